@@ -1,0 +1,2 @@
+Partial Class DataSet_Info
+End Class

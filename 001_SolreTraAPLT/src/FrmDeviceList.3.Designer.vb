@@ -1,0 +1,51 @@
+Partial Class FrmDeviceList
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents tlpMain As TableLayoutPanel
+    Friend WithEvents dgvMain As DataGridView
+    Friend WithEvents tlpBottomLine1 As TableLayoutPanel
+    Friend WithEvents btnSelectAll As Button
+    Friend WithEvents btnUnselectAll As Button
+    Friend WithEvents btnGetDeviceInfo As Button
+    Friend WithEvents btnDiscovery As Button
+    Friend WithEvents btnStop As Button
+    Friend WithEvents OpenFileDialog As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents DeviceList_BS As BindingSource
+    Friend WithEvents Utils_DS As Global.SolreTra.APLT.Utils_DS
+    Friend WithEvents dgvMain_BACnet_ID As DataGridViewTextBoxColumn
+    Friend WithEvents bgwGetControllerInfo As System.ComponentModel.BackgroundWorker
+    Friend WithEvents tsMain As ToolStrip
+    Friend WithEvents tsbImport As ToolStripButton
+    Friend WithEvents tsbExport As ToolStripButton
+    Friend WithEvents tsbAdd As ToolStripButton
+    Friend WithEvents tssSep1 As ToolStripSeparator
+    Friend WithEvents tsbDelete As ToolStripButton
+    Friend WithEvents tssSep2 As ToolStripSeparator
+    Friend WithEvents TslView As ToolStripLabel
+    Friend WithEvents TscViewCombo As ToolStripComboBox
+    Friend WithEvents btnValidate As Button
+    Friend WithEvents ContextMenu_BoolColumn As ContextMenuStrip
+    Friend WithEvents tsmCheckSelected As ToolStripMenuItem
+    Friend WithEvents ContextMenu_CAFColumn As ContextMenuStrip
+    Friend WithEvents tsmCheckAll As ToolStripMenuItem
+    Friend WithEvents tssCheckSep1 As ToolStripSeparator
+    Friend WithEvents tsmUncheckSelected As ToolStripMenuItem
+    Friend WithEvents tsmUncheckAll As ToolStripMenuItem
+    Friend WithEvents tssCAFFilename_Sep1 As ToolStripSeparator
+    Friend WithEvents tsmCAF_ClearSelected As ToolStripMenuItem
+    Friend WithEvents tsmCAF_ClearAll As ToolStripMenuItem
+    Friend WithEvents tsmCAF_Copy As ToolStripMenuItem
+    Friend WithEvents tsmCAF_Paste As ToolStripMenuItem
+    Friend WithEvents tssCAFFilename_Sep2 As ToolStripSeparator
+    Friend WithEvents tsmCAF_BrowseFilename As ToolStripMenuItem
+    Friend WithEvents TssSep3 As ToolStripSeparator
+    Friend WithEvents TsbShowLog As ToolStripButton
+    Friend WithEvents tsbEdit As ToolStripButton
+    Friend WithEvents tsdUtility As ToolStripDropDownButton
+    Friend WithEvents mnuDelete As ToolStripMenuItem
+    Friend WithEvents ContextMenu_TextColumn As ContextMenuStrip
+    Friend WithEvents TsmText_Copy As ToolStripMenuItem
+    Friend WithEvents TsmText_Paste As ToolStripMenuItem
+    Friend WithEvents TssText_Sep1 As ToolStripSeparator
+    Friend WithEvents TsmText_ClearSelected As ToolStripMenuItem
+End Class

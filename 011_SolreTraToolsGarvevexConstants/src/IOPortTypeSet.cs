@@ -1,0 +1,11 @@
+namespace SolreTra.Tools.Garvevex.Constants
+{
+    /// <summary>
+    /// Zero is Input, so an unset port reads as an input.
+    /// </summary>
+    public enum IOPortTypeSet : ushort
+    {
+        Input = 0,
+        Output = 1
+    }
+}

@@ -1,0 +1,9 @@
+namespace Evvedor.Service.LicenseService.Common
+{
+    /// <summary>
+    /// API, Machine related information.
+    /// </summary>
+    public class ApplicationConnection
+    {
+    }
+}

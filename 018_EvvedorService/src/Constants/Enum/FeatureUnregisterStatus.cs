@@ -1,0 +1,12 @@
+namespace Evvedor.Service.Constants.Enum;
+
+/// <summary>
+/// Implicit values 0 to 2, so default(FeatureUnregisterStatus) is FeatureNotFound. Reordering
+/// changes the numbers.
+/// </summary>
+public enum FeatureUnregisterStatus
+{
+	FeatureNotFound,
+	FeatureRemoved,
+	FeatureHistoryFound
+}

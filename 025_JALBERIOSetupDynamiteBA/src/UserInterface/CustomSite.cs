@@ -1,0 +1,12 @@
+using JALBERIO.Setup.Stick;
+using JALBERIO.Setup.Stick.UI;
+
+namespace JALBERIO.Setup.DynamiteBA.UserInterface
+{
+    /// <summary>
+    /// Marker view data with no members.
+    /// </summary>
+    public class CustomSite : IViewData
+    {
+    }
+}

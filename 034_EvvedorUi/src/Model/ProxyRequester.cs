@@ -1,0 +1,18 @@
+namespace Evvedor.Ui.Model
+{
+    /// <summary>
+    /// Represent the module.
+    /// </summary>
+    public enum ProxyRequester
+    {
+        /// <summary>
+        /// License module.
+        /// </summary>
+        LicenseModule,
+
+        /// <summary>
+        /// Update module.
+        /// </summary>
+        UpdateModule
+    }
+}

@@ -1,0 +1,33 @@
+using System.Numerics;
+using System.Xml;
+using SolreTra.Tools.Useful.DataStructures;
+using SolreTra.Tools.Useful.Collections;
+using SolreTra.Tools.Garvevex.Constants;
+using SolreTra.Tools.Garvevex.Classes.Helpers;
+
+namespace SolreTra.Tools.Garvevex.Classes.Elements
+ {
+    /// <summary>
+    /// Tag "bits". Set is stored as the "set" attribute through the EnumSet handler itself, with no
+    /// int cast. ToNode writes back every attribute, not a chosen subset.
+    /// </summary>
+    [ElementName("bits", false)]        // must be an exact match
+    public class Bits : ClassDataElementWithContent, IValue // mask structure
+     {
+        // CUSTOM PROPERTIES
+
+        public EnumSet? Set { get => AttributePropertyHandler<EnumSet>.Get("set", this); set => AttributePropertyHandler<EnumSet>.Set("set", this, value); }
+
+        // PRIMARY CONSTRUCTORS
+
+        public Bits(out Future<ClassDataElement> parentFuture, EnumSet? set, string content) : base(out parentFuture, content) => Set = set;
+
+        // XML CONSTRUCTORS
+
+        public Bits(ClassDataElement parent, Useful.DataStructures.DomNode node) : base(parent, node) { } // This method is the same for all subclasses
+
+        // OVERRIDES
+
+        public override Useful.DataStructures.DomNode ToNode() => new Useful.DataStructures.DomNode(Useful.Xml.DomConstants.JalberioNamespace + ElementName, Attributes, Content);
+    }
+}

@@ -1,0 +1,10 @@
+namespace SolreTra.Tools.Useful.Common
+{
+    /// <summary>
+    /// The copy also duplicates the contents, unlike IShallowCopyable.Copy.
+    /// </summary>
+    public interface IDeepCopyable<out T>
+    {
+        T DeepCopy();
+    }
+}

@@ -1,0 +1,11 @@
+namespace SolreTra.Tools.Validations
+{
+    /// <summary>
+    /// Level of a failure, set once when it is created.
+    /// </summary>
+    public enum Severity
+    {
+        Error,
+        Warning
+    }
+}

@@ -1,0 +1,13 @@
+namespace SolreTra.Tools.Garvevex.DeviceMessaging
+{
+    /// <summary>
+    /// Numbering is implicit from 0, so inserting a member shifts every later value.
+    /// </summary>
+    public enum TransferToDeviceType
+    {
+        FixedFiles,
+        BackgroundAndSwitch,
+        Netsensor,
+        None
+    }
+}

@@ -1,0 +1,10 @@
+namespace JALBERIO.Setup.Stick.Validation.RegularExpressions
+{
+    public interface IExpression
+    {
+        /// <summary>
+        /// Holds the regular-expression pattern text.
+        /// </summary>
+        string Expression { get; }
+    }
+}
