@@ -96,12 +96,12 @@ namespace SolreTra.Tools.Packaging.Bundles
         /// </summary>
         public byte[] SignHash(byte[] hash)
         {
-            return rsa.SignHash(hash, "SHA256");
+            return rsa.SignHash(hash, CryptoConfig.MapNameToOID("SHA256"));
         }
 
         public bool VerifyHash(byte[] hash, byte[] signature)
         {
-            return rsa.VerifyHash(hash, "SHA256", signature);
+            return rsa.VerifyHash(hash, CryptoConfig.MapNameToOID("SHA256"), signature);
         }
 
         public RsaCertificate GetPublicCertificate()

@@ -26,6 +26,7 @@ namespace Garvevex.Components.Soap
         /// </summary>
         Task<XDocument> Send(string webServiceUrl, SoapEnvelope envelope, IEnumerable<RequestHeader> headers);
         Task<XDocument> Send(string webServiceUrl, SoapEnvelope envelope, IEnumerable<RequestHeader> headers, CancellationToken? cancellationToken);
+        Task<XDocument> Send(string webServiceUrl, SoapEnvelope envelope, IEnumerable<RequestHeader> headers, CancellationToken? cancellationToken, LogLevel? request, LogLevel? receive);
         Task<XDocument> Send(string webServiceUrl, SoapEnvelope envelope, IEnumerable<RequestHeader> headers, CancellationToken? cancellationToken, LogLevel? request, LogLevel? receive, LogLevel? exception);
     }
 }

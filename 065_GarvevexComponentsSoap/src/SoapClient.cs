@@ -172,6 +172,12 @@ namespace Garvevex.Components.Soap
         }
 
         /// <inheritdoc/>
+        public async Task<XDocument> Send(string webServiceUrl, SoapEnvelope envelope, IEnumerable<RequestHeader> headers, CancellationToken? cancellationToken, LogLevel? request, LogLevel? receive)
+        {
+            return await Send(webServiceUrl, envelope, headers, cancellationToken, request, receive, null);
+        }
+
+        /// <inheritdoc/>
         public async Task<XDocument> Send(string webServiceUrl, SoapEnvelope envelope, IEnumerable<RequestHeader> headers, CancellationToken? cancellationToken, LogLevel? request, LogLevel? receive, LogLevel? exception)
         {
             using (UseLogging(request, receive, exception))

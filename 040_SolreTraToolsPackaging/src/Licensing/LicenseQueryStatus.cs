@@ -24,6 +24,15 @@ namespace SolreTra.Tools.Packaging.Licensing
         /// <summary>
         /// The license source is currently unavailable for checking license status.
         /// </summary>
-        ServiceUnavailable
+        ServiceUnavailable,
+
+        /// <summary>
+        /// The names a licence source of the APLT answers with; each is one of the states above.
+        /// </summary>
+        OK = Licensed,
+        NotLicensed = NotPresent,
+        NotRecognized = NotPresent,
+        Unlicensed = NotPresent,
+        LostLicense = Expired
     }
 }

@@ -209,7 +209,7 @@ namespace SolreTra.Tools.Useful.Collections
             // Methods
 
             ICollection<TKey> IDictionary<TKey, TValue>.Keys => ((IDictionary<TKey, TValue>)forward).Keys;
-            ICollection<TValue> IDictionary<TKey, TValue>.Values => forward.Values;
+            public ICollection<TValue> Values => forward.Values;
             bool ICollection<KeyValuePair<TKey, TValue>>.IsReadOnly => forward.IsReadOnly;
 
             public void Add(TKey key, TValue value)

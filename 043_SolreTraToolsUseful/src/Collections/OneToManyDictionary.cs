@@ -187,14 +187,14 @@ namespace SolreTra.Tools.Useful.Collections
             return changed;
         }
 
-        public bool AddRange(params (TKey key, TValue value)[] pairs)
+        public bool AddRange(params (TKey Key, TValue Value)[] pairs)
         {
             pairs.ThrowOnNullArgument(nameof(pairs));
 
             var changed = false;
             foreach (var pair in pairs)
             {
-                changed |= this.Add(pair.key, pair.value);
+                changed |= this.Add(pair.Key, pair.Value);
             }
 
             return changed;

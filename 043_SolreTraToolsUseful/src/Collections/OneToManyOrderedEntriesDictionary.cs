@@ -213,10 +213,10 @@ namespace SolreTra.Tools.Useful.Collections {
     /// <exception cref="ArgumentNullException">
     ///   <paramref name="pairs" /> is <see langword="null" />.
     /// </exception>
-    public void AddRange(params (TKey key, TValue value)[] pairs) {
+    public void AddRange(params (TKey Key, TValue Value)[] pairs) {
       pairs.ThrowOnNullArgument(nameof(pairs));
       foreach (var pair in pairs) {
-        Add(pair.key, pair.value);
+        Add(pair.Key, pair.Value);
       }
     }
 

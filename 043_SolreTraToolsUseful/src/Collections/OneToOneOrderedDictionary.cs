@@ -1,5 +1,6 @@
 using SolreTra.Tools.Useful.Common;
 using SolreTra.Tools.Useful.Exceptions;
+using SolreTra.Tools.Useful.Extensions;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
 using System;
 using System.Collections;
@@ -278,7 +279,7 @@ namespace SolreTra.Tools.Useful.Collections
                 }
                 return subset;
             }
-            else if (keyOrder == SubsetKeyOrder.OriginalOrder)
+            else if (keyOrder == SubsetKeyOrder.SourceCollectionOrder)
             {
                 // OriginalOrder walks this dictionary and keeps matching keys, so the result keeps
                 // this dictionary's order; duplicates in keys are ignored.

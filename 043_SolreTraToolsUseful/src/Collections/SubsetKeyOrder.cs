@@ -6,6 +6,11 @@ namespace SolreTra.Tools.Useful.Collections
     public enum SubsetKeyOrder
     {
         SourceCollectionOrder,
-        RequestedOrder
+        RequestedOrder,
+
+        // Other names the callers use for the source order.
+        SuperSet = SourceCollectionOrder,
+        Retain = SourceCollectionOrder,
+        KeepExtrasInOrder = SourceCollectionOrder
     }
 }

@@ -288,7 +288,7 @@ namespace SolreTra.Tools.Useful.DataStructures
 
                 return result;
             }
-            else if (keyOrder == SubsetKeyOrder.SourceOrder)
+            else if (keyOrder == SubsetKeyOrder.SourceCollectionOrder)
             {
                 // SourceOrder walks this collection's order and keeps only non-namespaced names
                 // whose local name is in the requested set, matching what string lookups elsewhere
@@ -355,7 +355,7 @@ namespace SolreTra.Tools.Useful.DataStructures
 
                 return result;
             }
-            else if (keyOrder == SubsetKeyOrder.SourceOrder)
+            else if (keyOrder == SubsetKeyOrder.SourceCollectionOrder)
             {
                 var result = new DomNodeAttributesCollection();
                 // DomName equality here includes the namespace, so only exact names are selected.
@@ -528,7 +528,7 @@ namespace SolreTra.Tools.Useful.DataStructures
         /// </summary>
         [DebuggerDisplay("Count = {Count}")]
         [DebuggerTypeProxy(typeof(DomNodeAttributesKeyCollectionDebugView))]
-        public class DomNodeAttributesKeyCollection : IIndexableEnumerable<DomName>
+        public class DomNodeAttributesKeyCollection : IIndexableEnumerable<DomName>, IReorderable<DomName>
         {
             /// <summary>
             /// The owning collection; all operations go back to it so the view never holds stale
@@ -606,7 +606,7 @@ namespace SolreTra.Tools.Useful.DataStructures
                 // empty collection reports a range error instead of allocating storage.
                 if (!this.Source.IsInitialized)
                 {
-                    _ = Ensure.IndexInCollection(nameof(index), index, 0);
+                    Ensure.IndexInCollection(nameof(index), index, 0);
                 }
 
                 // Only reached uninitialized if the check above did not throw; the access through
@@ -668,7 +668,7 @@ namespace SolreTra.Tools.Useful.DataStructures
             {
                 if (!this.Source.IsInitialized)
                 {
-                    _ = Ensure.IndexInCollection(nameof(index), index, 0);
+                    Ensure.IndexInCollection(nameof(index), index, 0);
                 }
 
                 this.Source.Data.Keys.MoveIndexToFirst(index);
@@ -712,7 +712,7 @@ namespace SolreTra.Tools.Useful.DataStructures
             {
                 if (!this.Source.IsInitialized)
                 {
-                    _ = Ensure.IndexInCollection(nameof(index), index, 0);
+                    Ensure.IndexInCollection(nameof(index), index, 0);
                 }
 
                 this.Source.Data.Keys.MoveIndexToLast(index);
@@ -738,7 +738,7 @@ namespace SolreTra.Tools.Useful.DataStructures
             {
                 if (!this.Source.IsInitialized)
                 {
-                    _ = Ensure.IndexInCollection(nameof(index), index, 0);
+                    Ensure.IndexInCollection(nameof(index), index, 0);
                 }
 
                 this.Source.Data.Keys.RemoveAt(index);

@@ -269,7 +269,7 @@ namespace SolreTra.Tools.Useful.DataStructures
         /// </summary>
         public override string ToString()
         {
-            return  String.Join(",", this.Ranges.ToArray());
+            return  String.Join(",", (object[])this.Ranges.ToArray());
         }
     }
 }

@@ -52,7 +52,7 @@ namespace SolreTra.Tools.Useful.Exceptions
         /// <param name="lowerLimit"><see cref="LowerLimit"/></param>
         /// <param name="upperLimit"><see cref="UpperLimit"/></param>
         /// <inheritdoc />
-        public ArgumentValueOutOfRangeException(string parameterName, T value, Optional<ViolatedBoundary> violatedBoundary, Optional<T> lowerLimit, Optional<T> upperLimit, string message)
+        public ArgumentValueOutOfRangeException(string parameterName, T value, Optional<ViolatedBoundary> violatedBoundary = null, Optional<T> lowerLimit = null, Optional<T> upperLimit = null, string message = null)
             : base(message)
         {
             // No check is made that the limits agree with violatedBoundary or with value; the

@@ -144,7 +144,7 @@ namespace SolreTra.Tools.Useful.Exceptions
         /// <param name="count">The size of the collection that the index is associated with (the indices are thus checked against the count).</param>
         /// <param name="includeCountInRange">Whether or not to include count (<paramref name="count"/>) as an acceptable value.</param>
         /// <exception cref="ArgumentValueOutOfRangeException{T}">Thrown when the given <paramref name="index"/> is invalid.</exception>
-        public static void IndexInCollection(string parameterName, int index, int count, bool includeCountInRange)
+        public static void IndexInCollection(string parameterName, int index, int count, bool includeCountInRange = false)
         {
             // Valid range is [0, count) or, with includeCountInRange, [0, count]; the latter suits
             // insert positions.

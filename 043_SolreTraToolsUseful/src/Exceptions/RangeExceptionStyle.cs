@@ -9,6 +9,10 @@ namespace SolreTra.Tools.Useful.Exceptions
         GreaterThanLessThan = 0,
 
         /// <summary>Only uses the Valid Range constructor parameter to generate the exception message.</summary>
-        DescriptorOnly = 1
+        DescriptorOnly = 1,
+
+        // Other names the callers use for the same styles.
+        Value = GreaterThanLessThan,
+        Description = DescriptorOnly
     }
 }

@@ -6,6 +6,17 @@ namespace SolreTra.Tools.Useful.Extensions
     public enum ParseFailureHandlingOptions
     {
         ReturnDefault,
-        ThrowException
+        ThrowException,
+
+        // Other names the callers use for the same two choices.
+        ReturnDefaultType = ReturnDefault,
+        ReturnZero = ReturnDefault,
+        Null = ReturnDefault,
+        LogFailureAndContinue = ReturnDefault,
+        ThrowNewException = ThrowException,
+        ThrowError = ThrowException,
+        Exception = ThrowException,
+        // 005 Caf wraps these calls in Helpers.ThrowOnFailure, which needs the failure thrown.
+        ReturnInvalid = ThrowException
     }
 }

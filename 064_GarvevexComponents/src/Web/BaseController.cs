@@ -104,9 +104,9 @@ namespace Garvevex.Components.Web
         {
             // GetType() returns the concrete controller type even while the base constructor runs,
             // so the logger category is the derived controller's assembly name.
-            return new LoggerFactory()
+            return LoggerFactory.Create(builder => builder
                 .AddConsole()
-                .AddDebug()
+                .AddDebug())
                 .CreateLogger(System.Reflection.Assembly.GetAssembly(GetType()).GetName().Name);
         }
 

@@ -34,6 +34,15 @@ namespace Garvevex.Components.Soap.Containers
         }
 
         /// <summary>
+        /// Initializes a new instance of the <see cref="SoapBody"/> class.
+        /// </summary>
+        /// <param name="element">The element to wrap the data.</param>
+        public SoapBody(XElement element) : this(new[] { element }, null, null)
+        {
+
+        }
+
+        /// <summary>
         /// Gets the wrapping elements collection.
         /// </summary>
         public IReadOnlyList<XElement> Elements { get; }

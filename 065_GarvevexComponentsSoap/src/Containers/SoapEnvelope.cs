@@ -122,6 +122,17 @@ namespace Garvevex.Components.Soap.Containers
         /// <summary>
         /// Creates a new instance of the <see cref="SoapEnvelope"/> class.
         /// </summary>
+        /// <param name="header">A header for the envelope.</param>
+        /// <param name="body">A body for the envelope.</param>
+        /// <returns>A new instance of the <see cref="SoapEnvelope"/> class.</returns>
+        public static SoapEnvelope Create(SoapHeader? header, SoapBody body)
+        {
+            return Create(header, body, null, null);
+        }
+
+        /// <summary>
+        /// Creates a new instance of the <see cref="SoapEnvelope"/> class.
+        /// </summary>
         /// <param name="body">A body for the envelope.</param>
         /// <returns>A new instance of the <see cref="SoapEnvelope"/> class.</returns>
         public static SoapEnvelope Create(SoapBody body)

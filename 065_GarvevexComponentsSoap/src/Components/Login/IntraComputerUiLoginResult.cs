@@ -14,7 +14,7 @@ namespace Garvevex.Components.Soap.Components.Login
     public IntraComputerUiLoginResult(String? namespaceUri, String securityToken)
     {
       // The token must parse as XML, because ToXml embeds it as a parsed element.
-      if(!XmlHelper.TryParseXml(securityToken, out _))
+      if(!XmlHelper.TryParseXml(securityToken, out XElement? _))
         throw new SoapException(SoapErrors.InvalidLoginResultSecurityToken);
 
       NamespaceUri = namespaceUri;
@@ -28,7 +28,7 @@ namespace Garvevex.Components.Soap.Components.Login
 
     public IntraComputerUiLoginResult(String? namespaceUri, String securityToken, Int32 userId, String userName, String? hostName, Boolean? fipsEnabled)
     {
-      if(!XmlHelper.TryParseXml(securityToken, out _))
+      if(!XmlHelper.TryParseXml(securityToken, out XElement? _))
         throw new SoapException(SoapErrors.InvalidLoginResultSecurityToken);
 
       if(String.IsNullOrWhiteSpace(userName))

@@ -18,7 +18,7 @@ namespace Garvevex.Components.Soap.Components.Login
 
       // The properties are assigned before this check, but a failure throws, so no object is ever
       // returned with an invalid token.
-      if(!XmlHelper.TryParseXml(securityToken, out _))
+      if(!XmlHelper.TryParseXml(securityToken, out XElement? _))
         throw new SoapException(SoapErrors.InvalidLoginResultSecurityToken);
 
       User = user ?? throw new SoapException(SoapErrors.EmptyUser);
