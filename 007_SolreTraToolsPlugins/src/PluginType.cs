@@ -18,6 +18,11 @@ namespace SolreTra.Tools.Plugins
         /// <summary>
         /// Fix plugin. Validation type plugin should implement corresponding fix plugin to be able to fix errors
         /// </summary>
-        Fix = 3
+        Fix = 3,
+
+        /// <summary>
+        /// Plugin kept as one instance for its host
+        /// </summary>
+        Singleton = 4
     }
 }

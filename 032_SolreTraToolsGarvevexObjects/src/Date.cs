@@ -179,7 +179,7 @@ namespace SolreTra.Tools.Garvevex.Objects
                 // Parse failures throw a plain Exception. The constructor checks the year again,
                 // so "1800.*.*.*" throws and "2155.*.*.*" becomes any year, like "*"; "255" in the
                 // other fields also becomes null.
-                if (!components[0].TryToUInt16(ref year))
+                if (!components[0].TryToUInt16(out year))
                     throw new System.Exception("Unable to parse the year in the given date.");
 
                 isYear = true;
@@ -187,7 +187,7 @@ namespace SolreTra.Tools.Garvevex.Objects
 
             if (components[1] != "*")
             {
-                if (!components[1].TryToByte(ref month))
+                if (!components[1].TryToByte(out month))
                     throw new System.Exception("Unable to parse the month in the given date.");
 
                 isMonth = true;
@@ -195,7 +195,7 @@ namespace SolreTra.Tools.Garvevex.Objects
 
             if (components[2] != "*")
             {
-                if (!components[2].TryToByte(ref day))
+                if (!components[2].TryToByte(out day))
                     throw new System.Exception("Unable to parse the day in the given date.");
 
                 isDay = true;
@@ -203,7 +203,7 @@ namespace SolreTra.Tools.Garvevex.Objects
 
             if (components[3] != "*")
             {
-                if (!components[3].TryToByte(ref dow))
+                if (!components[3].TryToByte(out dow))
                     throw new System.Exception("Unable to parse the day of the week in the given date.");
 
                 isDOW = true;

@@ -9,6 +9,7 @@ using SolreTra.Tools.Validations;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using Property = SolreTra.Tools.Garvevex.Objects.Elements.Property;
 
 namespace SolreTra.Tools.Garvevex.Objects
 {

@@ -6,6 +6,7 @@ using SolreTra.Tools.Garvevex.Classes.Elements;
 using SolreTra.Tools.Garvevex.Objects.Elements;
 using SolreTra.Tools.Garvevex.Objects.Global;
 using SolreTra.Tools.Garvevex.Objects.PropertyHandlers;
+using IValue = SolreTra.Tools.Garvevex.Classes.Elements.IValue;
 
 namespace SolreTra.Tools.Garvevex.Objects
 {

@@ -658,7 +658,7 @@ namespace SolreTra.Tools.Garvevex.Objects
                             p
                                 .Data
                                 ?.Value
-                                as BACoid;
+                                as Elements.BACoid;
 
                     if (valueAsBACoid != null)
                     {
@@ -942,7 +942,7 @@ namespace SolreTra.Tools.Garvevex.Objects
             {
                 var
                     baId =
-                        property.Data?.Value as BACoid;
+                        property.Data?.Value as Elements.BACoid;
 
                 if (baId != null)
                 {

@@ -45,7 +45,7 @@ namespace SolreTra.Tools.Garvevex.Objects
         {
             return !(a == b);
         }
-        public override Boolean Equals(Object obj)
+        public override Boolean Equals(object obj)
         {
             return obj is Time && (Time)obj == this;
         }

@@ -95,11 +95,11 @@ namespace SolreTra.Tools.Garvevex.Classes.Elements
             if (this.UniqueProperty == null)
             {
                 // Unlike Array and BitsProperty, the name gets no namespace prefix here.
-                return new DomNode(ElementName, this.Attributes);
+                return new DomNode(DomName.Get(ElementName), this.Attributes);
             }
             else
             {
-                return new DomNode(ElementName, this.Attributes, new DomNode[] { UniqueProperty.ToNode() });
+                return new DomNode(DomName.Get(ElementName), this.Attributes, new DomNode[] { UniqueProperty.ToNode() });
             }
         }
     }

@@ -32,11 +32,11 @@ namespace SolreTra.Tools.Garvevex.Classes.Elements
 
         // XML CONSTRUCTORS
 
-        public BacOId(ClassDataElement parent, Useful.DataStructures.DomNode node) : base(parent, node) { } // This method is the same for all subclasses
+        public BacOId(ClassDataElement parent, Tools.Useful.DataStructures.DomNode node) : base(parent, node) { } // This method is the same for all subclasses
 
         // OVERRIDES
 
-        public override Useful.DataStructures.DomNode ToNode() => new Useful.DataStructures.DomNode(Useful.Xml.DomConstants.JalberioNamespace + ElementName, Attributes.Subset(default(SubsetKeyOrder),
-                Useful.DataStructures.DomNamespace.None.GetName("id"), Useful.Xml.DomConstants.Nil), Content);
+        public override Tools.Useful.DataStructures.DomNode ToNode() => new Tools.Useful.DataStructures.DomNode(Useful.Xml.DomConstants.JalberioNamespace + ElementName, Attributes.Subset(default(SubsetKeyOrder),
+                Tools.Useful.DataStructures.DomNamespace.None.GetName("id"), Useful.Xml.DomConstants.Nil), Content);
     }
 }

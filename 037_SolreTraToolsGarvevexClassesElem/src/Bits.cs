@@ -24,10 +24,10 @@ namespace SolreTra.Tools.Garvevex.Classes.Elements
 
         // XML CONSTRUCTORS
 
-        public Bits(ClassDataElement parent, Useful.DataStructures.DomNode node) : base(parent, node) { } // This method is the same for all subclasses
+        public Bits(ClassDataElement parent, Tools.Useful.DataStructures.DomNode node) : base(parent, node) { } // This method is the same for all subclasses
 
         // OVERRIDES
 
-        public override Useful.DataStructures.DomNode ToNode() => new Useful.DataStructures.DomNode(Useful.Xml.DomConstants.JalberioNamespace + ElementName, Attributes, Content);
+        public override Tools.Useful.DataStructures.DomNode ToNode() => new Tools.Useful.DataStructures.DomNode(Useful.Xml.DomConstants.JalberioNamespace + ElementName, Attributes, Content);
     }
 }

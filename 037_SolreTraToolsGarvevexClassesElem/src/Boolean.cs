@@ -13,7 +13,7 @@ namespace SolreTra.Tools.Garvevex.Classes.Elements
     public class Boolean : ClassDataElementWithContent, IValue // boolean structure referred to as just a data type
      {
         // Constructors
-        public Boolean(ClassDataElement parent, Useful.DataStructures.DomNode node) : base(parent, node) { } // This method is the same for all classes and subclasses
+        public Boolean(ClassDataElement parent, Tools.Useful.DataStructures.DomNode node) : base(parent, node) { } // This method is the same for all classes and subclasses
 
         /// <summary>
         /// The bool is stored as text content: true becomes "1" and false "0". This constructor
@@ -22,6 +22,6 @@ namespace SolreTra.Tools.Garvevex.Classes.Elements
         public Boolean(out Future<ClassDataElement> parentFuture, bool content) : base(out parentFuture, content ? "1" : "0") {  }
 
         // Overrides
-        public override Useful.DataStructures.DomNode ToNode() => new Useful.DataStructures.DomNode(Useful.Xml.DomConstants.JalberioNamespace + ElementName, Attributes.Subset(default(SubsetKeyOrder), Useful.Xml.DomConstants.Nil), Content);
+        public override Tools.Useful.DataStructures.DomNode ToNode() => new Tools.Useful.DataStructures.DomNode(Useful.Xml.DomConstants.JalberioNamespace + ElementName, Attributes.Subset(default(SubsetKeyOrder), Useful.Xml.DomConstants.Nil), Content);
     }
 }

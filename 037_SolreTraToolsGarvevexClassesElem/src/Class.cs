@@ -18,7 +18,7 @@ namespace SolreTra.Tools.Garvevex.Classes.Elements
 
         // XML CONSTRUCTORS
 
-        public Class(ClassDataElement parent, Useful.DataStructures.DomNode node) : base(parent, node) { } // This method is the same for all subclasses
+        public Class(ClassDataElement parent, Tools.Useful.DataStructures.DomNode node) : base(parent, node) { } // This method is the same for all subclasses
 
         // PRIMARY CONSTRUCTORS
 
@@ -26,6 +26,6 @@ namespace SolreTra.Tools.Garvevex.Classes.Elements
 
         // OVERRIDES
 
-        public override Useful.DataStructures.DomNode ToNode() => new Useful.DataStructures.DomNode(Useful.Xml.DomConstants.JalberioNamespace + ElementName, Attributes);
+        public override Tools.Useful.DataStructures.DomNode ToNode() => new Tools.Useful.DataStructures.DomNode(Useful.Xml.DomConstants.JalberioNamespace + ElementName, Attributes);
     }
 }

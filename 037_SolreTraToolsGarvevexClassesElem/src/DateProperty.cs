@@ -1,7 +1,7 @@
 using Useful = SolreTra.Tools.Useful;
 using JToMetConstants = SolreTra.Tools.Garvevex.Constants;
 using DomNode = SolreTra.Tools.Useful.DataStructures.DomNode;
-using Future = SolreTra.Tools.Garvevex.Classes.Helpers.Future<SolreTra.Tools.Garvevex.Classes.ClassDataElement>;
+using Future = SolreTra.Tools.Garvevex.Classes.Helpers.Future<SolreTra.Tools.Garvevex.Classes.Elements.ClassDataElement>;
 using SolreTra.Tools.Garvevex.Useful.Xml;
 
 namespace SolreTra.Tools.Garvevex.Classes.Elements

@@ -9,8 +9,7 @@ using SolreTra.Tools.Useful.DataStructures;
 namespace SolreTra.Tools.Garvevex.Classes.Elements
 {
     [ElementName("dictionary", false)]
-    public class Dictionary<T> : ClassDataElement
-        where T : ClassDataElement
+    public class Dictionary : ClassDataElement
     {
         public EnumSet? Set
         {

@@ -4,7 +4,7 @@ using JToMetClasses = SolreTra.Tools.Garvevex.Classes;
 using Constants = SolreTra.Tools.Garvevex.Constants;
 using JToMetConstants = SolreTra.Tools.Garvevex.Constants;
 using DomNode = SolreTra.Tools.Useful.DataStructures.DomNode;
-using Future = SolreTra.Tools.Garvevex.Classes.Helpers.Future<SolreTra.Tools.Garvevex.Classes.ClassDataElement>;
+using Future = SolreTra.Tools.Garvevex.Classes.Helpers.Future<SolreTra.Tools.Garvevex.Classes.Elements.ClassDataElement>;
 using SolreTra.Tools.Useful.Collections;
 using SolreTra.Tools.Garvevex.Useful.Xml;
 
@@ -31,7 +31,7 @@ namespace SolreTra.Tools.Garvevex.Classes.Elements
 		/// <summary>
 		/// Gets or sets the text attribute
 		/// </summary>
-		public String Text
+		public string Text
 		{
 			get => StringAttributeHandler.Get( "text", this );
 			set => StringAttributeHandler.Set( "text", this, value );
@@ -53,7 +53,7 @@ namespace SolreTra.Tools.Garvevex.Classes.Elements
 		/// <param name="set"></param>
 		/// <param name="text"></param>
 		/// <param name="content"></param>
-		public Enum( out Future parentFuture, Constants.EnumSet? set, String text, string content ) : base( out parentFuture, content )
+		public Enum( out Future parentFuture, Constants.EnumSet? set, string text, string content ) : base( out parentFuture, content )
 		{
 			// Both arguments may be null and go to the setters unchanged. This happens after the
 			// base constructor has already stored the content.

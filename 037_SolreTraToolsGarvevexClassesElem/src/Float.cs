@@ -2,7 +2,7 @@ using System;
 using JToMet = SolreTra.Tools.Garvevex;
 using JToMetClasses = SolreTra.Tools.Garvevex.Classes;
 using DomNode = SolreTra.Tools.Useful.DataStructures.DomNode;
-using Future = SolreTra.Tools.Garvevex.Classes.Helpers.Future<SolreTra.Tools.Garvevex.Classes.ClassDataElement>;
+using Future = SolreTra.Tools.Garvevex.Classes.Helpers.Future<SolreTra.Tools.Garvevex.Classes.Elements.ClassDataElement>;
 using SolreTra.Tools.Useful.Collections;
 using SolreTra.Tools.Garvevex.Useful.Xml;
 

@@ -1,5 +1,4 @@
 using SolreTra.Tools.Garvevex.Classes.Helpers;
-using SolreTra.Tools.Garvevex.Constants.Exceptions;
 
 using SolreTra.Tools.Garvevex.Useful.Xml;
 

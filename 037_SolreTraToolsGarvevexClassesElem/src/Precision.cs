@@ -5,6 +5,7 @@ using SolreTra.Tools.Garvevex.Constants;
 using SolreTra.Tools.Garvevex.Useful.Xml;
 using SolreTra.Tools.Useful.Collections;
 using SolreTra.Tools.Useful.DataStructures;
+using SolreTra.Tools.Useful.Extensions;
 
 namespace SolreTra.Tools.Garvevex.Classes.Elements {
 	[ElementName("precision")]

@@ -6,6 +6,10 @@ namespace SolreTra.Tools.Validations
     public enum Severity
     {
         Error,
-        Warning
+        Warning,
+        Failure,
+        NonBlockingError,
+        Info,
+        Information = Info
     }
 }

@@ -1,4 +1,3 @@
-using SolreTra.Tools.Garvevex.Classes.Defaults;
 using SolreTra.Tools.Garvevex.Classes.Elements;
 using SolreTra.Tools.Garvevex.Constants;
 using SolreTra.Tools.Garvevex.Objects.Elements;
@@ -53,16 +52,16 @@ namespace SolreTra.Tools.Garvevex.Objects.Global
                 if (oldValue.Format == ReferenceFormat.FullyQualified)
                 {
                     if (!string.IsNullOrEmpty(oldValue.AsFullyQualifiedReference().Value))
-                        ReferenceMap.Remove(oldValue, propertyHandler, onlyCleanupValue: true);
+                        ReferenceMap.Remove(oldValue, propertyHandler, removeEmptyKey: true);
                 }
                 else if (oldValue.Format == ReferenceFormat.BACoid)
                 {
                     if (oldValue.AsBACoidReference().Value != BACoid.Default)
-                        ReferenceMap.Remove(oldValue, propertyHandler, onlyCleanupValue: true);
+                        ReferenceMap.Remove(oldValue, propertyHandler, removeEmptyKey: true);
                 }
                 else if (oldValue.Format == ReferenceFormat.ExternalBACoid)
                 {
-                    ReferenceMap.Remove(oldValue, propertyHandler, onlyCleanupValue: true);
+                    ReferenceMap.Remove(oldValue, propertyHandler, removeEmptyKey: true);
                 }
                 else
                 {
@@ -139,7 +138,7 @@ namespace SolreTra.Tools.Garvevex.Objects.Global
         /// </summary>
         public void RemoveHandler(IReferenceProperty handler, Reference currentValue)
         {
-            ReferenceMap.Remove(currentValue, handler, onlyCleanupValue: true);
+            ReferenceMap.Remove(currentValue, handler, removeEmptyKey: true);
         }
     }
 }

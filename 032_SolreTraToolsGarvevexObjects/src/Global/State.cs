@@ -2,10 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 
-using SolreTra.Tools.Literals;
 using SolreTra.Tools.Garvevex.Classes;
 using SolreTra.Tools.Garvevex.Classes.Elements;
-using SolreTra.Tools.Garvevex.Classes.Defaults;
 using SolreTra.Tools.Garvevex.Constants;
 using SolreTra.Tools.Garvevex.Objects.Elements;
 using SolreTra.Tools.Garvevex.Objects.PropertyHandlers;

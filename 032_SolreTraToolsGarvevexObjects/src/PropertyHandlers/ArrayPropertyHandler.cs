@@ -5,6 +5,7 @@ using SolreTra.Tools.Garvevex.Objects.Text;
 using SolreTra.Tools.Validations;
 using System;
 using System.Collections.Generic;
+using IValue = SolreTra.Tools.Garvevex.Objects.Elements.IValue;
 
 namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers {
 	/// <summary>
@@ -17,7 +18,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers {
 		#endregion
 
 		#region Constructors
-		public ArrayPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer valueContainer, Func<int, IValue> defaultElementFunc, State state) : base(parentHandler, property, indexer, valueContainer, defaultElementFunc, state) {
+		public ArrayPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer valueContainer, Func<int, Classes.Elements.IValue> defaultElementFunc, State state) : base(parentHandler, property, indexer, valueContainer, defaultElementFunc, state) {
 			// The size is read later through a cast to ArrayProperty, so any other property kind
 			// is rejected here.
 			if (!(property is ArrayProperty))
@@ -51,7 +52,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers {
 				Failure failure = new Failure(
 					"failure.array.less.than.size", Severity.NonBlockingError, State.Strings, this,
 					arrayProperty.Size,
-					((PropertyHandler)this).Value.Count
+					itemsCount
 				);
 				failures.Add(failure);
 			}
@@ -59,7 +60,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers {
 				Failure failure = new Failure(
 					"failure.array.greater.than.size", Severity.NonBlockingError, State.Strings, this,
 					arrayProperty.Size,
-					((PropertyHandler)this).Value.Count
+					itemsCount
 				);
 				failure.AddSuggestions(
 					new Suggestion(

@@ -10,8 +10,9 @@ using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
-using AttributeReference = SolreTra.Tools.Useful.AttributeReference;
+using AttributeReference = SolreTra.Tools.Garvevex.Objects.AttributeReference;
 using AttributeReferenceElement = SolreTra.Tools.Garvevex.Objects.Elements.AttributeReference;
+using IValue = SolreTra.Tools.Garvevex.Classes.Elements.IValue;
 
 namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers {
 	/// <summary>
@@ -67,7 +68,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers {
 		}
 
 		protected override ElementState ValueToElementState(AttributeReference value) {
-			if (value.Reference.Format == ReferenceFormat.ObjectName)
+			if (value.Reference.Format == ReferenceFormat.FullyQualified)
 			{
 				string refName = value.Reference.AsFullyQualifiedReference().Value;
 				return new ElementState(refName, new KeyValuePair<DomName, string>(IdAttributeName, ((int)value.Attribute).AsString()));
@@ -102,7 +103,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers {
 			// Obtain the class id from the linked attribute reference.
 			ClassSet? classId = null;
 			string refString = "";
-			if (Value.Reference.Format == ReferenceFormat.ObjectName)
+			if (Value.Reference.Format == ReferenceFormat.FullyQualified)
 			{
 				string refer = Value.Reference.AsFullyQualifiedReference().Value;
 				// An empty name counts as an unset reference and produces no failures.

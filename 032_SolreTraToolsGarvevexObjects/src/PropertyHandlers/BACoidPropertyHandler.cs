@@ -7,6 +7,7 @@ using SolreTra.Tools.Useful.Extensions;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
 using System.Collections.Generic;
 using System;
+using IValue = SolreTra.Tools.Garvevex.Classes.Elements.IValue;
 
 namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers {
 

@@ -10,6 +10,7 @@ using SolreTra.Tools.Garvevex.Constants;
 using SolreTra.Tools.Translations;
 using SolreTra.Tools.Useful.DataStructures;
 using SolreTra.Tools.Useful.Extensions;
+using IValue = SolreTra.Tools.Garvevex.Classes.Elements.IValue;
 
 namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers {
 
@@ -117,6 +118,23 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers {
 
       /// <inheritdoc cref="IPropertyHandler.HandlerType" />
       public override PropertyHandlerTypes HandlerType { get { return PropertyHandlerTypes.Bits; } }
+
+      /// <summary>
+      /// Gives the <see cref="EnumSet"/> if it can be determined, instead of throwing.
+      /// </summary>
+      public bool TryGetEnumSet(out EnumSet set)
+      {
+         try
+         {
+            set = EnumSet;
+            return true;
+         }
+         catch (Exception)
+         {
+            set = default(EnumSet);
+            return false;
+         }
+      }
 
       /// <summary>
       ///    The <see cref="EnumSet" /> that the value of this property represents.

@@ -25,6 +25,13 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers {
          property.ThrowOnNotNull(() => new ArgumentException("Argument property must be null.", nameof(property)));
       }
 
+      /// <summary>
+      /// The default comes from the class data; the property is not kept (a numeric handler passes its own).
+      /// </summary>
+      public BooleanPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, System.Func<int, Classes.Elements.IValue> defaultElementFunc, State state) :
+            base(parentHandler, null, indexer, objectValue, i => defaultElementFunc(i).As<Classes.Elements.Boolean>()?.Content.ToBoolean() ?? false, state) {
+      }
+
 
       protected override bool ElementToValue(ObjectElementWithContent content) {
          // The value is parsed through ToBoolean, whereas it is written as "1" or "0", so both

@@ -1,12 +1,12 @@
 using System;
 using System.Collections.Generic;
 
-using SolreTra.Garvevex.BasicServices;
 using SolreTra.Tools.Garvevex.Classes.Elements;
 using SolreTra.Tools.Garvevex.Objects.Elements;
 using SolreTra.Tools.Garvevex.Objects.Global;
 using SolreTra.Tools.Useful;
 using SolreTra.Tools.Validations;
+using IValue = SolreTra.Tools.Garvevex.Classes.Elements.IValue;
 
 
 namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers

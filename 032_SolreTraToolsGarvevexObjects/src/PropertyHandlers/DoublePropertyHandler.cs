@@ -1,6 +1,5 @@
 using System;
 
-using SolreTra.Garvevex.BasicServices;
 using SolreTra.Tools.Garvevex.Classes.Elements;
 using SolreTra.Tools.Garvevex.Objects.Elements;
 using SolreTra.Tools.Garvevex.Objects.Global;
@@ -21,6 +20,10 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 		public DoublePropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue,
 		                             State state) : base(parentHandler, property, indexer,
 		                                                           objectValue, i => 0d, state)
+		{}
+
+		public DoublePropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, System.Func<int, Classes.Elements.IValue> defaultElementFunc, State state) : base(parentHandler, property, indexer,
+		                                                           objectValue, i => defaultElementFunc(i).As<Classes.Elements.Double>()?.Content.ToDouble() ?? 0d, state)
 		{}
 
 		protected override Elements.Double CreateElement(IValueParent parentContainer, double value)

@@ -7,7 +7,6 @@ using SolreTra.Tools.Garvevex.Classes.Elements;
 using SolreTra.Tools.Garvevex.Constants;
 using SolreTra.Tools.Garvevex.Objects.Elements;
 using SolreTra.Tools.Garvevex.Objects.Global;
-using SolreTra.Tools.Garvevex.Objects.Resources.Enum;
 using SolreTra.Tools.Useful.DataStructures;
 using SolreTra.Tools.Useful.Extensions;
 using SolreTra.Tools.Validations;
@@ -32,7 +31,11 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         /// <param name="indexer">          The indexer.</param>
         /// <param name="objectValue">      The object value.</param>
         /// <param name="state">            (Immutable) the state.</param>
-        public EnumerationPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, State state) : base(parentHandler, property, indexer, objectValue, new Func<int, Enum>((i) => new Enum(0)), state)
+        public EnumerationPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, State state) : this(parentHandler, property, indexer, objectValue, _ => null, state)
+        {
+        }
+
+        public EnumerationPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, Func<int, Classes.Elements.IValue> defaultElementFunc, State state) : base(parentHandler, property as EnumerationProperty, indexer, objectValue, new Func<int, Enum>((i) => new Enum(defaultElementFunc(i).As<Classes.Elements.Enum>()?.Content.ToUInt16() ?? 0)), state)
         {
             //Used to grab the enum set of a parent
             var root = parentHandler;
@@ -152,11 +155,11 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 
                     // The size check applies only when the owning class marks the property with
                     // the "states" category.
-                    if (prop != null && prop.Parent.Attributes.TryGetValue("category", out category) && category == AttributeCategorySet.states.AsString())
+                    if (prop != null && prop.Parent.Attributes.TryGetValue("category", out category) && category == AttributeCategorySet.NumberOfStates.AsString())
                     {
                         // The value is read as dynamic so that it can be compared whatever numeric
                         // element type numberOfStates holds. A null value skips the check.
-                        dynamic categoryProperty = parent.Properties[AttributeSet.numberOfStates].Value;
+                        dynamic categoryProperty = parent.Properties[AttributeSet.NumberOfStates].Value;
                         if (categoryProperty != null && categoryProperty > State.Translation.GetSet((int)set).Size)
                         {
                             var failure = new Failure("failure.enum.set.size.less.than.state.size", Severity.Error, State.Strings, this, State.Translation.GetSet((int)set).Size, categoryProperty);
@@ -183,6 +186,23 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             {
                 EnumSet temp;
                 return TryGetEnumSet(out temp);
+            }
+        }
+
+        /// <summary>
+        /// Gives the <see cref="EnumSet"/> if it can be determined, instead of throwing.
+        /// </summary>
+        public bool TryGetEnumSet(out EnumSet set)
+        {
+            try
+            {
+                set = EnumSet;
+                return true;
+            }
+            catch (Exception)
+            {
+                set = default(EnumSet);
+                return false;
             }
         }
 

@@ -2,7 +2,6 @@ using System;
 using SolreTra.Tools.Garvevex.Classes.Elements;
 using SolreTra.Tools.Garvevex.Objects.Elements;
 using SolreTra.Tools.Garvevex.Objects.Global;
-using SolreTra.Tools.Garvevex.Objects.Resources.Float;
 using SolreTra.Tools.Translations;
 using SolreTra.Tools.Useful.Extensions;
 
@@ -16,6 +15,10 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         protected override int DigitsOfPrecision => 7;
 
         public FloatPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, State state) : base(parentHandler, property, indexer, objectValue, new Func<int, float>((i) => 0), state)
+        {
+        }
+
+        public FloatPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, System.Func<int, Classes.Elements.IValue> defaultElementFunc, State state) : base(parentHandler, property, indexer, objectValue, new Func<int, float>((i) => defaultElementFunc(i).As<Classes.Elements.Float>()?.Content.ToFloat() ?? 0), state)
         {
         }
 

@@ -4,6 +4,7 @@ using SolreTra.Tools.Garvevex.Objects.Global;
 using SolreTra.Tools.Validations;
 using System;
 using System.Collections.Generic;
+using IValue = SolreTra.Tools.Garvevex.Objects.Elements.IValue;
 
 namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 {

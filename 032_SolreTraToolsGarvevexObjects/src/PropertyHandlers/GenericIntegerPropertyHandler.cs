@@ -7,6 +7,7 @@ using SolreTra.Tools.Validations;
 using System;
 using System.Collections.Generic;
 using System.Diagnostics.CodeAnalysis;
+using IValue = SolreTra.Tools.Garvevex.Objects.Elements.IValue;
 
 namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 {
@@ -64,7 +65,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             // together.
             List<Failure> rvFailures = new();
 
-            NumericLimit? limit = Property?.Range;
+            Classes.Elements.Range? limit = Property?.Range;
 
             // Without a Range the property has no limits, and an empty list is returned.
             if( limit is not null )
@@ -99,7 +100,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                     Failure hLimitFailure = new( "failure.numeric.range.high.limit.exceeded", Severity.Error, State.Strings, this, hLimit );
 
                     hLimitFailure.AddSuggestions(
-                        new( "suggestion.numeric.range.set.value.to.high.limit", State.Strings, () => Value = ( T )Convert.ChangeType( hLimit, Value.GetType() ), hLimit )
+                        new Suggestion( "suggestion.numeric.range.set.value.to.high.limit", State.Strings, new Action( () => Value = ( T )Convert.ChangeType( hLimit, Value.GetType() ) ), hLimit )
                     );
 
                     rvFailures.Add( hLimitFailure );
@@ -113,7 +114,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                     Failure lLimitFailure = new( "failure.numeric.range.low.limit.exceeded", Severity.Error, State.Strings, this, lLimit );
 
                     lLimitFailure.AddSuggestions(
-                        new( "suggestion.numeric.range.set.value.to.low.limit", State.Strings, () => Value = ( T )Convert.ChangeType( lLimit, Value.GetType() ), lLimit )
+                        new Suggestion( "suggestion.numeric.range.set.value.to.low.limit", State.Strings, new Action( () => Value = ( T )Convert.ChangeType( lLimit, Value.GetType() ) ), lLimit )
                     );
 
                     rvFailures.Add( lLimitFailure );
@@ -131,7 +132,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                     if( lLimit != null )
                     {
                         zeroFailure.AddSuggestions(
-                            new( "suggestion.numeric.range.set.value.to.low.limit", State.Strings, () => Value = ( T )Convert.ChangeType( lLimit, Value.GetType() ), lLimit )
+                            new Suggestion( "suggestion.numeric.range.set.value.to.low.limit", State.Strings, new Action( () => Value = ( T )Convert.ChangeType( lLimit, Value.GetType() ) ), lLimit )
                         );
                     }
 

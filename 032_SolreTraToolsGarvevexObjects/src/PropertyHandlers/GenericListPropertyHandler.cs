@@ -173,7 +173,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                         elementExists = Optional<bool>.Defined(ValueContainer.Contains(Indexer));
 
                     if (!elementExists.Value)
-                        ValueContainer[Indexer] = OriginalElement;
+                        ValueContainer[Indexer] = (IValue)OriginalElement;
 
                     // The default count is captured on the first run. Redo and undo then work with
                     // the same number even if the default source would give a different one later.
@@ -308,7 +308,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                         elementExists = Optional<bool>.Defined(ValueContainer.Contains(Indexer));
 
                     if (!elementExists.Value)
-                        ValueContainer[Indexer] = OriginalElement;
+                        ValueContainer[Indexer] = (IValue)OriginalElement;
 
                     PropertyHandler propertyHandler;
                     // On the first run the handler creates the element and the created value is
@@ -351,7 +351,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                     elementExists = Optional<bool>.Defined(ValueContainer.Contains(Indexer));
 
                 if (!elementExists.Value)
-                    ValueContainer[Indexer] = OriginalElement;
+                    ValueContainer[Indexer] = (IValue)OriginalElement;
 
                 // A placeholder slot is inserted first and every later handler's Indexer is
                 // shifted up by one. Only then is the new handler created at the freed index.
@@ -407,7 +407,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                         elementExists = ValueContainer.Contains(Indexer);
 
                     if (!elementExists.Value)
-                        ValueContainer[Indexer] = OriginalElement;
+                        ValueContainer[Indexer] = (IValue)OriginalElement;
 
                     // Elements are deleted from the highest indexer down, so the index shifts done
                     // by RemovePropertyHandlerAtIndex do not disturb the indexers that are still
@@ -486,7 +486,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                         elementExists = ValueContainer.Contains(Indexer);
 
                     if (!elementExists.Value)
-                        ValueContainer[Indexer] = OriginalElement;
+                        ValueContainer[Indexer] = (IValue)OriginalElement;
 
                     OriginalElement.Insert(index, null);
                     for (var i = index; i < PropertyHandlers.Count; i++)
@@ -537,7 +537,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                         elementExists = ValueContainer.Contains(Indexer);
 
                     if (!elementExists.Value)
-                        ValueContainer[Indexer] = OriginalElement;
+                        ValueContainer[Indexer] = (IValue)OriginalElement;
 
                     RemovePropertyHandlerAtIndex(index);
                     OriginalElement.Delete(index);
@@ -601,7 +601,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             }
 
             if (optionalParentElement != null)
-                optionalParentElement.Value = newObjectValue;
+                optionalParentElement.Value = (IValue)newObjectValue;
 
             return newObjectValue;
         }
@@ -619,7 +619,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                 handler.Unregister();
                 var valueParent = container.CreateValueParent(i);
                 var newObjectValue = handler.GetDefaultElement(valueParent);
-                valueParent.Value = newObjectValue;
+                valueParent.Value = (IValue)newObjectValue;
             }
 
             return (ObjectElement)container;
@@ -739,7 +739,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             public void ForEachValue<T>(Action<T> action)
             {
                 for (var i = 0; i < Count; i++)
-                    action(this[i].Value);
+                    action((T)this[i].Value);
             }
 
             public void ForEach(Action<PropertyHandler> action)

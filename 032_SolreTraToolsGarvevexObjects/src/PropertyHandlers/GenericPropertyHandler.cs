@@ -5,6 +5,7 @@ using SolreTra.Tools.Garvevex.Objects.UndoRedo;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
 using System;
 using System.Linq;
+using IValue = SolreTra.Tools.Garvevex.Objects.Elements.IValue;
 
 namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 {

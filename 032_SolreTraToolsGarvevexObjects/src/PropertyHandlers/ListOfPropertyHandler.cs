@@ -56,7 +56,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         {
             // A null parent yields a ListOf with no parent element, so the caller must attach it
             // before it becomes part of the object.
-            return new ListOf(valueParent?.AsObjectElement(),State);
+            return new Elements.ListOf(valueParent?.AsObjectElement(),State);
         }
 
         ///<inheritdoc/>

@@ -25,6 +25,10 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             : base(parentHandler, property, indexer, objectValue, _=>0, state)
         {}
 
+        public LongPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, System.Func<int, Classes.Elements.IValue> defaultElementFunc, State state)
+            : base(parentHandler, property, indexer, objectValue, i => defaultElementFunc(i).As<Classes.Elements.Long>()?.Content.ToInt32() ?? 0, state)
+        {}
+
 
         /// <summary>
         ///     Creates a Long element holding the value, and sets it as the value of the parent container if one is provided.

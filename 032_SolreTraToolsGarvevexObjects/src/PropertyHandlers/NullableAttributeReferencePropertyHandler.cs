@@ -116,7 +116,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
       }
 
       // A null value, or an unrecognised format, produces an empty element.
-      return new Elements.ElementState(null);
+      return new Elements.ElementState((string)null);
     }
 
     /// <summary>

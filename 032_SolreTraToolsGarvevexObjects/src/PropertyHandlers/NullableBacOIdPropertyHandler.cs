@@ -13,7 +13,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
   /// Handles a nullable BACoid value that also acts as a reference to another object. The base
   /// handler gets no property descriptor, so no attribute-based checks apply.
   /// </summary>
-  public class NullableBACoidPropertyHandler : NullableGenericPropertyHandler<BACoid?, Elements.BACoid, Classes.Elements.VoidProperty>, IReferenceProperty
+  public class NullableBACoidPropertyHandler : NullableGenericPropertyHandler<BACoid?, Elements.BACoid, VoidProperty>, IReferenceProperty
   {
     private static readonly DomName IdAttributeName = DomNamespace.None.GetName("id");
 
@@ -48,11 +48,11 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
       // The instance is stored as content and the type as the id attribute, for example type 8,
       // instance 1 giving content "1" with id "8".
       if (value.HasValue)
-        return new Elements.ElementState(value: value.Value.Instance.AsString(),
+        return new Elements.ElementState(content: value.Value.Instance.AsString(),
           new KeyValuePair<DomName, string>(IdAttributeName, ((int)value.Value.Id).AsString())
         );
 
-      return new Elements.ElementState(null);
+      return new Elements.ElementState((string)null);
     }
 
     protected override BACoid? ElementToValue(ObjectElementWithContent content)

@@ -3,10 +3,10 @@ using SolreTra.Tools.Garvevex.Constants;
 using SolreTra.Tools.Garvevex.Objects.Elements;
 using SolreTra.Tools.Useful.Extensions;
 using SolreTra.Tools.Validations;
-using SolreTra.Tools.Validations.Extensions;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using IValue = SolreTra.Tools.Garvevex.Classes.Elements.IValue;
 
 namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 {
@@ -156,6 +156,23 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             return failures;
         }
 
+
+        /// <summary>
+        /// Gives the <see cref="EnumSet"/> if it can be determined, instead of throwing.
+        /// </summary>
+        public bool TryGetEnumSet(out EnumSet set)
+        {
+            try
+            {
+                set = EnumSet;
+                return true;
+            }
+            catch (Exception)
+            {
+                set = default(EnumSet);
+                return false;
+            }
+        }
 
         /// <summary>
         /// Gets the enumSet

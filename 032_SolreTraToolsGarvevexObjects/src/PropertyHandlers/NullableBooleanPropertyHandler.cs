@@ -25,6 +25,11 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             base(parentHandler, null, indexer, objectValue, _ => null, state)
             => property.ThrowOnNotNull(() => new System.ArgumentException("Argument property must be null.", nameof(property)));
 
+        public NullableBooleanPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, System.Func<int, Classes.Elements.IValue> defaultElementFunc, Global.State state) :
+            base(parentHandler, null, indexer, objectValue, i => defaultElementFunc(i).As<Classes.Elements.Boolean>() is { } element ? element.Content.ToBoolean() : default(bool?), state)
+        {
+        }
+
         /// <summary>
         /// The CreateElement
         /// </summary>

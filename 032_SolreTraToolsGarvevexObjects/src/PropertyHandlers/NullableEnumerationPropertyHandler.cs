@@ -13,6 +13,10 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
   using System.Collections.Generic;
   using System.Globalization;
   using System.Linq;
+  using IValue = SolreTra.Tools.Garvevex.Classes.Elements.IValue;
+  using Enum = SolreTra.Tools.Garvevex.Objects.Enum;
+  using Boolean = System.Boolean;
+  using String = System.String;
 
   #endregion
   /// <summary>
@@ -162,7 +166,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         else
           if (prop is not null
             && prop.Parent.Attributes.TryGetValue("category", out String category)
-            && category == AttributeCategorySet.PluginProperties.AsString())
+            && category == AttributeCategorySet.NumberOfStates.AsString())
         {
           // The object property is dynamic, so the comparison with the set size is resolved at run
           // time; a null value skips the size check.
@@ -184,6 +188,23 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
     #endregion
     #region Other Properties
     public Boolean HasEnumSet => this.TryGetEnumSet(out _);
+    /// <summary>
+    /// Gives the <see cref="EnumSet"/> if it can be determined, instead of throwing.
+    /// </summary>
+    public bool TryGetEnumSet(out EnumSet set)
+    {
+      try
+      {
+        set = EnumSet;
+        return true;
+      }
+      catch (Exception)
+      {
+        set = default(EnumSet);
+        return false;
+      }
+    }
+
     public EnumSet EnumSet
     {
       get

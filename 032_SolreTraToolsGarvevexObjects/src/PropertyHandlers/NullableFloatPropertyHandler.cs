@@ -34,6 +34,10 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
       : base(parentHandler, property, indexer, objectValue, _ => null, state)
     { }
 
+    public NullableFloatPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, System.Func<int, Classes.Elements.IValue> defaultElementFunc, State state)
+      : base(parentHandler, property, indexer, objectValue, i => defaultElementFunc(i).As<Classes.Elements.Float>() is { } element ? element.Content.ToFloat() : default(float?), state)
+    { }
+
     #endregion
 
     #region Methods

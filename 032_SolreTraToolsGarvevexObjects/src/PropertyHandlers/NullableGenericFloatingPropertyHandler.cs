@@ -71,7 +71,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                 hLimit);
           // The fix converts the limit to Value's own runtime type so the property keeps its type
           // after assignment.
-          v_0.AddSuggestions(new Suggestion("suggestion.numeric.range.set.value.to.high.limit", State.Strings, () => Value = Convert.ChangeType(hLimit, Value.GetType()), hLimit));
+          v_0.AddSuggestions(new Suggestion("suggestion.numeric.range.set.value.to.high.limit", State.Strings, new Action(() => Value = Convert.ChangeType(hLimit, Value.GetType())), hLimit));
           retVal.Add(v_0);
         }
         if (lLimit != null
@@ -88,7 +88,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
           v_1.AddSuggestions(new Suggestion(
                                 "suggestion.numeric.range.set.value.to.low.limit",
                                 State.Strings,
-                                () => Value = Convert.ChangeType(lLimit, Value.GetType()),
+                                new Action(() => Value = Convert.ChangeType(lLimit, Value.GetType())),
                                 lLimit)
                              );
           retVal.Add(v_1);
@@ -110,7 +110,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             v_2.AddSuggestions(new Suggestion(
                                 "suggestion.numeric.range.set.value.to.low.limit",
                                 State.Strings,
-                                () => Value = Convert.ChangeType(lLimit, Value.GetType()),
+                                new Action(() => Value = Convert.ChangeType(lLimit, Value.GetType())),
                                 lLimit)
                               );
           }

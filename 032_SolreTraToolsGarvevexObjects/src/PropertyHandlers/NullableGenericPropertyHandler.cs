@@ -153,7 +153,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             {
                 ObjectElementWithContent container = (ObjectElementWithContent) ValueContainer[Indexer];
                 //the hex data handler is assigned to the string classes. SO we need to verify that we support the value type we received.
-                string[] names = State.ObjectFactory.GetElementNames<TObjectElementValue>();
+                var names = State.ObjectFactory.GetElementNames<TObjectElementValue>();
                 // Element names come from the object factory for TObjectElementValue, so a
                 // container holding another element kind fails loudly here instead of being parsed
                 // as the wrong type.

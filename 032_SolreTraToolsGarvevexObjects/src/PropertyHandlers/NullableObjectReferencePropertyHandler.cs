@@ -12,6 +12,7 @@ using SolreTra.Tools.Useful.DataStructures;
 using SolreTra.Tools.Useful.Extensions;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
 using SolreTra.Tools.Validations;
+using IValue = SolreTra.Tools.Garvevex.Classes.Elements.IValue;
 
 // ReSharper disable HeapView.BoxingAllocation
 
@@ -165,7 +166,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                 return new ElementState(null, attributes);
             }
             else
-                return new ElementState(null);
+                return new ElementState((string)null);
         }
 
         /// <summary>
@@ -187,7 +188,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                 return failures;
 
             // Get ClassID (which might be a class set) for the referenced object.
-            var attributes = (obj.Element.Parent as Elements.Objects).Items.Where(o => o.Contains(StandardNames.sAttr.sObjName) && (o[StandardNames.sAttr.sObjName] as Elements.String).Content == refer).FirstOrDefault()?.Attributes;
+            var attributes = (obj.Element.Parent as Elements.Objects).Items.Where(o => o.Contains(AttributeSet.OBJECT_NAME) && (o[AttributeSet.OBJECT_NAME] as Elements.String).Content == refer).FirstOrDefault()?.Attributes;
             var classDataText = attributes?[ClassIdAttributeName];
             // It should be a string literal of an integer.
             var referencedClass = classDataText == null ? null : (ClassSet?)classDataText.ToInt32(ParseFailureHandlingOptions.Exception);
@@ -387,6 +388,10 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             : base(parentHandler, property, indexer, objectValue, _ => default, state)
         { }
 
+        public NullableShortPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, System.Func<int, Classes.Elements.IValue> defaultElementFunc, State state)
+            : base(parentHandler, property, indexer, objectValue, i => defaultElementFunc(i).As<Classes.Elements.Short>() is { } element ? element.Content.ToInt16() : default(short?), state)
+        { }
+
         #endregion
 
         /// Gets the type of the handler.
@@ -521,7 +526,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             var failures = new List<Failure>();
             // A string handler needs its StringProperty to know the size limit. Without it,
             // validation throws rather than returning failures.
-            var stringProp = Property ?? throw new Exception($"Missing expected {nameof(stringProp)} element in class data.");
+            var stringProp = Property ?? throw new Exception("Missing expected stringProp element in class data.");
 
             // A null Size means there is no limit. The limit is compared with the .NET string
             // Length, counted in UTF-16 code units. For example, Size 8 with a 10-character value

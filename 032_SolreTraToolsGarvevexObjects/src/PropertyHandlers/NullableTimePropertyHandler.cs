@@ -13,9 +13,10 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 
 	using Text;
 
-	using Translations.Extensions;
-
 	using Validations;
+	using IValue = SolreTra.Tools.Garvevex.Classes.Elements.IValue;
+
+	using Time = SolreTra.Tools.Garvevex.Objects.Time;
 
 	#endregion
 

@@ -8,9 +8,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 
 	using Global;
 
-	using Translations.Extensions;
-
-	using Useful.Extensions;
+	using Tools.Useful.Extensions;
 
 	#endregion
 
@@ -21,6 +19,9 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 	{
 		public NullableUnsignedLongPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, State state)
 			: base(parentHandler, property, indexer, objectValue, _ => null, state) { }
+
+		public NullableUnsignedLongPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, System.Func<int, Classes.Elements.IValue> defaultElementFunc, State state)
+			: base(parentHandler, property, indexer, objectValue, i => defaultElementFunc(i).As<Classes.Elements.UnsignedLong>() is { } element ? element.Content.ToUInt32() : default(uint?), state) { }
 
 		protected override Elements.UnsignedLong CreateElement(IValueParent parentContainer, uint? value)
 		{

@@ -8,9 +8,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 
 	using Global;
 
-	using Translations.Extensions;
-
-	using Useful.Extensions;
+	using Tools.Useful.Extensions;
 
 	#endregion
 
@@ -21,6 +19,9 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 	{
 		public NullableUnsignedShortPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, State state)
 			: base(parentHandler, property, indexer, objectValue, _ => null, state) { }
+
+		public NullableUnsignedShortPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, System.Func<int, Classes.Elements.IValue> defaultElementFunc, State state)
+			: base(parentHandler, property, indexer, objectValue, i => defaultElementFunc(i).As<Classes.Elements.UnsignedShort>() is { } element ? element.Content.ToUInt16() : default(ushort?), state) { }
 
 		protected override Elements.UnsignedShort CreateElement(IValueParent parentContainer, ushort? value)
 		{

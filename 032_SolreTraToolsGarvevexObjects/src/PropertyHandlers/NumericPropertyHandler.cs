@@ -6,7 +6,6 @@ using SolreTra.Tools.Garvevex.Classes.Elements;
 using SolreTra.Tools.Garvevex.Classes.Helpers;
 using SolreTra.Tools.Garvevex.Objects.Elements;
 using SolreTra.Tools.Garvevex.Objects.Global;
-using SolreTra.Tools.Garvevex.Objects.Global.Helpers;
 using SolreTra.Tools.Garvevex.Objects.UndoRedo;
 using SolreTra.Tools.Garvevex.Useful.Xml;
 using SolreTra.Tools.Translations;
@@ -561,7 +560,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 
                 // An ElementState built from null is the nil content. Comparing against it first
                 // means clearing an already-nil Numeric records no undo step.
-                static ElementState ValueToElementState() => new ElementState(null);
+                static ElementState ValueToElementState() => new ElementState((string)null);
 
                 ElementState newState = ValueToElementState();
                 if (!newState.Equals(previous))

@@ -10,7 +10,7 @@ using SolreTra.Tools.Validations;
 namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 {
     /// <summary>Provides a handler for the PropertyType='OId'.</summary>
-    public class OIdPropertyHandler : GenericPropertyHandler<Reference.OId, Elements.OId, VoidProperty>
+    public class OIdPropertyHandler : GenericPropertyHandler<Objects.OId, Elements.OId, VoidProperty>
     {
         #region CONSTRUCTORS
 
@@ -25,7 +25,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         /// <param name="state"></param>
         public OIdPropertyHandler(PropertyHandler parentHandler, Classes.Elements.IProperty property,
             int indexer, IValueContainer objectValue, Func<int, Classes.Elements.IValue> defaultElementFunc, Global.State state) :
-            base(parentHandler, null, indexer, objectValue, i => new Reference.OId(defaultElementFunc.Invoke(i).As<Classes.Elements.OId>()?.Content.ToUInt16() ?? 0), state)
+            base(parentHandler, null, indexer, objectValue, i => new Objects.OId(defaultElementFunc.Invoke(i).As<Classes.Elements.OId>()?.Content.ToUInt16() ?? 0), state)
         {
             // This handler has no class property. It passes null to the base and rejects a
             // non-null argument after construction.
@@ -42,7 +42,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         /// <param name="state"></param>
         public OIdPropertyHandler(PropertyHandler parentHandler, Classes.Elements.IProperty property,
             int indexer, IValueContainer objectValue, Global.State state) :
-            base(parentHandler, null, indexer, objectValue, _ => new Reference.OId(0), state)
+            base(parentHandler, null, indexer, objectValue, _ => new Objects.OId(0), state)
         {
             // Same rule as the other constructor: the property argument must be null.
             property.ThrowOnNotNull(() => new ArgumentException("Argument property must be null.", nameof(property)));
@@ -52,7 +52,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 
         #region IPropertyHandler IMPLEMENTATIONS
 
-        protected override Elements.OId CreateElement(IValueParent parentContainer, Reference.OId value)
+        protected override Elements.OId CreateElement(IValueParent parentContainer, Objects.OId value)
         {
             var ret = new Elements.OId(parentContainer?.AsObjectElement(), State);
             this.ValueToElementState(value).Restore(ret);
@@ -63,16 +63,16 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             return ret;
         }
 
-        protected override ElementState ValueToElementState(Reference.OId value)
+        protected override ElementState ValueToElementState(Objects.OId value)
         {
             // The instance is written as text content. ElementToValue parses it back as ushort, so
             // values outside 0 to 65535 will not round-trip.
             return new ElementState(value.Instance.AsString());
         }
 
-        protected override Reference.OId ElementToValue(ObjectElementWithContent content)
+        protected override Objects.OId ElementToValue(ObjectElementWithContent content)
         {
-            return new Reference.OId(content.Content.ToUInt16());
+            return new Objects.OId(content.Content.ToUInt16());
         }
 
         protected override List<Failure> ValidateDataType()

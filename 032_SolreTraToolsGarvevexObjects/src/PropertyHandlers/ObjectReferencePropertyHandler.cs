@@ -9,14 +9,13 @@ using SolreTra.Tools.Useful.Extensions;
 using SolreTra.Tools.Validations;
 using ClassSet = SolreTra.Tools.Garvevex.Constants.ClassSet;
 using AttributeSet = SolreTra.Tools.Garvevex.Constants.AttributeSet;
-using Re = SolreTra.Tools.Translations.TermContainer.Res;
 using SolreTra.Tools.Garvevex.Objects.UndoRedo;
 using SolreTra.Tools.Useful.DataStructures;
 
 namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 {
     /// <summary>Provides a handler for the PropertyType='ObjectReference'.</summary>
-    public class ObjectReferencePropertyHandler : GenericPropertyHandler<Garvevex.Objects.Reference.ObjectReference, ObjectReference, Classes.Elements.ObjectReferenceProperty>, IReferenceProperty
+    public class ObjectReferencePropertyHandler : GenericPropertyHandler<Garvevex.Objects.ObjectReference, Elements.ObjectReference, Classes.Elements.ObjectReferenceProperty>, IReferenceProperty
     {
         /// <summary>
         /// Attribute names stored on a reference element. When a BACoid form is used, these
@@ -39,7 +38,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         /// <param name="state"></param>
         public ObjectReferencePropertyHandler(PropertyHandler parentHandler, Classes.Elements.IProperty property,
             int indexer, IValueContainer objectValue, Func<int, Classes.Elements.IValue> defaultElementFunc, Global.State state) :
-            base(parentHandler, property, indexer, objectValue, _ => new Garvevex.Objects.Reference.ObjectReference(""), state)
+            base(parentHandler, property, indexer, objectValue, _ => new Garvevex.Objects.ObjectReference(""), state)
         {
         }
 
@@ -53,7 +52,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         /// <param name="state"></param>
         public ObjectReferencePropertyHandler(PropertyHandler parentHandler, Classes.Elements.IProperty property,
             int indexer, IValueContainer objectValue, Global.State state) :
-            base(parentHandler, property, indexer, objectValue, i => new Garvevex.Objects.Reference.ObjectReference(""), state)
+            base(parentHandler, property, indexer, objectValue, i => new Garvevex.Objects.ObjectReference(""), state)
         {
         }
 
@@ -65,11 +64,11 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         /// Builds a new reference element from a value. When a parent container is given, the new
         /// element is installed as its value.
         /// </summary>
-        protected override ObjectReference CreateElement(IValueParent parentContainer, Garvevex.Objects.Reference.ObjectReference value)
+        protected override Elements.ObjectReference CreateElement(IValueParent parentContainer, Garvevex.Objects.ObjectReference value)
         {
             // The element takes the parent's object element as its owner, or none when no parent
             // container is given.
-            var ret = new ObjectReference(parentContainer?.AsObjectElement(), State);
+            var ret = new Elements.ObjectReference(parentContainer?.AsObjectElement(), State);
             // The value's content and attributes are written into the element before it is
             // attached, so the parent never holds an empty element.
             this.ValueToElementState(value).Restore(ret);
@@ -85,21 +84,21 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         /// attribute is also present, it yields an external reference that names both the device
         /// and the object.
         /// </summary>
-        protected override Garvevex.Objects.Reference.ObjectReference ElementToValue(ObjectElementWithContent content)
+        protected override Garvevex.Objects.ObjectReference ElementToValue(ObjectElementWithContent content)
         {
             if (content.Attributes.TryGetValue(BacOidAttributeName, out var valueBacOid))
             {
                 if (content.Attributes.TryGetValue(DeviceBacOidAttributeName, out var deviceBacOid))
-                    return new Garvevex.Objects.Reference.ObjectReference(BACoid.ParseColonSeparatedBACoid(deviceBacOid),
+                    return new Garvevex.Objects.ObjectReference(BACoid.ParseColonSeparatedBACoid(deviceBacOid),
                         BACoid.ParseColonSeparatedBACoid(valueBacOid));
 
                 // A BACoid without a device attribute is read as a local BACoid reference.
-                return new Garvevex.Objects.Reference.ObjectReference(BACoid.ParseColonSeparatedBACoid(valueBacOid));
+                return new Garvevex.Objects.ObjectReference(BACoid.ParseColonSeparatedBACoid(valueBacOid));
             }
 
             // With no BACoid attribute, the text content is taken as a full reference, which may
             // be an empty string.
-            return new Garvevex.Objects.Reference.ObjectReference(content.Content);
+            return new Garvevex.Objects.ObjectReference(content.Content);
         }
 
         /// <summary>
@@ -107,11 +106,11 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         /// BACoid forms are stored as "id:instance" attributes with null content. For example, id 2
         /// and instance 5 become "2:5".
         /// </summary>
-        protected override ElementState ValueToElementState(Garvevex.Objects.Reference.ObjectReference value)
+        protected override ElementState ValueToElementState(Garvevex.Objects.ObjectReference value)
         {
             switch (value.Reference.Format)
             {
-                case ReferenceFormat.FullReference:
+                case ReferenceFormat.FullyQualified:
                     return new ElementState(value.Reference.AsFullyQualifiedReference().Value);
                 case ReferenceFormat.BACoid:
                     var bacOid = value.Reference.AsBACoidReference().Value;
@@ -191,21 +190,21 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 
         #region IReferencePropertyHandler
 
-        public Reference.Reference GetReferenceValue()
+        public Objects.Reference GetReferenceValue()
         {
             return this.Value.Reference;
         }
 
-        public void UpdateReference(Reference.Reference value)
+        public void UpdateReference(Objects.Reference value)
         {
-            this.Value = new Garvevex.Objects.Reference.ObjectReference(value);
+            this.Value = new Garvevex.Objects.ObjectReference(value);
         }
 
         /// <summary>
         /// Passes the previous reference to the state, which compares it with the current value in
         /// the change notification.
         /// </summary>
-        protected override void NotifyReferenceChanged(Garvevex.Objects.Reference.ObjectReference previousValue)
+        protected override void NotifyReferenceChanged(Garvevex.Objects.ObjectReference previousValue)
         {
             State.NotifyReferencePropertyHandlerValueChanged(this, previousValue.Reference);
         }

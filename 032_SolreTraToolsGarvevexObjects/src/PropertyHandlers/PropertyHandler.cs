@@ -8,7 +8,6 @@ using SolreTra.Tools.Translations;
 using SolreTra.Tools.Useful;
 using SolreTra.Tools.Useful.DataStructures;
 using SolreTra.Tools.Validations;
-using static SolreTra.Tools.Translations.TermContainer;
 using AttributeSet = SolreTra.Tools.Garvevex.Constants.AttributeSet;
 
 namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
@@ -367,6 +366,11 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         /// Gets the type identifier of this handler.
         /// </summary>
         public virtual PropertyHandlerTypes HandlerType => PropertyHandlerTypes.Custom;
+
+        /// <summary>
+        /// Gets the type identifier of this handler as text, for messages.
+        /// </summary>
+        public string GetTypeAsString() => HandlerType.ToString();
 
         /// <summary>
         /// Installs a new object as the current value of this property.

@@ -5,6 +5,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
     using Validations;
     using System;
     using System.Collections.Generic;
+    using Date = SolreTra.Tools.Garvevex.Objects.Date;
 
     /// <summary>
     /// This class is for handling Garvevex nullable Date values.

@@ -26,6 +26,10 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         {
         }
 
+        public NullableDoublePropertyHandler(PropertyHandler parentHandler, Classes.Elements.IProperty property, int indexer, IValueContainer objectValue, System.Func<int, Classes.Elements.IValue> defaultElementFunc, SolreTra.Tools.Garvevex.Objects.Global.State state) : base(parentHandler, property, indexer, objectValue, i => Classes.Elements.IValueExtensions.As<Classes.Elements.Double>(defaultElementFunc(i)) is { } element ? element.Content.ToDouble() : default(double?), state)
+        {
+        }
+
         /// <summary>
         /// Creates the <see cref="Double"/> from the value specified.
         /// </summary>

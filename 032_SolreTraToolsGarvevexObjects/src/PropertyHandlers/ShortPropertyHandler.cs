@@ -19,6 +19,10 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         {
         }
 
+        public ShortPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, System.Func<int, Classes.Elements.IValue> defaultElementFunc, State state) : base(parentHandler, property, indexer, objectValue, i => defaultElementFunc(i).As<Classes.Elements.Short>()?.Content.ToInt16() ?? 0, state)
+        {
+        }
+
         /// <summary>
         /// Restores the text state before attaching, so the parent never holds an element without
         /// content; with a null parent the element stays detached.

@@ -3,6 +3,7 @@ using SolreTra.Tools.Garvevex.Objects.Elements;
 using SolreTra.Tools.Garvevex.Objects.Global;
 using SolreTra.Tools.Useful;
 using SolreTra.Tools.Useful.Extensions;
+using UnsignedByte = SolreTra.Tools.Garvevex.Objects.Elements.UnsignedByte;
 
 namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 {
@@ -14,6 +15,10 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
     {
         public UnsignedBytePropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, State state)
             : base(parentHandler, property, indexer, objectValue, _ => 0, state)
+        { }
+
+        public UnsignedBytePropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, System.Func<int, Classes.Elements.IValue> defaultElementFunc, State state)
+            : base(parentHandler, property, indexer, objectValue, i => defaultElementFunc(i).As<Classes.Elements.UnsignedByte>()?.Content.ToByte() ?? 0, state)
         { }
 
         /// <summary>

@@ -3,6 +3,7 @@ using SolreTra.Tools.Garvevex.Objects.Elements;
 using SolreTra.Tools.Garvevex.Objects.Global;
 using SolreTra.Tools.Useful;
 using SolreTra.Tools.Useful.Extensions;
+using UnsignedShort = SolreTra.Tools.Garvevex.Objects.Elements.UnsignedShort;
 
 namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 {
@@ -14,6 +15,10 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
     {
         public UnsignedShortPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, State state)
             : base(parentHandler, property, indexer, objectValue, _ => (ushort)0, state)
+        { }
+
+        public UnsignedShortPropertyHandler(PropertyHandler parentHandler, IProperty property, int indexer, IValueContainer objectValue, System.Func<int, Classes.Elements.IValue> defaultElementFunc, State state)
+            : base(parentHandler, property, indexer, objectValue, i => defaultElementFunc(i).As<Classes.Elements.UnsignedShort>()?.Content.ToUInt16() ?? 0, state)
         { }
 
         /// <summary>

@@ -1,7 +1,5 @@
 using System;
 using SolreTra.Tools.Garvevex.Constants;
-using SolreTra.Tools.Garvevex.Classes.Data;
-using SolreTra.Tools.Garvevex.Classes.PropertyValues;
 using SolreTra.Tools.Garvevex.Objects.Global;
 using SolreTra.Tools.Garvevex.Objects.PropertyHandlers;
 
@@ -26,12 +24,12 @@ namespace SolreTra.Tools.Garvevex.Objects.UndoRedo
         private System.Action undoAction;
         private string descriptionKey { get; set; }
         private object[] toStringables { get; set; }
-        public Undoable(State state, System.Action doAction, System.Action undoAction, string descriptionKey, params object[] toStringables)
+        public Undoable(State state, System.Action redo, System.Action undo, string descriptionKey, params object[] toStringables)
         {
             this.state = state;
             this.descriptionKey = descriptionKey;
-            this.doAction = doAction;
-            this.undoAction = undoAction;
+            this.doAction = redo;
+            this.undoAction = undo;
             this.toStringables = toStringables;
         }
         public void Do()
