@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using SolreTra.Garvevex.Item.Services;
 using SolreTra.Garvevex.Navigation;
 using SolreTra.Garvevex.Logging;
 using SolreTra.GarvevexIII;

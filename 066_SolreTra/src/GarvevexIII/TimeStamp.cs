@@ -5,7 +5,6 @@ using System.Reflection;
 using System.Runtime.InteropServices;
 using System.Xml.Serialization;
 using SolreTra.Garvevex.BACnet;
-using SolreTra.Garvevex.Constants;
 using SolreTra.Garvevex.Logging;
 
 namespace SolreTra.GarvevexIII
@@ -46,6 +45,10 @@ namespace SolreTra.GarvevexIII
             UtcDateTime = Value;
             TimeZoneEnum = new EnumWrapper(TimeZoneEnumObjectType, TimeZoneEnumID);
 
+        }
+
+        public TimeStamp(DateTime Value) : this(Value, UtcTimeZoneEnumId)
+        {
         }
 
         public TimeStamp(string formattedUtcDateTime, ushort timeZoneId)

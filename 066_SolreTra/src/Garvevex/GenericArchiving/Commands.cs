@@ -2,8 +2,6 @@
 
 using System;
 using System.Collections.Generic;
-using SolreTra.Garvevex.DataReference;
-using SolreTra.Garvevex.Format.FlatFiles;
 using SolreTra.Garvevex.GenericArchiving.FileSystem;
 using SolreTra.Garvevex.Logging;
 
@@ -38,6 +36,11 @@ namespace SolreTra.Garvevex.GenericArchiving
         PreArchiveCopy = 0x100,
         PostArchiveCopy = 0x200,
         PostArchiveDelete = 0x400,
+        Backup = 0x2000,
+        Restore = 0x4000,
+        Delete = 0x8000,
+        Verify = 0x10000,
+        Enumerate = 0x20000,
     }
 
     public enum ArchiveCommandStatus
@@ -58,6 +61,8 @@ namespace SolreTra.Garvevex.GenericArchiving
         Normal = 0,
         High = -1,
         Highest = -2,
+        FIRST = -3,
+        FINAL = 3,
     }
 
     #endregion // Enums
@@ -99,6 +104,7 @@ namespace SolreTra.Garvevex.GenericArchiving
     internal enum CreateItemStatus
     {
         Ok,
+        Success = Ok,
         InvalidStorageConfiguration,
         CouldNotCreateObject,
         CouldNotAddFileContents,

@@ -63,7 +63,7 @@ namespace SolreTra.Garvevex.GenericArchiving
         /// <returns></returns>
         internal static SolreTra.GarvevexIII.FullyQualifiedReference DetermineStorageRoot(T genericItem)
         {
-            SolreTra.GarvevexIII.FullyQualifiedReference localDevice = genericItem.GetLocalDeviceReference();
+            var localDevice = genericItem.GetLocalDeviceReference();
             // The root always sits directly under the local device, addressed by its site and
             // device host names.
             return new SolreTra.GarvevexIII.FullyQualifiedReference(localDevice.SiteServerHostName, localDevice.DeviceHostname, GenericArchiveNodeReference);
@@ -297,15 +297,6 @@ namespace SolreTra.Garvevex.GenericArchiving
             return CreateBlankFileForPseudoFolderObject(genericItem, fqr.ToString());
         }
 
-        private static int CreateBlankFileForPseudoFolderObject(T genericItem, SolreTra.GarvevexIII.FullyQualifiedReference fqr)
-        {
-            if (null == genericItem || fqr == null)
-            {
-                return (int)GenericItemStatus.CallFailedInvalidParameter;
-            }
-
-            return CreateBlankFileForPseudoFolderObject(genericItem, fqr.ToString());
-        }
 
         /// <summary>
         /// Handles formatting a request to create an arbitrary item in the graph.  XML just needs a wrapper around a native Garvevex object.
@@ -381,14 +372,6 @@ namespace SolreTra.Garvevex.GenericArchiving
             return BuildXmlForCreateItem(fqr.ToString(), name, filename, classId, category);
         }
 
-        internal static System.Xml.XmlNode BuildXmlForCreateItem(SolreTra.GarvevexIII.FullyQualifiedReference fqr, string name, string filename, ClassId classId, int category = -1)
-        {
-            if (null == fqr)
-            {
-                return null;
-            }
-            return BuildXmlForCreateItem(fqr.ToString(), name, filename, classId, category);
-        }
 
         internal static bool CheckGarvevexObjectExists(T genericItem, string fqr, ClassId? expectedClassId = null)
         {
@@ -423,14 +406,6 @@ namespace SolreTra.Garvevex.GenericArchiving
             return CheckGarvevexObjectExists(genericItem, fqr.ToString(), expectedClassId);
         }
 
-        internal static bool CheckGarvevexObjectExists(T genericItem, SolreTra.GarvevexIII.FullyQualifiedReference fqr, ClassId? expectedClassId = null)
-        {
-            if (null == genericItem || null == fqr)
-            {
-                return false;
-            }
-            return CheckGarvevexObjectExists(genericItem, fqr.ToString(), expectedClassId);
-        }
 
         /// <summary>
         /// Clean a folder name to put on the file system graph.  We need something to represent a container of items/file name in the objectReference path system.

@@ -20,7 +20,14 @@ namespace SolreTra.Garvevex.Logging
         Warning = 7000,
         Info = 6000,
         Verbose = 1000,
-        Off = 0     // Nothing should be logging with this level, so if it is off, nothing gets logged.
+        Off = 0,     // Nothing should be logging with this level, so if it is off, nothing gets logged.
+
+        // The names 067's clients log with.
+        ERROR = Error,
+        WARNING = Warning,
+        INFO = Info,
+        DEBUG = Verbose,
+        Debug = Verbose,
     }
 
     /// <summary>

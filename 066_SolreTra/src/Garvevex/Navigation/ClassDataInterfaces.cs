@@ -9,9 +9,7 @@ using SolreTra.GarvevexIII.CoreXmlDatatypes;
 using System.Runtime.CompilerServices;
 using SolreTra.Garvevex.Commanding;
 using SolreTra.Garvevex.Database;
-using SolreTra.Garvevex.GenericNotification;
 using SolreTra.Garvevex.Item;
-using SolreTra.Garvevex.Utilities;
 using SolreTra.Garvevex.View;
 
 #endregion // Using Directives

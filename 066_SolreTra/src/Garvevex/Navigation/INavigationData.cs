@@ -6,7 +6,6 @@ using SolreTra.Garvevex.ObjectInterface;
 using SolreTra.GarvevexIII.CoreXmlDatatypes;
 using SolreTra.GarvevexIII.Constants;
 
-using SolreTra.Garvevex.Utilities;
 using SolreTra.Garvevex.Navigation;
 
 #endregion // Using Directives

@@ -2,7 +2,6 @@
 
 using SolreTra.Garvevex.ObjectInterface;
 
-using SolreTra.Garvevex.Utilities;
 
 #endregion // Using Directives
 

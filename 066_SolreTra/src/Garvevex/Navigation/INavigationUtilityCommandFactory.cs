@@ -1,4 +1,3 @@
-using SolreTra.Garvevex.DataReference;
 
 namespace SolreTra.Garvevex.Navigation
 {

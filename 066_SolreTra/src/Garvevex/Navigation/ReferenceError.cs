@@ -12,6 +12,9 @@ namespace SolreTra.Garvevex.Navigation
    {
       #region Construction
 
+      private readonly string reference;
+      private readonly Status status;
+
       /// <summary>
       /// Initialize the ReferenceError with default values.
       /// </summary>

@@ -53,7 +53,7 @@ namespace SolreTra.Garvevex.ObjectInterface
             // ThisDevice addresses the device's full reference. Every other destination addresses
             // the site reference.
             string reference =
-                destinationObject == DestinationObject.ThisDevice
+                destinationObject == DestinationObject.Device
                     ? deviceReference.ToString()
                     : deviceReference.SiteReference;
             // Keeps the element order, giving one AttributeValue per element.

@@ -8,6 +8,8 @@ using SolreTra.GarvevexIII.CoreXmlDatatypes;
 
 namespace SolreTra.Garvevex.TailoredSummary
 {
+    using Item = SolreTra.Garvevex.Navigation.Item;
+
 
     /// <summary>
     /// Describes an item in a cell of a <see cref="TailoredSummaryTable"/>.

@@ -39,6 +39,8 @@ namespace SolreTra.Garvevex.UserDictionary
         /// </summary>
         private const byte TAG_CUSTOMER_ID = 4;
 
+        private readonly Encoder encoder;
+
         /// <summary>
         /// Initializes a new instance of the <see cref="UserDictionaryMessage"/> class.
         /// </summary>

@@ -69,7 +69,7 @@ namespace SolreTra.GarvevexIII.CoreXmlDatatypes
 
 
 	[Serializable]
-	[XmlTypeAttribute(Namespace="http://core-schema.example/GarvevexIII/2002/3/Core", IncludeInSchema=false)]
+	[XmlTypeAttribute(Namespace="http://solretra.com/GarvevexIII/2002/3/Core", IncludeInSchema=false)]
 	public enum ParmDataType
 	{
 		none,

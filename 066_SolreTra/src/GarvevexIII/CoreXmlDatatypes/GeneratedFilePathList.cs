@@ -255,7 +255,7 @@ namespace SolreTra.GarvevexIII.CoreXmlDatatypes
                     break;
                 case categoryTag:
                     uniqueProperty = new uniqueProp();
-                    ushort enumProperty = reader.ReadEnumCS(categoryTag);
+                    ushort enumProperty = reader.ReadEnum16CS(categoryTag);
                     uniqueProperty.category = enumProperty.ToString();
                     break;
                 case reservedTag: // Unsupported property, ignore for now.

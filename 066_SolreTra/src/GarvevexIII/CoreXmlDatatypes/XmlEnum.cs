@@ -21,6 +21,11 @@ namespace SolreTra.GarvevexIII.CoreXmlDatatypes {
 
 		private const string NULL_INDICATOR= "*NULL*";
 
+		/// <summary>Enum set ids of the sets that callers name (no number for them is in the repo).</summary>
+		public enum Types : uint {
+			ObjectCategory = 65003,
+		}
+
 		public XmlEnum() {}
 		
 		public XmlEnum(uint Set, ushort Id) {

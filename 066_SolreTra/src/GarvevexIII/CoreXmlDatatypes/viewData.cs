@@ -1,7 +1,6 @@
 using System;
 using System.Globalization;
 using System.Xml.Serialization;
-using SolreTra.Garvevex.BasicServices;
 using SolreTra.GarvevexIII.Constants;
 using SolreTra.GarvevexIII.CoreXmlDatatypes;
 using log4net;

@@ -26,6 +26,7 @@ namespace SolreTra.GarvevexIII.Diagnostics
 		EventSync,
 		AuditSync,
 		Queueing,
+		SiteReferences,
 
 		/// <summary>
 		/// NumOfSwitchIds counts the switches only while it stays the last member.

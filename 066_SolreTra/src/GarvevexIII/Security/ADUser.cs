@@ -1,6 +1,5 @@
 using System;
 using System.Xml.Serialization;
-using SolreTra.Garvevex.Constants;
 using SolreTra.Garvevex.Security;
 
 namespace SolreTra.GarvevexIII.Security

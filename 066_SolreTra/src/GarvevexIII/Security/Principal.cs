@@ -20,7 +20,20 @@ namespace SolreTra.GarvevexIII.Security
 		ModifyItems			= 0x00000080, 
 		View                = 0x00000100,
 		Diagnostic          = 0x00000200,
-		AdvancedView        = 0x00000400
+		AdvancedView        = 0x00000400,
+
+		// The eleven positions of a PermissionSet's access string (067).
+		Create              = 0x00000800,
+		Delete              = 0x00001000,
+		Write               = 0x00002000,
+		GrantAccess         = 0x00004000,
+		Browse              = 0x00008000,
+		Monitor             = 0x00010000,
+		Adjust              = 0x00020000,
+		Enable              = 0x00040000,
+		Execute             = 0x00080000,
+		Acknowledge         = 0x00100000,
+		SecureAttributes    = 0x00200000
 	}
 	#endregion
 
@@ -42,7 +55,20 @@ namespace SolreTra.GarvevexIII.Security
 		ClearAuditHistory				= 0x00000080,
 		SystemConfigurationTool			= 0x00000100,
 		ScheduleReports					= 0x00000200,
-		MARSReportAccess				= 0x00000400
+		MARSReportAccess				= 0x00000400,
+
+		// The eleven positions of a PermissionSet's access string (067).
+		Create							= 0x00000800,
+		Delete							= 0x00001000,
+		Write							= 0x00002000,
+		GrantAccess						= 0x00004000,
+		Browse							= 0x00008000,
+		Monitor							= 0x00010000,
+		Adjust							= 0x00020000,
+		Enable							= 0x00040000,
+		Execute							= 0x00080000,
+		Acknowledge						= 0x00100000,
+		SecureAttributes				= 0x00200000
 	}
 	#endregion
 

@@ -1,8 +1,6 @@
 using SolreTra.Garvevex.FileManagement;
-using SolreTra.Garvevex.LocalizationManagement;
 using SolreTra.Garvevex.WebServices;
 using SolreTra.Garvevex.WebServices.Interfaces;
-using SolreTra.GarvevexIII.Remote.BACnetListener;
 using SolreTra.GarvevexIII.Security;
 using static SolreTra.Garvevex.FileManagement.FileTransfer;
 

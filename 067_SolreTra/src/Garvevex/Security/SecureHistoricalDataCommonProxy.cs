@@ -1,9 +1,7 @@
 using SolreTra.Garvevex.HelperClasses;
-using SolreTra.Garvevex.LocalizationManagement;
 using SolreTra.Garvevex.WebReferences;
 using SolreTra.Garvevex.WebServices;
 using SolreTra.Garvevex.WebServices.Interfaces;
-using SolreTra.GarvevexIII.Remote.ListInfoClasses;
 using SolreTra.GarvevexIII.Security;
 using System.Xml;
 

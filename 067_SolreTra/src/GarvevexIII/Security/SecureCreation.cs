@@ -2,7 +2,6 @@ using System;
 using System.Xml;
 
 using SolreTra.Garvevex;
-using SolreTra.Garvevex.BasicServices;
 
 using SolreTra.GarvevexIII.WebReferences;
 using SolreTra.GarvevexIII.WebServices.Interfaces;

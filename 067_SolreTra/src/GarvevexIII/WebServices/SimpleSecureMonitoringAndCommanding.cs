@@ -5,10 +5,8 @@ using System.Web.Services;
 using System.Web.Services.Protocols;
 using System.Xml.Serialization;
 using SolreTra.Garvevex;
-using SolreTra.GarvevexIII.BACnetEncoding;
 using SolreTra.GarvevexIII.CoreXmlDatatypes;
 using SolreTra.GarvevexIII.Security;
-using SolreTra.GarvevexIII.Utility.WebServices.XmlChecking;
 using SolreTra.GarvevexIII.WebReferences;
 
 namespace SolreTra.GarvevexIII.WebServices

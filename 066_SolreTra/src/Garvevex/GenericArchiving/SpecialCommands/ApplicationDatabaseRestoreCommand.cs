@@ -1,6 +1,5 @@
 using SolreTra.Garvevex.GenericArchiving.FileSystem;
 using SolreTra.Garvevex.Logging;
-using SolreTra.Garvevex.Utility;
 using System;
 using System.Collections.Generic;
 using System.Data;

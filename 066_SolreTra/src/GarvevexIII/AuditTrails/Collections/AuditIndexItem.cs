@@ -1,5 +1,4 @@
 using System.IO;
-using SolreTra.Garvevex.BasicServices;
 using SolreTra.GarvevexIII.CoreXmlDatatypes;
 
 namespace SolreTra.GarvevexIII.AuditTrails.Collections

@@ -295,7 +295,7 @@ namespace SolreTra.GarvevexIII.EventManagement.Collections
 
 			// Acknowledging adds an annotation, so None becomes One and any other count becomes
 			// Many.
-			if (AnnotationCount == AnnotationCountEnum.None)
+			if (AnnotationCount == AnnotationCountEnum.NoAnnotations)
 				_annotationCount = AnnotationCountEnum.OneAnnotation;
 			else
 				_annotationCount = AnnotationCountEnum.ManyAnnotations;

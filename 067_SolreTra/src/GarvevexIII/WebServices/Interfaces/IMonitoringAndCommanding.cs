@@ -1,7 +1,6 @@
 using System.ComponentModel;
 using System.Xml.Serialization;
 using System.Xml;
-using SolreTra.GarvevexIII.BACnetEncoding;
 using SolreTra.GarvevexIII.CoreXmlDatatypes;
 
 namespace SolreTra.GarvevexIII.WebServices.Interfaces

@@ -1,0 +1,88 @@
+using System.IO;
+using System.Text;
+using System.Xml;
+using SolreTra.GarvevexIII.Constants;
+using SolreTra.GarvevexIII.MoiConversions;
+using Xunit;
+
+public class MoiConversionTests
+{
+	private const string Ns = "http://solretra.com/GarvevexIII/2002/3/Core";
+
+	private const string ClassFile =
+		"<objectClasses xmlns='" + Ns + "'>" +
+		"<objectClass id='2' classVersion='3.1'><props>" +
+		"<prop id='85' type='float'/>" +
+		"<prop id='28' type='string'/>" +
+		"<prop id='117' type='enum'><uniqueProp><enumProp set='507'/></uniqueProp></prop>" +
+		"</props></objectClass></objectClasses>";
+
+	private static XmlDocument Load(string xml)
+	{
+		var doc = new XmlDocument();
+		doc.LoadXml(xml);
+		return doc;
+	}
+
+	[Fact]
+	public void ObjectGoesToMoiAndBackToXml()
+	{
+		var xml = Load(
+			"<objects xmlns='" + Ns + "'><object classid='2' classVersion='3.1' objectid='5' ref='AHU1.AV5'>" +
+			"<property id='85'><data><float>21.5</float></data></property>" +
+			"<property id='28'><data><string>Zone temp</string></data></property>" +
+			"</object></objects>");
+
+		var moi = new MemoryStream();
+		Assert.Equal(Status.Success, MoiConversion.XmlToMoi(xml, moi, MoiConversionType.Create, out _, out _));
+
+		var outDoc = new XmlDocument();
+		var status = MoiConversion.MoiToXml(new MemoryStream(moi.ToArray()), new MemoryStream(),
+			new MemoryStream(Encoding.UTF8.GetBytes(ClassFile)), out _, out _, outDoc);
+
+		Assert.Equal(Status.Success, status);
+		var obj = (XmlElement)outDoc.DocumentElement.FirstChild;
+		Assert.Equal("2", obj.GetAttribute("classid"));
+		Assert.Equal("3.1", obj.GetAttribute("classVersion"));
+		Assert.Equal("5", obj.GetAttribute("objectid"));
+		Assert.Equal("AHU1.AV5", obj.GetAttribute("ref"));
+		var ns = new XmlNamespaceManager(outDoc.NameTable);
+		ns.AddNamespace("c", Ns);
+		Assert.Equal("21.5", obj.SelectSingleNode("c:property[@id='85']/c:data/c:float", ns).InnerText);
+		Assert.Equal("Zone temp", obj.SelectSingleNode("c:property[@id='28']/c:data/c:string", ns).InnerText);
+	}
+
+	[Fact]
+	public void EnumPropertyTakesItsSetFromTheClassFile()
+	{
+		var xml = Load(
+			"<objects xmlns='" + Ns + "'><object classid='2' classVersion='3.1' objectid='1'>" +
+			"<property id='117'><data><enum set='507'>64</enum></data></property>" +
+			"</object></objects>");
+		var moi = new MemoryStream();
+		MoiConversion.XmlToMoi(xml, moi, MoiConversionType.Create, out _, out _);
+
+		var outDoc = new XmlDocument();
+		MoiConversion.MoiToXml(new MemoryStream(moi.ToArray()), new MemoryStream(),
+			new MemoryStream(Encoding.UTF8.GetBytes(ClassFile)), out _, out _, outDoc);
+
+		var e = (XmlElement)outDoc.GetElementsByTagName("enum")[0];
+		Assert.Equal("507", e.GetAttribute("set"));
+		Assert.Equal("64", e.InnerText);
+	}
+
+	[Fact]
+	public void TruncatedMoiIsABadResponse()
+	{
+		var xml = Load("<objects xmlns='" + Ns + "'><object classid='2' classVersion='3.1' objectid='5'>" +
+			"<property id='85'><data><float>1</float></data></property></object></objects>");
+		var moi = new MemoryStream();
+		MoiConversion.XmlToMoi(xml, moi, MoiConversionType.Create, out _, out _);
+		var cut = new byte[moi.Length - 3];
+		System.Array.Copy(moi.ToArray(), cut, cut.Length);
+
+		var status = MoiConversion.MoiToXml(new MemoryStream(cut), new MemoryStream(),
+			new MemoryStream(Encoding.UTF8.GetBytes(ClassFile)), out _, out _, new XmlDocument());
+		Assert.Equal(Status.BadResponse, status);
+	}
+}
