@@ -64,7 +64,8 @@ namespace Evvedor.Service.LicenseService
             }
 
             // Configuration is encrypted before the endpoint starts, on every start.
-            AppSettings.EncryptConfig();
+            // DPAPI config protection is Windows only: Mono's provider saves the sections away empty.
+            if (Environment.OSVersion.Platform == PlatformID.Win32NT) AppSettings.EncryptConfig();
             try
             {
                 this.licenseServiceHost.StartServiceEndPoint();

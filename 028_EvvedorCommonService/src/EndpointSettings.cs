@@ -93,12 +93,13 @@ namespace Evvedor.Common.Service
         /// <summary>
         ///     Get the In-proc Named Pipe client name.
         /// </summary>
-        public static string ClientEndPointAddress => LicenseClientEndPointAddress;
+        public static string ClientEndPointAddress => AppSettings.GetStringValue("LicenseServiceEndPointAddress", LicenseClientEndPointAddress);
 
         /// <summary>
         ///     Service Communication Binding.
         /// </summary>
-        public static NetNamedPipeBinding ServiceBinding => GetBindingDetails();
+        public static System.ServiceModel.Channels.Binding ServiceBinding =>
+            ClientEndPointAddress.StartsWith("net.tcp:") ? GetTcpBindingDetails() : (System.ServiceModel.Channels.Binding)GetBindingDetails();
 
         /// <summary>
         ///     The name of the licensing service.
@@ -156,6 +157,30 @@ namespace Evvedor.Common.Service
             BindingDetails.MaxConnections = AppSettings.GetIntValue("ServiceMaxConnections", DefaultMaxConnections);
 
             return (BindingDetails);
+        }
+
+        /// <summary>
+        ///     The same binding over TCP, for a net.tcp address set in LicenseServiceEndPointAddress
+        ///     (Mono serves no named pipes).
+        /// </summary>
+        private static NetTcpBinding GetTcpBindingDetails()
+        {
+            var binding = new NetTcpBinding(SecurityMode.Transport)
+            {
+                TransactionFlow = false,
+                TransferMode = TransferMode.Buffered,
+                HostNameComparisonMode = HostNameComparisonMode.StrongWildcard,
+                OpenTimeout = AppSettings.GetTimeSpanValue("ServiceOpenTimeout", DefaultServiceOpenTimeout),
+                CloseTimeout = AppSettings.GetTimeSpanValue("ServiceCloseTimeout", DefaultServiceCloseTimeout),
+                ReceiveTimeout = AppSettings.GetTimeSpanValue("ServiceReceiveTimeout", DefaultServiceReceiveTimeout),
+                SendTimeout = AppSettings.GetTimeSpanValue("ServiceSendTimeout", DefaultServiceSendTimeout),
+                MaxBufferPoolSize = AppSettings.GetIntValue("ServiceMaxBufferPoolSize", DefaultMaxBufferPoolSize),
+                MaxBufferSize = AppSettings.GetIntValue("ServiceMaxBufferSize", DefaultMaxBufferSize),
+                MaxReceivedMessageSize = AppSettings.GetIntValue("ServiceMaxReceivedMessageSize", DefaultMaxReceivedMessageSize),
+                MaxConnections = AppSettings.GetIntValue("ServiceMaxConnections", DefaultMaxConnections)
+            };
+            binding.Security.Transport.ProtectionLevel = System.Net.Security.ProtectionLevel.EncryptAndSign;
+            return binding;
         }
 
         #endregion " Private Method(s)"

@@ -227,7 +227,74 @@ namespace Evvedor.Common.Service
             /// <summary>
             ///     Agent response timed-out
             /// </summary>
-            CLC_SWMAPI_TIMEOUT
+            CLC_SWMAPI_TIMEOUT,
+
+            // The names the client (024, 034) uses for the codes above.
+            ActivatePKeyInvalid = CLC_ONLINE_LICENSE_PKEY_INVALID,
+            ActivateNoMoreActivationAllowed = CLC_ONLINE_NOMORE_ACTIVATIONS_ALLOWED,
+            ActivateEntitlementValidityPeriodExpired = CLC_ONLINE_LICENSE_PERIOD_EXPIRED,
+            ActivatePKeyMismatch = CLC_ONLINE_PKEY_MISMATCH,
+            ActivateOnlineLicenseStartDate = CLC_ONLINE_FUTURE_START_DATE,
+            ActivateOfflineLicenseStartDate = CLC_OFFLINE_FUTURE_START_DATE,
+            InvalidActivationFileContentError = CLC_OFFLINE_BAD_ACTIVATION_CONTENT,
+            ActivationFile_MismatchOnLockCode = CLC_OFFLINE_LOCK_CODE_MISMATCH,
+            OfflineActivationNotMatchFeatureError = CLC_OFFLINE_ACTIVATION_CONTENT_MISMATCH,
+            ActivateOfflineEntitlementValidityPeriodExpired = CLC_OFFLINE_LICENSE_PERIOD_EXPIRED,
+            OfflineLicenseRevokedEarlier = CLC_OFFLINE_ACTIVATION_CONTENT_REVOKED_EARLIER,
+            Revoke_NotAllowed = CLC_ONLINE_REVOKE_NOT_ALLOWED,
+            InvalidDectivationFileContentError = CLC_OFFLINE_BAD_DEACTIVATION_CONTENT,
+            OfflineDeactivationNotMatchFeatureError = CLC_OFFLINE_DEACTIVATION_CONTENT_MISMATCH,
+            LicenseRevokedEarlier = CLC_ONLINE_LICENSE_REVOKED_EARLIER,
+            Deactivate_AID_Mismatch = CLC_OFFLINE_DEACTIVATION_AID_MISMATCH,
+            Deactivate_LockCode_Mismatch = CLC_DEACTIVATE_DIFFERENT_LOCK_INFO,
+            GenerateDectivationFileLockcodeMismatchError = CLC_ACCESS_DENIED_CREATE_LICENSE_RELEASE_FILE,
+            GenerateDectivationFileInvalidActivationIdError = CLC_CREATE_LICENSE_RELEASE_FILE_FAILED,
+            CLCServicesNotRunning = CLC_SERVICE_NOT_STARTED,
+            GeneralError = CLC_INTERNAL_SERVER_ERROR,
+            StartGraceLicenseLockCodeMismatchError = CLC_START_GRACE_MISMATCH,
+            StartGraceLicenseInvalidGraceError = CLC_START_GRACE_INVALID_LICENSE,
+            StartGraceLicenseExhausted = CLC_START_GRACE_EXHAUSTED,
+            FailedToExtractPartnerScopeInformation = CLC_MACHINE_TAG_NOT_FOUND,
+            ProxyAuthenticationFailed = CLC_PROXY_AUTHENTICATION_ERROR,
+            NetworkConnectionError = CLC_NO_INTERNET_ERROR,
+            SWMServerError = CLC_SWMAPI_UNAVAILABLE,
+            RequestTimeout = CLC_SWMAPI_TIMEOUT,
+
+            // Codes of the client's calls to the product update service and the SWM API.
+            NoResponse = 600,
+            ServerError,
+            ServerDownCode,
+            Error,
+            UsernameExistedButEmailMismatch,
+            ProductUpdateServiceLocallyDownCode,
+
+            // Failures of the local MLDA licence cache.
+            MissingConfigurationInMlda,
+            FailedToCheckIntergrityLocalCache,
+            InconsitenceLocalCache,
+            FailedToUpdateLocalCache
         };
+
+        /// <summary>
+        ///     HTTP status code ranges.
+        /// </summary>
+        public static class HttpStatusCodes
+        {
+            public enum InformationalCodes
+            {
+                SC_CONTINUE = 100
+            }
+
+            public enum RedirectionCodes
+            {
+                SC_MULTIPLE_CHOICES = 300
+            }
+
+            public enum ClientErrorCodes
+            {
+                SC_BAD_REQUEST = 400,
+                SC_UNAUTHORIZED = 401
+            }
+        }
     }
 }

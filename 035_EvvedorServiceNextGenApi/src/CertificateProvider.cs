@@ -19,7 +19,7 @@ namespace Evvedor.Service.NextGen.Api
 
                 var selfSigned = request.CreateSelfSigned(DateTimeOffset.Now.AddDays(-1), DateTimeOffset.Now.AddYears(validityYears));
                 var certificate = new X509Certificate2(selfSigned.Export(X509ContentType.Pfx, password), password, X509KeyStorageFlags.MachineKeySet);
-                certificate.FriendlyName = friendlyName;
+                if (OperatingSystem.IsWindows()) certificate.FriendlyName = friendlyName; // Windows only (PlatformNotSupported on Unix)
                 return certificate;
             }
         }

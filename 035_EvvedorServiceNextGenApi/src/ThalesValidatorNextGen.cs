@@ -17,7 +17,8 @@ namespace Evvedor.Service.NextGen.Api
         {
 
             IEnumerable<string> thumbprint = new List<string> { "lsapiw64.dll", "lsdcod64.dll", "lsinit64.dll" };
-            string[] files = Directory.GetFiles(Path.Combine(installedPath, "NextGenService"), "*.dll");
+            // A missing folder validates nothing (the host only logs an exception thrown here and runs on).
+            string[] files = Directory.Exists(Path.Combine(installedPath, "NextGenService")) ? Directory.GetFiles(Path.Combine(installedPath, "NextGenService"), "*.dll") : Array.Empty<string>();
 
             int count = 0;
 

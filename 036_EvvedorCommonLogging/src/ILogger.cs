@@ -13,9 +13,9 @@ namespace Evvedor.Common.Logging
         void Info(string eventId, string message, params object[] parameters);
 
         /// <summary>
-        /// isEntry selects whether the message reads entering or exiting.
+        /// isStarting selects whether the message reads entering or exiting.
         /// </summary>
-        void MethodLog(string eventId, bool isEntry);
+        void MethodLog(string eventId, bool isStarting = true);
 
         void Trace(string eventId, string message, params object[] parameters);
 

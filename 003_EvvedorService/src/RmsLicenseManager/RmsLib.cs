@@ -30,7 +30,7 @@ using System.Threading;
 
 namespace Evvedor.Service.RmsLicenseManager
 {
-    public class RmsLib
+    public partial class RmsLib
     {
         private static int RmsInstanceCounter = 0;
         private static bool RmsInitialized = false;

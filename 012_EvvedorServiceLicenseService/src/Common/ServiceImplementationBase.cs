@@ -58,7 +58,7 @@ namespace Evvedor.Service.LicenseService.Common
         /// <summary>
         /// Checks the clc root authentication before implementing the operation.
         /// </summary>
-        protected void AuthorizeHeader(bool validateCertifiedEvvedor = true)
+        protected void AuthorizeHeader(bool authorizationIsRequired = true)
         {
             try
             {
@@ -84,7 +84,7 @@ namespace Evvedor.Service.LicenseService.Common
                 string calling_process_exe = System.Text.Encoding.ASCII.GetString(randomvalue);
 
                 //validate assemblies in the folder
-                ValidateAssembly(calling_process_exe, true, validateCertifiedEvvedor);
+                ValidateAssembly(calling_process_exe, true, authorizationIsRequired);
 
                 if (string.IsNullOrWhiteSpace(clcMesgHeader.UserId))
                 {

@@ -350,7 +350,7 @@ namespace Evvedor.Service.LicenseService.ServiceImplementations
             {
                 _licenseManager.InitializeRms();
 
-                response = _licenseManager.GetAllLicenses();
+                response = _licenseManager.GetAllLicenses().Select(RmsLib.ToContract<LicenseListItem>).ToList();
             }
             catch (AuthorizationException exception)
             {

@@ -50,6 +50,23 @@ namespace Evvedor.Service.LicenseService.ServiceImplementations
         /// method.</param>
         public void BeforeSendReply(ref Message reply, object correlationState)
         {
+            // ECDiffieHellmanCng is Windows CNG, which Mono lacks: there the reply goes without
+            // the CLCKey, IV and CLCRoot headers.
+            try
+            {
+                AddKeyHeaders(reply);
+            }
+            catch (Exception exception) when (exception is TypeLoadException || exception is PlatformNotSupportedException || exception is NotImplementedException)
+            {
+            }
+
+            var encodedFolderPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
+            var encryptedPath = EvvedorSecurity.Protect(System.Text.Encoding.UTF8.GetBytes(encodedFolderPath));
+            reply.Headers.Add(MessageHeader.CreateHeader("LCRoot", "http://www.jalberio.com/swm/softwareactivationmanager/2017/04", encryptedPath));
+        }
+
+        private void AddKeyHeaders(Message reply)
+        {
             //ECDH
             ECDiffieHellmanCng ecdh = new ECDiffieHellmanCng();
             ecdh.KeyDerivationFunction = ECDiffieHellmanKeyDerivationFunction.Hash;
@@ -68,10 +85,6 @@ namespace Evvedor.Service.LicenseService.ServiceImplementations
             reply.Headers.Add(MessageHeader.CreateHeader("CLCKey", "http://www.jalberio.com/swm/softwareactivationmanager/2017/04", clcPublicKey));
             reply.Headers.Add(MessageHeader.CreateHeader("IV", "http://www.jalberio.com/swm/softwareactivationmanager/2017/04", iv));
             reply.Headers.Add(MessageHeader.CreateHeader("CLCRoot", "http://www.jalberio.com/swm/softwareactivationmanager/2017/04", clcRoot));
-
-            var encodedFolderPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
-            var encryptedPath = EvvedorSecurity.Protect(System.Text.Encoding.UTF8.GetBytes(encodedFolderPath));
-            reply.Headers.Add(MessageHeader.CreateHeader("LCRoot", "http://www.jalberio.com/swm/softwareactivationmanager/2017/04", encryptedPath));
         }
 
         /// <summary>

@@ -1,6 +1,7 @@
 using System.Collections.Generic;
 using Evvedor.Service.Constants.Enum;
 using Evvedor.Service.LicenseStore.Impl;
+using Evvedor.Service.NextGen.LicenseStore.Implementation;
 
 namespace Evvedor.Service.LicenseStore;
 
@@ -32,4 +33,12 @@ public interface IDataAccess
     /// </summary>
     FeatureUnregisterStatus UnregisterFeature(string baseProductName, string baseProductVersion, string featureName,
         string featureVersion);
+
+    // The licence records, machine tag and licensing environments that the licence service keeps.
+    void AddFeatureLicense(FeatureLicenses featureLicense);
+    bool DeactivateFeatureLicense(string activationId, double deactivatedOn);
+    GetMachineTagResponse GetMachineTag();
+    void SetMachineTag(SetMachineTagRequest request, long utcStamp);
+    List<ConnectionOptionData> GetConnectionOptions();
+    void SaveConnectionOptions(IEnumerable<ConnectionOptionData> connectionOptions);
 }

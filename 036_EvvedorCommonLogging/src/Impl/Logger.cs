@@ -191,10 +191,10 @@ namespace Evvedor.Common.Logging.Impl
         /// Writes through Info, so nothing is logged unless both entry/exit and info logging are
         /// enabled.
         /// </summary>
-        public void MethodLog(string eventId, bool isEntry)
+        public void MethodLog(string eventId, bool isStarting = true)
         {
             if (IsEntryExitEnabled)
-                Info(eventId, string.Format("{0} {1}", isEntry ? "Entering to" : "Exiting to", eventId), null);
+                Info(eventId, string.Format("{0} {1}", isStarting ? "Entering to" : "Exiting to", eventId), null);
         }
 
         public void Trace(string eventId, string message, params object[] parameters)

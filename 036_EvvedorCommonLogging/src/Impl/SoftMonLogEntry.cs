@@ -12,8 +12,12 @@ namespace Evvedor.Common.Logging.Impl
             // A 19-character timestamp padded to 23 keeps the fixed column width.
             SoftMonTimeStamp = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss").PadRight(23);
             // Takes 9 characters from index 1 of the display name, e.g. "(UTC+01:00) ..." gives
-            // "UTC+01:00"; a display name shorter than 10 characters makes Substring throw.
-            SoftMonTimeZone = TimeZoneInfo.Local.DisplayName.Substring(1, 9).PadRight(12);
+            // "UTC+01:00".
+            var zone = TimeZoneInfo.Local;
+            // Mono names the zone only by its abbreviation ("UTC"): build the Windows "(UTC+01:00)" form.
+            var zoneName = zone.DisplayName.StartsWith("(") ? zone.DisplayName
+                : string.Format("(UTC{0}{1:hh\\:mm})", zone.BaseUtcOffset < TimeSpan.Zero ? "-" : "+", zone.BaseUtcOffset);
+            SoftMonTimeZone = zoneName.Substring(1, 9).PadRight(12);
             // Padded to 16 columns; a name longer than that is kept in full and widens the column.
             SoftMonApplicationShortName = LogEntryConstants.ApplicationShortName.PadRight(16);
             SoftMonApplicationComponent = AppDomain.CurrentDomain.FriendlyName;

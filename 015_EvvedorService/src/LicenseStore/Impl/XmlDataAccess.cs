@@ -24,7 +24,7 @@ namespace Evvedor.Service.LicenseStore.Impl;
 /// change. Every lookup and write reads xDocument, so OpenDb must run first or those calls throw on
 /// a null document.
 /// </summary>
-public class XmlDataAccess : IDataAccess
+public partial class XmlDataAccess : IDataAccess
 {
     #region Private Members
 

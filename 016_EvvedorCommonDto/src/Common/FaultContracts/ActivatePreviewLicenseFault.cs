@@ -13,12 +13,12 @@ namespace Evvedor.Common.Dto.Common.FaultContracts
         /// </summary>
         public ActivatePreviewLicenseFault() { }
 
-        public ActivatePreviewLicenseFault(Exceptions.ClcMessage message)
+        public ActivatePreviewLicenseFault(Evvedor.Common.Exceptions.ClcMessage message)
         {
             ServiceCLCMessage = message;
         }
 
         [DataMember]
-        public Exceptions.ClcMessage ServiceCLCMessage { get; set; }
+        public Evvedor.Common.Exceptions.ClcMessage ServiceCLCMessage { get; set; }
     }
 }

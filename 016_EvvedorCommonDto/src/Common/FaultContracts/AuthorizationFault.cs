@@ -10,12 +10,12 @@ namespace Evvedor.Common.Dto.Common.FaultContracts
     {
         public AuthorizationFault() { }
 
-        public AuthorizationFault(Exceptions.ClcMessage message)
+        public AuthorizationFault(Evvedor.Common.Exceptions.ClcMessage message)
         {
             ServiceCLCMessage = message;
         }
 
         [DataMember]
-        public Exceptions.ClcMessage ServiceCLCMessage { get; set; }
+        public Evvedor.Common.Exceptions.ClcMessage ServiceCLCMessage { get; set; }
     }
 }

@@ -10,12 +10,12 @@ namespace Evvedor.Common.Dto.Common.FaultContracts
     {
         public InvalidInputFault() { }
 
-        public InvalidInputFault(Exceptions.ClcMessage message)
+        public InvalidInputFault(Evvedor.Common.Exceptions.ClcMessage message)
         {
             ServiceCLCMessage = message;
         }
 
         [DataMember]
-        public Exceptions.ClcMessage ServiceCLCMessage { get; set; }
+        public Evvedor.Common.Exceptions.ClcMessage ServiceCLCMessage { get; set; }
     }
 }

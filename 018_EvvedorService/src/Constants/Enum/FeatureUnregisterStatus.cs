@@ -8,5 +8,9 @@ public enum FeatureUnregisterStatus
 {
 	FeatureNotFound,
 	FeatureRemoved,
-	FeatureHistoryFound
+	FeatureHistoryFound,
+	// The names the licence store returns.
+	DoesNotExist = FeatureNotFound,
+	Remove = FeatureRemoved,
+	Deregister = FeatureHistoryFound
 }

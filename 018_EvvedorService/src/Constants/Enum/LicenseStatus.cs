@@ -14,5 +14,14 @@ public enum LicenseStatus
 	commerce = 6,
 	perpetual = 7,
 	tech = 8,
-    demo  = 9
+    demo  = 9,
+	Failed = 10,
+	Invalid = 11,
+	NotLicensed = 12,
+	Removed = 13,
+	Uninstalled = 14,
+	// The NextGen API's names: it takes LICENSE_ENABLED for what IsLicenseActive returns when licensed.
+	LICENSE_ENABLED = Licensed,
+	LICENSE_NOT_AVAILABLE = 15,
+	LICENSE_EXPIRED = 16
 }

@@ -4,7 +4,7 @@ namespace Evvedor.Service.NextGen.Constants
 {
     public static class Logger
     {
-        public static void MethodLog( this ILogger logger, string eventId, bool isEntry )
+        public static void MethodLog( this ILogger logger, string eventId, bool isEntry = true )
         {
             // Example: eventId "E1", isEntry true gives "E1: Entering to E1".
             string message = string.Format( "{0} {1}", ( isEntry ? "Entering to" : "Exiting to" ), eventId );

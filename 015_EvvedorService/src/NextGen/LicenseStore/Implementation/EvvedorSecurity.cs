@@ -22,6 +22,11 @@ public static class EvvedorSecurity
             // Failure yields null instead of throwing, so callers must check for null.
             return null;
         }
+        catch (PlatformNotSupportedException)
+        {
+            // No DPAPI on this platform (.NET on Linux): the store is kept as it is.
+            return data;
+        }
     }
 
     public static byte[] Unprotect(byte[] data)
@@ -34,6 +39,10 @@ public static class EvvedorSecurity
         {
             // Wrong entropy, scope or corrupt input also ends here as null.
             return null;
+        }
+        catch (PlatformNotSupportedException)
+        {
+            return data;
         }
     }
 }
