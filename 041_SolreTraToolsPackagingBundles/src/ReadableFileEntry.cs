@@ -26,6 +26,11 @@ namespace SolreTra.Tools.Packaging.Bundles
         public override bool IsFile => true;
 
         /// <summary>
+        /// The decompressed size, where the table of contents tells it (stored files); otherwise null.
+        /// </summary>
+        public long? UncompressedSize => Window.Compression == CompressionMethod.None ? Window.Length : (long?)null;
+
+        /// <summary>
         /// Opens the file's decompressed contents. While verification is enabled, the bundle's signature and the
         /// file's hash are checked first.
         /// </summary>

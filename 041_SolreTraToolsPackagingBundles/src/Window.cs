@@ -25,7 +25,7 @@ namespace SolreTra.Tools.Packaging.Bundles
         /// </summary>
         public long Length { get; private set; }
 
-        private CompressionMethod Compression { get; set; }
+        internal CompressionMethod Compression { get; private set; }
 
         /// <summary>
         /// Constructs the <see cref="Window"/> object with the specified parameters.

@@ -44,5 +44,6 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         ObjectReference          = 22,
         OId                      = 23,
         List                     = 24,
+        Choice                   = 25,
     }
 }
