@@ -128,5 +128,18 @@ namespace SolreTra.Tools.Garvevex.DataTypes {
         /// Generic placeholder for all Numeric Data Types.
         /// </summary>
         Numeric = 23,
+
+        /// <summary>
+        /// No value was given; 054 tells it apart from <see cref="Null"/>.
+        /// </summary>
+        NoValue = 24,
+
+        /// <summary>
+        /// The names that the serializers (050) use for BitString, EnumMember, Null and ObjectId.
+        /// </summary>
+        Bits = BitString,
+        Enum = EnumMember,
+        None = Null,
+        OId = ObjectId,
     }
 }

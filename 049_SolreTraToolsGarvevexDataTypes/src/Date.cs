@@ -102,7 +102,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes
         /// Whether this Date represents a specific point in time.
         /// </summary>
         [MemberNotNullWhen(true, nameof(Year))]
-        public bool IsSpecificDate => Year.HasValue && (Month >= Month.January && Month <= Month.December) && (Day >= Day.Day_1 && Day <= Day.Day_31) && (DayOfWeek >= DayOfWeek.Monday && DayOfWeek <= DayOfWeek.Sunday);
+        public bool IsSpecificDate => Year.HasValue && (Month >= Month.January && Month <= Month.December) && (Day >= Day.Day1 && Day <= Day.Day31) && (DayOfWeek >= DayOfWeek.Monday && DayOfWeek <= DayOfWeek.Sunday);
 
         #region Object
 

@@ -52,7 +52,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes
 		/// Formats the long as a string.
 		/// </summary>
 		/// <returns> The long as a formatted string. </returns>
-		public override String ToString( )
+		public override string ToString( )
 		{
 			return this.Value.AsString( );
 		}

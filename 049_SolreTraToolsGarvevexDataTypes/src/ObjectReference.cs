@@ -364,7 +364,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes
 	            // null, so the result's PopulatedFields can be a subset of fields. Asking for
 	            // FullyQualifiedReference | ObjectBACoid from a reference holding only
 	            // ObjectBACoid yields just ObjectBACoid.
-	            if( throwExceptionIfFieldsAreNull && this.FullyQualifiedReference == null )
+	            if( throwExceptionIfFieldsAreNull && this.FullyQualifiedReference is null )
 	            {
 	                throw new InvalidOperationException(
 	                    $"The field {ObjectReferenceFields.FullyQualifiedReference} is expected to have a non-null value." );
@@ -476,7 +476,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes
         /// </exception>
         public FullyQualifiedReference ToFullyQualifiedReference()
         {
-            if( this.FullyQualifiedReference == null ) throw new InvalidOperationException( "The object reference doesn't have a fully qualified reference to create a reference for." );
+            if( this.FullyQualifiedReference is null ) throw new InvalidOperationException( "The object reference doesn't have a fully qualified reference to create a reference for." );
 
             return new FullyQualifiedReference( this.FullyQualifiedReference );
         }
@@ -522,7 +522,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes
 			// parts are written only when an object BACoid exists. A reference with no fields
 			// gives "".
 			var value = new StringBuilder( );
-		    var isFullyQualifiedNull = this.FullyQualifiedReference == null;
+		    var isFullyQualifiedNull = this.FullyQualifiedReference is null;
 
 		    if ( !isFullyQualifiedNull )
 		    {
@@ -576,7 +576,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes
                 // ==, or equal references could hash differently.
                 var hashCode = -1932421855;
 			    hashCode = hashCode*-1521134295 +
-			               (FullyQualifiedReference != null
+			               (FullyQualifiedReference is not null
 			                   ? FullyQualifiedReference.GetHashCode()
 			                   : 0);
 			    hashCode = hashCode*-1521134295 +

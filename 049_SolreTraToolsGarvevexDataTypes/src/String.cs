@@ -26,6 +26,11 @@ namespace SolreTra.Tools.Garvevex.DataTypes
         /// <summary>
         /// Gets the primitive value.
         /// </summary>
+        /// <summary>
+        /// Tells whether the value is null or holds no text.
+        /// </summary>
+        public static bool IsNullOrEmpty(String value) => value is null || value.Value.Length == 0;
+
         public string Value { get; }
 
         /// <inheritdoc/>

@@ -42,6 +42,14 @@ namespace SolreTra.Tools.Garvevex.DataTypes
         }
 
         /// <summary>
+        /// Initializes a new instance of the <see cref="Struct"/> class from the given elements.
+        /// </summary>
+        public Struct(params IDataTypeValue[] elements)
+            : this((IEnumerable<IDataTypeValue>)elements)
+        {
+        }
+
+        /// <summary>
         /// Initializes a new instance of the <see cref="Struct"/> class with an existing <see cref="ImmutableList{T}"/> collection.
         /// This is not validated so do not provide a list that contains null elements.
         /// </summary>

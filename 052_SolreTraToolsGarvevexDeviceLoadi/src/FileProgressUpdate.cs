@@ -75,6 +75,13 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.DownloadManagerTransfers
             /// The field device has received an error.
             /// </summary>
             Error,
+            Pending,
+            Empty = None,
+            Sending = InProgress,
+            Transferring = InProgress,
+            Verifying = Verification,
+            Success = Complete,
+            NoFileAvailable = Skipped,
         }
 
         /// <summary>

@@ -2,6 +2,8 @@
 
 using SolreTra.Tools.Garvevex.DataTypes;
 using System;
+using Boolean = System.Boolean;
+using String = System.String;
 using System.Collections.Generic;
 
 namespace SolreTra.Tools.Garvevex.DeviceMessaging

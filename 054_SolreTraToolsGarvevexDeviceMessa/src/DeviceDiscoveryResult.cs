@@ -1,5 +1,7 @@
 using SolreTra.Tools.Garvevex.DataTypes;
 using System;
+using Boolean = System.Boolean;
+using String = System.String;
 using System.Net;
 using System.Collections.Generic;
 using System.Linq;

@@ -16,8 +16,8 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging
         public static BACoid ToBACoid(this FileOid file)
         {
             // The double cast reinterprets the bits, so a value above Int32.MaxValue becomes
-            // negative instead of failing.
-            return new BACoid((ClassId)FileOid.FILE, (Int32) (UInt32) file);
+            // negative instead of failing. Class 10 is the BACnet File object type.
+            return new BACoid((ClassId)10, (Int32) (UInt32) file);
         }
     }
 }

@@ -36,6 +36,17 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging
         /// <summary>
         /// Constructor
         /// </summary>
+        /// <param name="error">The error code indicating why the object could not be accessed</param>
+        /// <param name="reference">The object that is not available</param>
+        public NoDataException(uint error, GarvevexReference reference) : base(string.Format("No object data available for {0} (error {1})", reference, error))
+        {
+            this.Reference = reference;
+            this.Error = error;
+        }
+
+        /// <summary>
+        /// Constructor
+        /// </summary>
         /// <param name="reference">The object to whom the property belongs</param>
         /// <param name="property">The property value that is not available</param>
         public NoDataException(GarvevexReference reference, uint property) : base(string.Format("No object data available for property {0} on {1} (and no specific error reported)", property, reference))

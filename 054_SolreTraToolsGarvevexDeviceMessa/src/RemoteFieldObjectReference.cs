@@ -50,7 +50,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging
             {
                 // The class comes before the instance, joined by a colon. Class 2 with instance
                 // 1234 gives "2:1234".
-                return $"{Object.Class}:{Object.Instance}";
+                return $"{Object.Class:D}:{Object.Instance}";
             }
         }
 

@@ -8,6 +8,9 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Mce
         Disconnected,
         Connected,
         Connecting,
-        Disconnecting
+        Disconnecting,
+        // The names Disconnect (056) and 001 wait on and show.
+        NotConnected = Disconnected,
+        InProgress = Connecting
     }
 }

@@ -132,7 +132,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Mce
         /// Only IPv4 is accepted because each address is sent to the engine as its raw bytes in an
         /// octet array.
         /// </summary>
-        internal GarvevexCommandEngineAdapter(IMceNativeMethods mce, ILoggerFactory loggerFactory, IPAddress networkInterface, ushort bacnetIpPort, IPAddress bacnetRouter, ushort bacnetNetworkNumber)
+        public GarvevexCommandEngineAdapter(IMceNativeMethods mce, ILoggerFactory loggerFactory, IPAddress networkInterface, ushort bacnetIpPort, IPAddress bacnetRouter, ushort bacnetNetworkNumber)
             : base(loggerFactory)
         {
             Mce = mce ?? throw new ArgumentNullException(nameof(mce));
@@ -514,7 +514,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Mce
 
         private static Array IPToArray(IPAddress ipAddress)
         {
-            return new Array(DataType.Octet, ipAddress.GetAddressBytes().Select(b => Convert.ToUnsignedByte(b)));
+            return new Array(DataType.UnsignedByte, ipAddress.GetAddressBytes().Select(b => (IDataTypeValue)Convert.ToUnsignedByte(b)));
         }
 
         private static void MceErrorHandler(uint errorCode, SendCommand command)

@@ -71,8 +71,8 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.DownloadManagerTransfers.Request
             LoadType = fileOid switch
             {
                 FileOid.BootCode => DownloadManagerLoadType.LegacyBootCode,
-                FileOid.MainApplication => DownloadManagerLoadType.LegacyMainCodeAndDeleteApplication,
-                FileOid.LegacyObjects => DownloadManagerLoadType.LegacyObjects,
+                FileOid.MainCode => DownloadManagerLoadType.LegacyMainCodeAndDeleteApplication,
+                FileOid.Moi => DownloadManagerLoadType.LegacyObjects,
                 FileOid.RadioCode => DownloadManagerLoadType.LegacyRadioCode,
                 _ => throw new ArgumentException($"{fileOid} is not supported by the Legacy Fixed Files process")
             };

@@ -61,7 +61,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Handlers
 
                     // BACnet integrations address their devices by instance number, the others by
                     // MAC address on the integration's trunk.
-                    bool isBACnetIntegration = data.Value.Class.Value == BACnetIntegrationClass;
+                    bool isBACnetIntegration = data.Value.Class == BACnetIntegrationClass;
                     // Get remote addresses.
                     ReadPropertyMultiple remoteAddressRead = new ReadPropertyMultiple();
                     if (isBACnetIntegration)

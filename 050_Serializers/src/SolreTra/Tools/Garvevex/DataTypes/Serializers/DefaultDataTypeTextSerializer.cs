@@ -101,19 +101,19 @@ namespace SolreTra.Tools.Garvevex.DataTypes.Serializers
 
             // Month, day and day of week use DateOctet.Any as their unknown marker rather than a
             // missing value, so they are compared to it instead of tested with HasValue.
-            if (value.Month.Equals(DateOctet.Any))
+            if (value.Month.Equals(Month.Any))
                 this.Builder.Append('*');
             else
                 this.Builder.Append(((Byte)value.Month).AsString());
             this.Builder.Append('.');
 
-            if (value.Day.Equals(DateOctet.Any))
+            if (value.Day.Equals(Day.Any))
                 this.Builder.Append('*');
             else
                 this.Builder.Append(((Byte)value.Day).AsString());
             this.Builder.Append('.');
 
-            if (value.DayOfWeek.Equals(DateOctet.Any))
+            if (value.DayOfWeek.Equals(DayOfWeek.Any))
                 this.Builder.Append('*');
             else
                 this.Builder.Append(((Byte)value.DayOfWeek).AsString());
@@ -259,6 +259,37 @@ namespace SolreTra.Tools.Garvevex.DataTypes.Serializers
         void IDataTypeVisitor.EndVisit() { }
 
         /// <summary>
+        /// Collections are written as "[a, b]" with each element in its own text form; the
+        /// elements are written here, so false keeps the collection from visiting them again.
+        /// </summary>
+        public bool Visit(Array value) => this.VisitElements(value);
+
+        public bool Visit(List value) => this.VisitElements(value);
+
+        public bool Visit(ListOf value) => this.VisitElements(value);
+
+        public bool Visit(Struct value) => this.VisitElements(value);
+
+        bool VisitElements(System.Collections.Generic.IEnumerable<IDataTypeValue> values)
+        {
+            this.Builder.Append('[');
+            var first = true;
+            foreach (var value in values)
+            {
+                if (!first)
+                    this.Builder.Append(", ");
+                first = false;
+                value.Accept(this);
+            }
+            this.Builder.Append(']');
+            return false;
+        }
+
+        public void Visit(AttributeReference value) => this.Builder.Append(value.ToString());
+
+        public void Visit(ObjectReference value) => this.Builder.Append(value.ToString());
+
+        /// <summary>
         /// Writes a known part with its AsString form or "*" when the part is missing, which keeps
         /// Time output in step with the extension method.
         /// </summary>
@@ -340,9 +371,9 @@ namespace SolreTra.Tools.Garvevex.DataTypes.Serializers
             // Same rules as the visitor, so a date known only by its year of 2024 becomes
             // "2024.*.*.*".
             string year = value.Year.HasValue ? value.Year.Value.AsString() : "*";
-            string month = value.Month.Equals(DateOctet.Any) ? "*" : ((Byte)value.Month).AsString();
-            string day = value.Day.Equals(DateOctet.Any) ? "*" : ((Byte)value.Day).AsString();
-            string dayOfWeek = value.DayOfWeek.Equals(DateOctet.Any) ? "*" : ((Byte)value.DayOfWeek).AsString();
+            string month = value.Month.Equals(Month.Any) ? "*" : ((Byte)value.Month).AsString();
+            string day = value.Day.Equals(Day.Any) ? "*" : ((Byte)value.Day).AsString();
+            string dayOfWeek = value.DayOfWeek.Equals(DayOfWeek.Any) ? "*" : ((Byte)value.DayOfWeek).AsString();
 
             return $"{year}.{month}.{day}.{dayOfWeek}";
         }

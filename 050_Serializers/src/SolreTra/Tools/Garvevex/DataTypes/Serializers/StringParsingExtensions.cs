@@ -40,7 +40,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes.Serializers {
 			ClassId classId;
 			// The class must fit in 10 bits, so 1023 = 2^10 - 1 is the largest accepted value.
 			// Values above it are rejected even when ClassId itself parses them.
-			if (!ClassId.TryParse(stringParts[0], out classId) || classId.Value > 1023) {
+			if (!ClassId.TryParse(stringParts[0], out classId) || (int)classId > 1023) {
 				throw new FormatException("Unable to parse the class as an int from [0-1023]: " + stringParts[0] + ".");
 			}
 			int instance;
@@ -151,7 +151,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes.Serializers {
 		public static Boolean ToBoolean(this string s, bool defaultValue) {
 			// Never throws on bad text; the fallback bool is mapped to the matching Boolean
 			// instead.
-			return s.ToBoolean(defaultValue) ? Boolean.True : Boolean.False;
+			return (s.TryToBoolean(out bool value) ? value : defaultValue) ? Boolean.True : Boolean.False;
 		}
 
 		/// <summary>
@@ -229,7 +229,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes.Serializers {
 			byte? p2 = !monthSet ? null : (byte?)month;
 			byte? p3 = !daySet ? null : (byte?)day;
 			byte? p4 = !dayOfWeekSet ? null : (byte?)dayOfWeek;
-			return new Date(p1, p2, p3, p4);
+			return new Date(p1, (Month)(p2 ?? 0xFF), (Day)(p3 ?? 0xFF), (DayOfWeek)(p4 ?? 0xFF));
 		}
 
 		/// <summary>
@@ -606,7 +606,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes.Serializers {
 				return false;
 			}
 			ClassId classId;
-			if (!ClassId.TryParse(stringParts[0], out classId) || classId.Value > 1023) {
+			if (!ClassId.TryParse(stringParts[0], out classId) || (int)classId > 1023) {
 				return false;
 			}
 			int instance;
@@ -760,7 +760,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes.Serializers {
 			byte? p2 = !monthSet ? null : (byte?)month;
 			byte? p3 = !daySet ? null : (byte?)day;
 			byte? p4 = !dayOfWeekSet ? null : (byte?)dayOfWeek;
-			result = new Date(p1, p2, p3, p4);
+			result = new Date(p1, (Month)(p2 ?? 0xFF), (Day)(p3 ?? 0xFF), (DayOfWeek)(p4 ?? 0xFF));
 			return true;
 		}
 

@@ -251,7 +251,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes.Serializers
 			// The class must fall in 0 to 1023 and the instance in 0 to 4194303. Those are the
 			// largest values of 10 and 22 bits, 2^10 - 1 and 2^22 - 1, which together fill 32
 			// bits.
-			if (!ClassId.TryParse(classString, out var @class) || @class.Value > 1023u)
+			if (!ClassId.TryParse(classString, out ClassId @class) || (uint)@class > 1023u)
 			{
 				throw new FormatException("Unable to parse the class as an int from [0-1023]: " + classString + ".");
 			}
@@ -320,7 +320,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes.Serializers
 			EnumSetId? set = null;
 			if (setString != null)
 			{
-				if (!EnumSetId.TryParse(setString, out var tempSet))
+				if (!EnumSetId.TryParse(setString, out EnumSetId tempSet))
 				{
 					throw new FormatException("Unable to parse the set as an EnumSetId: " + setString + ".");
 				}
@@ -578,7 +578,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes.Serializers
 			}
 			else
 			{
-				if (!EnumSetId.TryParse(setString, out var tempSet))
+				if (!EnumSetId.TryParse(setString, out EnumSetId tempSet))
 				{
 					throw new FormatException("Unable to parse the set as an EnumSetId: " + setString + ".");
 				}

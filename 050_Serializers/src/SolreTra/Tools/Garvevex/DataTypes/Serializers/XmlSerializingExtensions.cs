@@ -81,7 +81,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes.Serializers
         /// <summary>
         /// The standard core namespace for Garvevex data types.
         /// </summary>
-        public static readonly XNamespace CoreNamespace = XNamespace.Get("http://vendor.example/GarvevexIII/2002/3/Core");
+        public static readonly XNamespace CoreNamespace = XNamespace.Get("http://solretra.com/GarvevexIII/2002/3/Core");
         /// <summary>
         /// The XML Schema instance namespace.
         /// </summary>

@@ -1,0 +1,125 @@
+// The download manager of the stand-in's supervisors: the file transfer sessions of 052
+// (DownloadManagerTransfers). Files written to a field device are kept and read back by uploads.
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using SolreTra.Tools.Garvevex.DataTypes;
+using Convert = SolreTra.Tools.Garvevex.DataTypes.Convert;
+
+namespace ControllerStandIn
+{
+    public partial class DeviceTable
+    {
+        const uint GetCapabilities = 201, StartSession = 670, GetTrunkStatus = 231, DownloadBlock = 232, UploadBlock = 233, DisconnectClient = 235;
+        // Download manager statuses and errors (052's DownloadManagerStatus and DownloadManagerError).
+        const uint Failed = 0, Ok = 1, ReadyForNextBlock = 4, ToDeviceSuccessful = 10, ToComputerSuccessful = 12, ReadyForNextFile = 15;
+        const uint NoError = 1, UnableToConnectToDeviceObject = 47, UnspecifiedFileRequested = 56, NoValidSession = 60;
+        const uint UploadLoad = 5, BackgroundLoad = 7;
+        const int BlockSize = 256;
+        // The file a legacy load writes, by load type (052 DownloadManagerLegacyWriteJob).
+        static readonly Dictionary<uint, uint> LegacyLoadFile = new Dictionary<uint, uint> { { 1, 1 }, { 2, 2 }, { 3, 3 }, { 4, 2 }, { 6, 24 } };
+
+        class Session
+        {
+            public List<string> Devices;
+            public List<uint> Macs;
+            public List<(uint File, byte[] Data)> Files;
+            public int File, Offset;
+            public uint Status = ReadyForNextBlock;
+            public bool Upload;
+        }
+
+        readonly Dictionary<uint, Session> sessions = new Dictionary<uint, Session>();
+        readonly Dictionary<string, Dictionary<uint, byte[]>> deviceFiles = new Dictionary<string, Dictionary<uint, byte[]>>();
+        uint lastSession;
+
+        static IDataTypeValue State(uint status, uint error) => new List(new IDataTypeValue[] { new EnumMember(status), new EnumMember(error) });
+
+        IEnumerable<IDataTypeValue> DownloadManager(string manager, string supervisor, uint command, IList<IDataTypeValue> parameters)
+        {
+            var list = parameters.Count > 0 ? Convert.ToListDataType(parameters[0]) : null;
+            Session session = null;
+            if ((command == DownloadBlock || command == UploadBlock) && !sessions.TryGetValue(Convert.ChangeType<uint>(list[0]), out session))
+                return new[] { State(Failed, NoValidSession) };
+            switch (command)
+            {
+                case GetCapabilities:
+                    return new IDataTypeValue[] { new SolreTra.Tools.Garvevex.DataTypes.String(manager), new BitString(new[] { false, false }) };
+                case StartSession:
+                    return Start(manager, supervisor, list);
+                case GetTrunkStatus:
+                    return new[] { new List(sessions.SelectMany(s => s.Value.Macs.Select(mac => (IDataTypeValue)new List(new IDataTypeValue[]
+                    {
+                        new UnsignedLong(s.Key), new UnsignedLong(mac), State(s.Value.Status, NoError), Null.Instance,
+                        new List(new IDataTypeValue[] { new UnsignedShort((ushort)s.Value.File), new UnsignedShort((ushort)s.Value.Files.Count) }),
+                        new UnsignedShort(Percent(s.Value)),
+                    })))) };
+                case DownloadBlock:
+                    var block = System.Convert.FromBase64String(list[1].ToString());
+                    var file = session.Files[session.File];
+                    Buffer.BlockCopy(block, 0, file.Data, session.Offset, Math.Min(block.Length, file.Data.Length - session.Offset));
+                    session.Offset += block.Length;
+                    if (session.Offset >= file.Data.Length)
+                    {
+                        foreach (var device in session.Devices)
+                            deviceFiles[device][file.File] = file.Data;
+                        NextFile(session, ToDeviceSuccessful);
+                    }
+                    return new[] { State(Ok, NoError) };
+                case UploadBlock:
+                    var data = session.Files[session.File].Data;
+                    var length = Math.Min(BlockSize, data.Length - session.Offset);
+                    var text = System.Convert.ToBase64String(data, session.Offset, length);
+                    session.Offset += length;
+                    var last = session.Offset >= data.Length;
+                    if (last)
+                        NextFile(session, ToComputerSuccessful);
+                    return new IDataTypeValue[] { State(Ok, NoError), new SolreTra.Tools.Garvevex.DataTypes.Boolean(last), new SolreTra.Tools.Garvevex.DataTypes.String(text), new UnsignedLong((uint)length) };
+                default:
+                    foreach (var finished in sessions.Where(s => s.Value.Status == ToDeviceSuccessful || s.Value.Status == ToComputerSuccessful).ToList())
+                        sessions.Remove(finished.Key);
+                    return Enumerable.Empty<IDataTypeValue>();
+            }
+        }
+
+        static ushort Percent(Session session) => (ushort)(100 * session.File / Math.Max(1, session.Files.Count));
+
+        static void NextFile(Session session, uint done)
+        {
+            session.File++;
+            session.Offset = 0;
+            session.Status = session.File < session.Files.Count ? (session.Upload ? ReadyForNextBlock : ReadyForNextFile) : done;
+        }
+
+        /// <summary>Start session parameters: trunk, client, 0, match list, load type, MAC addresses, router, then for a
+        /// download the total length, 0 and (background) targets and file structs, for an upload the file numbers.</summary>
+        IEnumerable<IDataTypeValue> Start(string manager, string supervisor, List list)
+        {
+            var trunk = Convert.ChangeType<uint>(list[0]);
+            var load = Convert.ToEnumMember(list[4]).Member;
+            var macs = Convert.ToListDataType(list[5]).Select(m => Convert.ChangeType<uint>(m)).ToList();
+            var devices = macs.Select(mac => $"{supervisor}/$MSTP:{trunk}:{mac}:8:4194303").ToList();
+            if (!devices.All(objects.ContainsKey))
+                return new[] { State(Failed, UnableToConnectToDeviceObject) };
+            foreach (var device in devices.Where(d => !deviceFiles.ContainsKey(d)))
+                deviceFiles[device] = new Dictionary<uint, byte[]>();
+            var session = new Session { Devices = devices, Macs = macs, Upload = load == UploadLoad };
+            if (session.Upload)
+            {
+                var wanted = Convert.ToListDataType(list[7]).Select(f => Convert.ChangeType<uint>(f)).ToList();
+                if (!wanted.All(deviceFiles[devices[0]].ContainsKey))
+                    return new[] { State(Failed, UnspecifiedFileRequested) };
+                session.Files = wanted.Select(f => (f, deviceFiles[devices[0]][f])).ToList();
+            }
+            else
+            {
+                session.Files = load == BackgroundLoad
+                    ? Convert.ToListDataType(list[10]).Select(f => Convert.ToListDataType(f))
+                        .Select(f => ((uint)((BACoid)f[0]).Instance, new byte[Convert.ChangeType<uint>(f[1])])).ToList()
+                    : new List<(uint, byte[])> { (LegacyLoadFile[load], new byte[Convert.ChangeType<uint>(list[7])]) };
+            }
+            sessions[++lastSession] = session;
+            return new IDataTypeValue[] { State(Ok, NoError), new SolreTra.Tools.Garvevex.DataTypes.String(manager), new UnsignedLong(lastSession), new UnsignedLong(BlockSize) };
+        }
+    }
+}
