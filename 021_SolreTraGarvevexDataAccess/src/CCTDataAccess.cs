@@ -4,7 +4,6 @@ using SolreTra.Garvevex.DataAccess.Packages;
 using SolreTra.Garvevex.DataAccess.RequestManagement;
 using SolreTra.Garvevex.DataAccess.Common;
 using SolreTra.Garvevex.DataAccess.DataTypes;
-using SolreTra.Garvevex.DataAccess.DataEngine;
 using SolreTra.StateMachineEngine;
 using SolreTra.GarvevexIII.Constants;
 using SolreTra.Garvevex;

@@ -244,14 +244,16 @@ namespace JALBERIO.Setup.DynamiteBA
 
                             var growthPercentage = int.Parse(GetAttributeParameter(node, "GrowthPercentage"));
 
-                            PrerequisiteConditions.Add(new DbSizePrerequisite(engine,
+                            // Each prerequisite is built in a lambda: its class needs WPF to load, which
+                            // Mono lacks, and this method must still compile there.
+                            PrerequisiteConditions.Add(new Func<IPrerequisite>(() => new DbSizePrerequisite(engine,
                                                     dbNamesRequirements.Select(x => new DbSizeRequirement{ DbName = x, GrowthPercentage = growthPercentage }),
-                                                    new SqlServerConnector(log), log)
+                                                    new SqlServerConnector(log), log))()
                                                         ); 
 
                             break;
                         case "PotentialFipsLock":
-                            PrerequisiteConditions.Add(new FipsLockPrerequisite(engine, new SqlServerConnector(log), log));
+                            PrerequisiteConditions.Add(new Func<IPrerequisite>(() => new FipsLockPrerequisite(engine, new SqlServerConnector(log), log))());
                             break;
                         case "ConditionalMessage":
                             {
@@ -266,12 +268,12 @@ namespace JALBERIO.Setup.DynamiteBA
                                     messageContainsHtml = yesNoAttribue == "yes";
                                 }
 
-                                PrerequisiteConditions.Add(new ConditionalMessage(log,
+                                PrerequisiteConditions.Add(new Func<IPrerequisite>(() => new ConditionalMessage(log,
                                                                                   engine,
                                                                                   condition,
                                                                                   engine.BootstrapperStrings[messageId],
                                                                                   stringReplacementDictionary,
-                                                                                  messageContainsHtml));
+                                                                                  messageContainsHtml))());
                             }
                             break;
                         // Unknown prerequisite types are skipped without a log entry or flag,

@@ -17,9 +17,6 @@ using JALBERIO.Setup.Stick.UI.Views;
 using JALBERIO.Setup.DynamiteBA.UserInterface;
 using JALBERIO.Setup.DynamiteBA.CustomFeatures;
 using JALBERIO.Setup.DynamiteBA.Sequence;
-using JALBERIO.Setup.Stick.Strategies.Views;
-using JALBERIO.Setup.Stick.Strategies.Navigation;
-using JALBERIO.Setup.Stick.Strategies.Model;
 using JALBERIO.Setup.DynamiteBA.Sequence.Help;
 using JALBERIO.Setup.DynamiteBA.Sequence.Standard;
 using JALBERIO.Setup.DynamiteBA.Sequence.Present;
@@ -231,15 +228,18 @@ namespace JALBERIO.Setup.DynamiteBA
                 // Create and execute a strategy for the given action
                 StrategyFactory strategyFactory = new StrategyFactory(engine, logger, customizations, conditionContainer);
                 IStrategy strategy = strategyFactory.GetStrategyFor(sequence, clientType);
-                strategy.Load(this.Command.GetCommandLineArgs());
+                // GetCommandLineArgs calls shell32's CommandLineToArgvW, which only Windows has.
+                strategy.Load(System.Environment.OSVersion.Platform == PlatformID.Win32NT ? this.Command.GetCommandLineArgs()
+                    : System.Text.RegularExpressions.Regex.Matches(this.Command.CommandLine, "\"([^\"]*)\"|\\S+").Cast<System.Text.RegularExpressions.Match>().Select(m => m.Groups[1].Success ? m.Groups[1].Value : m.Value).ToArray());
             }
             catch (Exception ex)
             {
                 logger.LogException(ex);
 
-                CustomLog.CreateCustomLog(this.logger, new CurrentEnvironment(this.logger, engine), engine);
+                CustomLog.CreateCustomLog(this.logger, engine.Bundle.Packages, new CurrentEnvironment(this.logger, engine), engine.Bundle.Name);
 
-                MessageBox.Show($"Error: {ex.Message}\n{ex.StackTrace}", $"{engine.Bundle.Name} Setup", MessageBoxButton.OK, MessageBoxImage.Hand);
+                // In a lambda so that Loaded compiles where WPF is missing (Mono); only this call then fails.
+                new Action(() => MessageBox.Show($"Error: {ex.Message}\n{ex.StackTrace}", $"{engine.Bundle.Name} Setup", MessageBoxButton.OK, MessageBoxImage.Hand))();
 
                 throw new Exception($"Aborting setup", ex);
             }

@@ -96,19 +96,21 @@ namespace JALBERIO.Setup.DynamiteBA
                 case "engine":
                     return engine;
                 case "viewContainer":
+                    // The views are built in lambdas: their classes need WPF to load, which Mono
+                    // lacks, and this method must still compile there for the silent strategies.
                     // A new view container or view is created for each request, so each strategy
                     // gets its own instance.
-                    return new ViewContainer(engine.Bundle.Name + " Setup", engine);
+                    return new Func<object>(() => new ViewContainer(engine.Bundle.Name + " Setup", engine))();
                 case "exceptionView":
-                    return new ExceptionView(bundleLog);
+                    return new Func<object>(() => new ExceptionView(bundleLog))();
                 case "passiveExceptionView":
-                    return new PassiveViewExit(bundleLog);
+                    return new Func<object>(() => new PassiveViewExit(bundleLog))();
                 case "progressView":
-                    return new ProgressView(engine.Status);
+                    return new Func<object>(() => new ProgressView(engine.Status))();
                 case "passiveProgressView":
                     // Hide percent because the current logic only get the engine.Status from the CurrentDeployment, not CDIs.
                     // and it causes the progress bar to bounce between 0% and 100%
-                    return new PassiveProgressView();
+                    return new Func<object>(() => new PassiveProgressView())();
                 case "sqlInstances":
                     // Detects local SQL Server instances at the moment the strategy is built.
                     return new SqlServerDetector(bundleLog).DetermineLocalSqlServerInstances().ToList();

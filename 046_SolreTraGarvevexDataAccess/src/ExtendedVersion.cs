@@ -152,6 +152,15 @@ namespace SolreTra.Garvevex.DataAccess {
 			return CompareTo(other, upperBound) == 0;
 		}
 
+		/// <summary>How many leading parts a comparison takes.</summary>
+		public enum CompareOption {
+			MajorOnly = 1,
+		}
+
+		public bool Equals(ExtendedVersion other, CompareOption option) {
+			return Equals(other, (int)option);
+		}
+
 		public int CompareTo(object obj) {
 
 			// Null sorts before any instance.

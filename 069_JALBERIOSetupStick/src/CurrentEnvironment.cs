@@ -203,5 +203,10 @@ namespace JALBERIO.Setup.Stick
         /// </summary>
         public IEnumerable<SqlServerInstance> LocalSqlInstances => new SqlServerDetector(log).DetermineLocalSqlServerInstances();
         public IEnumerable<SqlServerInstance> LocalSsrsInstances => new SsrsDetector().DetermineLocalSsrsInstances();
+
+        /// <summary>
+        /// Burn's WixBundleOriginalSource is the path of the bundle as it was started.
+        /// </summary>
+        public string RuntimeDirectory => System.IO.Path.GetDirectoryName(engine.StringVariables["WixBundleOriginalSource"]);
     }
 }

@@ -12,6 +12,7 @@ namespace JALBERIO.Setup.Stick
         int ExitCode { get; set; }
         double PercentComplete { get; }
         bool IsCancelled { get; }
+        bool IsRestartAllowed { get; set; }
         string Message { get; }
         void Cancel();
         /// <summary>

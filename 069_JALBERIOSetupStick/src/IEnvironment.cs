@@ -15,6 +15,10 @@ namespace JALBERIO.Setup.Stick
         bool IsDomainController { get; }
         bool IsPersonalWindows { get; }
         string HostName { get; }
+        /// <summary>
+        /// The folder the setup runs from, where its installer files are.
+        /// </summary>
+        string RuntimeDirectory { get; }
 
         /// <summary>
         /// Database engine instances of SQL Server found on this machine.

@@ -7,6 +7,7 @@ namespace JALBERIO.Setup.Stick
     public enum RestartRequireState
     {
         None,
+        NoRestart = None,
         RestartRequired,
         RestartInitiated
     }

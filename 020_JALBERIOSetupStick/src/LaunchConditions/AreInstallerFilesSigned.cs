@@ -167,7 +167,7 @@ namespace JALBERIO.Setup.Stick.LaunchConditions
 
         protected override bool DetermineIfConditionIsMet()
         {
-            var runspace = RunspaceFactory.CreateRunspace(RunspaceConfiguration.Create());
+            var runspace = RunspaceFactory.CreateRunspace();
             runspace.Open();
 
             var installerFilesCount = listOfInstallerFileNames.Count();
@@ -293,10 +293,11 @@ namespace JALBERIO.Setup.Stick.LaunchConditions
 
         private bool VerifyAuthenticodeSignature(string file, string filePath, Runspace runspace)
         {
-            Pipeline pipeline = runspace.CreatePipeline();
-            var command = new Command("Get-AuthenticodeSignature");
+            var pipeline = PowerShell.Create();
+            pipeline.Runspace = runspace;
+            var command = new System.Management.Automation.Runspaces.Command("Get-AuthenticodeSignature");
             command.Parameters.Add("FilePath", filePath);
-            pipeline.Commands.Add(command);
+            pipeline.Commands.AddCommand(command);
 
             var signature = pipeline.Invoke()[0].BaseObject as Signature;
             if ((signature?.Status.Equals(SignatureStatus.Valid)).GetValueOrDefault())

@@ -18,4 +18,22 @@ namespace JALBERIO.Setup.Stick.Models
             InstallWindowsOnly = installWindowsOnly;
         }
     }
+
+    /// <summary>
+    /// Values of AdvancedFeaturesModel.InstallFeaturesStandalone.
+    /// </summary>
+    public enum state
+    {
+        No = 0,
+        Yes = 1
+    }
+
+    /// <summary>
+    /// Values of AdvancedFeaturesModel.InstallWindowsOnly.
+    /// </summary>
+    public enum installState
+    {
+        None = 0,
+        Windows = 1
+    }
 }

@@ -5,6 +5,7 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Documents;
 using JALBERIO.Setup.Stick.SQL;
+using SqlCredential = JALBERIO.Setup.Stick.SQL.SqlCredential;
 
 namespace JALBERIO.Setup.Stick.PrerequisiteConditions
 {

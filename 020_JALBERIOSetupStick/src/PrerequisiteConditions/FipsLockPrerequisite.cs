@@ -6,6 +6,7 @@ using System.IO;
 using System.Windows;
 using System.Windows.Documents;
 using JALBERIO.Setup.Stick.SQL;
+using SqlCredential = JALBERIO.Setup.Stick.SQL.SqlCredential;
 using SolreTra.Garvevex.GarvevexSecurityLibrary.PasswordStorage;
 
 namespace JALBERIO.Setup.Stick.PrerequisiteConditions

@@ -13,7 +13,7 @@ namespace JALBERIO.Setup.Stick.Testing
         public bool IsElevated { get; }
         public int NumberOfSteps { get; }
         public int StepNumber { get; }
-        public ExitCodes ExitCode { get; set; }
+        public int ExitCode { get; set; }
         public double PercentComplete { get; }
         public bool IsCancelled { get; }
         public bool IsRestartAllowed { get; set; }

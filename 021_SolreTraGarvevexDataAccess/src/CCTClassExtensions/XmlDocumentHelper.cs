@@ -4,6 +4,9 @@ namespace SolreTra.Garvevex.DataAccess.CCTClassExtensions
 {
 	public static class XmlDocumentHelper
 	{
+		/// <summary>The namespace of CAF (Garvevex core) XML.</summary>
+		public const string DefaultNamespace = "http://solretra.com/GarvevexIII/2002/3/Core";
+
 		public static XmlElement CreateXmlElement(XmlDocument doc, string name, string namespaceUri)
 		{
 			return doc.CreateElement(null, name, namespaceUri);
@@ -14,7 +17,7 @@ namespace SolreTra.Garvevex.DataAccess.CCTClassExtensions
 		/// &lt;a&gt;&lt;b&gt;lastValue&lt;/b&gt;&lt;/a&gt;. The result is not attached to doc, and
 		/// an empty names array returns null.
 		/// </summary>
-		public static XmlElement CreateXmlElementChain(XmlDocument doc, string lastValue, string namespaceUri, params string[] names)
+		public static XmlElement CreateXmlElementChain(this XmlDocument doc, string lastValue, string namespaceUri, params string[] names)
 		{
 			XmlElement value = null;
 			for (int i = names.Length - 1; i >= 0; i--)

@@ -7,14 +7,14 @@ namespace SolreTra.Garvevex.DataAccess.CCTClassExtensions
 		/// <summary>
 		/// Returns null for a null node, a node without attributes, or a missing attribute.
 		/// </summary>
-		public static string GetAttributeValue(XmlNode node, string attributeName)
+		public static string GetAttributeValue(this XmlNode node, string attributeName)
 		{
 			return node != null && node.Attributes != null && node.Attributes[attributeName] != null
 				? node.Attributes[attributeName].Value
 				: null;
 		}
 
-		public static void RemoveSelf(XmlNode node)
+		public static void RemoveSelf(this XmlNode node)
 		{
 			if (node.ParentNode != null)
 			{

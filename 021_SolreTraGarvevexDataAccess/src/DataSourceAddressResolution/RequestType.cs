@@ -15,5 +15,7 @@ namespace SolreTra.Garvevex.DataAccess.DataSourceAddressResolution
         /// Default mode of the resolver; Function.xml needs a matching entry.
         /// </summary>
         Unknown,
+        /// <summary>Commands to a device (uploads and downloads).</summary>
+        CommandRequest,
     }
 }

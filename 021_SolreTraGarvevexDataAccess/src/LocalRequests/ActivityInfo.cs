@@ -4,6 +4,7 @@ using SolreTra.Garvevex.DataAccess.DataTypes.SimpleDataTypes;
 using System.Linq;
 
 namespace SolreTra.Garvevex.DataAccess.LocalRequests {
+    using Connection = SolreTra.Garvevex.DataAccess.DataTypes.SimpleDataTypes.Connection;
 
 		/// <summary>
 		/// Activity related info

@@ -1,6 +1,4 @@
 using System;
-using Dif.Objects;
-using Dif.Streams;
 using SolreTra.Garvevex.DataAccess.RequestManagement;
 
 namespace SolreTra.Garvevex.DataAccess.LocalRequests

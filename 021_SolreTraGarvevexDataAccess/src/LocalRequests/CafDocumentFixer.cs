@@ -11,6 +11,7 @@ using Block = SolreTra.Garvevex.DataAccess.DataTypes.SimpleDataTypes.Block;
 
 namespace SolreTra.Garvevex.DataAccess.LocalRequests
 {
+    using Connection = SolreTra.Garvevex.DataAccess.DataTypes.SimpleDataTypes.Connection;
     /// <summary>
     /// Used to find specific problems with out-of-date data in a CAF document and correct them.
     /// The CAF document has problems in it that can cause issues when trying to download

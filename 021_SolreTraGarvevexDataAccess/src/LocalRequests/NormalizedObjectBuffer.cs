@@ -44,7 +44,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
 
                     foreach (AttributeInstance prop in props)
                     {
-                        if (prop.Id == (ushort)JalberioPropId.PROP_ID_SWITCH)
+                        if ((ushort)prop.Id == (ushort)JalberioPropId.PROP_ID_SWITCH)
                         {
                             switchVal = prop.Value;
                             break;

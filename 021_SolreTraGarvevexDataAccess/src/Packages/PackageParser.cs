@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.IO.Compression;
 using System.Xml;
-using Trace = SolreTra.Garvevex.DataAccess.LocalRequests.Trace;
+using Trace = SolreTra.Garvevex.DataAccess.Trace;
 
 namespace SolreTra.Garvevex.DataAccess.Packages
 {

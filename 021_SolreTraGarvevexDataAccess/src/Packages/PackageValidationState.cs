@@ -16,6 +16,7 @@ namespace SolreTra.Garvevex.DataAccess.Packages
         /// <summary>
         /// Needs Validation
         /// </summary>
-        REQUIRES_VALIDATION
+        REQUIRES_VALIDATION,
+        MISSING
     }
 }

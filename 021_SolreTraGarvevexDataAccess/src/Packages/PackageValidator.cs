@@ -1,7 +1,7 @@
 using System;
 using System.IO.Compression;
 using System.Security.Cryptography;
-using Trace = SolreTra.Garvevex.DataAccess.LocalRequests.Trace;
+using Trace = SolreTra.Garvevex.DataAccess.Trace;
 
 namespace SolreTra.Garvevex.DataAccess.Packages
 {

@@ -3,7 +3,7 @@ using System.IO;
 using System.IO.Compression;
 using System.Xml;
 using SolreTra.Garvevex.DataAccess.CCTClassExtensions;
-using Trace = SolreTra.Garvevex.DataAccess.LocalRequests.Trace;
+using Trace = SolreTra.Garvevex.DataAccess.Trace;
 
 namespace SolreTra.Garvevex.DataAccess.Packages
 {

@@ -224,7 +224,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                 return reference;
 
             XmlDocument doc = new XmlDocument();
-            procs.FDBReadAttributes(itemId, new ushort[] { 32527 }, doc);
+            ((IFdbStoredProcedures)procs).FDBReadAttributes(itemId, new ushort[] { 32527 }, doc);
             GarvevexObjects mos = GarvevexObjects.Deserialize(new XmlNodeReader(doc.DocumentElement));
             ObjectInstance oi = mos[0];
 

@@ -45,6 +45,8 @@ namespace SolreTra.Garvevex.DataAccess.DataSourceAddressResolution
          this.Add(FunctionId.SingleObjectPropertyValueRead, requestSupplier);
          this.Add(FunctionId.MultipleObjectPropertyValueRead, requestSupplier);
          this.Add(FunctionId.MultipleObjectPropertyValueWrite, requestSupplier);
+         this.Add(FunctionId.SendCommand, requestSupplier);
+         this.Add(FunctionId.Synchronize, requestSupplier);
       }
 
       private void AddCommFunctions()
@@ -64,6 +66,13 @@ namespace SolreTra.Garvevex.DataAccess.DataSourceAddressResolution
          this.Add(FunctionId.NetworkGroupAttributeRead, requestSupplier);
          this.Add(FunctionId.NetworkGroupAttributeWrite, requestSupplier);
          this.Add(FunctionId.NamedSourceExportEvents, requestSupplier);
+         foreach (FunctionId function in new[] { FunctionId.Connect, FunctionId.Disconnect, FunctionId.GetConnectionStatus,
+            FunctionId.GetDeviceList, FunctionId.GetDownloadActions, FunctionId.GetControllerInfo, FunctionId.StartDeviceDiscovery,
+            FunctionId.CancelDeviceDiscovery, FunctionId.GetDiscoveredList, FunctionId.GetSupervisorList, FunctionId.GetSupervisorListNew,
+            FunctionId.ConnectToEthernetWithLogin, FunctionId.GetApplicationIncompatibilities, FunctionId.GetBACnetSCOperationalCertificates })
+         {
+            this.Add(function, requestSupplier);
+         }
       }
 
       private void AddSyncAgentFunctions()
@@ -79,6 +88,13 @@ namespace SolreTra.Garvevex.DataAccess.DataSourceAddressResolution
          this.Add(FunctionId.AuditHandler, requestSupplier);
          this.Add(FunctionId.UserRequestHandler, requestSupplier);
          this.Add(FunctionId.SyncAgentAuditAction, requestSupplier);
+         foreach (FunctionId function in new[] { FunctionId.SubmitNewCommand, FunctionId.GetCommandStatus, FunctionId.ChangeCommandState,
+            FunctionId.GetDevicePackageFileInformation, FunctionId.GetRadioPackageFileInformation, FunctionId.UpdateDeviceCache,
+            FunctionId.PopulateMapDownloadData, FunctionId.GetControllerPackageData, FunctionId.GetProvisioningPackageNecessity,
+            FunctionId.GetSabProvisioning })
+         {
+            this.Add(function, requestSupplier);
+         }
       }
 
       /// <summary>

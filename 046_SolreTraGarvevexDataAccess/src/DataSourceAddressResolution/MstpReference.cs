@@ -9,6 +9,7 @@ namespace SolreTra.Garvevex.DataAccess.DataSourceAddressResolution
    public class MstpReference : DataReference
    {
       public const int WildcardInstanceId = 0x3fffff; // 4194303 or 22 bits
+      public const uint DefaultObjectInstance = WildcardInstanceId;
 
       /// <summary>
       /// Initializes a new instance of the <see cref="MstpReference" /> class.

@@ -333,7 +333,7 @@ namespace SolreTra.Garvevex.DataAccess.DeviceData
 		/// <param name="deviceFamily">Device Family</param>
 		/// <param name="deviceVersion">Device Version</param>
 		/// <returns>A <see cref="DevicePackage"/>  based on the product code input</returns>
-		public DevicePackage GetLatestPackageByProductCodeAndVersions(string productCode, byte? deviceFamily, byte? deviceVersion)
+		public DevicePackage GetLatestPackageByProductCodeAndVersions(string productCode, byte? deviceFamily, byte? deviceVersion = null)
 		{
 			return GetLatestPackage(GetPackagesByProductCode(productCode), deviceFamily, deviceVersion);
 		}
@@ -361,7 +361,7 @@ namespace SolreTra.Garvevex.DataAccess.DeviceData
 		/// <param name="deviceFamily">Device Family</param>
 		/// <param name="deviceVersion">Device Version</param>
 		/// <returns>An Enumerable of DeviceResource objects</returns>
-		public IEnumerable<DeviceResource> GetPossibleResourcesByProductCode(string productCode, byte? deviceFamily, byte? deviceVersion)
+		public IEnumerable<DeviceResource> GetPossibleResourcesByProductCode(string productCode, byte? deviceFamily, byte? deviceVersion = null)
 		{
 			var package = GetLatestPackageByProductCodeAndVersions(productCode, deviceFamily, deviceVersion);
 			if (package == null)

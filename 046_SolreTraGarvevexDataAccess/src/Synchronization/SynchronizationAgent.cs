@@ -18,6 +18,7 @@ using SolreTra.Garvevex.DataAccess.Synchronization.Operation;
 using SolreTra.Garvevex.DataAccess.Synchronization.Validation;
 using SolreTra.Garvevex.DataAccess.Util;
 using SolreTra.GarvevexIII.Constants;
+using Command = SolreTra.Garvevex.DataAccess.DataTypes.Command;
 
 namespace SolreTra.Garvevex.DataAccess.Synchronization
 {

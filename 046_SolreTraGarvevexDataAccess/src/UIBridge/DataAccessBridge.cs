@@ -4,7 +4,6 @@ using System.Xml;
 using System.Xml.Serialization;
 using System.Runtime.InteropServices;
 using System;
-using JALBERIO.MoiConversions.GarvevexTypes;
 using SolreTra.Garvevex.DataAccess;
 using SolreTra.Garvevex.DataAccess.DataTypes;
 using SolreTra.Garvevex.DataAccess.DataSourceAddressResolution;
@@ -233,7 +232,7 @@ namespace SolreTra.Garvevex.DataAccess.UIBridge
                 this.DeserializeRequest(requestXML, out requestedFunction);
 
                 // status code will be 0 if not initialized, RequestType None
-                if (requestedFunction.Id != RequestType.None &&
+                if (requestedFunction.Id != FunctionId.None &&
                     requestedFunction.Ref != null)
                 {
                     CustomSerializableObject.SerializeGarvevexValue(RequestQueue.Instance.CreateRequest(

@@ -9,7 +9,6 @@ using SolreTra.Garvevex.DataAccess.LocalRequests.Compatibility;
 using SolreTra.Garvevex.DataAccess.Synchronization.Operation;
 using SolreTra.GarvevexIII.Constants;
 
-using JALBERIO.MoiConversions.DatumGarvevexObjects;
 
 namespace SolreTra.Garvevex.DataAccess.Util
 {

@@ -97,17 +97,22 @@ namespace JALBERIO.Setup.Stick.CommandLine
     {
         public string Id { get; private set; }
         public bool IsRequired { get; private set; }
+        private readonly bool optional;
 
         // Prefer to only initialize with id, instead of mapping to the engine, if possible.
-        public StringParameter(string Id, bool IsRequired = false)
+        public StringParameter(string Id, bool IsRequired = false, bool optional = true)
         {
             this.Id = Id;
             this.IsRequired = IsRequired;
+            this.optional = optional;
         }
 
         public void PerformMapping(IEngine engine, string value)
         {
             // The variable name keeps Id's case. A flag arrives here as "True".
+            // A switch whose value is not optional must not come as a flag.
+            if (!this.optional && value == bool.TrueString)
+                throw new MissingRequiredParameterException(this.Id);
             engine.StringVariables[this.Id] = value;
         }
     }

@@ -10,18 +10,6 @@ using System.Threading;
 namespace JALBERIO.Setup.Stick.Engines
 {
     /// <summary>
-    /// Localized string lookup with an English fallback.
-    /// </summary>
-    public interface IBootstrapperStrings
-    {
-        bool Contains(string id);
-        bool Contains(string id, bool includeDefaultLanguage);
-
-        string this[string id] { get; }
-
-    }
-
-    /// <summary>
     /// Loads "key=value" lines from strings.properties in a per-culture folder beside the assembly.
     /// </summary>
     public class BootstrapperStrings : IBootstrapperStrings

@@ -3,14 +3,6 @@ using System.Xml.XPath;
 
 namespace JALBERIO.Setup.Stick.Engines
 {
-    public interface IBundle
-    {
-        string Name { get; }
-        Version Version { get; }
-
-        Package[] Packages { get; }
-    }
-
     /// <summary>
     /// Bundle name, version and packages, with the summed installed size of all packages.
     /// </summary>

@@ -35,6 +35,7 @@ namespace JALBERIO.Setup.Stick.Engines
         public int StepNumber { get; private set; }
 
         public int ExitCode { get; set; }
+        public bool IsRestartAllowed { get; set; }
 
         public event EventHandler ElevationFailed;
         public event EventHandler<ProgressUpdateEventArgs> Progress;
@@ -230,7 +231,7 @@ namespace JALBERIO.Setup.Stick.Engines
 
         private void BootstrapperApplication_Error(object sender, ErrorEventArgs e)
         {
-            if (e.ErrorType == ErrorType.ElevationRequired)
+            if (e.ErrorType == ErrorType.Elevate)
             {
                 this.IsCancelled = true;
 

@@ -36,7 +36,7 @@ namespace JALBERIO.Setup.Stick.Engines
             // Status reports elevation.
             this.BootstrapperApplication.Engine.Elevate(IntPtr.Zero);
 
-            this.bundleEnv = new JALBERIO.Setup.Stick.Engines.CurrentEnvironment(this.bundleLog, this);
+            this.bundleEnv = new JALBERIO.Setup.Stick.CurrentEnvironment(this.bundleLog, this);
 
             // The wrappers must exist before the bundle is built, because its name and version are
             // read through them. A missing or malformed WixBundleVersion throws out of the
@@ -157,6 +157,8 @@ namespace JALBERIO.Setup.Stick.Engines
 
         private void BootstrapperApplication_Shutdown(object sender, ShutdownEventArgs e)
         {
+            if (this.Status.IsRestartAllowed)
+                e.Result = Result.Restart;
             CustomLog.CustomLog.CreateCustomLog(this.bundleLog, this.Bundle.Packages, this.bundleEnv, this.Bundle.Name);
         }
 

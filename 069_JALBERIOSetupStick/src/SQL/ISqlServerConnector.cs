@@ -12,6 +12,7 @@ namespace JALBERIO.Setup.Stick.SQL
         bool IsMixedMode(SqlCredential credential);
         SqlServerInstance GetInstanceInfo(SqlCredential credential);
         bool DatabaseExists(string databaseName, SqlCredential credential);
+        System.Data.SqlClient.SqlConnection GetConnection(SqlCredential credential, string database = "master");
         /// <summary>
         /// Returns a plain Object, so callers must cast the result.
         /// </summary>

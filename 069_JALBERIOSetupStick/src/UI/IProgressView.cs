@@ -14,5 +14,6 @@ namespace JALBERIO.Setup.Stick.UI
         event EventHandler Cancel;
         void Finished(RestartRequireState restartRequired, string message);
         void SetHeader(System.Windows.Controls.UserControl element);
+        void SetMessage(string message);
     }
 }

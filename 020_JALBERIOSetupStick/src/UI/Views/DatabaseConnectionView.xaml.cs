@@ -11,16 +11,10 @@ using System.Windows.Controls;
 using System.Windows.Data;
 using System.Windows.Input;
 using System.Windows.Media;
-using JALBERIO.Setup.Stick.Controllers;
-using JALBERIO.Setup.Stick.DataHandlers;
-using JALBERIO.Setup.Stick.Exceptions;
 using JALBERIO.Setup.Stick.Models;
 using JALBERIO.Setup.Stick.Properties;
-using JALBERIO.Setup.Stick.Reporting;
-using JALBERIO.Setup.Stick.Services;
-using JALBERIO.Setup.Stick.Settings;
 using JALBERIO.Setup.Stick.SQL;
-using JALBERIO.Setup.Stick.Utils;
+using SqlCredential = JALBERIO.Setup.Stick.SQL.SqlCredential;
 using JALBERIO.Setup.Stick.Validation;
 using Microsoft.Win32;
 

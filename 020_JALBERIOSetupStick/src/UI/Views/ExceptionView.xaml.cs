@@ -2,10 +2,6 @@ using System;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
-using JALBERIO.Setup.Stick.Controllers;
-using JALBERIO.Setup.Stick.DataHandlers;
-using JALBERIO.Setup.Stick.Settings;
-using JALBERIO.Setup.Stick.Utils;
 
 namespace JALBERIO.Setup.Stick.UI.Views
 {

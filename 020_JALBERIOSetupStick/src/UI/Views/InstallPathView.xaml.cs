@@ -6,7 +6,6 @@ using JALBERIO.Setup.Stick.UI;
 using JALBERIO.Setup.Stick.UI.Views;
 using System.IO;
 using JALBERIO.Setup.Stick.Properties;
-using JALBERIO.Setup.Stick.Utility;
 
 namespace JALBERIO.Setup.Stick.UI.Views
 {

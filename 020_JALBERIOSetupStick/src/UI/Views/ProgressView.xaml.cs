@@ -105,6 +105,10 @@ namespace JALBERIO.Setup.Stick.UI.Views
             parentWindow?.Close();
         }
 
+        public void SetHeader(UserControl element)
+        {
+        }
+
         public void SetMessage(string message)
         {
             lblMessage.Text = message;

@@ -1,5 +1,6 @@
 using System;
 using System.Data;
+using Jalberio = SolreTra.Garvevex.DataAccess;
 
 namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
 {

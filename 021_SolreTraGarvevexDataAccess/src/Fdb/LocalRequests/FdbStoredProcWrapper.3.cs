@@ -1,38 +1,22 @@
 using System;
 using System.Data;
 using System.Data.SqlClient;
-using Constants;
-using SolreTra.InstanceMapping.Garvevex;
-using SolreTra.Garvevex.UtilityServices;
 using SolreTra.Garvevex.DataAccess.Packages;
 using SolreTra.GarvevexIII.Constants;
-using SolreTra.GarvevexIII.Objects;
-using SolreTra.Garvevex.BasicServices;
 using SolreTra.Garvevex.DataAccess.DataTypes;
-using SolreTra.Garvevex.DataAccess.Interfaces;
 using SolreTra.Garvevex.DataAccess.LocalRequests;
-using SolreTra.Garvevex.DataAccess.Network.Stores;
-using SolreTra.Garvevex.DataAccess.ServicesMode.LocalRequests.Remote;
-using SolreTra.Garvevex.PointMapInformation;
-using SolreTra.Garvevex.UtilityServices.Tracing;
 using System.Linq;
 using SolreTra.Garvevex.DataAccess.Fdb;
 using System.Data.SqlTypes;
-using StateMachineEngine;
+using SolreTra.StateMachineEngine;
 using System.Xml;
-using EnumDescriptions;
-using SolreTra.Tools.Garvevex.Applications.Controllers.Base.GarvevexControlProperties;
 
 using System.IO;
-using SolreTra.Tools.Garvevex.Constants.BACnet;
-using MOIConversions;
-using SolreTra.Tools.Garvevex.Classes;
-using SolreTra.Tools.Garvevex.Objects;
 using TraceLevel = System.Diagnostics.TraceLevel;
 
 namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
 {
-    public partial class FdbStoredProcWrapper : DataTypes.IFdbStoredProcedures, IDisposable
+    public partial class FdbStoredProcWrapper : IFdbStoredProcedures, IDisposable
     {
         #region public methods
         public Guid GetItemidFromBacoid(string bacnetClassid, int instance)

@@ -6,7 +6,6 @@ using System.Xml;
 using System.IO;
 using System.Collections.Generic;
 using SolreTra.GarvevexIII.Constants;
-using SolreTra.FileAccess;
 using SolreTra.Garvevex.DataAccess.LocalRequests;
 
 namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests

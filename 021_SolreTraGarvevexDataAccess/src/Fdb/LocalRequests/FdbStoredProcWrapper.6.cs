@@ -7,6 +7,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
     using System.Data.SqlClient;
     using System.Data.SqlTypes;
     using System.Diagnostics;
+    using Trace = SolreTra.Garvevex.DataAccess.Trace;
     using System.Reflection;
     using System.Xml;
 

@@ -4,7 +4,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests.Compatibility
     using System.Collections.Generic;
     using System.Globalization;
     using Communication;
-    using DataAccess.DataTypes;
+    using SolreTra.Garvevex.DataAccess.DataTypes;
     using DataSourceAddressResolution;
     using Synchronization.Common;
     using SolreTra.GarvevexIII.Constants;
@@ -223,7 +223,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests.Compatibility
         /// <param name="routerMacAddress">The MAC address of the router to the device</param>
         /// <param name="instance">For device connections this would be Null, for Network Trunk connections this would be the controllers instance.</param>
         /// <returns>A ControllerInfo class that contains the device's name, model enum and firmware version</returns>
-        public ControllerInfo GetControllerInfo(ushort macAddress, ushort routerMacAddress, uint? instance)
+        public ControllerInfo GetControllerInfo(ushort macAddress, ushort routerMacAddress, uint? instance = null)
         {
             // Both an error status and a result that is not a GarvevexList come back as null, so a
             // null return does not say which failure happened.

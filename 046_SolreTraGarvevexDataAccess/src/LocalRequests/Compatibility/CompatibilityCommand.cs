@@ -1,7 +1,7 @@
 namespace SolreTra.Garvevex.DataAccess.LocalRequests.Compatibility
 {
     using System;
-    using DataAccess.DataTypes;
+    using SolreTra.Garvevex.DataAccess.DataTypes;
 
     /// <summary>
     /// The DataTypes.Command class was developed internally as a means for storing parameters needed by the requesting features

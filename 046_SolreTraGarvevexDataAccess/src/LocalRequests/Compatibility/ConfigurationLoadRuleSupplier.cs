@@ -4,7 +4,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests.Compatibility
     using System.IO;
     using System.Xml;
     using System.Xml.Serialization;
-    using DataAccess.DataTypes;
+    using SolreTra.Garvevex.DataAccess.DataTypes;
     using Synchronization.Common;
 
     /// <summary>

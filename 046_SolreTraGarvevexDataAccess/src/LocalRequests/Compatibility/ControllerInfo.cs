@@ -1,6 +1,6 @@
 namespace SolreTra.Garvevex.DataAccess.LocalRequests.Compatibility
 {
-    using DataAccess.DataTypes;
+    using SolreTra.Garvevex.DataAccess.DataTypes;
 
     /// <summary>
     ///  Class to represent Garvevex ControllerInfo.

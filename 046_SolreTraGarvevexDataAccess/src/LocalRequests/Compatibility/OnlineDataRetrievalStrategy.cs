@@ -40,6 +40,25 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests.Compatibility
             }
         }
 
+        public override IEnumerable<GarvevexBACoid> GetSabdiBACoids(
+            ushort macAddress)
+        {
+            // The same child list; the SABDI interface objects are the children of their class.
+            var mstructure = (GarvevexCollection) ReadAttrValue(
+                macAddress,
+                new GarvevexBACoid(ClassId.LoopInterface, 2u),
+                ClassAttr.ATTR_Loop_Interface_Childlist);
+
+            foreach (var collectionItem in mstructure)
+            {
+                var childListOid = GetChildListOid((GarvevexCollection) collectionItem);
+                if (childListOid.ClassId == ClassId.FcSabdiInterfaceObject)
+                {
+                    yield return childListOid;
+                }
+            }
+        }
+
         private static GarvevexBACoid GetChildListOid(
             GarvevexCollection mstruct)
         {

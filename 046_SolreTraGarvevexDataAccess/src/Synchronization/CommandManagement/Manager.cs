@@ -11,8 +11,6 @@ using SolreTra.Garvevex.DataAccess.Synchronization.Operation;
 using SolreTra.Garvevex.DataAccess.RequestManagement;
 using SolreTra.Garvevex.DataAccess.ClassExtensions;
 using SolreTra.GarvevexIII.Constants;
-using SolreTra.GarvevexIII.HelperLibrary;
-using static SolreTra.Garvevex.DataAccess.Synchronization.Common.SynchHelper;
 
 namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
 {
@@ -71,13 +69,13 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
         /// <summary>
         /// Handles gettting trunkstatus based on the mac address and instance numbers
         /// </summary>
-        private Status getTrunkStatus(Command cmdResponse)
+        private Status getTrunkStatus(DataTypes.Command cmdResponse)
         {
             Status status = Status.Success;
 
             // An error element is thrown rather than returned, so it reaches the caller's general
             // catch and is only traced there, not failed.
-            if (cmdResponse.ElemType == Command.CommandElements.CmdErrElem)
+            if (cmdResponse.ElemType == DataTypes.Command.CommandElements.CmdErrElem)
             {
                 AgentLog.WriteTrace(className, "getTrunkStatus", AgentString.Get("Trace0080"));
                 String message = ((Status)Enum.Parse(typeof(Status), cmdResponse.CmdError.Code.ToString())).ToString();
@@ -1082,7 +1080,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
 
                 AgentLog.WriteTrace(className, "activateTrunkStatus", "Calling GetTrunkStatus()");
 
-                Command command = new Command();
+                DataTypes.Command command = new DataTypes.Command();
 
                 // Command id 231 is the trunk status request; its single boolean parameter selects
                 // a full status.
@@ -1114,7 +1112,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
                 {
                     object response = RequestQueue.Instance.CreateRequest(FunctionId.SendCommand, dataReference, reqArray, new TimeSpan(0, 2, 0));
 
-                    Command cmdResponse = response as Command;
+                    DataTypes.Command cmdResponse = response as DataTypes.Command;
 
                     if (cmdResponse != null)
                     {

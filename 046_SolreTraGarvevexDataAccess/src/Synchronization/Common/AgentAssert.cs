@@ -19,7 +19,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Common
         /// <param name="condition">Condition to be tested</param>
         /// <param name="errorText">Message to be displayed, if assertion does not succeed</param>
         /// <param name="lineNumber">Line from where assertion was called</param>
-        internal static void CheckCondition(bool condition, string errorText, int lineNumber)
+        internal static void CheckCondition(bool condition, string errorText, [System.Runtime.CompilerServices.CallerLineNumber] int lineNumber = 0)
         {
             if (condition == false)
             {

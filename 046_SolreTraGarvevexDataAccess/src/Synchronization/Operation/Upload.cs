@@ -19,7 +19,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Operation
     /// <summary>
     /// This class provides utility progress and handlers used to support upload.
     /// </summary>
-    public class Upload
+    public partial class Upload
     {
         /// <summary>
         /// Local BACnet device class Id string comparison.

@@ -12,7 +12,6 @@ using System.IO;
 using System.Linq;
 using System.Security.Principal;
 using SolreTra.Garvevex.DataAccess.LocalRequests;
-using SolreTra.Garvevex.DataAccess.UserSecurity;
 using Command = SolreTra.Garvevex.DataAccess.DataTypes.Command;
 
 namespace SolreTra.Garvevex.DataAccess.Synchronization.Operation

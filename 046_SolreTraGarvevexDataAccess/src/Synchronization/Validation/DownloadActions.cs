@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Xml;
-using SolreTra.Garvevex.BasicServices;
 using SolreTra.Garvevex.DataAccess.Communication;
 using SolreTra.Garvevex.DataAccess.DataTypes;
 using SolreTra.Garvevex.DataAccess.DeviceData;

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Xml;
-using SolreTra.Garvevex.DataAccess.Code;
 using SolreTra.Garvevex.DataAccess.DataTypes;
 using SolreTra.Garvevex.DataAccess.DeviceData;
 using SolreTra.Garvevex.DataAccess.LocalRequests.Compatibility;
@@ -10,10 +9,10 @@ using SolreTra.Garvevex.DataAccess.Package;
 using SolreTra.Garvevex.DataAccess.Synchronization.Common;
 using SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement;
 using SolreTra.Garvevex.DataAccess.Synchronization.Operation;
-using SolreTra.Garvevex.DataAccess.Url;
 using SolreTra.Garvevex.DataAccess.Util;
 using SolreTra.GarvevexIII.Constants;
 using TraceLevel = System.Diagnostics.TraceLevel;
+using Command = SolreTra.Garvevex.DataAccess.DataTypes.Command;
 
 namespace SolreTra.Garvevex.DataAccess.Synchronization.Validation
 {

@@ -18,6 +18,12 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes
 		{
 		}
 
+		/// <summary>An element with no set id.</summary>
+		public GarvevexEnum(ushort elementId)
+		{
+			this.elementId = elementId;
+		}
+
 		public GarvevexEnum(ushort setId, ushort elementId)
 		{
 			this.setId = setId;
@@ -30,6 +36,13 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes
 		{
 			get { return setId; }
 			set { setId = value; setIncluded = true; }
+		}
+
+		/// <summary>The set id as text, or null when the value has no set.</summary>
+		[XmlIgnore]
+		public string SetIdString
+		{
+			get { return setIncluded ? setId.ToString() : null; }
 		}
 
 		[XmlIgnore]

@@ -30,6 +30,18 @@ namespace SolreTra.GarvevexIII.Security
         /// that is itself RSA-encrypted with the public key; any other key text gives it in clear,
         /// for a login over a secure connection.
         /// </summary>
+        /// <summary>The login credentials of an intra-computer login: as ConstructSiteLogInXmlHeader.</summary>
+        public static XmlNode ConstructLogInXmlHeader(string publicKeyXml, string userName, string password)
+        {
+            return ConstructSiteLogInXmlHeader(publicKeyXml, userName, password);
+        }
+
+        /// <summary>The intra-computer password is made from the product's hidden secret, so it cannot be made here.</summary>
+        public static string GenerateNewIntraPassword(DateTime localTimeOnHost)
+        {
+            throw new NotSupportedException("The intra-computer login needs the product's hidden secret.");
+        }
+
         public static XmlNode ConstructSiteLogInXmlHeader(string publicKeyXml, string userName, string password)
         {
             var doc = new XmlDocument();
@@ -152,6 +164,12 @@ namespace SolreTra.GarvevexIII.Security
     public static class IntraComputerSecurity
     {
         public static TimeSpan SiteUtcOffset { get; set; }
+
+        /// <summary>The intra-computer account, named by the product's hidden secret.</summary>
+        public static string IntraComputerUserName
+        {
+            get { throw new NotSupportedException("The intra-computer login needs the product's hidden secret."); }
+        }
 
         public static LoginResult GetLoginResult(DateTime serverTime)
         {

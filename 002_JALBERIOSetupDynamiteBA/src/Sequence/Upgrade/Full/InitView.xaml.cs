@@ -3,7 +3,6 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media.Imaging;
 using JALBERIO.Setup.Stick.UI;
-using JALBERIO.Setup.Stick.Logging;
 using JALBERIO.Setup.Stick;
 using JALBERIO.Setup.Stick.CommandLine;
 using JALBERIO.Setup.Stick.SQL;

@@ -1,6 +1,5 @@
 using JALBERIO.Setup.Stick;
 using JALBERIO.Setup.Stick.CommandLine;
-using JALBERIO.Setup.Stick.Logging;
 using JALBERIO.Setup.Stick.SQL;
 using JALBERIO.Setup.Stick.Strategies;
 using JALBERIO.Setup.Stick.UI;

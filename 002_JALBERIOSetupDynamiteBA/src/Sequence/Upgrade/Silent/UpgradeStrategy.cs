@@ -3,7 +3,6 @@ using System.Diagnostics;
 using JALBERIO.Setup.Stick;
 using JALBERIO.Setup.Stick.UI;
 using JALBERIO.Setup.Stick.UI.Views;
-using JALBERIO.Setup.Stick.Logging;
 using JALBERIO.Setup.Stick.CommandLine;
 using JALBERIO.Setup.Stick.SQL;
 using JALBERIO.Setup.Stick.Strategies;

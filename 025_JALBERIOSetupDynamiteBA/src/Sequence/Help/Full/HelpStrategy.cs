@@ -1,7 +1,6 @@
 using JALBERIO.Setup.DynamiteBA.Properties;
 using JALBERIO.Setup.DynamiteBA.UserInterface;
 using JALBERIO.Setup.Stick;
-using JALBERIO.Setup.Stick.Arguments;
 using JALBERIO.Setup.Stick.Models;
 using JALBERIO.Setup.Stick.Strategies;
 using JALBERIO.Setup.Stick.UI;

@@ -2,7 +2,6 @@ using System.Linq;
 using JALBERIO.Setup.DynamiteBA.Properties;
 using JALBERIO.Setup.DynamiteBA.UserInterface;
 using JALBERIO.Setup.Stick;
-using JALBERIO.Setup.Stick.Arguments;
 using JALBERIO.Setup.Stick.Models;
 using JALBERIO.Setup.Stick.SQL;
 using JALBERIO.Setup.Stick.Strategies;

@@ -3,8 +3,6 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using System.Windows.Media.Imaging;
-using JALBERIO.Setup.Stick.Environment.SQL;
-using JALBERIO.Setup.DynamiteBA.Helpers;
 using JALBERIO.Setup.DynamiteBA.Properties;
 using JALBERIO.Setup.DynamiteBA.UserInterface;
 using JALBERIO.Setup.Stick;
@@ -249,9 +247,9 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Present.Full
                     }
                 }
 
-                engine.NumericVariables["INSTALLSTANDALONELINUXSERVICES"] = ((AdvancedFeaturesView)view).Model.InstallFeaturesStandalone ? 1 : 0;
+                engine.NumericVariables["INSTALLSTANDALONELINUXSERVICES"] = ((AdvancedFeaturesView)view).Model.InstallFeaturesStandalone != 0 ? 1 : 0;
                 engine.StringVariables["LINUXPASSWORD"] = ((AdvancedFeaturesView)view).Model.Password;
-                engine.NumericVariables["DONOTINSTALLNGE"] = ((AdvancedFeaturesView)view).Model.InstallWindowsOnly ? 1 : 0;
+                engine.NumericVariables["DONOTINSTALLNGE"] = ((AdvancedFeaturesView)view).Model.InstallWindowsOnly != 0 ? 1 : 0;
             }
         }
         #endregion methods

@@ -3,7 +3,6 @@ using System.Linq;
 using JALBERIO.Setup.DynamiteBA.Properties;
 using JALBERIO.Setup.DynamiteBA.UserInterface;
 using JALBERIO.Setup.Stick;
-using JALBERIO.Setup.Stick.Arguments;
 using JALBERIO.Setup.Stick.CommandLine;
 using JALBERIO.Setup.Stick.SQL;
 using JALBERIO.Setup.Stick.Strategies;

@@ -12,7 +12,6 @@ using JALBERIO.Setup.Stick.UI.Views;
 using JALBERIO.Setup.Stick.SQL;
 using Microsoft.Tools.WindowsInstallerXml.Bootstrapper;
 using JALBERIO.Setup.DynamiteBA.UserInterface;
-using JALBERIO.Setup.DynamiteBA.UpgradePath;
 
 namespace JALBERIO.Setup.DynamiteBA.Sequence.Standard.Full
 {
@@ -362,7 +361,7 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Standard.Full
                 {
                     // The config helper installs when the instance is local and default or no SQL
                     // is installed.
-                    engine.NumericVariables["INSTALLSQLCONFIGHELPER"] = databaseconnectionView.Model.InstanceIsLocalAndDefaultOrNoSQLInstalled ? 1 : 0;
+                    engine.NumericVariables["INSTALLSQLCONFIGHELPER"] = databaseconnectionView.Model.InstanceIsLocalAndDefaultOrNoSQLInstalled != 0 ? 1 : 0;
                 }
                 else
                 {
@@ -393,7 +392,7 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Standard.Full
                 }
                 if (upgradeDatabaseConnectionView.Model != null)
                 {
-                    engine.NumericVariables["INSTALLSQLCONFIGHELPER"] = upgradeDatabaseConnectionView.Model.InstanceIsLocalAndDefaultOrNoSQLInstalled ? 1 : 0;
+                    engine.NumericVariables["INSTALLSQLCONFIGHELPER"] = upgradeDatabaseConnectionView.Model.InstanceIsLocalAndDefaultOrNoSQLInstalled != 0 ? 1 : 0;
                 }
                 else
                 {

@@ -302,7 +302,7 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Upgrade.Full
                     engine.StringVariables[variable] = dbView.Model.ServerName;
                 }
                 // 1 when the instance is local and default or no SQL is installed, otherwise 0.
-                engine.NumericVariables["INSTALLSQLCONFIGHELPER"] = dbView.Model.InstanceIsLocalAndDefaultOrNoSQLInstalled ? 1 : 0;
+                engine.NumericVariables["INSTALLSQLCONFIGHELPER"] = dbView.Model.InstanceIsLocalAndDefaultOrNoSQLInstalled != 0 ? 1 : 0;
             }
             else if (view.GetType() == typeof(DatabaseConnectionView))
             {
@@ -320,14 +320,14 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Upgrade.Full
                     }
                     engine.StringVariables["SQLSERVER"] = dbView.Model.ServerName;
                 }
-                engine.NumericVariables["INSTALLSQLCONFIGHELPER"] = dbView.Model.InstanceIsLocalAndDefaultOrNoSQLInstalled ? 1 : 0;
+                engine.NumericVariables["INSTALLSQLCONFIGHELPER"] = dbView.Model.InstanceIsLocalAndDefaultOrNoSQLInstalled != 0 ? 1 : 0;
             }
             else if (view.GetType() == typeof(NetworkSelectorView))
             {
                 engine.StringVariables["NETADAPTERNAME"] = ((NetworkSelectorView)view).Model.Name;
                 engine.StringVariables["MACADDRESS"] = ((NetworkSelectorView)view).Model.MacAddress;
                 engine.StringVariables["IPADDRESS"] = ((NetworkSelectorView)view).Model.IpAddress;
-                engine.NumericVariables["ISDHCPENABLED"] = ((NetworkSelectorView)view).Model.IsDhcpEnabled ? 1 : 0;
+                engine.NumericVariables["ISDHCPENABLED"] = ((NetworkSelectorView)view).Model.IsDhcpEnabled != 0 ? 1 : 0;
             }
             else if (view.GetType().Equals(typeof(AdvancedFeaturesView)))
             {
@@ -345,9 +345,9 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Upgrade.Full
                         return;
                     }
                 }
-                engine.NumericVariables["INSTALLSTANDALONELINUXSERVICES"] = ((AdvancedFeaturesView)view).Model.InstallFeaturesStandalone ? 1 : 0;
+                engine.NumericVariables["INSTALLSTANDALONELINUXSERVICES"] = ((AdvancedFeaturesView)view).Model.InstallFeaturesStandalone != 0 ? 1 : 0;
                 engine.StringVariables["LINUXPASSWORD"] = ((AdvancedFeaturesView)view).Model.Password;
-                engine.NumericVariables["DONOTINSTALLNGE"] = ((AdvancedFeaturesView)view).Model.InstallWindowsOnly ? 1 : 0;
+                engine.NumericVariables["DONOTINSTALLNGE"] = ((AdvancedFeaturesView)view).Model.InstallWindowsOnly != 0 ? 1 : 0;
             }
         }
     }

@@ -9,7 +9,6 @@ using JALBERIO.Setup.Stick.UI;
 using System.Windows;
 using System.Windows.Controls;
 using JALBERIO.Setup.Stick.UI.Views;
-using JALBERIO.Setup.Stick.UI.Validation;
 using JALBERIO.Setup.Stick.Strategies;
 using Microsoft.Tools.WindowsInstallerXml.Bootstrapper;
 using static JALBERIO.Setup.Stick.CommandLine.GenericBooleanParameter;

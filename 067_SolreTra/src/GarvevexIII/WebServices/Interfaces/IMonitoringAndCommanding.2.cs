@@ -15,7 +15,8 @@ namespace SolreTra.GarvevexIII.WebServices.Interfaces
         UnlicensedItems,
         nonMVE,
         Spaces,
-        Equipment
+        Equipment,
+        Hierarchy
     }
 
     /// <summary>

@@ -65,6 +65,10 @@ namespace SolreTra.GarvevexIII.WebServices.Interfaces
     [XmlType(Namespace = "http://solretra.com/GarvevexIII/WebServices/Item/MonitoringAndCommanding")]
     public class WritePropertyMultipleResult
     {
+        public string FailedObject;
+        public int StatusCode;
+        public int FailedProperty;
+        public int FailedIndex;
     }
 
     /// <summary>The reply of CreateItem.</summary>

@@ -1,0 +1,71 @@
+using System;
+using System.Linq;
+using JALBERIO.Setup.Stick.CommandLine;
+using JALBERIO.Setup.Stick.Helpers;
+using JALBERIO.Setup.Stick.LaunchConditions;
+using JALBERIO.Setup.Stick.SQL;
+using JALBERIO.Setup.Stick.Testing;
+using JALBERIO.Setup.Stick.Validation;
+using Xunit;
+
+namespace JALBERIO.Setup.Stick.Tests
+{
+    public class StickTests
+    {
+        [Fact]
+        public void CommandLineMapsValuesAndFlagsToEngineVariables()
+        {
+            var engine = new TestEngine();
+            var allowReboot = false;
+            new ParameterCollection(engine)
+            {
+                new StringParameter("SQLSERVER", optional: false),
+                new StringParameter("PDIR"),
+                new GenericBooleanParameter("ALLOWREBOOT", x => allowReboot = x)
+            }.Map(new[] { "/sqlserver", @"db1\SQLEXPRESS", "/ALLOWREBOOT", "/PDIR", @"C:\Garvevex" });
+            Assert.Equal(@"db1\SQLEXPRESS", engine.StringVariables["SQLSERVER"]);
+            Assert.Equal(@"C:\Garvevex", engine.StringVariables["PDIR"]);
+            Assert.True(allowReboot);
+        }
+
+        [Fact]
+        public void SwitchThatNeedsAValueMayNotComeAlone()
+        {
+            var parameters = new ParameterCollection(new TestEngine()) { new StringParameter("SQLSERVER", optional: false), new BooleanParameter("REMOVEDB") };
+            Assert.Throws<MissingRequiredParameterException>(() => parameters.Map(new[] { "/SQLSERVER", "/REMOVEDB" }));
+        }
+
+        [Fact]
+        public void UnknownAndRepeatedSwitchesAreRefused()
+        {
+            Assert.Throws<UndefinedParameterException>(() => new ParameterCollection(new TestEngine()) { new StringParameter("PDIR") }.Map(new[] { "/TPDIR", "x" }));
+            Assert.Throws<DuplicateParameterException>(() => new ParameterCollection(new TestEngine()) { new StringParameter("PDIR") }.Map(new[] { "/PDIR", "x", "/PDIR", "y" }));
+        }
+
+        [Fact]
+        public void DnsNameLongerThanAllowedFailsTheLaunchCondition()
+        {
+            var environment = new EnvironmentMock(new Version(10, 0), true, true, "a-very-long-host-name", null, null, 0, false, false, new Version(4, 8));
+            Assert.False(new DnsNameLength(new TraceLog(), environment, 15).IsConditionMet());
+            Assert.True(new DnsNameLength(new TraceLog(), environment, 21).IsConditionMet());
+        }
+
+        [Fact]
+        public void SqlCredentialWithBadInstanceNameFailsValidation()
+        {
+            var result = new SqlCredential("db1;drop").TryValidate();
+            Assert.False(result.IsSuccess);
+            Assert.Contains(result.Results, x => x.Key == "ServerName");
+            Assert.True(new SqlCredential(@"db1\SQLEXPRESS").TryValidate().IsSuccess);
+        }
+
+        [Fact]
+        public void ConditionalMessageHtmlBecomesFlowDocumentXaml()
+        {
+            var xaml = HtmlToXamlConverter.ConvertHtmlToXaml("Needs <b>SQL&nbsp;2019</b><ul><li>one</li><li>two</li></ul><p>See <a href=\"http://x/\">x</a><br>end</p>", true);
+            Assert.Equal("<FlowDocument xmlns=\"http://schemas.microsoft.com/winfx/2006/xaml/presentation\"><Paragraph><Run>Needs </Run><Bold><Run>SQL\u00a02019</Run></Bold></Paragraph>"
+                + "<List MarkerStyle=\"Disc\"><ListItem><Paragraph><Run>one</Run></Paragraph></ListItem><ListItem><Paragraph><Run>two</Run></Paragraph></ListItem></List>"
+                + "<Paragraph><Run>See </Run><Hyperlink NavigateUri=\"http://x/\"><Run>x</Run></Hyperlink><LineBreak /><Run>end</Run></Paragraph></FlowDocument>", xaml);
+        }
+    }
+}

@@ -1,0 +1,183 @@
+using System;
+using System.IO;
+using System.Xml;
+using SolreTra.Garvevex.DataAccess;
+using SolreTra.Garvevex.DataAccess.UIBridge;
+using Xunit;
+
+namespace SolreTra.Garvevex.DataAccess.Tests
+{
+    /// <summary>Starts the bridge once, as 001 does, over a device table the managed MCE answers from.</summary>
+    public class BridgeFixture : IDisposable
+    {
+        public readonly DataAccessBridge Bridge = new DataAccessBridge();
+        public readonly string StartResult;
+        readonly string dir = Path.Combine(Path.GetTempPath(), "dataaccess-" + Guid.NewGuid().ToString("N"));
+
+        public BridgeFixture()
+        {
+            Directory.CreateDirectory(dir);
+            File.WriteAllText(Path.Combine(dir, "devices.xml"),
+                "<table xmlns:c='http://solretra.com/GarvevexIII/2002/3/Core'>" +
+                "<object ref='SITE:NAE1' type='server' classid='185' name='NAE1'/>" +
+                "<object ref='SITE:NAE1/$MSTP:1:4:8:4194303'><property id='77'><c:string>AHU-1</c:string></property>" +
+                "<property id='1000000'><c:enum set='425'>5</c:enum></property><property id='70'><c:string>MS-FEC1610-0</c:string></property>" +
+                "<property id='75'><c:BACoid id='8'>1004</c:BACoid></property><property id='847'><c:enum set='25'>0</c:enum></property>" +
+                "<property id='2858'><c:unsignedByte>4</c:unsignedByte></property><property id='6056'><c:unsignedLong>1004</c:unsignedLong></property>" +
+                "<property id='4400'><c:enum set='1222'>0</c:enum></property><property id='2390'><c:string>old</c:string></property></object>" +
+                "</table>");
+            Directory.CreateDirectory(Path.Combine(dir, "packages"));
+            string[] settings =
+            {
+                "da.AssemblyPath*" + dir, "da.DocPath*" + dir, "da.DataSourceAddressResolution.FunctionFile*" + Path.Combine(dir, "Function.xml"),
+                "da.DataSourceAddressResolution.CommunicateThruSiteDirector*false", "FdbDataBaseName*FDB", "da.FdbServerHostname*127.0.0.1",
+                "FdbConnectionInfoPath*" + Path.Combine(dir, "FdbConnection.Info"), "da.TraceLevel*3", "da.SyncAgent.RootSubDir*sync",
+                "da.SyncAgent.Trace.SubDir*trace", "da.SyncAgent.Serialization.SubDir*ser", "da.SyncAgent.Serialization.File*ser.xml",
+                "da.SyncAgent.DownloadObjects.DownloadFileSubDir*dl", "da.SyncAgent.DownloadLanguage.DownloadFileSubDir*lang",
+                "da.SyncAgent.Upload.UploadFileSubDir*up", "da.releaseModePackagesPath*" + Path.Combine(dir, "packages"),
+            };
+            StartResult = Bridge.Start(settings);
+        }
+
+        public XmlDocument Request(string xml)
+        {
+            var doc = new XmlDocument { XmlResolver = null };
+            doc.LoadXml(Bridge.Request(xml));
+            return doc;
+        }
+
+        public void Dispose()
+        {
+            Bridge.Stop();
+            try { Directory.Delete(dir, true); } catch (IOException) { }
+        }
+    }
+
+    [CollectionDefinition("bridge")]
+    public class BridgeCollection : ICollectionFixture<BridgeFixture> { }
+
+    /// <summary>The requests are built as 001 (ModMain.vb) builds them.</summary>
+    [Collection("bridge")]
+    public class BridgeTests
+    {
+        const string Device = "/$MSTP:1:4:8:4194303";
+        readonly BridgeFixture f;
+
+        public BridgeTests(BridgeFixture fixture)
+        {
+            f = fixture;
+            Assert.Equal("0", f.StartResult.Trim());
+        }
+
+        static string Blank(FunctionId id)
+        {
+            return "<Request><Function Ref=\"{00000000-0000-0000-0000-000000000000}\" Id=\"" + (ushort)id + "\" /></Request>";
+        }
+
+        static string Parameter(int id, string inner)
+        {
+            return "<parameter id=\"" + id + "\" internalParm=\"false\"><data>" + inner + "</data></parameter>";
+        }
+
+        /// <summary>BuildBlueToothConnectRequest: connection type 0 (Bluetooth), trunk 1.</summary>
+        static string Connect()
+        {
+            return "<?xml version=\"1.0\"?><Request><Function Id=\"" + (ushort)FunctionId.PrepareApplicationCommandFunctionality + "\" Ref=\"{}\"><command id=\"1\"><parameters>" +
+                Parameter(1, "<enum>0</enum>") + Parameter(2, "<unsignedShort>3</unsignedShort>") + Parameter(3, "<enum>4</enum>") +
+                Parameter(4, "<string></string>") + Parameter(5, "<unsignedShort>1</unsignedShort>") + Parameter(6, "<unsignedShort>1</unsignedShort>") +
+                Parameter(7, "<unsignedShort>1</unsignedShort>") + Parameter(8, "<array><unsignedByte>0</unsignedByte><unsignedByte>0</unsignedByte><unsignedByte>0</unsignedByte><unsignedByte>0</unsignedByte></array>") +
+                Parameter(9, "<unsignedShort>0</unsignedShort>") + Parameter(10, "<unsignedShort>0</unsignedShort>") +
+                Parameter(11, "<array><unsignedByte>0</unsignedByte><unsignedByte>0</unsignedByte><unsignedByte>0</unsignedByte><unsignedByte>0</unsignedByte></array>") +
+                "</parameters></command></Function></Request>";
+        }
+
+        static string Status(XmlDocument reply)
+        {
+            var n = reply.SelectSingleNode("/Response/command/parameters/parameter[1]/data/list/listElement[1]"); if (n == null) throw new Exception(reply.OuterXml); return n.InnerText;
+        }
+
+        void Connected()
+        {
+            Assert.Equal("1", Status(f.Request(Connect())));
+        }
+
+        [Fact]
+        public void ConnectGetStatusAndClose()
+        {
+            Connected();
+            Assert.Equal("1", Status(f.Request(Blank(FunctionId.GetConnectionStatus))));
+            var closed = f.Request("<?xml version=\"1.0\"?><Request><Function Id=\"" + (ushort)FunctionId.CloseCommsConnection + "\" Ref=\"00000000-0000-0000-0000-000000000000\"></Function></Request>");
+            Assert.Equal("0", Status(closed));
+            Assert.Equal("47", f.Request(Blank(FunctionId.StartDeviceDiscovery)).SelectSingleNode("/Response/StatusResult/@Code").Value);
+        }
+
+        [Fact]
+        public void DiscoverDevices()
+        {
+            Connected();
+            Assert.Equal("OK", f.Request(Blank(FunctionId.StartDeviceDiscovery)).SelectSingleNode("/Response/StatusResult/@Name").Value);
+            var list = f.Request(Blank(FunctionId.GetDiscoveredDeviceList));
+            Assert.Equal("1", list.SelectSingleNode("/Response/command/parameters/parameter[1]/data/enum").InnerText);
+            Assert.Equal("AHU-1", list.SelectSingleNode("/Response/command/parameters/parameter[4]/data/list/listElement[1]/list/listElement[1]/string").InnerText);
+            Assert.Equal("OK", f.Request(Blank(FunctionId.CancelDeviceDiscovery)).SelectSingleNode("/Response/StatusResult/@Name").Value);
+        }
+
+        [Fact]
+        public void GetControllerInformation()
+        {
+            Connected();
+            var info = f.Request("<?xml version=\"1.0\"?><Request><Function Id=\"" + (ushort)FunctionId.GetControllerInfo +
+                "\" Ref=\"00000000-0000-0000-0000-000000000000\"><unsignedShort>4</unsignedShort><unsignedShort>255</unsignedShort></Function></Request>");
+            Assert.Equal("AHU-1", info.SelectSingleNode("/Response/list/listElement[1]/string").InnerText);
+            // BuildGetControllerPackageDataRequest: model, ACS and DMCS version; no package of the model is installed.
+            var package = f.Request("<?xml version=\"1.0\"?><Request><Function Id=\"" + (ushort)FunctionId.GetControllerPackageData +
+                "\" Ref=\"00000000-0000-0000-0000-000000000000\"><command id=\"1\"><parameters>" + Parameter(1, "<string>MS-FEC1610-0</string>") +
+                Parameter(2, "<string>3</string>") + Parameter(3, "<string>2</string>") + "</parameters></command></Function></Request>");
+            Assert.Null(package.SelectSingleNode("/Response/FieldControllerPackage/Hardware"));
+            // BuildGetDownloadActionsRequest without a CAF: the radio actions of the controller at MAC 4.
+            var actions = f.Request("<Request><Function Ref=\"{{}}\" Id=\"" + (ushort)FunctionId.GetDownloadActions + "\"><command id=\"1\"><parameters>" +
+                Parameter(1, "<string></string>") + Parameter(2, "<string>4</string>") + Parameter(3, "<string>1004</string>") + "</parameters></command></Function></Request>");
+            var loadActions = (Synchronization.Validation.DeviceLoadActions)new System.Xml.Serialization.XmlSerializer(typeof(Synchronization.Validation.DeviceLoadActions))
+                .Deserialize(new XmlNodeReader(actions.FirstChild.FirstChild));
+            Assert.Equal((ushort)4, loadActions.LoadActions[0].MacAddress);
+        }
+
+        [Fact]
+        public void GetAndPutAttribute()
+        {
+            Connected();
+            string read = "<?xml version=\"1.0\"?><Request><Function Id=\"" + (ushort)FunctionId.GetAttribute +
+                "\" Ref=\"{00000000-0000-0000-0000-000000000000}\"><item propertyList=\"2390\" reference=\"" + Device + "\" /></Function></Request>";
+            Assert.Equal("old", f.Request(read).SelectSingleNode("/Response/items/item/object/property/data/string").InnerText);
+            var written = f.Request("<?xml version=\"1.0\"?><Request><Function Id=\"" + (ushort)FunctionId.PutAttribute +
+                "\" Ref=\"{00000000-0000-0000-0000-000000000000}\"><object classid=\"862\" ref=\"" + Device + "\"><property id=\"2390\"><data><string>AHU-new</string></data></property></object></Function></Request>");
+            Assert.Equal("OK", written.SelectSingleNode("/Response/StatusResult/@Name").Value);
+            Assert.Equal("AHU-new", f.Request(read).SelectSingleNode("/Response/items/item/object/property/data/string").InnerText);
+        }
+
+        [Fact]
+        public void PutOfAPropertyTheDeviceLacksIsRefused()
+        {
+            Connected();
+            var written = f.Request("<Request><Function Id=\"" + (ushort)FunctionId.PutAttribute + "\" Ref=\"{00000000-0000-0000-0000-000000000000}\"><object classid=\"8\" ref=\"" +
+                Device + "\"><property id=\"1138\"><data><boolean>true</boolean></data></property></object></Function></Request>");
+            Assert.Equal("32", written.SelectSingleNode("/Response/StatusResult/@Code").Value);
+        }
+
+        [Fact]
+        public void RunCommonOperation()
+        {
+            Connected();
+            var reply = f.Request("<?xml version=\"1.0\"?><Request><Function Id=\"" + (ushort)FunctionId.CommonOps + "\" Ref=\"" + Device +
+                "\"><command userId=\"5651\"><parameters/></command></Function></Request>");
+            Assert.Equal("5651", reply.SelectSingleNode("/Response/command/@userId").Value);
+        }
+
+        [Fact]
+        public void UnknownFunctionAndMalformedRequestGiveMissingParameters()
+        {
+            Assert.Equal("50", f.Request(Blank((FunctionId)999)).SelectSingleNode("/Response/StatusResult/@Code").Value);
+            Assert.Equal("MissingParameters", f.Request("<Request><Function Ref=\"{}\"/></Request>").SelectSingleNode("/Response/StatusResult/@Name").Value);
+        }
+    }
+}
