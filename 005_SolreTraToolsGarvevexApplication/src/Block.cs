@@ -12,7 +12,6 @@ using SolreTra.Tools.Garvevex.Objects.Elements;
 using SolreTra.Tools.Garvevex.Objects.PropertyHandlers;
 using SolreTra.Tools.Useful.Extensions;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
-using SolreTra.Tools.Useful.Extensions.Core;
 using SolreTra.Tools.Useful.Exceptions;
 using Enum = SolreTra.Tools.Garvevex.Objects.Enum;
 using BACoid = SolreTra.Tools.Garvevex.Objects.BACoid;
@@ -432,7 +431,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
 
             // The object is deleted last because every step above reads its identifier or its
             // parent.
-            Object.Delete(permanent: true);
+            Object.Delete(clearReferences: true);
         }
 
         /// <summary>
@@ -486,7 +485,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
         /// <returns>A well-known Block object.</returns>
         internal static Block GetBlockInstance(Diagram diagram, ushort blockIndex) {
             // Throws when blockIndex is not a valid position in the block list.
-            Ensure.IndexInCollection(paramName: nameof(blockIndex), i: blockIndex, items: diagram.Object.Properties[AttributeSet.blockList].AsArray().Items.Count);
+            Ensure.IndexInCollection(parameterName: nameof(blockIndex), index: blockIndex, count: diagram.Object.Properties[AttributeSet.blockList].AsArray().Items.Count);
             var blockBacOId = diagram.Object.Properties[AttributeSet.blockList].AsArray().Items[blockIndex].AsBACoid().Value;
             var blockObject = diagram.Object.Objects[blockBacOId];
             return GetBlockInstanceHelper(diagram, blockObject);
@@ -526,7 +525,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
         /// does not exist within this block object type, or the property associated with the
         /// <paramref name="portAttribute"/> is not compatible with <paramref name="portClass"/>.
         /// </exception>
-        public Port AddPort(ClassSet portClass, AttributeSet portAttribute, bool exposedForConnection) {
+        public Port AddPort(ClassSet portClass, AttributeSet portAttribute, bool exposedForConnection = true) {
             // IsValidPortClass is virtual, so a subclass can narrow which port classes it accepts.
             if (!IsValidPortClass(portClass)) {
                 throw new ArgumentException($"{portClass}({portClass.AsString()}) is not a valid port class.");
@@ -580,7 +579,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                 Object.Properties[AttributeSet.exposedPorts].AsArray().Items.Add(new Enum((ushort)portAttribute));
             }
 
-            var port = Port.GetPortInstance(parentBlock: this, portObject: portObject);
+            var port = Port.GetPortInstance(block: this, portObject: portObject);
             // Defaults come from the definition validated above. For a generic attribute, that is
             // the inputs or outputs definition.
             port.SetDefaultPropertyValues(property);
@@ -670,10 +669,10 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
             // The highest port is not below the maximum, so the ports are walked downward from one
             // below it to find the first gap. With ports at maximum, maximum-1 and maximum-3, this
             // returns maximum-2. With no gap, it returns one below the lowest port.
-            var expectedNumber = ((ushort)minimumPort - 1).AsAttributeSet();
+            var expectedNumber = ((ushort)minimumPort - 1).ToAttributeSet();
             for (int i = 1; i < ports.Length; i++) {
                 if (ports[i].GetAttribute() < expectedNumber) { return expectedNumber; }
-                expectedNumber = ((ushort)expectedNumber - 1).AsAttributeSet();
+                expectedNumber = ((ushort)expectedNumber - 1).ToAttributeSet();
             }
 
             return expectedNumber;
@@ -957,17 +956,17 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                 // or output class.
                 if (includeInputs && block.Object.ClassId.IsOutputBlockClass() ||
                     includeOutputs && block.Object.ClassId.IsInputBlockClass()) {
-                    yield return Port.GetPortInstance(parentBlock: block, portObject: null);
+                    yield return Port.GetPortInstance(block: block, portObject: null);
                 } else {
                     foreach (var child in block.Object.Children) {
                         if (includeInputs) {
                             if (child.ClassId.IsInputBlockClass()) {
-                                yield return Port.GetPortInstance(parentBlock: block, portObject: child);
+                                yield return Port.GetPortInstance(block: block, portObject: child);
                             }
                         }
                         if (includeOutputs) {
                             if (child.ClassId.IsOutputBlockClass()) {
-                                yield return Port.GetPortInstance(parentBlock: block, portObject: child);
+                                yield return Port.GetPortInstance(block: block, portObject: child);
                             }
                         }
                     }

@@ -249,7 +249,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 				ExceptionHandlingExtensions.ThrowOnFalse(portModel.Signals.Where(s => s == signal.SignalId).Any(), () => new Exception("The given signal is not supported by the given port model."));
 				ExceptionHandlingExtensions.ThrowOnNull(Diagram.Caf.Device.Model, () => new Exception("Can not map a hardware point without a device model."));
 				ExceptionHandlingExtensions.ThrowOnTrue(Diagram.Caf.Device.Model.PortType != PortTypeSet.IO, () => new Exception("The given port model data type must be IO."));
-				ExceptionHandlingExtensions.ThrowOnTrue(portModel.Type != PortReferenceTypeSet.Input, () => new Exception("The given port model is not an input port."));
+				ExceptionHandlingExtensions.ThrowOnTrue(portModel.Type != IOPortTypeSet.Input, () => new Exception("The given port model is not an input port."));
 				// A sensor binds exactly one port, so signals that span several ports are
 				// rejected.
 				ExceptionHandlingExtensions.ThrowOnTrue(signal.Coupling, () => new Exception("Sensors do not support coupled signals (signals which use more than one port)."));

@@ -6,7 +6,6 @@ using SolreTra.Tools.Garvevex.Objects;
 using SolreTra.Tools.Garvevex.Objects.Global;
 using SolreTra.Tools.Garvevex.Objects.PropertyHandlers;
 using SolreTra.Tools.Garvevex.Objects.UndoRedo;
-using SolreTra.Tools.Garvevex.Plugins.Exceptions;
 using SolreTra.Tools.Garvevex.Plugins.Fixes;
 using SolreTra.Tools.Garvevex.Plugins.Translations;
 using SolreTra.Tools.Garvevex.Plugins.Validations;
@@ -31,7 +30,7 @@ using System.Reflection;
 using System.Security.Cryptography;
 using System.Text;
 using System.Text.RegularExpressions;
-using ExceptionHelpers = SolreTra.Tools.Useful.Helpers.Exceptions;
+using ExceptionHelpers = SolreTra.Tools.Garvevex.Applications.Controllers.Helpers;
 
 namespace SolreTra.Tools.Garvevex.Applications.Controllers {
 
@@ -253,11 +252,11 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
             packageManager.ThrowOnNull(() => new ArgumentNullException(nameof(packageManager)));
 
             UniqueIdentifier defaultApplicationRestrictions = new UniqueIdentifier();
-            defaultApplicationRestrictions.Add(PackageConstants.Packages.PackageDomainKey, PackageConstants.Packages.PackageControlDomainValue, restrictDomain: true);
-            defaultApplicationRestrictions.Add(PackageConstants.Packages.PackageTypeKey, PackageConstants.Packages.Release.Name, restrictDomain: true);
-            defaultApplicationRestrictions.Add(PackageConstants.Packages.Common.DeviceVersionKey, deviceVersion.AsString(), restrictDomain: true);
-            defaultApplicationRestrictions.Add(PackageConstants.Packages.Common.DeviceFamilyKey, deviceFamily.AsString(), restrictDomain: true);
-            defaultApplicationRestrictions.Add(PackageConstants.Packages.Release.StandardVersionKey, standardsVersion, restrictDomain: true);
+            defaultApplicationRestrictions.Add(PackageConstants.Packages.PackageDomainKey, PackageConstants.Packages.PackageControlDomainValue, uniqueIdentifier: true);
+            defaultApplicationRestrictions.Add(PackageConstants.Packages.PackageTypeKey, PackageConstants.Packages.Release.Name, uniqueIdentifier: true);
+            defaultApplicationRestrictions.Add(PackageConstants.Packages.Common.DeviceVersionKey, deviceVersion.AsString(), uniqueIdentifier: true);
+            defaultApplicationRestrictions.Add(PackageConstants.Packages.Common.DeviceFamilyKey, deviceFamily.AsString(), uniqueIdentifier: true);
+            defaultApplicationRestrictions.Add(PackageConstants.Packages.Release.StandardVersionKey, standardsVersion, uniqueIdentifier: true);
 
             Feature defaultApplicationFeature = packageManager.GetLatestFeatureByIdentifier(PackageConstants.Packages.Common.Version, PackageConstants.Features.DefaultApplication.FeatureName, defaultApplicationRestrictions);
             defaultApplicationFeature.ThrowOnNull(() => new MissingClassCacheException("Unable to find class cache in the available packages for device family '{0}' and device version '{1}'.".FormatInvariant(deviceFamily, deviceVersion)));
@@ -365,17 +364,17 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                 && context.StandardsVersion == StandardsVersion;
 
             UniqueIdentifier commonRestrictions = new UniqueIdentifier();
-            commonRestrictions.Add(PackageConstants.Packages.PackageDomainKey, PackageConstants.Packages.PackageControlDomainValue, restrictDomain: true);
-            commonRestrictions.Add(PackageConstants.Packages.PackageTypeKey, PackageConstants.Packages.DeviceCommon.Name, restrictDomain: true);
-            commonRestrictions.Add(PackageConstants.Packages.Common.DeviceVersionKey, deviceVersion.AsString(), restrictDomain: true);
-            commonRestrictions.Add(PackageConstants.Packages.Common.DeviceFamilyKey, deviceFamily.AsString(), restrictDomain: true);
+            commonRestrictions.Add(PackageConstants.Packages.PackageDomainKey, PackageConstants.Packages.PackageControlDomainValue, uniqueIdentifier: true);
+            commonRestrictions.Add(PackageConstants.Packages.PackageTypeKey, PackageConstants.Packages.DeviceCommon.Name, uniqueIdentifier: true);
+            commonRestrictions.Add(PackageConstants.Packages.Common.DeviceVersionKey, deviceVersion.AsString(), uniqueIdentifier: true);
+            commonRestrictions.Add(PackageConstants.Packages.Common.DeviceFamilyKey, deviceFamily.AsString(), uniqueIdentifier: true);
 
             UniqueIdentifier releaseRestrictions = new UniqueIdentifier();
-            releaseRestrictions.Add(PackageConstants.Packages.PackageDomainKey, PackageConstants.Packages.PackageControlDomainValue, restrictDomain: true);
-            releaseRestrictions.Add(PackageConstants.Packages.PackageTypeKey, PackageConstants.Packages.Release.Name, restrictDomain: true);
-            releaseRestrictions.Add(PackageConstants.Packages.Common.DeviceVersionKey, deviceVersion.AsString(), restrictDomain: true);
-            releaseRestrictions.Add(PackageConstants.Packages.Common.DeviceFamilyKey, deviceFamily.AsString(), restrictDomain: true);
-            releaseRestrictions.Add(PackageConstants.Packages.Release.StandardVersionKey, StandardsVersion, restrictDomain: true);
+            releaseRestrictions.Add(PackageConstants.Packages.PackageDomainKey, PackageConstants.Packages.PackageControlDomainValue, uniqueIdentifier: true);
+            releaseRestrictions.Add(PackageConstants.Packages.PackageTypeKey, PackageConstants.Packages.Release.Name, uniqueIdentifier: true);
+            releaseRestrictions.Add(PackageConstants.Packages.Common.DeviceVersionKey, deviceVersion.AsString(), uniqueIdentifier: true);
+            releaseRestrictions.Add(PackageConstants.Packages.Common.DeviceFamilyKey, deviceFamily.AsString(), uniqueIdentifier: true);
+            releaseRestrictions.Add(PackageConstants.Packages.Release.StandardVersionKey, StandardsVersion, uniqueIdentifier: true);
 
             if (reuseClassData) {
                 ClassData = context.ClassData;
@@ -430,9 +429,9 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                 {
                     var valRestrictions = new UniqueIdentifier();
 
-                    valRestrictions.Add(PackageConstants.Packages.PackageDomainKey, PackageConstants.Packages.PackageControlDomainValue, restrictDomain: true);
-                    valRestrictions.Add(PackageConstants.Packages.Common.DeviceVersionKey, deviceVersion.AsString(), restrictDomain: true);
-                    valRestrictions.Add(PackageConstants.Packages.Common.DeviceFamilyKey, deviceFamily.AsString(), restrictDomain: true);
+                    valRestrictions.Add(PackageConstants.Packages.PackageDomainKey, PackageConstants.Packages.PackageControlDomainValue, uniqueIdentifier: true);
+                    valRestrictions.Add(PackageConstants.Packages.Common.DeviceVersionKey, deviceVersion.AsString(), uniqueIdentifier: true);
+                    valRestrictions.Add(PackageConstants.Packages.Common.DeviceFamilyKey, deviceFamily.AsString(), uniqueIdentifier: true);
 
                     IEnumerable<Feature> validationFeatures = packageManager.GetLatestUniqueFeaturesByIdentifier(PackageConstants.Packages.Common.Version, PackageConstants.Features.Validations.FeatureName, valRestrictions);
                     Validations = LoadValidations(validationFeatures, ClassData);
@@ -511,7 +510,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                         }
                         else if (childNode.Name == "DeviceType") {
                             if (childNode.Attributes.TryGetValue("Name", out string typeName)) {
-                                if (TryParseEnum(typeName, out ToolDeviceTypeSet deviceTypeParsed)) {
+                                if (System.Enum.TryParse(typeName, out ToolDeviceTypeSet deviceTypeParsed)) {
                                     deviceTypes.Add(deviceTypeParsed);
                                 }
                                 else {
@@ -694,57 +693,57 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                 }, () => (int?)null);
             };
 
-            if (chain.Is(ComplexAttributes.ActivitySequencer.StateBlockList.State, PropertyHandlerTypes.Enumeration).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3162, PropertyHandlerTypes.List).IsTrue()) {
+            if (chain.Is(ComplexAttributes.ActivitySequencer.StateBlockList.State, PropertyHandlerTypes.Enum).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3162, PropertyHandlerTypes.List).IsTrue()) {
                 return tryGetStateTextReferenceEnumSet;
             }
-            if (chain.Is(ComplexAttributes.ActivitySequencer.StateConnectionList.State, PropertyHandlerTypes.Enumeration).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3461, PropertyHandlerTypes.List).IsTrue()) {
+            if (chain.Is(ComplexAttributes.ActivitySequencer.StateConnectionList.State, PropertyHandlerTypes.Enum).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3461, PropertyHandlerTypes.List).IsTrue()) {
                 return tryGetStateTextReferenceEnumSet;
             }
 
 
-            if (chain.Is(ComplexAttributes.FiniteStateMachine.InputInformationArray.InputLabel, PropertyHandlerTypes.Enumeration).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3304, PropertyHandlerTypes.Array).IsTrue()) {
+            if (chain.Is(ComplexAttributes.FiniteStateMachine.InputInformationArray.InputLabel, PropertyHandlerTypes.Enum).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3304, PropertyHandlerTypes.Array).IsTrue()) {
                 return ph => 509;
             }
 
-            if (chain.Is(ComplexAttributes.FiniteStateMachine.SimpleStateArray.StateName, PropertyHandlerTypes.Enumeration).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3186, PropertyHandlerTypes.Array).IsTrue()) {
+            if (chain.Is(ComplexAttributes.FiniteStateMachine.SimpleStateArray.StateName, PropertyHandlerTypes.Enum).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3186, PropertyHandlerTypes.Array).IsTrue()) {
                 return getBinaryInputOutputValueStateText;
             }
-            if (chain.Is(ComplexAttributes.FiniteStateMachine.SimpleStateArray.StateEnum, PropertyHandlerTypes.Enumeration).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3186, PropertyHandlerTypes.Array).IsTrue()) {
+            if (chain.Is(ComplexAttributes.FiniteStateMachine.SimpleStateArray.StateEnum, PropertyHandlerTypes.Enum).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3186, PropertyHandlerTypes.Array).IsTrue()) {
                 return getBinaryInputOutputValueStateText;
             }
 
-            if (chain.Is(ComplexAttributes.FiniteStateMachine.TransitionExpressionArray.Operand, PropertyHandlerTypes.Enumeration).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3189, PropertyHandlerTypes.Array).IsTrue()) {
+            if (chain.Is(ComplexAttributes.FiniteStateMachine.TransitionExpressionArray.Operand, PropertyHandlerTypes.Enum).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3189, PropertyHandlerTypes.Array).IsTrue()) {
                 return ph => 851;
             }
-            if (chain.Is(ComplexAttributes.FiniteStateMachine.TransitionExpressionArray.OperatorBValue, PropertyHandlerTypes.Enumeration).ParentIs(PropertyHandlerTypes.Choice).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3189, PropertyHandlerTypes.Array).IsTrue()) {
+            if (chain.Is(ComplexAttributes.FiniteStateMachine.TransitionExpressionArray.OperatorBValue, PropertyHandlerTypes.Enum).ParentIs(PropertyHandlerTypes.Choice).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3189, PropertyHandlerTypes.Array).IsTrue()) {
                 return getOperatorBValueStateText;
             }
 
-            if (chain.Is(3404, PropertyHandlerTypes.Enumeration).IsTrue()) {
+            if (chain.Is(3404, PropertyHandlerTypes.Enum).IsTrue()) {
                 return getBinaryInputOutputValueStateText;
             }
 
-            if (chain.Is(ComplexAttributes.JalberioSchedule.WeeklySchedule.Value, PropertyHandlerTypes.Enumeration).ParentIs(PropertyHandlerTypes.Choice).ParentIs(PropertyHandlerTypes.Struct).ParentIs(PropertyHandlerTypes.List).ParentIs(123, PropertyHandlerTypes.Array).IsTrue()) {
+            if (chain.Is(ComplexAttributes.JalberioSchedule.WeeklySchedule.Value, PropertyHandlerTypes.Enum).ParentIs(PropertyHandlerTypes.Choice).ParentIs(PropertyHandlerTypes.Struct).ParentIs(PropertyHandlerTypes.List).ParentIs(123, PropertyHandlerTypes.Array).IsTrue()) {
                 return getClockEvent;
             }
 
 
-            if (chain.Is(ComplexAttributes.JalberioSchedule.ExceptionSchedule.TimeValuesMembers.Value, PropertyHandlerTypes.Enumeration).ParentIs(PropertyHandlerTypes.Choice).ParentIs(PropertyHandlerTypes.Struct).ParentIs(ComplexAttributes.JalberioSchedule.ExceptionSchedule.TimeValues, PropertyHandlerTypes.List).ParentIs(PropertyHandlerTypes.Struct).ParentIs(38, PropertyHandlerTypes.List).IsTrue()) {
+            if (chain.Is(ComplexAttributes.JalberioSchedule.ExceptionSchedule.TimeValuesMembers.Value, PropertyHandlerTypes.Enum).ParentIs(PropertyHandlerTypes.Choice).ParentIs(PropertyHandlerTypes.Struct).ParentIs(ComplexAttributes.JalberioSchedule.ExceptionSchedule.TimeValues, PropertyHandlerTypes.List).ParentIs(PropertyHandlerTypes.Struct).ParentIs(38, PropertyHandlerTypes.List).IsTrue()) {
                 return getClockEvent;
             }
 
-            if (chain.Is(174, PropertyHandlerTypes.Enumeration).IsTrue()) {
+            if (chain.Is(174, PropertyHandlerTypes.Enum).IsTrue()) {
                 return getClockEvent;
             }
 
-            if (chain.Is(ComplexAttributes.SimpleInterlock.Source.Value, PropertyHandlerTypes.Enumeration).ParentIs(PropertyHandlerTypes.Choice).ParentIs(PropertyHandlerTypes.Struct).ParentIs(751, PropertyHandlerTypes.List).IsTrue()) {
+            if (chain.Is(ComplexAttributes.SimpleInterlock.Source.Value, PropertyHandlerTypes.Enum).ParentIs(PropertyHandlerTypes.Choice).ParentIs(PropertyHandlerTypes.Struct).ParentIs(751, PropertyHandlerTypes.List).IsTrue()) {
                 return getAttributeReferenceSource;
             }
 
-            if (chain.Is(ComplexAttributes.ControlSequence.BreakConditions.Value, PropertyHandlerTypes.Enumeration).ParentIs(PropertyHandlerTypes.Choice).ParentIs(PropertyHandlerTypes.Struct).ParentIs(64019, PropertyHandlerTypes.List).IsTrue()) {
+            if (chain.Is(ComplexAttributes.ControlSequence.BreakConditions.Value, PropertyHandlerTypes.Enum).ParentIs(PropertyHandlerTypes.Choice).ParentIs(PropertyHandlerTypes.Struct).ParentIs(64019, PropertyHandlerTypes.List).IsTrue()) {
                 return getReferenceSource;
             }
-            if (chain.Is(PropertyHandlerTypes.Enumeration).ParentIs(3809, PropertyHandlerTypes.Choice).IsTrue()) {
+            if (chain.Is(PropertyHandlerTypes.Enum).ParentIs(3809, PropertyHandlerTypes.Choice).IsTrue()) {
                 return getBinaryInputOutputValueStateText;
             }
 
@@ -815,9 +814,9 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                            || (bool)f.PackageIdentifier.Has(PackageConstants.Packages.Device.DeviceType, PackageConstants.Packages.Device.DeviceTypes.SmartEquipment)))
                 .OrderByDescending(f => f.Timestamp)
                 .GroupBy(f => new {
-                    DeviceVersion = f.PackageIdentifier[PackageConstants.Packages.Common.DeviceVersionKey, restrictDomain: true],
-                    DeviceFamily  = f.PackageIdentifier[PackageConstants.Packages.Common.DeviceFamilyKey, restrictDomain: true],
-                    Model         = f.PackageIdentifier[PackageConstants.Packages.Device.Model,            restrictDomain: true]
+                    DeviceVersion = f.PackageIdentifier[PackageConstants.Packages.Common.DeviceVersionKey, unique: true],
+                    DeviceFamily  = f.PackageIdentifier[PackageConstants.Packages.Common.DeviceFamilyKey, unique: true],
+                    Model         = f.PackageIdentifier[PackageConstants.Packages.Device.Model,            unique: true]
                 })
                 .Select(deviceGroups => deviceGroups.FirstOrDefault())
                 .Select(feature => new DeviceModel(ClassData, feature))
@@ -836,8 +835,8 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                            || (bool)f.PackageIdentifier.Has(PackageConstants.Packages.Device.DeviceType, PackageConstants.Packages.Device.DeviceTypes.SABusDeviceIntegration)))
                 .OrderByDescending(f => f.Timestamp)
                 .GroupBy(f => new {
-                    DeviceType = f.PackageIdentifier[PackageConstants.Packages.Device.DeviceType, restrictDomain: true],
-                    Model      = f.PackageIdentifier[PackageConstants.Packages.Device.Model,      restrictDomain: true]
+                    DeviceType = f.PackageIdentifier[PackageConstants.Packages.Device.DeviceType, unique: true],
+                    Model      = f.PackageIdentifier[PackageConstants.Packages.Device.Model,      unique: true]
                 })
                 .Select(deviceGroups => deviceGroups.FirstOrDefault())
                 .Select(feature => new DeviceModel(ClassData, feature))
@@ -854,9 +853,9 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                        && (bool)f.PackageIdentifier.Has(PackageConstants.Packages.PackageTypeKey, PackageConstants.Packages.DeviceInterface.Name))
                 .OrderByDescending(f => f.Timestamp)
                 .GroupBy(f => new {
-                    InterfaceName     = f.PackageIdentifier[PackageConstants.Packages.DeviceInterface.InterfaceName,     restrictDomain: true],
-                    InterfaceRevision = f.PackageIdentifier[PackageConstants.Packages.DeviceInterface.InterfaceRevision, restrictDomain: true],
-                    VendorId          = f.PackageIdentifier[PackageConstants.Packages.DeviceInterface.VendorId,          restrictDomain: true]
+                    InterfaceName     = f.PackageIdentifier[PackageConstants.Packages.DeviceInterface.InterfaceName,     unique: true],
+                    InterfaceRevision = f.PackageIdentifier[PackageConstants.Packages.DeviceInterface.InterfaceRevision, unique: true],
+                    VendorId          = f.PackageIdentifier[PackageConstants.Packages.DeviceInterface.VendorId,          unique: true]
                 })
                 .Select(deviceGroups => deviceGroups.FirstOrDefault())
                 .Select(feature => new GenericInterfaces.GenericInterfaceModel(feature))
@@ -1220,7 +1219,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                 // UpgradeDownload and ObjectReference are left out of the copy, so the new object
                 // keeps its own reference and does not inherit the old download flag.
                 newCafObj.SetFromElement(
-                    oldCafObj.GetElement(filter: attr => ((int)attr) != (int)AttributeSet.UpgradeDownload && attr != AttributeSet.ObjectReference),
+                    oldCafObj.GetElement(null, false, attr => ((int)attr) != (int)AttributeSet.UpgradeDownload && attr != AttributeSet.ObjectReference),
                     null);
                 foreach (var child in oldCafObj.Children) {
                     ClassSet newClass = child.ClassId;
@@ -1287,7 +1286,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
 
             void CopyObjectAndAnyChildrenTo106(Object newCafObj, Object oldCafObj) {
                 newCafObj.Instance = oldCafObj.Instance;
-                newCafObj.SetFromElement(oldCafObj.GetElement(filter: attr => ((int)attr) != (int)AttributeSet.UpgradeDownload && attr != AttributeSet.ObjectReference), null);
+                newCafObj.SetFromElement(oldCafObj.GetElement(null, false, attr => ((int)attr) != (int)AttributeSet.UpgradeDownload && attr != AttributeSet.ObjectReference), null);
                 foreach (var child in oldCafObj.Children) {
 
                     ClassSet newClass = child.ClassId;
@@ -1330,7 +1329,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                 // TransitionRate is also left out here. On this device class it is moved instead
                 // into the SchedFormat property of a new child of class JalberioVavBasic with
                 // instance 3.
-                newCafObj.SetFromElement(oldCafObj.GetElement(filter:
+                newCafObj.SetFromElement(oldCafObj.GetElement(null, false,
                     attr => ((int)attr) != (int)AttributeSet.UpgradeDownload &&
                     attr != AttributeSet.ObjectReference &&
                     ((int)attr) != (int)AttributeSet.TransitionRate)
@@ -1374,7 +1373,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
 
             void CopyObjectAndAnyChildrenTo108(Object newCafObj, Object oldCafObj) {
                 newCafObj.Instance = oldCafObj.Instance;
-                newCafObj.SetFromElement(oldCafObj.GetElement(filter: attr => (int)attr != (int)AttributeSet.UpgradeDownload && attr != AttributeSet.ObjectReference), null);
+                newCafObj.SetFromElement(oldCafObj.GetElement(null, false, attr => (int)attr != (int)AttributeSet.UpgradeDownload && attr != AttributeSet.ObjectReference), null);
                 foreach (var child in oldCafObj.Children) {
                     ClassSet newClass = child.ClassId;
                     int newInstance = child.Instance;

@@ -5,9 +5,6 @@ using
 
 
 SolreTra.Tools.Garvevex.Constants;
-using SolreTra.Tools.Garvevex.Constants.Logic;
-using SolreTra.Tools.Garvevex.Constants.Packaging;
-using SolreTra.Tools.Garvevex.Useful.Extensions.Enums;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
 
 namespace SolreTra.Tools.Garvevex.Applications.Controllers
@@ -30,7 +27,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             }
         }
 
-        public override Objects.Object Object { get; protected set; }
+        public override Object Object { get; protected set; }
 
 
         /// <summary>
@@ -60,7 +57,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 
                 if (Object.Properties[AttributeSet.AimDeviceIdentifier] != null && model.Guid != null)
                 {
-                    Object.Properties[AttributeSet.AimDeviceIdentifier].AsHexBinary().Value = new Objects.HexBinary(model.Guid);
+                    Object.Properties[AttributeSet.AimDeviceIdentifier].AsHexBinary().Value = new Garvevex.Objects.HexBinary(model.Guid);
                 }
 
                 //if this is a rio and we know the device class, set limits for each intrinsic port type
@@ -267,7 +264,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
         /// </summary>
         public Bus ParentBus { get; private set; }
 
-        internal ChildDevice(Caf caf, RootDevice parentDevice, Bus parentBus, Objects.Object childDeviceObject)
+        internal ChildDevice(Caf caf, RootDevice parentDevice, Bus parentBus, Object childDeviceObject)
         {
             Object = childDeviceObject;
             this.caf = caf;
@@ -357,7 +354,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             Object.Delete(true);
         }
 
-        internal ChildDevice(Caf caf, RootDevice parentDevice, Bus parentBus, Objects.Object childDeviceObject, DeviceModel model)
+        internal ChildDevice(Caf caf, RootDevice parentDevice, Bus parentBus, Object childDeviceObject, DeviceModel model)
         {
             Object = childDeviceObject;
             this.caf = caf;

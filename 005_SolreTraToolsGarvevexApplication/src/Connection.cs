@@ -9,7 +9,6 @@ using SolreTra.Tools.Garvevex.Objects.Elements;
 using SolreTra.Tools.Garvevex.Objects.PropertyHandlers;
 using SolreTra.Tools.Useful.Extensions;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
-using SolreTra.Tools.Useful.Helper;
 using Enum = SolreTra.Tools.Garvevex.Objects.Enum;
 using BACoid = SolreTra.Tools.Garvevex.Objects.BACoid;
 #endregion
@@ -99,7 +98,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 
                 // A port child is found by the attribute it is linked to; null is returned when no
                 // child carries the source attribute.
-                var matchingSource = b.Object.Children.Where(a => a.Properties[AttributeSet.Port.AssociatedAttribute]?.AsEnum()?.Value.Member == (int)SourceAttribute).FirstOrDefault();
+                var matchingSource = b.Object.Children.Where(a => a.Properties[ObjectAttributes.Port.AssociatedAttribute]?.AsEnum()?.Value.Member == (int)SourceAttribute).FirstOrDefault();
                 if (matchingSource == null)
                 {
                     return null;
@@ -122,7 +121,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     return Port.GetPortInstance(b, null);
                 }
 
-                var matchingDestination = b.Object.Children.Where(a => a.Properties[AttributeSet.Port.AssociatedAttribute]?.AsEnum()?.Value.Member == (int)DestinationAttribute).FirstOrDefault();
+                var matchingDestination = b.Object.Children.Where(a => a.Properties[ObjectAttributes.Port.AssociatedAttribute]?.AsEnum()?.Value.Member == (int)DestinationAttribute).FirstOrDefault();
                 if (matchingDestination == null)
                 {
                     return null;
@@ -138,7 +137,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
         /// <summary>
         /// Null when the diagram has no state block, which in turn makes SwimlaneText null.
         /// </summary>
-        public Enum? StateSet => Diagram.StateBlock?.Object.Properties[AttributeSet.StateTranslation.EnumerationText].AsEnum().Value;
+        public Enum? StateSet => Diagram.StateBlock?.Object.Properties[ObjectAttributes.StateTranslation.EnumerationText].AsEnum().Value;
 
         public string SwimlaneText
         {
@@ -239,7 +238,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             var destination = Destination.Block.AsControlPointPrimitive();
             if (destination != null && destination.Connections.None())
             {
-                destination.Object.Properties[AttributeSet.ControlPointPrimitive.Value].AsBoolean().Value = true;
+                destination.Object.Properties[ObjectAttributes.ControlPointPrimitive.Value].AsBoolean().Value = true;
             }
 
             // Several links can join the same two blocks, for example on different ports or state

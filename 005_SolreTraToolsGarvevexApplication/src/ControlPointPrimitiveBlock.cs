@@ -2,7 +2,6 @@ using System;
 using System.Linq;
 using SolreTra.Tools.Garvevex.Objects;
 using SolreTra.Tools.Garvevex.Classes.Elements;
-using SolreTra.Tools.Packaging.Device;
 using SolreTra.Tools.Translations;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
 
@@ -22,7 +21,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 
 		#region Initialization
 
-		internal ControlPointPrimitiveBlock(Diagram diagram, Objects.Object blockObject) : base(diagram, blockObject)
+		internal ControlPointPrimitiveBlock(Diagram diagram, Object blockObject) : base(diagram, blockObject)
 		{
 		}
 
@@ -97,7 +96,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 			{
 				// First() throws when the block has no I1 port; the property counts as present
 				// only when the I1 port's object carries it.
-				return Ports.Where(p => p.GetAttribute(PortDirection.Typical) == Constants.PortClassSet.ControlPointI1).First().Object.Properties[Constants.AttributeSet.DisplayPrecision] != null;
+				return Ports.Where(p => p.GetAttribute(PortDirection.Typical) == (Constants.AttributeSet)Constants.PortClassSet.ControlPointI1).First().Object.Properties[Constants.AttributeSet.DisplayPrecision] != null;
 			}
 		}
 
@@ -117,7 +116,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 					// A missing display precision reads as null rather than throwing.
 					return default;
 				}
-				return (Constants.DisplayPrecisionSet)Ports.Where(p => p.GetAttribute(PortDirection.Typical) == Constants.PortClassSet.ControlPointI1).First().Object.Properties[Constants.AttributeSet.DisplayPrecision].AsEnum().Value.Member;
+				return (Constants.DisplayPrecisionSet)Ports.Where(p => p.GetAttribute(PortDirection.Typical) == (Constants.AttributeSet)Constants.PortClassSet.ControlPointI1).First().Object.Properties[Constants.AttributeSet.DisplayPrecision].AsEnum().Value.Member;
 			}
 			set
 			{
@@ -129,7 +128,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 					{
 						throw new Exception("Cannot set the display precision on the I1 port of this control point.  The I1 port does not have a display precision property.");
 					}
-					Ports.Where(p => p.GetAttribute(PortDirection.Typical) == Constants.PortClassSet.ControlPointI1).First().Object.Properties[Constants.AttributeSet.DisplayPrecision].AsEnum().Value = new Objects.Enum((ushort)value.Value);
+					Ports.Where(p => p.GetAttribute(PortDirection.Typical) == (Constants.AttributeSet)Constants.PortClassSet.ControlPointI1).First().Object.Properties[Constants.AttributeSet.DisplayPrecision].AsEnum().Value = new Garvevex.Objects.Enum((ushort)value.Value);
 				}
 				else
 				{
@@ -148,7 +147,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 		{
 			get
 			{
-				return Ports.Where(p => p.GetAttribute(PortDirection.Typical) == Constants.PortClassSet.ControlPointI1).First().Object.Properties[Constants.AttributeSet.UnitsType] != null;
+				return Ports.Where(p => p.GetAttribute(PortDirection.Typical) == (Constants.AttributeSet)Constants.PortClassSet.ControlPointI1).First().Object.Properties[Constants.AttributeSet.UnitsType] != null;
 			}
 		}
 
@@ -167,7 +166,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 				{
 					return default;
 				}
-				return (Constants.UnitSet)Ports.Where(p => p.GetAttribute(PortDirection.Typical) == Constants.PortClassSet.ControlPointI1).First().Object.Properties[Constants.AttributeSet.UnitsType].AsEnum().Value.Member;
+				return (Constants.UnitSet)Ports.Where(p => p.GetAttribute(PortDirection.Typical) == (Constants.AttributeSet)Constants.PortClassSet.ControlPointI1).First().Object.Properties[Constants.AttributeSet.UnitsType].AsEnum().Value.Member;
 			}
 			set
 			{
@@ -179,7 +178,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 					{
 						throw new Exception("Cannot set the units on the I1 port of this control point.  The I1 port does not have a units property.");
 					}
-					Ports.Where(p => p.GetAttribute(PortDirection.Typical) == Constants.PortClassSet.ControlPointI1).First().Object.Properties[Constants.AttributeSet.UnitsType].AsEnum().Value = new Objects.Enum((ushort)value.Value);
+					Ports.Where(p => p.GetAttribute(PortDirection.Typical) == (Constants.AttributeSet)Constants.PortClassSet.ControlPointI1).First().Object.Properties[Constants.AttributeSet.UnitsType].AsEnum().Value = new Garvevex.Objects.Enum((ushort)value.Value);
 				}
 				else
 				{
@@ -200,7 +199,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 			{
 				// Unlike the other I1 lookups, this returns null when no I1 port exists, so
 				// StatesText then fails on I1.Object.
-				return Ports.Where(p => p.GetAttribute(PortDirection.Typical) == Constants.PortClassSet.ControlPointI1).FirstOrDefault();
+				return Ports.Where(p => p.GetAttribute(PortDirection.Typical) == (Constants.AttributeSet)Constants.PortClassSet.ControlPointI1).FirstOrDefault();
 			}
 		}
 
@@ -403,7 +402,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 				// the checks with messages.
 				var hardwarePoint = HardwarePoint;
 				(value.ClassId == hardwarePoint.Object.ClassId).ThrowOnFalse(() => new Exception("The given signal is not valid for the existing hardware point class."));
-				var port = Ports.Where(p => p.GetAttribute(PortDirection.Typical) == Constants.PortClassSet.ControlPointI1).First();
+				var port = Ports.Where(p => p.GetAttribute(PortDirection.Typical) == (Constants.AttributeSet)Constants.PortClassSet.ControlPointI1).First();
 				(value.ControlPointPortClass != null).ThrowOnFalse(() => new Exception("The given signal cannot be used for control point primitives."));
 				(value.ControlPointPortClass == port.Object.ClassId).ThrowOnFalse(() => new Exception("The given signal is not valid for the existing control point primitive I1 port."));
 				(!value.Coupling && hardwarePoint.IsMapped && Signal.Coupling).ThrowOnTrue(() => new Exception("The coupled signal must be un-mapped before changing the signal."));
@@ -482,7 +481,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 			}
 		}
 
-		private void UpdateHardwarePointEnumeration(Objects.Object hardwarePointObj, Constants.EnumSet set)
+		private void UpdateHardwarePointEnumeration(Object hardwarePointObj, Constants.EnumSet set)
 		{
 			var hardwarePointClassData = hardwarePointObj.Objects.Caf.ClassData;
 			var hardwarePointDestinationUniqueProperty = hardwarePointClassData.GetProperty(hardwarePointObj.ClassId, DestinationAttribute).UniqueProperty;
@@ -492,11 +491,11 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 			// present gets the new value.
 			if (hardwarePointObj.Properties[hardwarePointDestinationEnumSetProperty.Value].AsEnum() != null)
 			{
-				hardwarePointObj.Properties[hardwarePointDestinationEnumSetProperty.Value].AsEnum().Value = new Objects.Enum((ushort)set);
+				hardwarePointObj.Properties[hardwarePointDestinationEnumSetProperty.Value].AsEnum().Value = new Garvevex.Objects.Enum((ushort)set);
 			}
 			else
 			{
-				hardwarePointObj.Properties[hardwarePointDestinationEnumSetProperty.Value].AsNullableEnum().Value = new Objects.Enum((ushort)set);
+				hardwarePointObj.Properties[hardwarePointDestinationEnumSetProperty.Value].AsNullableEnum().Value = new Garvevex.Objects.Enum((ushort)set);
 			}
 		}
 

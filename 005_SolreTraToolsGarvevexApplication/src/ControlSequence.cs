@@ -2,11 +2,10 @@ using System.Linq;
 using System;
 using SolreTra.Tools.Translations;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
-using SolreTra.Tools.Packaging.Device;
 using SolreTra.Tools.Useful.Extensions;
 using SolreTra.Tools.Garvevex.Objects.PropertyHandlers;
 using SolreTra.Tools.Garvevex.Objects;
-using ExceptionHelpers = SolreTra.Tools.Useful.Helpers.Exceptions;
+using ExceptionHelpers = SolreTra.Tools.Garvevex.Applications.Controllers.Helpers;
 
 namespace SolreTra.Tools.Garvevex.Applications.Controllers
 {
@@ -42,7 +41,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 				// The setter cannot create the attribute, so it throws rather than silently
 				// ignoring the value.
 				Object.Properties[Constants.AttributeSet.BackupModeBackupType].ThrowOnNull(() => new Exception("The Language property does not exist on this Control Sequence object."));
-				Object.Properties[Constants.AttributeSet.BackupModeBackupType].AsEnum().Value = new Objects.Enum((ushort)value);
+				Object.Properties[Constants.AttributeSet.BackupModeBackupType].AsEnum().Value = new Garvevex.Objects.Enum((ushort)value);
 			}
 		}
 
@@ -72,11 +71,11 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 			{
 				// Locale and Language share one stored value, converted between the two enum
 				// types; changing one changes the other and the translations returned.
-				return Language;
+				return (Constants.LocaleSet)Language;
 			}
 			set
 			{
-				Language = value;
+				Language = (Constants.InternationalizationLanguagesSet)value;
 			}
 		}
 
@@ -154,7 +153,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 
 		#region Initialization
 
-		internal ControlSequence(Objects.Object controlSequenceObject) : base(controlSequenceObject)
+		internal ControlSequence(Object controlSequenceObject) : base(controlSequenceObject)
 		{
 		}
 

@@ -7,10 +7,8 @@ using SolreTra.Tools.Packaging;
 using SolreTra.Tools.Packaging.Bundles;
 using SolreTra.Tools.Useful.DataStructures;
 using SolreTra.Tools.Useful.Extensions;
-using SolreTra.Tools.Useful.Images;
 using SolreTra.Tools.Useful.Xml;
 using SolreTra.Tools.Garvevex.Classes;
-using SolreTra.Tools.Garvevex.Classes.Extensions;
 
 namespace SolreTra.Tools.Garvevex.Applications.Controllers
 {

@@ -9,6 +9,7 @@ using SolreTra.Tools.Garvevex.Objects.PropertyHandlers;
 using SolreTra.Tools.Useful.Extensions;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
 using Enum = SolreTra.Tools.Garvevex.Objects.Enum;
+using Bits = SolreTra.Tools.Garvevex.Objects.Bits;
 
 using SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces.Elements;
 
@@ -89,7 +90,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 }
 
                 // Add a new block for the point and set up the block properties.
-                var block = Add(ClassSet.ANALOG_CONNECTION_BLOCK).AsSensorPrimitive();
+                var block = Add(ClassSet.ANALOG_CONNECTION_BLOCK, FolderNameSet.Sensors).AsSensorPrimitive();
 
                 // Tagging the block with the generic interface group sets it apart from other
                 // connection blocks.
@@ -97,10 +98,10 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 groupSet.Items.Add((ushort)ConnectionBlockGroup.GenericInterfaceGroup);
 
                 // Add  the input port for sensing data to the block.
-                var sensorPort = block.AddPort(GetSensorPortClass(point.DataType), propertyInstance: AttributeSet.SensorPortValue, enabled: true);
+                var sensorPort = block.AddPort(GetSensorPortClass(point.DataType), AttributeSet.SensorPortValue, true);
 
                 // Add the output port for sending forced values.
-                var overridePort = block.AddPort(ClassSet.BINARY_BLOCK_SENSOR_PORT, propertyInstance: AttributeSet.Forced, enabled: true);
+                var overridePort = block.AddPort(ClassSet.BINARY_BLOCK_SENSOR_PORT, AttributeSet.Forced, true);
                 
                 // The forced port needs its associated attribute objects given defaults before it
                 // can be used.
@@ -125,7 +126,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 sources.Items[0].AsAttributeReference().Value = new AttributeReference(pointObject.Reference, AttributeSet.ReliableOperatingValue);
 
                 // Set the descriptors.
-                var systemOfUnits = pointObject.Objects.Caf.ControlSequences.First().SystemOfUnits;
+                var systemOfUnits = (MeasurementSystem)pointObject.Objects.Caf.ControlSequences.First().SystemOfUnits;
                 pointObject.Properties[AttributeSet.Description].AsString().Value = objectName;
                 block.Object.Properties[AttributeSet.Description].AsString().Value = objectName;
 
@@ -155,7 +156,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 // The option bit string is 32 bits: 30 cleared bits, then bit 30 is the
                 // reinforce-writes flag and bit 31 is set only when the write strategy is
                 // OutOfService.
-                dataSource.Items[StructElementSet.DataSourceOption].First().AsBits().Value = new Bits(Enumerable.Repeat(false, 30).Append(point.ReinforceWrites, point.WriteStrategy == AttributeWriteStrategy.OutOfService));
+                dataSource.Items[StructElementSet.DataSourceOption].First().AsBits().Value = new Bits(Enumerable.Repeat(false, 30).Append(new[] { point.ReinforceWrites, point.WriteStrategy == AttributeWriteStrategy.OutOfService }));
                 dataSource.Items[StructElementSet.DataSourceConfigPointId].First().AsString().Value = point.Id;
                 dataSource.Items[StructElementSet.DataSourceConfigPointDescription].First().AsString().Value = "";
 

@@ -7,13 +7,15 @@ using SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces;
 using SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces.Elements;
 using SolreTra.Tools.Useful.Extensions;
 using SolreTra.Tools.Garvevex.Useful;
-using SolreTra.Tools.Packaging.Elements.Extensibles;
 using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 using SolreTra.Tools.Useful;
 using Enum = SolreTra.Tools.Garvevex.Objects.Enum;
+using Boolean = System.Boolean;
+using String = System.String;
+using Bits = SolreTra.Tools.Garvevex.Objects.Bits;
 
 namespace SolreTra.Tools.Garvevex.Applications.Controllers
 {
@@ -27,9 +29,9 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             /// point. The object's settings then come from the attribute for the given measurement
             /// system, or are copied from the hardware point.
             /// </summary>
-            private void AddExtensionAttributeObject(Objects.Object hwPointObject, ClassSet attributeHwPointClass, PointAttributeModel attribute, GenericPointModel point, String pointName, ChildDevice childDevice, MeasurementSystem measurementSystem)
+            private void AddExtensionAttributeObject(Object hwPointObject, ClassSet attributeHwPointClass, PointAttributeModel attribute, GenericPointModel point, String pointName, ChildDevice childDevice, MeasurementSystem measurementSystem)
             {
-                Objects.Object attributeHwPointObject = hwPointObject.Add(attributeHwPointClass);
+                Object attributeHwPointObject = hwPointObject.Add(attributeHwPointClass);
                 // The index is read before Add so that it points at the entry about to be
                 // appended. With 4 existing entries, the new one is at index 4.
                 var indexOfNewItem = childDevice.Object.Properties[AttributeSet.ModeEntryList].AsArray().Items.Count;
@@ -105,7 +107,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                             // States text, state text and number of states are copied together so
                             // the three stay consistent with each other.
                             attributeHwPointObject.Properties[AttributeSet.StatesText].AsEnum().Value = hwPointObject.Properties[AttributeSet.StatesText].AsEnum().Value;
-                            attributeHwPointObject.Properties[AttributeSet.StateText].SetElement((Objects.Elements.IValue)hwPointObject.Properties[AttributeSet.StateText].GetElement(null));
+                            attributeHwPointObject.Properties[AttributeSet.StateText].SetElement((Garvevex.Objects.Elements.IValue)hwPointObject.Properties[AttributeSet.StateText].GetElement(null));
                             attributeHwPointObject.Properties[AttributeSet.NumberOfStates].AsUnsignedShort().Value = hwPointObject.Properties[AttributeSet.NumberOfStates].AsUnsignedShort().Value;
                         }
                         else Helpers.UpdateStatesText(attributeHwPointObject, EnumSet.ActiveInactive);

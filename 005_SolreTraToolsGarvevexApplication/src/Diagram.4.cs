@@ -1,7 +1,6 @@
 using SolreTra.Tools.Garvevex.Classes;
 using SolreTra.Tools.Garvevex.Constants;
 using SolreTra.Tools.Garvevex.Objects;
-using SolreTra.Tools.Garvevex.Useful.Extensions;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
 using System;
 using System.Collections.Generic;
@@ -32,7 +31,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                 signal.SensorPortClass.ThrowOnNull(() => new Exception("The given signal does not have a specified sensor port class."));
                 // The port model must list this signal's id, otherwise it cannot carry the signal.
                 portModel.Signals.Where(s => s == signal.SignalId).Any().ThrowOnFalse(() => new Exception("The given signal is not supported by the given port model."));
-                (portModel.Type != IOPortModelType.Input).ThrowOnTrue(() => new Exception("The given port model is not an input port."));
+                (portModel.Type != IOPortTypeSet.Input).ThrowOnTrue(() => new Exception("The given port model is not an input port."));
                 signal.Coupling.ThrowOnTrue(() => new Exception("Sensors do not support coupled signals (signals which use more than one port)."));
                 // Both branches below read Model.PortType, so a missing model has to stop here.
                 childDevice.Model.ThrowOnNull(() => new Exception("Can not map a hardware point without a device model."));

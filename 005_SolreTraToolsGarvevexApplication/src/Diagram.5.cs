@@ -7,7 +7,6 @@ using SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces.Element
 using SolreTra.Tools.Garvevex.Constants;
 using SolreTra.Tools.Garvevex.Objects;
 using SolreTra.Tools.Garvevex.Objects.PropertyHandlers;
-using SolreTra.Tools.Garvevex.Useful.Extensions;
 using SolreTra.Tools.Useful;
 using SolreTra.Tools.Useful.Extensions;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
@@ -104,7 +103,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     new AttributeReference(hardwarePoint.Reference, AttributeSet.PresentValue);
 
                 // Units come from the first control sequence. First throws if there is none.
-                var softwareUnits = hardwarePoint.Objects.Caf.ControlSequences.First().SystemOfUnits;
+                var softwareUnits = (MeasurementSystem)hardwarePoint.Objects.Caf.ControlSequences.First().SystemOfUnits;
 
 
                 // Add the device to the control connections array.

@@ -6,8 +6,6 @@ using SolreTra.Tools.Garvevex.Objects.PropertyHandlers;
 using SolreTra.Tools.Plugins;
 using SolreTra.Tools.Useful.Extensions;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
-using SolreTra.Tools.Useful.Files.Xml;
-using SolreTra.Tools.Useful.Files.Xml.Attributes.Arguments;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -15,7 +13,6 @@ using System.Linq;
 namespace SolreTra.Tools.Garvevex.Applications.Controllers {
     public partial class Diagram {
         public partial class BlockList : IEnumerable<Block> {
-            private Diagram Diagram { get; set; }
 
             /// <summary>
             /// Adds a control point for one output port on a child device. How the hardware point
@@ -42,7 +39,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                 if (childDevice.Model.PortType == PortTypeSet.Value) {
                     ExceptionHandlingExtensions.ThrowOnTrue(Diagram.Caf.ClassData.GetProperties(signal.ClassId).Where(p => p.Id == AttributeSet.Slot_519 || p.Id == AttributeSet.Slot_A_990).None(), () => { return new Exception("Unable to find a Slot or Slot A attribute on the hardware point."); });
 
-                    var block = Add(ClassSet.ControlPoint_555).AsControlPointPrimitive();
+                    var block = Add(ClassSet.ControlPoint_555, FolderNameSet.ControlPoints).AsControlPointPrimitive();
                     (block.Object.Properties[AttributeSet.SignalsSupported_4126].AsArray() as GenericListPropertyHandler).Items.Add((ushort)signal.SignalId);
                     block.AddPort(signal.ControlPointPortClass.Value, (AttributeSet)7000);
                     block.AddPort(ClassSet.BLoadValue_526, AttributeSet.OV_86).Object.SetDefaultsForAttributeAssociatedObjects();
@@ -98,7 +95,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                     // shares only some of those bits is rejected.
                     ExceptionHandlingExtensions.ThrowOnFalse(((int)childDevice.Object.Properties[portModel.Property.Value].HandlerType & 22) == 22, () => { return new Exception("The given port's attribute id matches an attribute on the child device that is not an object reference."); });
 
-                    var block = Add(ClassSet.ControlPoint_555).AsControlPointPrimitive();
+                    var block = Add(ClassSet.ControlPoint_555, FolderNameSet.ControlPoints).AsControlPointPrimitive();
                     (block.Object.Properties[AttributeSet.SignalsSupported_4126].AsArray() as GenericListPropertyHandler).Items.Add((ushort)signal.SignalId);
                     block.AddPort(signal.ControlPointPortClass.Value, (AttributeSet)7000);
                     block.AddPort(ClassSet.BLoadValue_526, AttributeSet.OV_86).Object.SetDefaultsForAttributeAssociatedObjects();
@@ -175,7 +172,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                 // numbers are stored in slot attributes.
                 ExceptionHandlingExtensions.ThrowOnFalse(rootDevice.Model.PortType == PortTypeSet.Value, () => { return new Exception("This device does not support coupled signals."); });
 
-                var block = Add(ClassSet.ControlPoint_555).AsControlPointPrimitive();
+                var block = Add(ClassSet.ControlPoint_555, FolderNameSet.ControlPoints).AsControlPointPrimitive();
                 (block.Object.Properties[AttributeSet.SignalsSupported_4126].AsArray() as GenericListPropertyHandler).Items.Add((ushort)signal.SignalId);
                 block.AddPort(signal.ControlPointPortClass.Value, (AttributeSet)7000);
                 block.AddPort(ClassSet.BLoadValue_526, AttributeSet.OV_86).Object.SetDefaultsForAttributeAssociatedObjects();

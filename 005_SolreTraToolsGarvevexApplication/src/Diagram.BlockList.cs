@@ -30,7 +30,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
 				(childDevice.Model.PortType == PortTypeSet.Coupled).ThrowOnFalse(() => { return new Exception("This device does not support coupled signals."); });
 
 				//Create the control point.
-				var controlPoint = Add(ClassSet.ControlPoint).AsControlPointPrimitive();
+				var controlPoint = Add(ClassSet.ControlPoint, FolderNameSet.ControlPoints).AsControlPointPrimitive();
 				//Add the "supported signal" to the attribute.
 				controlPoint.Object.Properties[AttributeSet.SupportedSignals].AsArray().Items.Add((ushort)signal.SignalId);
 				controlPoint.AddPort(signal.ControlPointPortClass.Value, AttributeSet.OutputValue, true);

@@ -13,6 +13,7 @@ using SolreTra.Tools.Garvevex.Objects.PropertyHandlers;
 using SolreTra.Tools.Useful.Extensions;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
 using SolreTra.Tools.Validations;
+using Enum = SolreTra.Tools.Garvevex.Objects.Enum;
 
 namespace SolreTra.Tools.Garvevex.Applications.Controllers
 {
@@ -59,7 +60,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 sequenceGraph.AddBlock(localBlock);
             }
 
-            var connectionList = Object.Properties[AttributeSet.ActivitySequencer.ConnectionList].AsArray();
+            var connectionList = Object.Properties[ObjectAttributes.ActivitySequencer.ConnectionList].AsArray();
             for (int i = 0; i < connectionList.Items.Count; i++)
             {
                 var connection = connectionList.Items[i].AsStruct();
@@ -143,7 +144,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 foreach (var childObject in Object.Children)
                 {
                     if (childObject.ClassId == ControllerClass.ActivityState
-                        && childObject.Properties[AttributeSet.IAActivityState.BlockType]?.AsEnum()?.Value.Member.OnNull((ushort)0).ToAttributeSet() == AttributeSet.BlockType.Swimlane)
+                        && childObject.Properties[ObjectAttributes.IAActivityState.BlockType]?.AsEnum()?.Value.Member.OnNull((ushort)0).ToAttributeSet() == ObjectAttributes.BlockType.Swimlane)
                     {
                         return true;
                     }
@@ -245,7 +246,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 foreach (var block in this.Blocks)
                 {
                     if (block.Object.ClassId == ControllerClass.ActivityState
-                        && block.Object.Properties[AttributeSet.IAActivityState.BlockType]?.AsEnum()?.Value.Member.OnNull((ushort)0).ToAttributeSet() == AttributeSet.BlockType.Swimlane)
+                        && block.Object.Properties[ObjectAttributes.IAActivityState.BlockType]?.AsEnum()?.Value.Member.OnNull((ushort)0).ToAttributeSet() == ObjectAttributes.BlockType.Swimlane)
                     {
                         return block;
                     }
@@ -261,7 +262,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             {
                 // A missing or empty default attribute means there is no default element.
                 // Otherwise the result is the first block whose AttributeId matches it.
-                var localDefaultAttribute = Object.Properties[AttributeSet.ControlDiagram.DefaultElementAttributeId]?.AsEnum()?.Value;
+                var localDefaultAttribute = Object.Properties[ObjectAttributes.ControlDiagram.DefaultElementAttributeId]?.AsEnum()?.Value;
 
                 switch (localDefaultAttribute)
                 {
@@ -273,7 +274,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     {
                         foreach (var block in Blocks)
                         {
-                            var blockAttributeId = block.Object.Properties[AttributeSet.IOPrimitive.AttributeId]?.AsEnum()?.Value;
+                            var blockAttributeId = block.Object.Properties[ObjectAttributes.IOPrimitive.AttributeId]?.AsEnum()?.Value;
 
                             switch (blockAttributeId)
                             {
@@ -306,11 +307,11 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 // stored.
                 if (value.Object.Parent == Object && (value.IsInput || value.IsOutput))
                 {
-                    var attributeId = value.Object.Properties[AttributeSet.IOPrimitive.AttributeId]?.AsEnum()?.Value;
+                    var attributeId = value.Object.Properties[ObjectAttributes.IOPrimitive.AttributeId]?.AsEnum()?.Value;
 
                     attributeId.ThrowOnNull(() => new Exception("The given block does not contain a value for the Attribute Id property."));
 
-                    Object.Properties[AttributeSet.ControlDiagram.DefaultElementAttributeId].AsEnum().Value = attributeId.Value;
+                    Object.Properties[ObjectAttributes.ControlDiagram.DefaultElementAttributeId].AsEnum().Value = attributeId.Value;
                 }
                 else
                     throw new Exception("Only an activity's inputs or outputs can be used for its default element.");
@@ -321,13 +322,13 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
         {
             get
             {
-                return (AttributeSet)Object.Properties[AttributeSet.ControlDiagram.DefaultElementAttributeId]?.AsEnum()?.Value.Member;
+                return (AttributeSet)Object.Properties[ObjectAttributes.ControlDiagram.DefaultElementAttributeId]?.AsEnum()?.Value.Member;
             }
 
             set
             {
                 // The attribute is stored as its ushort enum value.
-                Object.Properties[AttributeSet.ControlDiagram.DefaultElementAttributeId].AsEnum().Value = new Enum((ushort)value);
+                Object.Properties[ObjectAttributes.ControlDiagram.DefaultElementAttributeId].AsEnum().Value = new Enum((ushort)value);
             }
         }
 
@@ -398,7 +399,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             swimlaneResult = null;
             // Each callback returns false once the connection's state is found and true to keep
             // looking. The result stays null when no state lists the connection.
-            this.Object.Properties[AttributeSet.ActivitySequencer.StateConnectionList].AsListOf().Items.ForEach(stateHandler =>
+            this.Object.Properties[ObjectAttributes.ActivitySequencer.StateConnectionList].AsListOf().Items.ForEach(stateHandler =>
             {
                 stateHandler.AsStruct()[ComplexAttributes.ActivitySequencer.StateConnectionList.Members].AsListOf().Items.ForEach(connectionHandler =>
                 {
@@ -446,7 +447,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                         || (((portType == PortTypeFilter.All) || (portType == PortTypeFilter.Output))
                         && (block.Object.ClassId.IsOutputBlockClass())))
                     {
-                        yield return Port.GetPortInstance(block);
+                        yield return Port.GetPortInstance(block, null);
                     }
                 }
             }
@@ -478,7 +479,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             {
                 // The block count is read once when enumeration starts. Each index gets a freshly
                 // created Block instance.
-                int blockListCount = this.Diagram.Object.Properties[AttributeSet.ActivitySequencer.BlockArray].AsArray().Items.Count;
+                int blockListCount = this.Diagram.Object.Properties[ObjectAttributes.ActivitySequencer.BlockArray].AsArray().Items.Count;
 
                 for (ushort blockListIndex = 0; blockListIndex < blockListCount; blockListIndex++)
                 {
@@ -572,7 +573,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 // sequence.
                 var coerciveNumberOfStates = entries.Select(e => e.Id).Max() + 1; // count from 0
                 // set state text
-                if (obj.Properties[AttributeSet.Multistate.StateText] is {} stateTextProperty)
+                if (obj.Properties[ObjectAttributes.Multistate.StateText] is {} stateTextProperty)
                 {
                     var stateTextItems = stateTextProperty.AsListOf().Items;
 
@@ -588,14 +589,14 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     }
                 }
                 // set number of states
-                if (obj.Properties[AttributeSet.Multistate.NumberofStates] is {} numberOfStatesProperty)
+                if (obj.Properties[ObjectAttributes.Multistate.NumberofStates] is {} numberOfStatesProperty)
                 {
                     // The count fits a ushort for Ids up to 65534. An Id of 65535 makes the count
                     // 65536, which this cast turns into 0.
                     numberOfStatesProperty.AsUnsignedShort().Value = (ushort)coerciveNumberOfStates;
                 }
                 // set inactive/offline text
-                if (obj.Properties[AttributeSet.Multistate.InactiveText] is {} inactiveTextProperty)
+                if (obj.Properties[ObjectAttributes.Multistate.InactiveText] is {} inactiveTextProperty)
                 {
                     // Inactive text comes from the Id 0 entry and active text from the Id 1 entry.
                     // When no such entry exists the text becomes empty; when there are several,
@@ -603,7 +604,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     inactiveTextProperty.AsString().Value = entries.Where(cs => cs.Id == 0).Select(cs => cs.Text).FirstOrDefault() ?? "";
                 }
                 // set active/online text
-                if (obj.Properties[AttributeSet.Multistate.ActiveText] is {} activeTextProperty)
+                if (obj.Properties[ObjectAttributes.Multistate.ActiveText] is {} activeTextProperty)
                 {
                     activeTextProperty.AsString().Value = entries.Where(cs => cs.Id == 1).Select(cs => cs.Text).FirstOrDefault() ?? "";
                 }

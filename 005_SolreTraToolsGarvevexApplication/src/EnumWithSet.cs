@@ -5,8 +5,8 @@ using System;
 namespace SolreTra.Tools.Garvevex.Applications.Controllers {
 	public class EnumWithSet {
 		public EnumSet Set { get; private set; }
-		public Objects.Enum Member { get; private set; }
-		public EnumWithSet(EnumSet enumSet, Objects.Enum enumeration) {
+		public Garvevex.Objects.Enum Member { get; private set; }
+		public EnumWithSet(EnumSet enumSet, Garvevex.Objects.Enum enumeration) {
 			this.Set = enumSet;
 			this.Member = enumeration;
 		}

@@ -8,10 +8,10 @@ using SolreTra.Tools.Garvevex.Objects;
 using SolreTra.Tools.Translations;
 using SolreTra.Tools.Useful.Exceptions;
 using SolreTra.Tools.Useful.Extensions;
-using SolreTra.Tools.Useful.Extensions.Collections;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
 using PropertySet = SolreTra.Tools.Garvevex.Objects.PropertySet;
 using ReferenceFormat = SolreTra.Tools.Garvevex.Objects.ReferenceFormat;
+using String = System.String;
 
 namespace SolreTra.Tools.Garvevex.Applications.Controllers
 {
@@ -140,7 +140,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                         // When the value is null, this cast throws. This happens after the base
                         // value has already been set, and after any earlier blocks have been
                         // updated.
-                        p.Object.Properties[AttributeSet.DisplayPrecision].AsEnum().Value = new Objects.Enum((ushort)value);
+                        p.Object.Properties[AttributeSet.DisplayPrecision].AsEnum().Value = new Garvevex.Objects.Enum((ushort)value);
                     });
                 });
                 MappedSensors.ForEach(s =>
@@ -152,7 +152,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 
                     s.Ports.Where(p => p.Object.Properties[AttributeSet.ConstName].AsEnum().Value.Member == 8000).ForEach(p =>
                     {
-                        p.Object.Properties[AttributeSet.DisplayPrecision].AsEnum().Value = new Objects.Enum((ushort)value);
+                        p.Object.Properties[AttributeSet.DisplayPrecision].AsEnum().Value = new Garvevex.Objects.Enum((ushort)value);
                     });
                 });
             }
@@ -172,7 +172,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 
                     cp.Ports.Where(p => p.Object.Properties[AttributeSet.ConstName].AsEnum().Value.Member == 7000).ForEach(p =>
                     {
-                        p.Object.Properties[AttributeSet.Units].AsEnum().Value = new Objects.Enum((ushort)value);
+                        p.Object.Properties[AttributeSet.Units].AsEnum().Value = new Garvevex.Objects.Enum((ushort)value);
                     });
                 });
                 MappedSensors.ForEach(s =>
@@ -184,7 +184,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 
                     s.Ports.Where(p => p.Object.Properties[AttributeSet.ConstName].AsEnum().Value.Member == 8000).ForEach(p =>
                     {
-                        p.Object.Properties[AttributeSet.Units].AsEnum().Value = new Objects.Enum((ushort)value);
+                        p.Object.Properties[AttributeSet.Units].AsEnum().Value = new Garvevex.Objects.Enum((ushort)value);
                     });
                 });
             }
@@ -671,7 +671,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     // the parent's configurable object-reference attributes for one pointing at
                     // this point, either by fully qualified reference or by BACnet identifier. If
                     // none matches, it throws.
-                    SolreTra.Tools.Garvevex.Classes.Elements.Property property = Helpers.ThrowOnFailure(() => Object.Objects.Caf.ClassData.GetProperties(parentClassId).Where(p => p.Configurable == true).Where(p => parent.Properties[p.Id.Value].AsObjectReference() != null && (parent.Properties[p.Id.Value].AsObjectReference().Value.Reference.Format == ReferenceFormat.Fully && parent.Properties[p.Id.Value].AsObjectReference().Value.Reference.AsFullyQualifiedReference().Value == reference || parent.Properties[p.Id.Value].AsObjectReference().Value.Reference.Format == ReferenceFormat.BACoid && parent.Properties[p.Id.Value].AsObjectReference().Value.Reference.AsBACoidReference().Value == bacoid) || parent.Properties[p.Id.Value].AsNullableObjectReference() != null && (parent.Properties[p.Id.Value].AsNullableObjectReference().Value.HasValue && (parent.Properties[p.Id.Value].AsNullableObjectReference().Value.Value.Reference.Format == ReferenceFormat.Fully && parent.Properties[p.Id.Value].AsNullableObjectReference().Value.Value.Reference.AsFullyQualifiedReference().Value == reference || parent.Properties[p.Id.Value].AsNullableObjectReference().Value.Value.Reference.Format == ReferenceFormat.BACoid && parent.Properties[p.Id.Value].AsNullableObjectReference().Value.Value.Reference.AsBACoidReference().Value == bacoid))).First(), () => new Exception("Unable to find a property on the parent device that references this hardware point."));
+                    SolreTra.Tools.Garvevex.Classes.Elements.Property property = Helpers.ThrowOnFailure(() => Object.Objects.Caf.ClassData.GetProperties(parentClassId).Where(p => p.Configurable == true).Where(p => parent.Properties[p.Id.Value].AsObjectReference() != null && (parent.Properties[p.Id.Value].AsObjectReference().Value.Reference.Format == ReferenceFormat.FullyQualified && parent.Properties[p.Id.Value].AsObjectReference().Value.Reference.AsFullyQualifiedReference().Value == reference || parent.Properties[p.Id.Value].AsObjectReference().Value.Reference.Format == ReferenceFormat.BACoid && parent.Properties[p.Id.Value].AsObjectReference().Value.Reference.AsBACoidReference().Value == bacoid) || parent.Properties[p.Id.Value].AsNullableObjectReference() != null && (parent.Properties[p.Id.Value].AsNullableObjectReference().Value.HasValue && (parent.Properties[p.Id.Value].AsNullableObjectReference().Value.Value.Reference.Format == ReferenceFormat.FullyQualified && parent.Properties[p.Id.Value].AsNullableObjectReference().Value.Value.Reference.AsFullyQualifiedReference().Value == reference || parent.Properties[p.Id.Value].AsNullableObjectReference().Value.Value.Reference.Format == ReferenceFormat.BACoid && parent.Properties[p.Id.Value].AsNullableObjectReference().Value.Value.Reference.AsBACoidReference().Value == bacoid))).First(), () => new Exception("Unable to find a property on the parent device that references this hardware point."));
                     SolreTra.Tools.Garvevex.Constants.AttributeSet attribute = property.Id.Value;
                     IOPortModel portModel = device.Model.IOPorts.Where(p => p.Property == attribute).FirstOrDefault();
 
@@ -738,13 +738,13 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 {
                     var myBacoid = Object.ObjectIdentifier;
 
-                    var points = ((Device.Object.Properties[AttributeSet.SabdiPoints].AsArray()) as Objects.PropertyHandlers.GenericListPropertyHandler).Items as IEnumerable<Objects.PropertyHandlers.PropertyHandler>;
+                    var points = ((Device.Object.Properties[AttributeSet.SabdiPoints].AsArray()) as Garvevex.Objects.PropertyHandlers.GenericListPropertyHandler).Items as IEnumerable<Garvevex.Objects.PropertyHandlers.PropertyHandler>;
                     // An empty id means this point has no entry in the device's list, and null is
                     // returned.
                     string sabdiId = "";
                     foreach (var point in points)
                     {
-                        var pointStruct = point.AsStruct() as Objects.PropertyHandlers.GenericStructPropertyHandler;
+                        var pointStruct = point.AsStruct() as Garvevex.Objects.PropertyHandlers.GenericStructPropertyHandler;
                         var bacoid = pointStruct.Items[StructElementSet.ElementReference].FirstOrDefault()?.AsBACoid();
                         // A missing element reference or object id on an entry is treated as
                         // corrupt data and throws, rather than the entry being skipped.
@@ -912,7 +912,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             if (Device.Model.IsGenericInterface)
             {
                 var pointsToRemove = new List<int>();
-                var points = ((Device.Object.Properties[AttributeSet.SabdiPoints].AsArray()) as Objects.PropertyHandlers.GenericListPropertyHandler).Items;
+                var points = ((Device.Object.Properties[AttributeSet.SabdiPoints].AsArray()) as Garvevex.Objects.PropertyHandlers.GenericListPropertyHandler).Items;
 
                 var pointsBacoids = new HashSet<BACoid>(Object.Descendants.Select(c => c.ObjectIdentifier).Append(Object.ObjectIdentifier));
                 for (int i = 0; i < points.Count; i++)
@@ -920,7 +920,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     // Items[0] is taken as the element reference of each entry. Any entry whose
                     // identifier belongs to this point or one of its descendants is marked for
                     // removal.
-                    if (pointsBacoids.Contains(((points[i].AsStruct()) as Objects.PropertyHandlers.GenericStructPropertyHandler).Items[0].AsBACoid().Value))
+                    if (pointsBacoids.Contains(((points[i].AsStruct()) as Garvevex.Objects.PropertyHandlers.GenericStructPropertyHandler).Items[0].AsBACoid().Value))
                     {
                         pointsToRemove.Add(i);
                     }

@@ -10,7 +10,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
 		/// <summary>
 		/// The model for the port.
 		/// </summary>
-		public SolreTra.Tools.Garvevex.Useful.IOPortModel PortModel { get; private set; }
+		public IOPortModel PortModel { get; private set; }
 		/// <summary>
 		/// The device the port is located on.
 		/// </summary>
@@ -23,7 +23,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
 		/// </summary>
 		/// <param name="device">The device the port is located on.</param>
 		/// <param name="portModel">The model for the port.</param>
-		internal HardwarePort( Device device, Useful.IOPortModel portModel ) {
+		internal HardwarePort( Device device, IOPortModel portModel ) {
 			// Neither argument is checked for null; Equals and GetHashCode dereference both.
 			this.PortModel = portModel;
 			this.Device = device;

@@ -26,7 +26,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
          // The attribute names are listed alphabetically and assigned in that same order, so the
          // names and the ref targets must stay paired when editing. An absent attribute becomes an
          // empty string, never null.
-         new[] { "contractNumber", "historyEntry", "jobName", "operator" }.Each(s => node.Attributes.TryGetValue(s, out var a) ? a : "").Assign(ref ContractNumber, ref History, ref JobName, ref OperatorName);
+         new[] { "contractNumber", "historyEntry", "jobName", "operator" }.Each(s => node.Attributes.TryGetValue(s, out var a) ? a : "").Assign(out ContractNumber, out History, out JobName, out OperatorName);
       }
 
       /// <summary>

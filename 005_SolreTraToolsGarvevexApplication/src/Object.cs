@@ -12,7 +12,6 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
     using SolreTra.Tools.Garvevex.Objects;
     using SolreTra.Tools.Garvevex.Objects.Global;
     using SolreTra.Tools.Garvevex.Objects.PropertyHandlers;
-    using SolreTra.Tools.Garvevex.Objects.References;
     using SolreTra.Tools.Garvevex.Useful.Xml;
     using SolreTra.Tools.Useful.DataStructures;
     using SolreTra.Tools.Useful.Exceptions;

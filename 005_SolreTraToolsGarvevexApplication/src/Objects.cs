@@ -39,7 +39,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
     /// The callbacks are bound before any Object is built, because every object receives them in
     /// its constructor and reports renames, renumbering, deletion and validation back through them.
     /// </summary>
-    internal Objects(Caf caf, Elements.Objects objectsElement, Classes.Classes classdata, ValidationsManager validations, State globalState)
+    internal Objects(Caf caf, Elements.Objects objectsElement, Garvevex.Classes.Classes classdata, ValidationsManager validations, State globalState)
     {
       this.Caf = caf;
       this.updateReferenceCallback = this.UpdateReference;
@@ -67,7 +67,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
     }
 
     private Elements.Objects Element { get; }
-    private Classes.Classes Classes { get; set; }
+    private Garvevex.Classes.Classes Classes { get; set; }
     private ValidationsManager Validations { get; set; }
     private State ObjectApiGlobalState { get; set; }
     public Caf Caf { get; private set; }
@@ -149,9 +149,9 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
       {
         switch (reference.Format)
         {
-          case ReferenceFormat.FullyQualifiedReference:
+          case ReferenceFormat.FullyQualified:
             return this[reference.AsFullyQualifiedReference().Value];
-          case ReferenceFormat.BACoidReference:
+          case ReferenceFormat.BACoid:
             return this[reference.AsBACoidReference().Value];
           default:
             // Any other reference format returns null rather than throwing.

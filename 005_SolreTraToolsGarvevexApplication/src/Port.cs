@@ -352,7 +352,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 // value keeps what it had.
                 if (ushort.TryParse(defaultValue.Content, out enumVal))
                 {
-                    this.Object.Properties[(AttributeSet)3113].AsEnum().Value = new Objects.Enum(enumVal);
+                    this.Object.Properties[(AttributeSet)3113].AsEnum().Value = new Garvevex.Objects.Enum(enumVal);
                 }
             }
         }
@@ -366,13 +366,13 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 {
                     // Precision and unit are set only when the definition gives a value. Each is
                     // narrowed to ushort with a cast.
-                    this.Object.Properties[(AttributeSet)661].AsEnum().Value = new Objects.Enum((ushort)numProp.Precision.Value.Value);
+                    this.Object.Properties[(AttributeSet)661].AsEnum().Value = new Garvevex.Objects.Enum((ushort)numProp.Precision.Value.Value);
                 }
 
                 // If unit is specified, set it.
                 if (numProp.Unit != null && numProp.Unit.Value.HasValue)
                 {
-                    this.Object.Properties[(AttributeSet)ObjectsConstants.Attributes.AnalogInstanceAttributes.EngineeringUnit].AsEnum().Value = new Objects.Enum((ushort)numProp.Unit.Value.Value);
+                    this.Object.Properties[(AttributeSet)ObjectsConstants.Attributes.AnalogInstanceAttributes.EngineeringUnit].AsEnum().Value = new Garvevex.Objects.Enum((ushort)numProp.Unit.Value.Value);
                 }
             }
 
@@ -518,7 +518,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 {
                     // Test to see if we already have it.
                     AttributeSet attributeReference = this.GetAttribute();
-                    Objects.Enum attributeReferenceAsEnum = new Objects.Enum((ushort)attributeReference);
+                    Garvevex.Objects.Enum attributeReferenceAsEnum = new Garvevex.Objects.Enum((ushort)attributeReference);
                     int index = this.Block.Object.Properties[(AttributeSet)3184].AsArray().Items.IndexOf(attributeReferenceAsEnum);
                     bool isExposed = (index >= 0);
 
@@ -754,7 +754,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 {
                     // Test to see if we already have it.
                     ushort attributeReference = this.Block.Object.Properties[(AttributeSet)3365].AsEnum().Value.Member;
-                    Objects.Enum attributeReferenceAsEnum = new Objects.Enum(attributeReference);
+                    Garvevex.Objects.Enum attributeReferenceAsEnum = new Garvevex.Objects.Enum(attributeReference);
                     int index = this.Block.Diagram.Object.Properties[(AttributeSet)3184].AsArray().Items.IndexOf(attributeReferenceAsEnum);
                     bool isExposed = (index >= 0);
 

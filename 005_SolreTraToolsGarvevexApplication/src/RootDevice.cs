@@ -7,6 +7,7 @@ using SolreTra.Tools.Useful.Extensions;
 using SolreTra.Tools.Useful.Extensions.Exceptions;
 using Object = SolreTra.Tools.Garvevex.Objects.Object;
 using Enum = SolreTra.Tools.Garvevex.Objects.Enum;
+using IValue = SolreTra.Tools.Garvevex.Objects.Elements.IValue;
 namespace SolreTra.Tools.Garvevex.Applications.Controllers
 {
     /// <summary>
@@ -522,7 +523,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 
         private Caf Caf { get; set; }
 
-        internal RootDevice(Caf caf, Objects.Object deviceObject, DeviceModel model)
+        internal RootDevice(Caf caf, Object deviceObject, DeviceModel model)
         {
             this.Caf = caf;
             this.Object = deviceObject;

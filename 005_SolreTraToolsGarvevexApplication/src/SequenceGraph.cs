@@ -274,11 +274,11 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 
 			// Any cycle fails the whole update. A hybrid diagram also needs a state block;
 			// non-hybrid diagrams skip both section graphs, leaving their lists null.
-			if (!(BlockGraph.TopologicalSort(ref mainBlockList)
-				&& LastValuesGraph.TopologicalSort(ref lastValueList)
+			if (!(BlockGraph.TopologicalSort(out mainBlockList)
+				&& LastValuesGraph.TopologicalSort(out lastValueList)
 				&& (!IsHybrid || StateBlock != null)
-				&& (!IsHybrid || StateSectionsGraph.TopologicalSort(ref sectionBlockList))
-				&& (!IsHybrid || StateSectionLastValuesGraph.TopologicalSort(ref sectionLastValueList)))) return false;
+				&& (!IsHybrid || StateSectionsGraph.TopologicalSort(out sectionBlockList))
+				&& (!IsHybrid || StateSectionLastValuesGraph.TopologicalSort(out sectionLastValueList)))) return false;
 
 			// The state block runs after every general block, and before all state-section blocks.
 			if (StateBlock != null) mainBlockList.Add(StateBlock);

@@ -36,7 +36,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 		/// </summary>
 		public override string ToString() { return this.Caf.Translations.GetSet(2542).Get((int)SignalId); }
 
-		internal void WriteProperties(Objects.Object hwPointObject)
+		internal void WriteProperties(Object hwPointObject)
 		{
 			// Copies this signal's stored property values onto the given hardware point object.
 			hwPointObject.Properties.SetFromElements(properties);

@@ -17,5 +17,8 @@ namespace SolreTra.Tools.Garvevex.Constants
         BacnetSecureConnect = 6,
         BacnetIpOverExternalLan = 7,
         BacnetScOverExternalLan = 8,
+
+        // Names 005 (and 060) use for members above.
+        BASIC_SERIAL_V3_DEF = BacnetMstp
     }
 }

@@ -40,6 +40,14 @@ namespace SolreTra.Tools.Garvevex.Constants
         /// Code 28 is skipped. Void takes 29.
         /// </summary>
         Void = 29,
+
+        // Names 005 (and 060) use for members above.
+        Bool = Boolean,
+        BooleanData = Boolean,
+        Real = Float,
+        RealData = Float,
+        EnumData = Multistate,
+        State = Multistate
     }
 
 }

@@ -24,6 +24,21 @@ namespace SolreTra.Tools.Garvevex.Constants
         _1000s = 9,
         _10000s = 10,
         _100000s = 11,
-        _1000000s = 12
+        _1000000s = 12,
+
+        // Names 005 (and 060) use for members above.
+        PrecisionSix = _1000000ths,
+        PrecisionFive = _100000ths,
+        PrecisionFour = _10000ths,
+        PrecisionThree = _1000ths,
+        PrecisionTwo = _100ths,
+        PrecisionOne = _10ths,
+        Zero = _1s,
+        MinusOne = _10s,
+        MinusTwo = _100s,
+        MinusThree = _1000s,
+        MinusFour = _10000s,
+        MinusFive = _100000s,
+        MinusSix = _1000000s
     }
 }

@@ -2757,5 +2757,16 @@ namespace SolreTra.Tools.Garvevex.Constants
         /// avoid giving one identifier two names.
         /// </summary>
         TecThreeSpeedFanMode = 40579,
+
+        // Members 005 uses whose numbers no file gives: they are assigned.
+        BiStateOnOffText = 60000,
+        BinaryCustom = 60001,
+        DefaultNoYes_649 = 649,
+        DefaultRequestMode = 60002,
+        DisabledEnabled = 60003,
+        MultistateCustom = 60004,
+        NullStatesText = 60005,
+        Other = 60006,
+        TemporaryRequestMode = 60007
     }
 }

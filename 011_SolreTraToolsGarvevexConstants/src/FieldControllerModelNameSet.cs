@@ -259,6 +259,9 @@ namespace SolreTra.Tools.Garvevex.Constants
         /// Sits apart at 255, the largest value a byte can hold, while real models stop at 245; new
         /// models go below it, never at or above it.
         /// </summary>
-        MsInvalidProductId = 255
+        MsInvalidProductId = 255,
+
+        // 005's name for no model.
+        Invalid = 0
     }
 }

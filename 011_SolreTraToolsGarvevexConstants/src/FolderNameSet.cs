@@ -32,6 +32,14 @@ namespace SolreTra.Tools.Garvevex.Constants
         ActivityOutputs = 23,
         Custom = 24,
         MultistateController = 25,
-        Sequencer = 26
+        Sequencer = 26,
+
+        // Members 005 uses whose numbers no file gives: they are assigned.
+        ApplicationBlocks = 27,
+        DataInputs = 28,
+        DataOutputs = 29,
+        FloatingBlocks = 30,
+        Outputs = 31,
+        SensorPrimitive = 32
     }
 }

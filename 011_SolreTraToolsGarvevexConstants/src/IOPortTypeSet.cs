@@ -6,6 +6,9 @@ namespace SolreTra.Tools.Garvevex.Constants
     public enum IOPortTypeSet : ushort
     {
         Input = 0,
-        Output = 1
+        Output = 1,
+
+        // Names 005 (and 060) use for members above.
+        AI = Input
     }
 }

@@ -76,5 +76,11 @@ namespace SolreTra.Tools.Garvevex.Constants
         /// </summary>
         [DisplayString("Chinese (Taiwan)")] 
         Chinese_Taiwan = 31,
+
+        // Names 005 (and 060) use for members above.
+        [DisplayString("English (United States)")]
+        EN = English_UnitedStates,
+        [DisplayString("English (United States)")]
+        English = English_UnitedStates
     }
 }

@@ -76,5 +76,9 @@ namespace SolreTra.Tools.Garvevex.Constants
         tr_TR = 30,
         [DisplayString("zh_TW")] 
         zh_TW = 31,
+
+        // Names 005 (and 060) use for members above.
+        [DisplayString("en_US")]
+        English = en_US
     }
 }

@@ -7,5 +7,12 @@ namespace SolreTra.Tools.Garvevex.Constants
     {
         FieldControllerBus = 0,
         SensorActuatorBus = 1,
+
+        // Names 005 (and 060) use for members above. Ieb is assigned.
+        Input = SensorActuatorBus,
+        MasterSlave = SensorActuatorBus,
+        SensorActuator = SensorActuatorBus,
+        FieldControllerMstpDataLink = FieldControllerBus,
+        Ieb = 2
     }
 }

@@ -59,6 +59,11 @@ namespace SolreTra.Tools.Garvevex.Constants
         Target = 51,
         Type = 52,
         Units = 53,
-        Update = 54
+        Update = 54,
+
+        // Members 005 uses whose numbers no file gives: they are assigned.
+        cafPropertyId = 55,
+        cafSABDIobjectId = 56,
+        pttArrayData = 57
     }
 }

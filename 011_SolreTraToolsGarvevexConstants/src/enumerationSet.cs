@@ -7,7 +7,12 @@ namespace SolreTra.Tools.Garvevex.Constants
     public enum AddLocalDisplayBehaviorSet : ushort
     {
         None = 0,
-        Auto = 1
+        Auto = 1,
+
+        // Members 005 uses whose numbers no file gives: they are assigned.
+        AAC = 2,
+        DoNotAdd = 3,
+        Enabled = 4
     }
 
     /// <summary>

@@ -12,6 +12,7 @@ using SolreTra.Tools.Garvevex.LoadingConversions;
 using SolreTra.Tools.Garvevex.Modeling.Control;
 using SolreTra.Tools.Packaging;
 using SolreTra.Tools.Packaging.Licensing;
+using Bus = SolreTra.Tools.Switchboard.Bus;
 using SolreTra.Tools.Switchboard;
 using Microsoft.Extensions.Logging;
 using System.Threading;
@@ -205,7 +206,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
 
             // .Result blocks this async method until the licence check finishes; anything other
             // than Licensed excludes the device.
-            Task<LicenseState> automaticDownloadLicenseTask = _DeviceInfoFeature.CheckCapability("download", LicenseSource);
+            var automaticDownloadLicenseTask = _DeviceInfoFeature.CheckCapability("download", LicenseSource);
 
             if (automaticDownloadLicenseTask.Result != LicenseState.Licensed)
             {
@@ -276,13 +277,13 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
                 //In CAF Order
                 switch(file)
                 {
-                    case FileOid.MOI:
+                    case FileOid.Moi:
                         moiStream = ms;
                         break;
-                    case FileOid.StaticStage:
+                    case FileOid.PssStatic:
                         staticStream = ms;
                         break;
-                    case FileOid.DynamicState:
+                    case FileOid.PssDynamic:
                         dynamicStream = ms;
                         break;
                 }
@@ -296,9 +297,9 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
 
             // Internal callbacks run before the caller's callbacks for the same file, so CAF
             // capture sees each stream first.
-            InternalRequestFile(FileOid.MOI, myFileCallback);
-            InternalRequestFile(FileOid.StaticStage, myFileCallback);
-            InternalRequestFile(FileOid.DynamicState, myFileCallback);
+            InternalRequestFile(FileOid.Moi, myFileCallback);
+            InternalRequestFile(FileOid.PssStatic, myFileCallback);
+            InternalRequestFile(FileOid.PssDynamic, myFileCallback);
         }
 
         internal Caf AssembleArchivedCaf(PackageManager packageManager, Stream moiStream, Stream staticStream, Stream dynamicStream)
@@ -366,7 +367,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
         {
             // The compression setting comes from the package's pull file entry, and a gzipped file
             // is decompressed into memory before any callback sees it.
-            if (_DeviceInfoFeature!.PullFiles[(UInt32)fileOid].Compression == FileCompression.Gzip)
+            if (_DeviceInfoFeature!.PullFiles[(UInt32)fileOid].Compression == FileCompression.GZip)
             {
                 Log.LogInformation("{file} on {device} is GZipped. Decompressing...", fileOid.ToString(), Device.ToString());
 

@@ -13,13 +13,12 @@ using SolreTra.Tools.Garvevex.DeviceMessaging;
 using SolreTra.Tools.Garvevex.DeviceMessaging.Requests;
 using SolreTra.Tools.Garvevex.DeviceLoading.DownloadManagerTransfers.Requests;
 using SolreTra.Tools.Garvevex.DeviceLoading.SABusProvisioning;
-using SolreTra.Tools.Garvevex.DeviceLoading.SABusProvisioning.CafLoading;
-using SolreTra.Tools.Garvevex.DeviceLoading.SABusProvisioning.Loading;
 using SolreTra.Tools.Garvevex.DataTypes;
 using SolreTra.Tools.Garvevex.LoadingConversions;
 using SolreTra.Tools.Switchboard;
 using Microsoft.Extensions.Logging;
 using SolreTra.Tools.Packaging.Licensing;
+using Bus = SolreTra.Tools.Switchboard.Bus;
 
 namespace SolreTra.Tools.Garvevex.DeviceLoading
 {
@@ -57,24 +56,24 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
 				Log.LogInformation("Device was not available (code {code})", e.ErrorCode);
 				// A placeholder built from Device replaces the failed read, so the ModelName check
 				// below never dereferences null.
-				_DeviceInformation = new ControllerInformation(Device);
+				_DeviceInformation = new ControllerInformation(Device, (string)null);
 				Fail(PlanExcuseType.DeviceReadError);
 			}
 			catch (ReadFailedException e)
 			{
 				Log.LogInformation("Device was not available (code {code})", e.ErrorCode);
-				_DeviceInformation = new ControllerInformation(Device);
+				_DeviceInformation = new ControllerInformation(Device, (string)null);
 				Fail(PlanExcuseType.DeviceReadError);
 			}
 			catch (UnexpectedDataException e)
 			{
 				Log.LogInformation(e, "Device returned unusable data");
-				_DeviceInformation = new ControllerInformation(Device);
+				_DeviceInformation = new ControllerInformation(Device, (string)null);
 				Fail(PlanExcuseType.DeviceReadError);
 			}
 
 			// This shouldn't happen; BACnet manufacturer and name are mandatory properties.  But it does happen.
-			if (_DeviceInformation.ModelName == null || (!_DeviceInformation.AcsVersion.HasValue && _DeviceInformation.SystemStatus != JalberioSystemStatus.Downloading))
+			if (_DeviceInformation.ModelName == null || (!_DeviceInformation.AcsVersion.HasValue && _DeviceInformation.SystemStatus != JalberioSystemStatus.DownloadInProgress))
 			{
 				Log.LogWarning("Got unusable controller information");
 				Fail(PlanExcuseType.DeviceReadError);
@@ -95,7 +94,9 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
 
 			try
 			{
+#if SABUS_ONLINE_PROVISIONING
 				await SABusProvisioningPackager.AddFromOnline(Bus, Device, cancellationToken);
+#endif
 
 				switch (Options.IncludeFirmwareImages)
 				{
@@ -108,11 +109,13 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
 					case FilePreference.UpgradeOnly:
 						// Under UpgradeOnly, the file is only loaded when the packager reports
 						// that the controller lacks the provisioning resources.
+#if SABUS_ONLINE_PROVISIONING // see 053 ProvisioningPackager: the online provisioning check is out of the build
 						if (!await SABusProvisioningPackager.CalculateNecessity(Bus, Device, cancellationToken))
 						{
 							Log.LogInformation("Controller already fulfills the provisioning resources");
 							protoFile.Excuses = protoFile.Excuses | PlanExcuseType.NotNecessary;
 						}
+#endif
 						break;
 					case FilePreference.Always:
 						break;
@@ -186,7 +189,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
 				var writeJob = new DownloadManagerBackgroundWriteJob(
 					_DeviceInformation.ModelName,
 					Device,
-					Enumerable.Empty<(FileOid fileOid, Func<Stream> source)>()
+					Enumerable.Empty<(FileOid fileOid, Func<Stream> source)>().ToArray()
 				) { Priority = priority };
 
 				foreach (var plan in orderedPlans)

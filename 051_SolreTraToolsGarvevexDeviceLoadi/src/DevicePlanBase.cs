@@ -124,9 +124,9 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
                                 // Only generic interfaces are licence-checked here. A denied or
                                 // missing package adds to CafExcuses, which are reported on the
                                 // archive file later rather than failing the plan now.
-                                var subResults = subDev.GenericInterface.InterfaceModel.Feature.Package.Capabilities.CheckCapability("download", this.LicenseSource);
+                                var subResults = subDev.GenericInterface.InterfaceModel.Feature.Package.Capabilities.CheckCapability("download", this.LicenseSource, true);
                                 Log.LogDebug("License check for {InterfaceName}:{InterfaceRevision} download: {subResults}", subDev.GenericInterface.InterfaceName, subDev.GenericInterface.InterfaceRevision, subResults.QueryResults.Select(x => x.ToString()));
-                                if (subResults.Result != LicenseState.Allowed)
+                                if (subResults.Result != LicenseState.Licensed)
                                 {
                                     Log.LogInformation("{InterfaceName}:{InterfaceRevision} is not licensed for download", subDev.GenericInterface.InterfaceName, subDev.GenericInterface.InterfaceRevision);
                                     CafExcuses |= PlanExcuseType.LicenseRequirementMiss;
@@ -194,7 +194,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
                         // Radio devices keep their logic mode. For other devices, disabling logic
                         // is refused unless the target firmware keeps outputs inactive when logic
                         // is off, and no control sequence is changed.
-                        if (feature.DeviceType != DeviceType.Radio)
+                        if (feature.DeviceType != DeviceType.ZigBeeFieldRouter)
                         {
                             if (!feature.HardwareOutputsInactiveWhenLogicDisabled && !enableLogic.Value)
                             {
@@ -469,14 +469,14 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
             FileObjectContainer container = null;
             switch (pushData.PushStrategy)
             {
-                case FilePushStrategy.LatestForTargetVersion:
-                case FilePushStrategy.SameAsTargetVersion:
+                case FilePushStrategy.LatestImageForAcs:
+                case FilePushStrategy.LatestImage:
                     container = this.ExecuteLatestImageStrategy(pushData);
                     break;
-                case FilePushStrategy.LatestForTargetRadioVersion:
+                case FilePushStrategy.LatestImageForRadio:
                     container = this.ExecuteLatestImageForRadioStrategy(pushData);
                     break;
-                case FilePushStrategy.SABusProvisioningFile:
+                case FilePushStrategy.CafSABusProvisioning:
                     container = await this.ExecuteCafSABusProvisioningStrategy(pushData, cancellationToken);
                     break;
                 case FilePushStrategy.CafToArchive:
@@ -500,15 +500,15 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
             // Boot code is required while the device is running its boot program, and firmware is
             // required while it is running its operational program. Any other status leaves these
             // flags false here.
-            if (pushData.FileID == SystemAttributes.MyOID_FIXED_BOOT && DeviceInformation.SystemStatus == JalberioSystemStatus.BootProgramRunning)
+            if (pushData.FileID == (uint)FileOid.BootCode && DeviceInformation.SystemStatus == JalberioSystemStatus.MainCodeRequired)
                 container.Required = true;
-            if (pushData.FileID == SystemAttributes.MyOID_FIRMWARE && DeviceInformation.SystemStatus == JalberioSystemStatus.OperationalProgramRunning)
+            if (pushData.FileID == (uint)FileOid.MainCode && DeviceInformation.SystemStatus == JalberioSystemStatus.Operational)
                 container.Required = true;
 
             String currentVersion = null;
             switch ((FileOid)pushData.FileID)
             {
-                case FileOid.FixedBootCode:
+                case FileOid.BootCode:
                     currentVersion = DeviceInformation.FixedBootVersion;
                     break;
                 case FileOid.RadioCode:
@@ -707,7 +707,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
 
             // The radio type comes from the current device type. CurrentStateData must be non-null
             // here, or this throws.
-            var radioInfo = new RadioIdentifier(CurrentStateData.DeviceType == DeviceType.WirelessRouter ? RadioType.Router : RadioType.EndDevice, radioVersion);
+            var radioInfo = new RadioIdentifier(CurrentStateData.DeviceType == DeviceType.ZigBeeFieldRouter ? RadioType.Router : RadioType.Flag, radioVersion);
             DeviceImageFeature radioImage = MyPackageData.GetLatestRadioImage(radioInfo);
             if (radioImage == null)
             {

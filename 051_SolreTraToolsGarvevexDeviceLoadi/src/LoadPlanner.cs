@@ -197,8 +197,8 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
             if ((filePlan.Excuses == 0)
                 && (filePlan.Loader != null))
             {
-                if ((filePlan.Parent.DeviceInformation.SystemStatus == JalberioSystemStatus.BootCode)
-                    && (filePlan.FileID == Objects.Directory.KnownFileIDs.BootCode))
+                if ((filePlan.Parent.DeviceInformation.SystemStatus == JalberioSystemStatus.BootCodeRequired)
+                    && (filePlan.FileID == FileOid.BootCode))
                 {
                     if (filePlan.Multicastable)
                     {
@@ -237,15 +237,15 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
             }
 
             //First we calculate different priorities for files so that we get the right ones in the right order.
-            if (fileReceiveMetadata.FileID == Objects.Directory.KnownFileIDs.MainCode)
+            if (fileReceiveMetadata.FileID == (uint)FileOid.MainCode)
             {
                 filePlan.Priority = DevicePlanFile.FileTransferPriority.MainCode;
             }
-            else if (fileReceiveMetadata.FileID == Objects.Directory.KnownFileIDs.BootCode)
+            else if (fileReceiveMetadata.FileID == (uint)FileOid.BootCode)
             {
                 // Boot code only gets the required priority while the device reports the boot code
                 // state; otherwise it keeps its existing priority.
-                if (device.DeviceInformation.SystemStatus == JalberioSystemStatus.BootCode)
+                if (device.DeviceInformation.SystemStatus == JalberioSystemStatus.BootCodeRequired)
                 {
                     filePlan.Priority = DevicePlanFile.FileTransferPriority.BootCodeRequired;
                 }
@@ -263,7 +263,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
 
             //Now we calculate if a file plan is multicastable.
             var _EligibleForMulticast = device.CurrentStateData.UseBackgroundDownload ||
-                                        filePlan.FileID == Objects.Directory.KnownFileIDs.MainCode;             //Background DL or, we never DL the app, so ride along in BGDL Kits or mechanic mode only.
+                                        filePlan.FileID == FileOid.MainCode;             //Background DL or, we never DL the app, so ride along in BGDL Kits or mechanic mode only.
 
             if (!_EligibleForMulticast)
             {

@@ -171,7 +171,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
 
             // Only a download already in progress is refused. Planning still goes on so that other
             // excuses can be added too.
-            if (device.DeviceInformation.SystemStatus == JalberioSystemStatus.downloadInProgress)
+            if (device.DeviceInformation.SystemStatus == JalberioSystemStatus.DownloadInProgress)
             {
                 Log.LogInformation($"Device is not ready to receive a download, current System Status is {device.DeviceInformation.SystemStatus}");
                 device.Fail(PlanExcuseType.DeviceNotReady);
@@ -220,8 +220,8 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
             }
 
             // The check is waited on synchronously with .Result even though this method is async.
-            var level = device.TargetStateData.CheckCapability(name: "download", licenseSource: LicenseSource).Result;
-            if (level != LicenseState.Valid)
+            var level = device.TargetStateData.CheckCapability(capabilityName: "download", licenseSource: LicenseSource).Result;
+            if (level != LicenseState.Licensed)
                 device.Fail(PlanExcuseType.LicenseRequirementMiss);
 
             await device.CalculateAutomaticFiles(cancellationToken);
@@ -246,7 +246,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
             var info = await device.DetermineState(cancellationToken);
             // A missing model name or version, or a disabled device, counts as a read error. The
             // later checks need both values.
-            if (info?.ModelName == null || info.AcsVersion == null || info.SystemStatus == JalberioSystemStatus.DeviceDisabled)
+            if (info?.ModelName == null || info.AcsVersion == null || info.SystemStatus == JalberioSystemStatus.NonOperational)
             {
                 device.Fail(PlanExcuseType.DeviceReadError);
                 return false;

@@ -32,5 +32,6 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
         MissingOtherPackage = 131072,
         Excluded = 262144,
         DeviceNotReady = 524288,
+        InvalidStates = IncompatibleFileType,
     }
 }

@@ -14,6 +14,7 @@ using SolreTra.Tools.Packaging.Licensing;
 using SolreTra.Tools.Switchboard;
 using SolreTra.Tools.SmartEquipment.SEPack;
 using Microsoft.Extensions.Logging;
+using Bus = SolreTra.Tools.Switchboard.Bus;
 
 namespace SolreTra.Tools.Garvevex.DeviceLoading.SABusProvisioning
 {
@@ -53,12 +54,12 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.SABusProvisioning
 
             foreach (var child in saBus.Devices)
             {
-                var iomType = child.Object.Properties[BaClassIdentifier.MODEL_NAME].Value;
+                var iomType = child.Object.Properties[Constants.AttributeSet.ModelName].AsString().Value;
 
                 if (!child.Points.Any())
                 {
                     if (!iomType.EndsWith("-DIS1710-0"))
-                        Log.LogInformation("Skipped {Device}({Instance}) because it didn't map any points", (string)child.Object.Properties[BaClassIdentifier.NAME].Value, child.Object.Instance);
+                        Log.LogInformation("Skipped {Device}({Instance}) because it didn't map any points", child.Object.Properties[Constants.AttributeSet.Name].AsString().Value, child.Object.Instance);
                 }
                 else if (child.IsGenericInterface)
                 {
@@ -78,7 +79,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.SABusProvisioning
                 }
                 else if (child.Model == null)
                 {
-                    Log.LogInformation("Other SA Device: Skipped {Device}({ClassId}:{Instance}) because no device model/package was available", (string)child.Object.Properties[BaClassIdentifier.MODEL_NAME]?.AsString().Value, child.Object.ClassId, child.Object.Instance);
+                    Log.LogInformation("Other SA Device: Skipped {Device}({ClassId}:{Instance}) because no device model/package was available", (string)child.Object.Properties[Constants.AttributeSet.ModelName]?.AsString().Value, child.Object.ClassId, child.Object.Instance);
 
                     // not handling custom sa devices
                     continue;
@@ -91,6 +92,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.SABusProvisioning
             }
         }
 
+#if SABUS_ONLINE_PROVISIONING // Out of the build: these two need a later DeviceMessaging (ProvisionerState, batch reads) and control data cache; nothing calls them.
         /// <summary>
         /// Collects model names reported live by the device; devices whose provisioner state is
         /// Unsupported are dropped at once. The set only grows here, so repeated calls accumulate
@@ -229,6 +231,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.SABusProvisioning
 
             return false;
         }
+#endif
 
         public void WritePackage(string controllerModelName, Stream targetStream)
         {

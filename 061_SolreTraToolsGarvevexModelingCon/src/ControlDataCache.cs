@@ -7,6 +7,7 @@ using System.Collections.Concurrent;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using Version = System.Version;
 
 namespace SolreTra.Tools.Garvevex.Modeling.Control
 {
@@ -187,9 +188,9 @@ namespace SolreTra.Tools.Garvevex.Modeling.Control
       // Matches every device-info feature for the model at any device version; the package manager
       // picks the latest.
       UniqueIdentifier key = new UniqueIdentifier();
-      key.Add(PackageDomainKey, ControlDomain);
-      key.Add(PackageTypeKey, DevicePackageType);
-      key.Add(DeviceModelKey, modelName);
+      key.Add(PackageDomainKey, ControlDomain, true);
+      key.Add(PackageTypeKey, DevicePackageType, true);
+      key.Add(DeviceModelKey, modelName, true);
 
       // now, find the correct instance of feature
       Feature feature = Packages.GetLatestFeatureByIdentifier(PackageVersion, DeviceInfoFeature, key);
@@ -208,12 +209,12 @@ namespace SolreTra.Tools.Garvevex.Modeling.Control
     public DeviceInfoFeature GetLatestDeviceInfoAtVersion(DeviceIdentifier identifier)
     {
       UniqueIdentifier key = new UniqueIdentifier();
-      key.Add(PackageDomainKey, ControlDomain);
-      key.Add(PackageTypeKey, DevicePackageType);
+      key.Add(PackageDomainKey, ControlDomain, true);
+      key.Add(PackageTypeKey, DevicePackageType, true);
       // Device version is matched as its decimal text, so the package key must use the same
       // formatting.
-      key.Add(DeviceVersionKey, identifier.DeviceVersion.ToString());
-      key.Add(DeviceModelKey, identifier.ModelName);
+      key.Add(DeviceVersionKey, identifier.DeviceVersion.ToString(), true);
+      key.Add(DeviceModelKey, identifier.ModelName, true);
 
       // now, find the correct instance of feature
       Feature feature = Packages.GetLatestFeatureByIdentifier(PackageVersion, DeviceInfoFeature, key);
@@ -232,10 +233,10 @@ namespace SolreTra.Tools.Garvevex.Modeling.Control
     public DeviceImageFeature GetLatestDeviceImageAtVersion(DeviceIdentifier identifier)
     {
       UniqueIdentifier key = new UniqueIdentifier();
-      key.Add(PackageDomainKey, ControlDomain);
-      key.Add(PackageTypeKey, DeviceImagePackageType);
-      key.Add(DeviceVersionKey, identifier.DeviceVersion.ToString());
-      key.Add(DeviceModelKey, identifier.ModelName);
+      key.Add(PackageDomainKey, ControlDomain, true);
+      key.Add(PackageTypeKey, DeviceImagePackageType, true);
+      key.Add(DeviceVersionKey, identifier.DeviceVersion.ToString(), true);
+      key.Add(DeviceModelKey, identifier.ModelName, true);
 
       // now, find the correct instance of feature then downselect
       var features = Packages.GetLatestUniqueFeaturesByIdentifier(PackageVersion, DeviceImagesFeature, key)
@@ -284,9 +285,9 @@ namespace SolreTra.Tools.Garvevex.Modeling.Control
     public DeviceImageFeature GetLatestDeviceImage(string modelName)
     {
       UniqueIdentifier key = new UniqueIdentifier();
-      key.Add(PackageDomainKey, ControlDomain);
-      key.Add(PackageTypeKey, DeviceImagePackageType);
-      key.Add(DeviceModelKey, modelName);
+      key.Add(PackageDomainKey, ControlDomain, true);
+      key.Add(PackageTypeKey, DeviceImagePackageType, true);
+      key.Add(DeviceModelKey, modelName, true);
 
       // now, find the correct instance of feature then downselect
       var features = Packages.GetLatestUniqueFeaturesByIdentifier(PackageVersion, DeviceImagesFeature, key)
@@ -339,10 +340,10 @@ namespace SolreTra.Tools.Garvevex.Modeling.Control
       // chooses among the matches.
       var radiotype = identifier.Type.ToIdentifierName();
       UniqueIdentifier key = new UniqueIdentifier();
-      key.Add(PackageDomainKey, ControlDomain);
-      key.Add(PackageTypeKey, RadioImagePackageType);
-      key.Add(RadioTypeKey, radiotype);
-      key.Add(RadioCoprocessorKey, identifier.Version.ToString());
+      key.Add(PackageDomainKey, ControlDomain, true);
+      key.Add(PackageTypeKey, RadioImagePackageType, true);
+      key.Add(RadioTypeKey, radiotype, true);
+      key.Add(RadioCoprocessorKey, identifier.Version.ToString(), true);
 
       // now, find the correct instance of feature then downselect
       var features = Packages.GetLatestUniqueFeaturesByIdentifier(PackageVersion, RadioImagesFeature, key)
@@ -381,10 +382,10 @@ namespace SolreTra.Tools.Garvevex.Modeling.Control
     public IEnumerable<DeviceImageFeature> GetInterfaceRelatedImages(InterfaceIdentifier identifier)
     {
       var key = new UniqueIdentifier();
-      key.Add(PackageDomainKey, ControlDomain);
-      key.Add(PackageTypeKey, InterfaceImagePackageType);
-      key.Add(InterfaceNameKey, identifier.Name);
-      key.Add(InterfaceRevisionKey, identifier.Revision.ToString());
+      key.Add(PackageDomainKey, ControlDomain, true);
+      key.Add(PackageTypeKey, InterfaceImagePackageType, true);
+      key.Add(InterfaceNameKey, identifier.Name, true);
+      key.Add(InterfaceRevisionKey, identifier.Revision.ToString(), true);
 
       // Groups by model so one newest image per model is returned. Features that lack a model or
       // image-version key are dropped before grouping, which keeps First() from throwing.
@@ -439,8 +440,8 @@ namespace SolreTra.Tools.Garvevex.Modeling.Control
 
       // build a unique identifier
       UniqueIdentifier key = new UniqueIdentifier();
-      key.Add(PackageDomainKey, ControlDomain);
-      key.Add(PackageTypeKey, DisplayLanguagePackageType);
+      key.Add(PackageDomainKey, ControlDomain, true);
+      key.Add(PackageTypeKey, DisplayLanguagePackageType, true);
 
       // now, find the correct instance of feature
       var feature = Packages.GetLatestFeatureByIdentifier(PackageVersion, DisplayLanguageFeature, key);
@@ -472,10 +473,10 @@ namespace SolreTra.Tools.Garvevex.Modeling.Control
     public Classes.Classes GetClassData(uint deviceFamily, uint deviceVersion)
     {
       UniqueIdentifier key = new UniqueIdentifier();
-      key.Add(PackageDomainKey, ControlDomain);
-      key.Add(PackageTypeKey, DeviceCommonPackageType);
-      key.Add(DeviceVersionKey, deviceVersion.ToString());
-      key.Add(DeviceFamilyKey, deviceFamily.ToString());
+      key.Add(PackageDomainKey, ControlDomain, true);
+      key.Add(PackageTypeKey, DeviceCommonPackageType, true);
+      key.Add(DeviceVersionKey, deviceVersion.ToString(), true);
+      key.Add(DeviceFamilyKey, deviceFamily.ToString(), true);
 
       // Find the feature
       var feature = Packages.GetLatestFeatureByIdentifier(PackageVersion, "classcache", key);

@@ -153,9 +153,9 @@ namespace SolreTra.Tools.Garvevex.Modeling.Control
 			if (capabilityName == null) { throw new ArgumentNullException(nameof(capabilityName)); }
 			if (licenseSource == null) { throw new ArgumentNullException(nameof(licenseSource)); }
 
-			// Overrides are always included in the check; the result is logged before it is
+			// The check stops at the first failed query; the result is logged before it is
 			// returned.
-			var retval = Source.Package.Capabilities.CheckCapability(capabilityName, licenseSource, includeOverrides: true);
+			var retval = Source.Package.Capabilities.CheckCapability(capabilityName, licenseSource, shortCircuit: true);
 			Log.LogInformation("License check for {PackageID} {capability}: {result} {subResults}", PackageID, capabilityName, retval.Result, String.Join("; ", retval.QueryResults.Select(x => x.ToString())));
 			return retval;
 		}

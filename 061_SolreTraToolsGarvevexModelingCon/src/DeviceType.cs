@@ -50,7 +50,12 @@ namespace SolreTra.Tools.Garvevex.Modeling.Control
 		/// <summary>
 		/// SA Bus Device Integration.
 		/// </summary>
-		SABusDeviceIntegration = 7
+		SABusDeviceIntegration = 7,
+
+		/// <summary>
+		/// IP device.
+		/// </summary>
+		IPDevice = 8
 	}
 
 	/// <summary>

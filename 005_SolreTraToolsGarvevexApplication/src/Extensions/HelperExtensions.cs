@@ -185,7 +185,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Extensions
         /// <param name="propertyHandler">Property to find the parent of.</param>
         /// <param name="objects">The objects object that was used to open the caf.</param>
         /// <returns></returns>
-        public static Objects.Object GetParentCafObject(this Objects.PropertyHandlers.PropertyHandler propertyHandler, Objects.Objects objects)
+        public static Object GetParentCafObject(this Garvevex.Objects.PropertyHandlers.PropertyHandler propertyHandler, Objects objects)
         {
             var parentObj = propertyHandler.GetParentObject();
             // The parent object's identifier is used to look up the matching entry in the objects

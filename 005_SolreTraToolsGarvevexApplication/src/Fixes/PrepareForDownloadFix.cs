@@ -19,7 +19,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Fixes {
         /// The three deletions run first, so the property 4129 search and the move below only see
         /// the trimmed tree.
         /// </summary>
-        public void Fix(DomNode cafRootNode, Classes classData) {
+        public void Fix(DomNode cafRootNode, Classes.Classes classData) {
             DeleteJobInfo(cafRootNode);
             DeleteBreakConditions(cafRootNode, classData);
             DeleteControllerNumber(cafRootNode, classData);
@@ -57,7 +57,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Fixes {
             cafRootNode.Content.Delete(jobInfo);
         }
 
-        private void DeleteBreakConditions(DomNode cafRootNode, Classes classData) {
+        private void DeleteBreakConditions(DomNode cafRootNode, Classes.Classes classData) {
             foreach (var objectNode in cafRootNode.Content.Where(node => node.Name == "object")) {
                 if (!classData.InheritsFrom((ClassSet)(UInt16)Int32.Parse(objectNode.Attributes["classid"]), ClassSet.Logic))
                     continue;
@@ -70,7 +70,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Fixes {
             }
         }
 
-        private void DeleteControllerNumber(DomNode cafRootNode, Classes classData) {
+        private void DeleteControllerNumber(DomNode cafRootNode, Classes.Classes classData) {
             foreach (var objectNode in cafRootNode.Content.Where(node => node.Name == "object")) {
                 // An object is handled when its class inherits from either IpNetwork or
                 // IpNetworkManager.
@@ -84,7 +84,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Fixes {
             }
         }
 
-        private void TuckLogicDisplayAttrs(DomNode cafRootNode, Classes classData) {
+        private void TuckLogicDisplayAttrs(DomNode cafRootNode, Classes.Classes classData) {
             String[] PropsToTuck = new[] { "3894", "3926", "3927", "6001", "3383", "3384" };
             var objectNodes = cafRootNode.Content.Where(node => node.Name == "object");
 

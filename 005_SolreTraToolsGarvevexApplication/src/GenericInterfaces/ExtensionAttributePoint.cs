@@ -4,6 +4,7 @@ using SolreTra.Tools.Garvevex.Objects;
 using SolreTra.Tools.Garvevex.Useful;
 using SolreTra.Tools.Garvevex.Objects.Elements;
 using SolreTra.Tools.Garvevex.Objects.PropertyHandlers;
+using BACoid = SolreTra.Tools.Garvevex.Objects.BACoid;
 using SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces.Elements;
 
 namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
@@ -118,7 +119,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
                 if (sProp == null) return null;
 
                 // FirstOrDefault followed by .Value throws if the property id element is empty.
-                string attributeSetName = sProp.Items[StructElementSet.cafPropertyId].FirstOrDefault().Value;
+                string attributeSetName = (string)sProp.Items[StructElementSet.cafPropertyId].FirstOrDefault().Value;
                 return attributeSetName;
             }
         }

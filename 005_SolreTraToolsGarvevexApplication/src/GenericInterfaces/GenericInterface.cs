@@ -1,7 +1,5 @@
 using SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces.Elements;
-using SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces.Elements.Extractors;
 using SolreTra.Tools.Garvevex.Constants;
-using SolreTra.Tools.Garvevex.Constants.DefinableTypes;
 using SolreTra.Tools.Garvevex.Objects;
 using SolreTra.Tools.Garvevex.Objects.PropertyHandlers;
 using SolreTra.Tools.Useful.Extensions;
@@ -23,7 +21,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
         /// <summary>
         /// Object with the generic interface.
         /// </summary>
-        private Garvevex.Objects.Object Object { get; }
+        private Controllers.Object Object { get; }
         /// <summary>
         /// Device information as used by the handler.
         /// </summary>
@@ -341,7 +339,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
         /// <summary>
         /// Construct the object
         /// </summary>
-        internal GenericInterface(Garvevex.Objects.Object obj, GenericInterfaceModel interfaceModel)
+        internal GenericInterface(Controllers.Object obj, GenericInterfaceModel interfaceModel)
         {
             (interfaceModel != null && interfaceModel.SchemaMajorVersion != 1).ThrowOnTrue(() => new Exception($"Unsupported model schema version: {interfaceModel.SchemaMajorVersion}.{interfaceModel.SchemaMinorVersion}"));
 

@@ -4,7 +4,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
     using Elements;
     using System;
     using System.Collections.Generic;
-    using Useful.Collections;
+    using SolreTra.Tools.Useful.Collections;
 
     /// <summary>
     /// Model of one attribute on a generic point, built from an attribute definition plus a preset

@@ -2,7 +2,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
 {
     using Elements;
     using System.Collections.Generic;
-    using Useful.Collections;
+    using SolreTra.Tools.Useful.Collections;
 
     /// <summary>
     /// Named application preset that overlays point overrides on a shared list of point templates.

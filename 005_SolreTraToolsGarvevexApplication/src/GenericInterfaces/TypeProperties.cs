@@ -3,7 +3,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
     using Elements;
     using System;
     using System.Linq;
-    using Useful.Collections;
+    using SolreTra.Tools.Useful.Collections;
 
     public abstract class TypeProperties
     {

@@ -1,6 +1,6 @@
 namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces.Elements
 {
-    using Useful.DataStructures;
+    using SolreTra.Tools.Useful.DataStructures;
 
     /// <summary>
     /// Attribute definition; its data child holds exactly one Float, Enum or Boolean element.

@@ -1,6 +1,6 @@
 namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces.Elements
 {
-    using Useful.DataStructures;
+    using SolreTra.Tools.Useful.DataStructures;
 
     /// <summary>
     /// Boolean data type; Default stays null when the XML attribute is missing.

@@ -1,6 +1,6 @@
 namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces.Elements
 {
-    using Useful.DataStructures;
+    using SolreTra.Tools.Useful.DataStructures;
 
     /// <summary>
     /// Communication section of a device, holding its sensor actuator bus.

@@ -1,6 +1,6 @@
 namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces.Elements
 {
-    using Useful.DataStructures;
+    using SolreTra.Tools.Useful.DataStructures;
 
     /// <summary>
     /// Device description: communication, vendor, firmware check, reset check attribute and model

@@ -1,6 +1,6 @@
 namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces.Elements
 {
-    using Useful.DataStructures;
+    using SolreTra.Tools.Useful.DataStructures;
 
     /// <summary>
     /// Enum data type; Set names an enumeration set and Default is an entry value.

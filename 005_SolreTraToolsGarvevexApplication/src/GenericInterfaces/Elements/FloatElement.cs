@@ -1,7 +1,7 @@
 namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces.Elements
 {
     using System.Collections.Generic;
-    using Useful.DataStructures;
+    using SolreTra.Tools.Useful.DataStructures;
 
     /// <summary>
     /// Float data type. Null attributes are left unset, and Measurement children hold per-system

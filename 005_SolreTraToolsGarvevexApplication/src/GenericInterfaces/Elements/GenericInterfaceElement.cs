@@ -253,7 +253,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces.Ele
             //push items into the container with the handler
             foreach (string elementName in GetElementNameToTypeMapping(placeHolderTypes).Keys)
             {
-                if (elementNameToNodeMapping.TryGetValues(elementName, ref nodes))
+                if (elementNameToNodeMapping.TryGetValues(elementName, out nodes))
                 {
                     foreach (DomNode node in nodes)
                     {

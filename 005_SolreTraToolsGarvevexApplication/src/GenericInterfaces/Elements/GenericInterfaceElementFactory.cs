@@ -69,7 +69,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces.Ele
                 foreach (Type possibleGenericInterfaceType in possibleGenericInterfaceTypes)
                 {
 
-                    if (parentTypeMapping.TryGetValues(possibleGenericInterfaceType, ref expectedParentTypes))
+                    if (parentTypeMapping.TryGetValues(possibleGenericInterfaceType, out expectedParentTypes))
                     {
                         foreach (Type expectedParentType in expectedParentTypes)
                         {

@@ -20,6 +20,8 @@ using SolreTra.Tools.Useful.DataStructures;
 using SolreTra.Tools.Useful.Xml;
 using Microsoft.Extensions.Logging;
 using PackageManager = SolreTra.Tools.Packaging.PackageManager;
+using UnsignedByte = SolreTra.Tools.Garvevex.Objects.Elements.UnsignedByte;
+using Property = SolreTra.Tools.Garvevex.Classes.Elements.Property;
 
 namespace SolreTra.Tools.Garvevex.LoadingConversions
 {
@@ -51,7 +53,7 @@ namespace SolreTra.Tools.Garvevex.LoadingConversions
 			// Save writes the XML and returns the failures found; with validate false the list can
 			// still be non-empty, and any failure stops the conversion before anything reaches
 			// moiStream.
-			List<Validations.Failure> failures = caf.Save(mstream, OutputFormat.XML, validate);
+			List<Validations.Failure> failures = caf.Save(mstream, OutputFormat.Xml, validate);
 
 			if (failures.Any())
 			{
@@ -60,7 +62,7 @@ namespace SolreTra.Tools.Garvevex.LoadingConversions
 
 			// Save leaves the position at the end of the XML, so rewind or XmlToMoi reads nothing.
 			mstream.Position = 0;
-			Status moiStatus = MoiConversion.XmlToMoi(mstream, moiStream, MoiConversionType.Default,
+			Status moiStatus = MoiConversion.XmlToMoi(mstream, moiStream, MoiConversionType.Create,
 				out string problemObject, out ushort problemAttribute);
 
 			if (moiStatus != Status.Success)

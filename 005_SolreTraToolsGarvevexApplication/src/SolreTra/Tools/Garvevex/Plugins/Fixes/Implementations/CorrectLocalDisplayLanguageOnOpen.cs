@@ -32,11 +32,11 @@ namespace SolreTra.Tools.Garvevex.Plugins.Fixes.Implementations
                 return;
             }
 
-            if (unitaryControllerObject.Content.Where(n => n.Name == PropertyNodeName && n.Attributes[IdAttributeName] == ((int)AttributeSet.JalberioLocalDisplayLanguage).ToString()).FirstOrDefault() == null)
+            if (unitaryControllerObject.Content.Where(n => n.Name == PropertyNodeName.LocalName && n.Attributes[IdAttributeName] == ((int)AttributeSet.JalberioLocalDisplayLanguage).ToString()).FirstOrDefault() == null)
             {
                 // Assumes a system configuration object exists whenever the unitary controller
                 // lacks the property, because its Content is read without a null check.
-                var systemConfigurationProperty = cafRootNode.Content.Where(node => node.Name == "object" && node.Attributes[ClassIdAttributeName] == ((int)ClassSet.JalberioSystemConfiguration).ToString()).FirstOrDefault().Content.Where(n => n.Name == PropertyNodeName && n.Attributes[IdAttributeName] == ((int)AttributeSet.JalberioLocalDisplayLanguage).ToString()).FirstOrDefault();
+                var systemConfigurationProperty = cafRootNode.Content.Where(node => node.Name == "object" && node.Attributes[ClassIdAttributeName] == ((int)ClassSet.JalberioSystemConfiguration).ToString()).FirstOrDefault().Content.Where(n => n.Name == PropertyNodeName.LocalName && n.Attributes[IdAttributeName] == ((int)AttributeSet.JalberioLocalDisplayLanguage).ToString()).FirstOrDefault();
 
                 // Falls back first to the copied property's text, then to the class default when
                 // it is an enum, and finally to English.

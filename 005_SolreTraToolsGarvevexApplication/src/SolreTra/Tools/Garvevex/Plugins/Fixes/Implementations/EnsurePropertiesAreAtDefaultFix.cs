@@ -121,7 +121,7 @@ namespace SolreTra.Tools.Garvevex.Plugins.Fixes.Implementations
                                 continue;
                         }
 
-                        valueNode = new DomNode(property.Type, attributes, value);
+                        valueNode = new DomNode(DomNamespace.Inherit + property.Type, attributes, value);
                     }
 
                     // Builds property(id) > data > value, the nesting the existing property nodes

@@ -6,7 +6,6 @@ using SolreTra.Tools.Garvevex.Constants;
 using SolreTra.Tools.Plugins;
 using SolreTra.Tools.Useful.DataStructures;
 using SolreTra.Tools.Useful.Extensions;
-using SolreTra.Tools.Useful.Graphs;
 
 namespace SolreTra.Tools.Garvevex.Plugins.Fixes.Implementations
 {
@@ -45,7 +44,7 @@ namespace SolreTra.Tools.Garvevex.Plugins.Fixes.Implementations
                     DomNode parentNode = DataNode.Parent;
                     // The new list node takes the original value node as its only child, so the
                     // value itself is kept unchanged.
-                    DomNode newNode = new DomNode(property.Type, new List<KeyValuePair<DomName, string>>(), new[] { DataNode });
+                    DomNode newNode = new DomNode(DomNamespace.Inherit + property.Type, new List<KeyValuePair<DomName, string>>(), new[] { DataNode });
                     parentNode.Content.Delete(DataNode);
                     // The wrapper is appended at the end of the parent's content, not at the
                     // removed node's position.

@@ -1,0 +1,116 @@
+using System.IO;
+using System.IO.Compression;
+using System.Linq;
+using System.Text;
+using SolreTra.Tools.Garvevex.Applications.Controllers;
+using Xunit;
+
+public class CafTests
+{
+    static Stream Text(string xml) => new MemoryStream(Encoding.UTF8.GetBytes(xml));
+
+    [Fact]
+    public void OpensWalksAndSavesACafAsXmlAndAsZipAndOpensItAgain()
+    {
+        using (var packages = new Packages())
+        {
+            var pm = packages.Load();
+            var caf = new Caf(Text(Packages.CafXml), pm);
+
+            var device = caf.Device;
+            Assert.Equal("AHU-1", device.Name);
+            var child = device.SensorActuatorBus.Devices.Single();
+            Assert.Equal(SolreTra.Tools.Garvevex.Constants.ClassSet.NetSensorDevice, child.Object.ClassId);
+            Assert.Equal("Zone temperature", child.Points.Single().Name);
+
+            var xml = new MemoryStream();
+            Assert.Empty(caf.Save(xml, OutputFormat.Xml, false));
+            var zip = new MemoryStream();
+            Assert.Empty(caf.Save(zip, OutputFormat.Caf, false));
+
+            var fromXml = new Caf(new MemoryStream(xml.ToArray()), pm);
+            Caf fromZip;
+            using (var archive = new ZipArchive(new MemoryStream(zip.ToArray())))
+                fromZip = new Caf(archive.Entries.Single().Open(), pm);
+
+            foreach (var again in new[] { fromXml, fromZip })
+                Assert.Equal("Zone temperature", again.Device.SensorActuatorBus.Devices.Single().Points.Single().Name);
+        }
+    }
+
+    [Fact]
+    public void CreatesTheDefaultCafAndAddsAChildDeviceAndAPointWithUndoAndRedo()
+    {
+        using (var packages = new Packages())
+        {
+            var empty = Packages.CafXml.Substring(0, Packages.CafXml.IndexOf("<object ref='8-1/972_2.627_4'")) + "</objects>";
+            var caf = new Caf(65, 10, "10.4", packages.Load(defaultCaf: empty));
+
+            Assert.Equal("FEC2611", caf.Device.Model.ModelName);
+            var bus = caf.Device.Buses.Single();
+            Assert.Empty(bus.Devices);
+
+            var child = bus.AddChildDevice(caf.DeviceModels.Single(m => m.ModelName == "NS8000"));
+            var point = caf.Objects.Add(child.Object, (SolreTra.Tools.Garvevex.Constants.ClassSet)628);
+            var name = point.Properties[SolreTra.Tools.Garvevex.Constants.AttributeSet.Name].AsString();
+            name.Value = "Supply temperature";
+
+            Assert.Equal("Supply temperature", bus.Devices.Single().Points.Single().Name);
+            caf.UndoRedo.Undo();
+            Assert.Equal("", bus.Devices.Single().Points.Single().Name);
+            caf.UndoRedo.Redo();
+            Assert.Equal("Supply temperature", bus.Devices.Single().Points.Single().Name);
+            Assert.StartsWith(child.Object.Reference + ".", point.Reference);
+        }
+    }
+
+    [Fact]
+    public void UpgradesAFamily65CafFromVersion64To68ThroughEachDefaultCaf()
+    {
+        using (var packages = new Packages())
+        {
+            var pm = packages.Load(versions: new[] { ("64", "10.4"), ("65", "10.5"), ("66", "10.6"), ("67", "10.7"), ("68", "10.8") });
+            var caf = new Caf(Text(Packages.Caf("64", "10.4")), pm);
+
+            var upgraded = caf.Upgrade(65, 68, "10.8", pm);
+
+            Assert.Equal(68, upgraded.Device.Version);
+            Assert.Equal("10.8", upgraded.StandardsVersion);
+            Assert.Equal("Zone temperature", upgraded.Device.SensorActuatorBus.Devices.Single().Points.Single().Name);
+            Assert.Equal(64, caf.Device.Version);
+            Assert.ThrowsAny<System.Exception>(() => upgraded.Upgrade(65, 66, "10.6", pm));
+        }
+    }
+
+    [Fact]
+    public void ValidatesThroughThePackagesPluginAndSwitchesTheLocale()
+    {
+        using (var packages = new Packages())
+        {
+            var pm = packages.Load(validationsDll: typeof(NamedDeviceChecks).Assembly.Location);
+            var caf = new Caf(Text(Packages.CafXml), pm);
+            Assert.Empty(caf.Validate());
+
+            var child = caf.Device.SensorActuatorBus.Devices.Single();
+            child.Object.Properties[SolreTra.Tools.Garvevex.Constants.AttributeSet.Name].AsString().Value = "";
+            var failure = Assert.Single(caf.Validate());
+            Assert.Equal(child.Object.Reference, ((SolreTra.Tools.Garvevex.Plugins.Validations.IValidatableObject)failure.SourceObject).Reference);
+            Assert.NotEmpty(caf.Save(new MemoryStream(), OutputFormat.Xml));
+
+            Assert.Equal("Room", caf.Translations.GetSet(815).Get(1));
+            caf.Locale = SolreTra.Tools.Garvevex.Constants.LocaleSet.de_DE;
+            Assert.Equal("Raum", caf.Translations.GetSet(815).Get(1));
+            Assert.Equal(new[] { "Englisch", "Deutsch" }, caf.SupportedLocales.Select(l => l.DisplayString).OrderByDescending(n => n));
+        }
+    }
+}
+
+// A validation plugin as a package carries it: the test DLL itself goes into the package's validations feature.
+[SolreTra.Tools.Garvevex.Plugins.Validations.GarvevexClass(SolreTra.Tools.Garvevex.Constants.ClassSet.NetSensorDevice)]
+public class NamedDeviceChecks : SolreTra.Tools.Garvevex.Plugins.Validations.IValidationPlugin
+{
+    public System.Collections.Generic.List<SolreTra.Tools.Validations.Failure> NameIsGiven(SolreTra.Tools.Garvevex.Plugins.Validations.IValidatableObject obj) =>
+        obj.GetProperty(SolreTra.Tools.Garvevex.Constants.AttributeSet.Name).AsString().Value == ""
+            ? new System.Collections.Generic.List<SolreTra.Tools.Validations.Failure> { new SolreTra.Tools.Validations.Failure("unnamed", SolreTra.Tools.Validations.Severity.Error, null, obj) }
+            : new System.Collections.Generic.List<SolreTra.Tools.Validations.Failure>();
+}
