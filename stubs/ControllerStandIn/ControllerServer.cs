@@ -1,7 +1,9 @@
 // Stand-in for the supervisor web server (IIS, /GarvevexIII/WS/) that 057 and 058 reach with SOAP 1.1
 // over HTTPS and HTTP: LoginService.asmx (LoginOverSecureConnection, GetPublicKey, Login, Logout) and
 // MonitoringAndCommanding.asmx (ReadPropertyMultiple, WritePropertyMultiple, SendCommand, GetNavView),
-// answered from a DeviceTable. Refusals come back as SOAP faults.
+// answered from a DeviceTable, under /GarvevexIII/WS/ and the tool's /GarvevexIII/Tool/. The device file
+// service and the tool's archive service (067, 071) are in ControllerServer.Tool.cs. Refusals come back
+// as SOAP faults; a refused login as the service raises it ("Invalid Credentials").
 using System;
 using System.IO;
 using System.Linq;
@@ -17,7 +19,7 @@ using System.Xml.Linq;
 
 namespace ControllerStandIn
 {
-    public sealed class ControllerServer : IDisposable
+    public sealed partial class ControllerServer : IDisposable
     {
         static readonly XNamespace Soap = "http://schemas.xmlsoap.org/soap/envelope/";
         static readonly XNamespace Login = "http://solretra.com/GarvevexIII/WebServices/Security/LoginService/";
@@ -85,7 +87,8 @@ namespace ControllerStandIn
                         status = 500;
                         answer = new XElement(Soap + "Fault",
                             new XElement("faultcode", "soap:" + (e is DeviceTableException ? "Server" : "Client")),
-                            new XElement("faultstring", "System.Web.Services.Protocols.SoapException: Server was unable to process request. ---> Exception: " + e.Message));
+                            new XElement("faultstring", e is DeviceTableException d && d.Code == DeviceTable.InvalidCredentials ? e.Message
+                                : "System.Web.Services.Protocols.SoapException: Server was unable to process request. ---> Exception: " + e.Message));
                     }
                     var envelope = new XElement(Soap + "Envelope", new XAttribute(XNamespace.Xmlns + "soap", Soap), new XElement(Soap + "Body", answer));
                     var content = Encoding.UTF8.GetBytes("<?xml version=\"1.0\" encoding=\"utf-8\"?>" + envelope.ToString(SaveOptions.DisableFormatting));
@@ -137,7 +140,7 @@ namespace ControllerStandIn
             var operation = request.Root.Element(Soap + "Body")?.Elements().FirstOrDefault()
                 ?? throw new SoapFaultException("No operation in the SOAP body");
             var name = operation.Name.LocalName;
-            if (path.EndsWith("/GarvevexIII/WS/Security/LoginService.asmx", StringComparison.OrdinalIgnoreCase))
+            if (Is(path, "Security/LoginService.asmx"))
             {
                 switch (name)
                 {
@@ -157,7 +160,7 @@ namespace ControllerStandIn
                         return new XElement(Login + "LogoutResponse");
                 }
             }
-            else if (path.EndsWith("/GarvevexIII/WS/Item/MonitoringAndCommanding.asmx", StringComparison.OrdinalIgnoreCase))
+            else if (Is(path, "Item/MonitoringAndCommanding.asmx"))
             {
                 if (!table.IsLoggedIn(Token(request)))
                     throw new SoapFaultException("Invalid security token");
@@ -167,7 +170,7 @@ namespace ControllerStandIn
                     case "ReadPropertyMultiple":
                         return Response(name, table.Read(Request("readRequest")));
                     case "WritePropertyMultiple":
-                        return new XElement(Monitoring + name + "Response", table.Write(Request("writeRequest")));
+                        return new XElement(Monitoring + name + "Response", Qualified(table.Write(Request("writeRequest")), Monitoring));
                     case "SendCommand":
                         return Response(name, table.Command((string)operation.Element(Monitoring + "reference"), Request("commandRequest")));
                     case "GetNavView":
@@ -179,7 +182,23 @@ namespace ControllerStandIn
                             new XAttribute("classid", o.ClassId ?? ""), new XAttribute("itemName", o.Name ?? ""))));
                 }
             }
+            else if (Is(path, "DeviceServices/Device.asmx"))
+                return DeviceService(name, operation, request);
+            else if (Is(path, "Archive/Archive.asmx"))
+                return ArchiveService(name, operation, request);
             throw new SoapFaultException($"Unknown operation {name} at {path}");
+        }
+
+        /// <summary>A service of the supervisor (/GarvevexIII/WS/) or of the tool (/GarvevexIII/Tool/).</summary>
+        static bool Is(string path, string service) =>
+            path.EndsWith("/GarvevexIII/WS/" + service, StringComparison.OrdinalIgnoreCase) || path.EndsWith("/GarvevexIII/Tool/" + service, StringComparison.OrdinalIgnoreCase);
+
+        /// <summary>Puts the elements without a namespace into the service's, as its generated clients read them.</summary>
+        static XElement Qualified(XElement element, XNamespace ns)
+        {
+            foreach (var e in element.DescendantsAndSelf().Where(e => e.Name.Namespace == XNamespace.None))
+                e.Name = ns + e.Name.LocalName;
+            return element;
         }
 
         static XElement Response(string operation, object content) =>

@@ -42,8 +42,8 @@ namespace ControllerStandIn
     public partial class DeviceTable
     {
         // Error codes the table answers with: an unknown object as 059 reads it (object-level),
-        // the others are BACnet's.
-        public const uint UnknownObject = 33055, UnknownProperty = 32, UnsupportedCommand = 45;
+        // the others are BACnet's; a refused login has none.
+        public const uint UnknownObject = 33055, UnknownProperty = 32, UnsupportedCommand = 45, InvalidCredentials = 0;
         // Property ids: BACnet ones and those the code reads by number.
         public const uint Description = 28, FirmwareRevision = 44, ModelName = 70, ObjectIdentifier = 75, ObjectName = 77,
             SystemStatus = 847, BootVersion = 884, MacAddress = 2858, ControllerNumber = 6056;
@@ -91,7 +91,7 @@ namespace ControllerStandIn
             {
                 if (userName == null || !users.TryGetValue(userName, out var user)
                     || (hashed ? Sha1Base64(user.Password) : user.Password) != password)
-                    throw new DeviceTableException(0, "Invalid Credentials");
+                    throw new DeviceTableException(InvalidCredentials, "Invalid Credentials");
                 var token = Guid.NewGuid().ToString("N");
                 tokens[token] = userName;
                 return (user.Id, token);
