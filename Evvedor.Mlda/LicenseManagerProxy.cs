@@ -23,9 +23,6 @@ namespace Evvedor.Mlda
     {
         private const string HeaderNamespace = "http://www.jalberio.com/swm/softwareactivationmanager/2017/04";
 
-        private readonly ChannelFactory<ILicenseManager> factory = new ChannelFactory<ILicenseManager>(
-            EndpointSettings.ServiceBinding, new EndpointAddress(EndpointSettings.ClientEndPointAddress));
-
         public LicenseStatusResponse IsLicensed(LicenseStatusRequest request) => Call(c => c.IsLicensed(request));
 
         public IEnumerable<LicenseListItem> GetAllLicenses() => Call(c => c.GetAllLicenses());
@@ -72,9 +69,12 @@ namespace Evvedor.Mlda
 
         private T Call<T>(Func<ILicenseManager, T> operation)
         {
-            var channel = factory.CreateChannel();
+            // A factory per call: a failed call leaves a factory unusable (Mono disposes it).
+            var factory = new ChannelFactory<ILicenseManager>(EndpointSettings.ServiceBinding,
+                new EndpointAddress(EndpointSettings.ClientEndPointAddress));
             try
             {
+                var channel = factory.CreateChannel();
                 T result;
                 using (new OperationContextScope((IContextChannel)channel))
                 {
@@ -88,12 +88,12 @@ namespace Evvedor.Mlda
                     OperationContext.Current.OutgoingMessageHeaders.Add(MessageHeader.CreateHeader("MldaKey", HeaderNamespace, MldaPublicKey()));
                     result = operation(channel);
                 }
-                ((IClientChannel)channel).Close();
+                factory.Close();
                 return result;
             }
             catch
             {
-                ((IClientChannel)channel).Abort();
+                factory.Abort();
                 throw;
             }
         }

@@ -179,7 +179,7 @@ namespace SolreTra.Tools.Garvevex.Constants
         PrimitiveControlPointName = 60094,
         ProductName = 60095,
         PropLocalMacAddress = 60096,
-        PropertyListItems = 60097,
+        PropertyListItems = HardwareReference,
         ReliableOperatingValue = 60098,
         RemoteDisplayDevice640InputListEditor = 60099,
         Report_Destination_Port = 60100,

@@ -958,7 +958,7 @@ namespace SolreTra.Tools.Garvevex.Constants
         ANALOG_CONNECTION_BLOCK = 937,
         FloatPort = 938,
         BooleanPort = 939,
-        PropertyListArray = 940,
+        PropertyListArray = OutputFloatBlock,
         AnalogAttribute = 941,
         EnumAttribute = 942,
         StringAttribute = 943,

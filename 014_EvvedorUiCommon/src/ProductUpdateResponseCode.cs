@@ -59,6 +59,17 @@ namespace Evvedor.Ui.Common
         /// Product not subscribed
         /// </summary>
         UPDATE_SERVICE_PRODUCT_NOT_SUBSCRIBED = 127,
+
+        // The names the Software Manager (034) uses.
+        UpdateProcessNotRunning = UPDATE_SERVICE_NOT_STARTED,
+        UpdateSavePathNotFoundError = DOWNLOAD_NO_FREE_SPACE_FOUND_ON_DRIVE,
+        ReleaseEolProductNotFoundError = 1215,
+        UpdateIdentifierNotFoundError,
+        AuthExpiredLicenseNotFoundError,
+        UpdateSavePathEmptyError,
+        UpdateSavePathInvalidError,
+        DownloaderUpdateSavePathEmptyError,
+        UpdateFileNotFoundLocallyError,
     }
 
 }

@@ -29,7 +29,9 @@ namespace Evvedor.Ui
 
             Warning = 2,
 
-            Error = 3
+            Error = 3,
+
+            Success = 4
         }
 
         /// <summary>

@@ -87,8 +87,13 @@ namespace Launch.Tests
                 Assert.NotEqual(IntPtr.Zero, window);
                 var ev = new XClientMessageEvent { type = 33, window = window, format = 32,
                     message_type = XInternAtom(display, "WM_PROTOCOLS", false), l0 = XInternAtom(display, "WM_DELETE_WINDOW", false) };
-                XSendEvent(display, window, false, IntPtr.Zero, ref ev);
-                XFlush(display);
+                // a close sent before the box is ready to take it is lost: send it again until the program ends
+                for (var i = 0; i < 30 && !p.HasExited; i++)
+                {
+                    XSendEvent(display, window, false, IntPtr.Zero, ref ev);
+                    XFlush(display);
+                    p.WaitForExit(1000);
+                }
                 Assert.True(p.WaitForExit(30000));
             }
             finally

@@ -13,6 +13,8 @@ namespace Evvedor.Ui.Model
         /// <summary>
         /// Update module.
         /// </summary>
-        UpdateModule
+        UpdateModule,
+
+        Common
     }
 }

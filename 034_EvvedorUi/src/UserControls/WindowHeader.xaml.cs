@@ -36,5 +36,20 @@ namespace Evvedor.Ui.UserControls
                 this.ViewLicenseHistory.IsEnabled = false;
             }
         }
+
+        private void MachineTagMenuItem_OnClick(object sender, RoutedEventArgs e)
+        {
+            // The dialog shows an empty tag when the licence service cannot be read.
+            GetMachineTagResponse machineTag = null;
+            try
+            {
+                machineTag = new LicensingManager().GetMachineTag(new GetMachineTagRequest());
+            }
+            catch (Exception)
+            {
+            }
+
+            new View.MachineTagDialog(machineTag).ShowDialog();
+        }
     }
 }

@@ -255,7 +255,7 @@ namespace Evvedor.Ui.Utility
             string dialogContent = this.responseMessageDictionary.First().Value.ToString();
             // The Success icon is used only when the text contains the single-activation success
             // message. Quantity-limit messages get Information.
-            UiHelper.DialogType dialogType = dialogContent.Contains(Resource.SAM_Activation_SuccessfulMessage) ? UiHelper.DialogType.Success : UiHelper.DialogType.Information;
+            UiHelper.DialogType dialogType = dialogContent.Contains(Resource.SAM_Activation_SuccessfulMessage) ? UiHelper.DialogType.Success : UiHelper.DialogType.Info;
             NotificationDialog activationMessageDlg = new NotificationDialog(windowTitle, dialogContent, dialogType);
             activationMessageDlg.ShowMessage();
         }

@@ -15,7 +15,7 @@ namespace Evvedor.Ui.Utility
         /// <typeparam name="T">Type of child control</typeparam>
         /// <param name="parent">Parent control</param>
         /// <returns>returns the child controls of given parent.</returns>
-        public static List<T> GetVisualChildCollection<T>(object parent) where T : Visual
+        public static List<T> GetVisualChildCollection<T>(this object parent) where T : Visual
         {
             var visualCollection = new List<T>();
             GetVisualChildCollection(parent as DependencyObject, visualCollection);

@@ -182,7 +182,7 @@ namespace Evvedor.Ui.ViewModel
                 try
                 {
                     // Check for connectivity
-                    if (licenseManager.GetConnectionStatus(UserProfile.ProxyCredential).ConnectionStatus != 1)
+                    if (licenseManager.GetConnectionStatus(UserProfile.ProxyCredential).ConnectionStatus != 200)
                     {
                         // Display connection errorwindow
                         NotificationDialog connectionErrorWindow = new NotificationDialog(

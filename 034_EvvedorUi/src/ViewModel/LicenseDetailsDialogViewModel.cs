@@ -266,7 +266,7 @@ namespace Evvedor.Ui.ViewModel
             }
             catch (Exception ex)
             {
-                LogWriter.LogWriter.Info("LicenseDetailsDialogViewModel.GetAllLicenseDetails", "Exception occurred on CLC call, response code {0} received for {1}.", new object[] { ex.Message, "GetAllLicenseDetails" });
+                LogWriter.Info("LicenseDetailsDialogViewModel.GetAllLicenseDetails", "Exception occurred on CLC call, response code {0} received for {1}.", new object[] { ex.Message, "GetAllLicenseDetails" });
                 NotificationDialog window = new NotificationDialog(Resource.SAM_WindowTitleForGenericError, UserNotification.GetNotification(ex.Message, false), UiHelper.DialogType.Error);
                 window.ShowMessage();
             }
@@ -290,7 +290,7 @@ namespace Evvedor.Ui.ViewModel
             }
             catch (Exception ex)
             {
-                LogWriter.LogWriter.Info("LicenseDetailsDialogViewModel.GetAllLicenseDetails", "Exception occurred on CLC call, response code {0} received for {1}.", new object[] { ex.Message, "GetAllLicenseDetails" });
+                LogWriter.Info("LicenseDetailsDialogViewModel.GetAllLicenseDetails", "Exception occurred on CLC call, response code {0} received for {1}.", new object[] { ex.Message, "GetAllLicenseDetails" });
                 NotificationDialog window = new NotificationDialog(Resource.SAM_WindowTitleForGenericError, UserNotification.GetNotification(ex.Message, false), UiHelper.DialogType.Error);
                 window.ShowMessage();
             }

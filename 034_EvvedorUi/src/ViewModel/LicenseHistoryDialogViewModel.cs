@@ -1,3 +1,4 @@
+using TimerServiceControl;
 using Microsoft.Win32;
 using Evvedor.Ui.Model;
 using Evvedor.Common.Dto.Services.DataContracts;

@@ -1,3 +1,4 @@
+using TimerServiceControl;
 using OfflineLicensingParse;
 using Evvedor.Common.Configuration;
 using Evvedor.Common.Dto.Services.DataContracts;
@@ -670,7 +671,7 @@ namespace Evvedor.Ui.ViewModel
             {
                 // An update that has not finished downloading, or whose file is missing, is reset
                 // to Pending and its download is cancelled before the dialog opens.
-                if (productUpdateViewDetails.DownloadStatus != DownloadStatus.Success || !File.Exists(productUpdateViewDetails.DownloadLocation))
+                if (productUpdateViewDetails.DownloadStatus != DownloadStatus.Successful || !File.Exists(productUpdateViewDetails.DownloadLocation))
                 {
                     productUpdateViewDetails.DownloadStatus = DownloadStatus.Pending;
                     DownloadWrapper.CancelDownload(new DownloadEventArgs

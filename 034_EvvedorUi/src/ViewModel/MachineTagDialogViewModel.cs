@@ -1,7 +1,7 @@
 namespace Evvedor.Ui.ViewModel
 {
     using AdornDecorator;
-    using Common.Dto.Services.DataContracts;
+    using Evvedor.Common.Dto.Services.DataContracts;
     using Properties;
     using Evvedor.Ui.Events;
     using Evvedor.Ui.ExternalInterface.MLDA.Impl;

@@ -1,3 +1,4 @@
+using TimerServiceControl;
 using Evvedor.Common.Configuration;
 using Evvedor.Common.Dto.Services.DataContracts;
 using Evvedor.Ui.AdornDecorator;

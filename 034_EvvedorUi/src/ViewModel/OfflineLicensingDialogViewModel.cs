@@ -205,7 +205,7 @@ namespace Evvedor.Ui.ViewModel
 
             // Any action type other than Activate or Deactivate leaves the title, content and both
             // buttons at their defaults, so the dialog shows with both buttons collapsed.
-            if (actionType == ActionType.Activate)
+            if (actionType == ActionType.ActivateNew)
             {
                 this.Title = Resource.SAM_ActivateOfflineDialogTitle;
                 this.DialogContent = Resource.SAM_ActivateOfflineLicenseDialogContent;

@@ -100,7 +100,7 @@ namespace Evvedor.Ui.ViewModel
             // Activate button state is set along the way.
             List<ActivatePreviewResponse> productkeysList = productKeysList;
             this.BaseProductName = baseProductName;
-            this.licenseManager = new Mlda.LicensingManager();
+            this.licenseManager = new Mlda::LicensingManager();
             this.closeOnlineProductKeyListDialogCommand = new BaseCommand(this.CloseOnlineProductKeyListDialog);
             this.AddedProductKeys = DisplayProductkeysAdded(productkeysList);
             this.activateProductCommand = new BaseCommand(this.ActivateProduct);

@@ -1,3 +1,4 @@
+using TimerServiceControl;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
@@ -732,7 +733,7 @@ namespace Evvedor.Ui.ViewModel
         {
             string proxyUrl = string.Format("http://{0}:{1}", proxyHostUrl, ProxyPortNo);
 
-            if (!AppHelper.CheckProxyStatus(SamConstants.LicensingPortalAddress, proxyUrl))
+            if (!AppHelper.CheckProxyStatus(SamConstants.LicensingPortalAddress, proxyUrl, null, true))
             {
                 LogWriter.Error("GetConnectionStatus", Resource.SAM_USRMSG_PROXY_SERVER_ERROR);
                 var dialog = new NotificationDialog(

@@ -1,3 +1,4 @@
+using TimerServiceControl;
 using Evvedor.Common.Configuration;
 using Evvedor.Common.Dto.Common;
 using Evvedor.Common.Dto.Services.DataContracts;
@@ -732,7 +733,7 @@ namespace Evvedor.Ui.ViewModel
                 }
 
                 var lstDownloadWrapper = DownloadWrapper.GetDownloadManagerList(ref downloadURLExpiry, ref downloadRetryAttempt, IsDownloadRunning, isRefreshRunning, SamConstants.LicensingPortalAddress);
-                if (lstDownloadWrapper.StatusCode == (int)ApiErrorCode.DownloadSuccess && lstDownloadWrapper.ResponseContent != null)
+                if ((int)lstDownloadWrapper.StatusCode == (int)ApiErrorCode.DownloadSuccess && lstDownloadWrapper.ResponseContent != null)
                 {
                     this.UpdateProductUpdates(lstDownloadWrapper.ResponseContent, downloadURLExpiry);
                     this.CheckRunningDownloads(lstDownloadWrapper);
@@ -1061,7 +1062,7 @@ namespace Evvedor.Ui.ViewModel
                 PackageCdnUrl = productUpdateDetails.PackageCdnUrl
             });
 
-            if (downloadResponse.StatusCode == (int)ApiErrorCode.DownloadSuccess)
+            if ((int)downloadResponse.StatusCode == (int)ApiErrorCode.DownloadSuccess)
             {
                 this.CheckProductUpdates();
                 this.IsDownloadManagerQueueEmpty = true;
@@ -1100,7 +1101,7 @@ namespace Evvedor.Ui.ViewModel
                 BaseProductDisplayName = productUpdateDetails.ProductDisplayName
             });
 
-            if (downloadResponse.StatusCode == (int)ApiErrorCode.DownloadSuccess)
+            if ((int)downloadResponse.StatusCode == (int)ApiErrorCode.DownloadSuccess)
             {
                 this.IsInitialized = false;
             }
@@ -1180,7 +1181,7 @@ namespace Evvedor.Ui.ViewModel
                     IsEventHandlerAttached = productUpdateDetails.IsEventHandlerAttached
                 });
 
-                if (downloadResponse.StatusCode == (int)ApiErrorCode.DownloadSuccess)
+                if ((int)downloadResponse.StatusCode == (int)ApiErrorCode.DownloadSuccess)
                 {
                     this.RefreshDownloadDetails();
                 }
@@ -1375,7 +1376,7 @@ namespace Evvedor.Ui.ViewModel
 
                     UpdateErrorDetailsDialog detailsView = new UpdateErrorDetailsDialog(productWithSchedulerFailedStatus);
                     detailsView.ShowDialog();
-                    if (detailsView.DialogResult == UpdateErrorDetailsDialogResult.Yes)
+                    if (detailsView.DialogResult == UpdateErrorDetailsDialogResult.Retrieve)
                     {
                         try
                         {
@@ -1559,7 +1560,7 @@ namespace Evvedor.Ui.ViewModel
             var downloadResponse = downloadWrapper.AddDownloadItemToQueue(product.ProductName, product.ProductVersion, product.ProductDisplayName,
                 product.PackageCdnUrl, product.DownloadLocation, DownloadSegments);
 
-            if (downloadResponse.StatusCode == (int)ApiErrorCode.DownloadSuccess || downloadResponse.StatusCode == (int)ApiErrorCode.ProductAlreadyDownloaded)
+            if ((int)downloadResponse.StatusCode == (int)ApiErrorCode.DownloadSuccess || (int)downloadResponse.StatusCode == (int)ApiErrorCode.ProductAlreadyDownloaded)
             {
                 var startdownloadResponse = downloadWrapper.StartDownload(new DownloadEventArgs()
                 {
@@ -1569,7 +1570,7 @@ namespace Evvedor.Ui.ViewModel
                     BaseProductDisplayName = product.ProductDisplayName
                 });
 
-                if (startdownloadResponse.StatusCode == (int)ApiErrorCode.DownloadSuccess)
+                if ((int)startdownloadResponse.StatusCode == (int)ApiErrorCode.DownloadSuccess)
                 {
                     this.RefreshDownloadDetails();
                 }

@@ -1,0 +1,14 @@
+namespace Evvedor.Ui.Events
+{
+    using System;
+
+    public class SwmEventArgs<T> : EventArgs
+    {
+        public SwmEventArgs(string eventName)
+        {
+            this.EventName = eventName;
+        }
+
+        public string EventName { get; }
+    }
+}

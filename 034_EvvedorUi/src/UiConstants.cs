@@ -1,0 +1,11 @@
+namespace Evvedor.Ui
+{
+    public static class UiConstants
+    {
+        public enum FileType
+        {
+            HelpFile,
+            TermsAndConditionsFile
+        }
+    }
+}
