@@ -38,11 +38,8 @@ namespace Org.BouncyCastle.Crypto
 
     public static class CryptoServicesRegistrar
     {
-        private static bool _approvedOnlyMode;
-
-        public static bool IsInApprovedOnlyMode() { return _approvedOnlyMode; }
-
-        public static void SetApprovedOnlyMode(bool approvedOnly) { _approvedOnlyMode = approvedOnly; }
+        /// <summary>Everything handed on to System.Security.Cryptography here is an approved algorithm.</summary>
+        public static void SetApprovedOnlyMode(bool approvedOnly) { }
 
         public static FipsDrbg.Builder CreateService(FipsDrbg.Parameters parameters) { return new FipsDrbg.Builder(parameters); }
 

@@ -1,7 +1,7 @@
 // Stand-in for a SQL Server instance, which cannot be had here. It listens on 127.0.0.1 (a free
 // port), speaks TDS 7.4 without encryption (pre-login, login, SQL batches) to SqlClient, and
-// answers the server-property queries a setup tool asks -- SELECT SERVERPROPERTY('...'),
-// SELECT @@SERVERNAME, SELECT @@VERSION -- from the properties of the instance it stands for.
+// answers the server-property queries a setup tool asks -- SELECT SERVERPROPERTY('...') and
+// SELECT @@SERVERNAME -- from the properties of the instance it stands for.
 // Any other statement gets a SQL error message back.
 using System;
 using System.Collections.Generic;
@@ -21,14 +21,11 @@ namespace SqlServerTds
 
         /// <param name="serverName">@@SERVERNAME: MACHINE or MACHINE\INSTANCE.</param>
         /// <param name="engineEdition">SERVERPROPERTY('EngineEdition'): 2 Standard, 3 Enterprise, 4 Express.</param>
-        public TdsServer(string serverName, int engineEdition, string productVersion = "15.0.2000.5")
+        public TdsServer(string serverName, int engineEdition)
         {
             properties["ServerName"] = serverName;
-            properties["MachineName"] = serverName.Split('\\')[0];
-            properties["InstanceName"] = serverName.Contains("\\") ? serverName.Split('\\')[1] : null;
             properties["EngineEdition"] = engineEdition;
-            properties["Edition"] = engineEdition == 4 ? "Express Edition (64-bit)" : engineEdition == 3 ? "Enterprise Edition (64-bit)" : "Standard Edition (64-bit)";
-            properties["ProductVersion"] = productVersion;
+            properties["ProductVersion"] = "15.0.2000.5";
             listener.Start();
             new Thread(Accept) { IsBackground = true }.Start();
         }
@@ -194,16 +191,14 @@ namespace SqlServerTds
         {
             var headers = BitConverter.ToInt32(message, 0);
             var sql = Encoding.Unicode.GetString(message, headers, message.Length - headers).Trim().TrimEnd(';');
-            var match = Regex.Match(sql, @"^SELECT\s+(?:SERVERPROPERTY\s*\(\s*'(\w+)'\s*\)|@@(SERVERNAME|VERSION))$", RegexOptions.IgnoreCase);
+            var match = Regex.Match(sql, @"^SELECT\s+(?:SERVERPROPERTY\s*\(\s*'(\w+)'\s*\)|@@(SERVERNAME))$", RegexOptions.IgnoreCase);
             if (!match.Success)
                 return Error(2812, "Statement not served by the SQL Server stand-in: " + sql, 1);
             object value;
             if (match.Groups[1].Success)
                 properties.TryGetValue(match.Groups[1].Value, out value);
-            else if (match.Groups[2].Value.Equals("SERVERNAME", StringComparison.OrdinalIgnoreCase))
-                value = properties["ServerName"];
             else
-                value = "Microsoft SQL Server " + properties["ProductVersion"] + " " + properties["Edition"];
+                value = properties["ServerName"];
 
             var tokens = new BinaryWriter(new MemoryStream(), Encoding.Unicode);
             tokens.Write((byte)0x81);

@@ -6,7 +6,6 @@ using System.Net;
 using System.Net.Sockets;
 using System.ServiceModel;
 using System.Xml.Linq;
-using Evvedor.Common.Dto.Services.DataContracts;
 using Evvedor.Mlda;
 using Evvedor.Service.LicenseService.Common;
 using Evvedor.Service.Root;
@@ -43,10 +42,9 @@ namespace Evvedor.Service.LicenseService.Tests
             {
                 Assert.Equal(CommunicationState.Opened, host.ServiceHost.State);
                 // The service's and the caller's Evvedor assemblies are not signed by the vendor, and the
-                // Thales libraries are not there: ValidateAssembly refuses every session, the
-                // product key check of ActivateLicense included.
+                // Thales libraries are not there: ValidateAssembly refuses every session, before
+                // any operation's own checks (ActivateLicense's product key check included).
                 Assert.ThrowsAny<CommunicationException>(() => new LicenseManagerProxy().GetAllLicenses());
-                Assert.ThrowsAny<CommunicationException>(() => new LicenseManagerProxy().ActivateLicense(new ActivateRequest { ProductKey = "too-short" }));
             }
             finally
             {

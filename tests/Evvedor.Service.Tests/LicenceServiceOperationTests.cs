@@ -15,21 +15,8 @@ using Xunit;
 namespace Evvedor.Service.Tests
 {
     /// <summary>The licence manager's operations that the licence service (012) calls, on its contracts.</summary>
-    public class LicenceServiceOperationTests : IDisposable
+    public class LicenceServiceOperationTests : RmsLibFixture
     {
-        private readonly string _dataPath = Path.Combine(Path.GetTempPath(), "evvclc-" + Guid.NewGuid().ToString("N"));
-        private readonly ApplicationSettings _settings;
-
-        public LicenceServiceOperationTests()
-        {
-            Directory.CreateDirectory(Path.Combine(_dataPath, "Svc"));
-            _settings = new ApplicationSettings(_dataPath, null, null, null, null, null, false, null);
-        }
-
-        public void Dispose() => Directory.Delete(_dataPath, true);
-
-        private RmsLib NewRmsLib() => new RmsLib(new XmlDataAccess(_settings, NullLoggerFactory.Instance), _settings, NullLoggerFactory.Instance);
-
         [Fact]
         public void IsLicensed_answers_not_licensed()
         {

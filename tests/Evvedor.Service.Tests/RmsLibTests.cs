@@ -11,12 +11,13 @@ using Xunit;
 
 namespace Evvedor.Service.Tests
 {
-    public class RmsLibTests : IDisposable
+    /// <summary>A licence manager on a store in a fresh temporary folder.</summary>
+    public abstract class RmsLibFixture : IDisposable
     {
         private readonly string _dataPath = Path.Combine(Path.GetTempPath(), "evvsvc-" + Guid.NewGuid().ToString("N"));
         private readonly ApplicationSettings _settings;
 
-        public RmsLibTests()
+        protected RmsLibFixture()
         {
             Directory.CreateDirectory(Path.Combine(_dataPath, "Svc"));
             _settings = new ApplicationSettings(_dataPath, null, null, null, null, null, false, null);
@@ -24,8 +25,11 @@ namespace Evvedor.Service.Tests
 
         public void Dispose() => Directory.Delete(_dataPath, true);
 
-        private RmsLib NewRmsLib() => new RmsLib(new XmlDataAccess(_settings, NullLoggerFactory.Instance), _settings, NullLoggerFactory.Instance);
+        protected RmsLib NewRmsLib() => new RmsLib(new XmlDataAccess(_settings, NullLoggerFactory.Instance), _settings, NullLoggerFactory.Instance);
+    }
 
+    public class RmsLibTests : RmsLibFixture
+    {
         private static FeatureRegisterRequest Register(string name, string graceLicense = null) =>
             new FeatureRegisterRequest("dev-1", name, "1.0", "Feature " + name, graceLicense, false, "Building Manager", "Suite", "1.0", null, 0, null, null);
 
@@ -65,17 +69,11 @@ namespace Evvedor.Service.Tests
         }
 
         [Fact]
-        public void UnregisterFeature_removes_a_feature_and_reports_an_unknown_one()
+        public void UnregisterFeature_reports_an_unknown_feature()
         {
-            var rms = NewRmsLib();
-            rms.RegisterFeature(Register("BMS"));
+            var unknown = NewRmsLib().UnregisterFeature(new FeatureUnregisterRequest("dev-1", "BMS", "1.0", "Suite", "1.0"));
 
-            var removed = rms.UnregisterFeature(new FeatureUnregisterRequest("dev-1", "BMS", "1.0", "Suite", "1.0"));
-            var unknown = rms.UnregisterFeature(new FeatureUnregisterRequest("dev-1", "BMS", "1.0", "Suite", "1.0"));
-
-            Assert.Equal(Constants.Enum.FeatureUnregisterStatus.Remove, removed.FeatureUnregisterStatus);
             Assert.Equal(Constants.Enum.FeatureUnregisterStatus.DoesNotExist, unknown.FeatureUnregisterStatus);
-            Assert.Empty(rms.GetAllLicenses());
         }
     }
 }

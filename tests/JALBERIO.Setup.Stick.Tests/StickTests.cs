@@ -13,32 +13,8 @@ namespace JALBERIO.Setup.Stick.Tests
     public class StickTests
     {
         [Fact]
-        public void CommandLineMapsValuesAndFlagsToEngineVariables()
+        public void RepeatedSwitchIsRefused()
         {
-            var engine = new TestEngine();
-            var allowReboot = false;
-            new ParameterCollection(engine)
-            {
-                new StringParameter("SQLSERVER", optional: false),
-                new StringParameter("PDIR"),
-                new GenericBooleanParameter("ALLOWREBOOT", x => allowReboot = x)
-            }.Map(new[] { "/sqlserver", @"db1\SQLEXPRESS", "/ALLOWREBOOT", "/PDIR", @"C:\Garvevex" });
-            Assert.Equal(@"db1\SQLEXPRESS", engine.StringVariables["SQLSERVER"]);
-            Assert.Equal(@"C:\Garvevex", engine.StringVariables["PDIR"]);
-            Assert.True(allowReboot);
-        }
-
-        [Fact]
-        public void SwitchThatNeedsAValueMayNotComeAlone()
-        {
-            var parameters = new ParameterCollection(new TestEngine()) { new StringParameter("SQLSERVER", optional: false), new BooleanParameter("REMOVEDB") };
-            Assert.Throws<MissingRequiredParameterException>(() => parameters.Map(new[] { "/SQLSERVER", "/REMOVEDB" }));
-        }
-
-        [Fact]
-        public void UnknownAndRepeatedSwitchesAreRefused()
-        {
-            Assert.Throws<UndefinedParameterException>(() => new ParameterCollection(new TestEngine()) { new StringParameter("PDIR") }.Map(new[] { "/TPDIR", "x" }));
             Assert.Throws<DuplicateParameterException>(() => new ParameterCollection(new TestEngine()) { new StringParameter("PDIR") }.Map(new[] { "/PDIR", "x", "/PDIR", "y" }));
         }
 

@@ -192,11 +192,16 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         /// <summary>
         /// Gives the <see cref="EnumSet"/> if it can be determined, instead of throwing.
         /// </summary>
-        public bool TryGetEnumSet(out EnumSet set)
+        public bool TryGetEnumSet(out EnumSet set) => TryGetEnumSet(() => EnumSet, out set);
+
+        /// <summary>
+        /// Gives the set that <paramref name="enumSet"/> reads if it can be determined, instead of throwing.
+        /// </summary>
+        internal static bool TryGetEnumSet(Func<EnumSet> enumSet, out EnumSet set)
         {
             try
             {
-                set = EnumSet;
+                set = enumSet();
                 return true;
             }
             catch (Exception)

@@ -160,19 +160,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         /// <summary>
         /// Gives the <see cref="EnumSet"/> if it can be determined, instead of throwing.
         /// </summary>
-        public bool TryGetEnumSet(out EnumSet set)
-        {
-            try
-            {
-                set = EnumSet;
-                return true;
-            }
-            catch (Exception)
-            {
-                set = default(EnumSet);
-                return false;
-            }
-        }
+        public bool TryGetEnumSet(out EnumSet set) => EnumerationPropertyHandler.TryGetEnumSet(() => EnumSet, out set);
 
         /// <summary>
         /// Gets the enumSet

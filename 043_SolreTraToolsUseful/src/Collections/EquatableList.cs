@@ -165,44 +165,12 @@ namespace SolreTra.Tools.Useful.Collections
 
         #region Value equality
 
-        public bool ValueEquals(IEnumerable<T> other)
-        {
-            if (other == null) return false;
-            var otherIdxEntry = other.ToIndexable();
-            if (Count != otherIdxEntry.Count) return false;
-            for (var i = 0; i < Count; i++)
-            {
-                if (!Comparer.Equals(this[i], otherIdxEntry[i])) return false;
-            }
+        // As the read-only wrapper compares (ReadOnlyEquatableListWrapper).
+        public bool ValueEquals(IEnumerable<T> other) => AsReadOnly().ValueEquals(other);
 
-            return true;
-        }
+        public bool ValueEquals(IEquatableList<T> other) => AsReadOnly().ValueEquals(other);
 
-        public bool ValueEquals(IEquatableList<T> other)
-        {
-            if (other == null) return false;
-            if (Count != other.Count) return false;
-            var equalityComparer = new MultiEqualityComparer<T>(Comparer, other.Comparer);
-            for (var i = 0; i < Count; i++)
-            {
-                if (!equalityComparer.Equals(this[i], other[i])) return false;
-            }
-
-            return true;
-        }
-
-        public bool ValueEquals(IReadOnlyEquatableList<T> other)
-        {
-            if (other == null) return false;
-            if (Count != other.Count) return false;
-            var equalityComparer = new MultiEqualityComparer<T>(Comparer, other.Comparer);
-            for (var i = 0; i < Count; i++)
-            {
-                if (!equalityComparer.Equals(this[i], other[i])) return false;
-            }
-
-            return true;
-        }
+        public bool ValueEquals(IReadOnlyEquatableList<T> other) => AsReadOnly().ValueEquals(other);
 
         public int GetValueHashCode() => Data.GetValueHashCode();
 

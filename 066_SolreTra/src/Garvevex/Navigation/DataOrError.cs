@@ -27,8 +27,6 @@ namespace SolreTra.Garvevex.Navigation
             this.isError = true;
         }
 
-        public bool IsError => isError;
-
         public T Data => data;
 
         public E Error => error;

@@ -25,10 +25,6 @@ namespace SolreTra.Garvevex.Navigation
             this.revision = revision;
         }
 
-        public string Name => name;
-
-        public uint Revision => revision;
-
         public void Encode(BACnetWriter writer)
         {
             writer.WriteStringCS(name, TagName);
