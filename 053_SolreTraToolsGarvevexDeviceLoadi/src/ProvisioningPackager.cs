@@ -92,7 +92,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.SABusProvisioning
             }
         }
 
-#if SABUS_ONLINE_PROVISIONING // Out of the build: these two need a later DeviceMessaging (ProvisionerState, batch reads) and control data cache; nothing calls them.
+#if SABUS_ONLINE_PROVISIONING // Out of the build: these two need a later DeviceMessaging (provisioner states Unsupported/Provisioned/Satisfied/Alternate, batch reads) and control data cache that no part holds; their calls in 051 DevicePlan are out with them.
         /// <summary>
         /// Collects model names reported live by the device; devices whose provisioner state is
         /// Unsupported are dropped at once. The set only grows here, so repeated calls accumulate

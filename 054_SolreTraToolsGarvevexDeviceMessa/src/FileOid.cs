@@ -1,11 +1,12 @@
 namespace SolreTra.Tools.Garvevex.DeviceMessaging
 {
     /// <summary>
-    /// The numbering is explicit and runs without gaps from 1 to 35. Renumbering or reordering
+    /// The numbering is explicit and runs without gaps from 0 to 35. Renumbering or reordering
     /// members changes the underlying uint of each affected kind.
     /// </summary>
     public enum FileOid : uint
     {
+        None = 0,
         BootCode = 1,
         MainCode = 2,
         Moi = 3,

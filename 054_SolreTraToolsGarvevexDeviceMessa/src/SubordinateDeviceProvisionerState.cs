@@ -2,7 +2,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging
 {
     /// <summary>
     /// Unknown is 0, so a default-initialised field reads as Unknown. The states run without gaps
-    /// from 0 to 12.
+    /// from 0 to 13.
     /// </summary>
     public enum SubordinateDeviceProvisionerState
     {
@@ -18,6 +18,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging
         ProvisioningFailedAutoRetryAfterDelay = 9,
         NotSupported = 10,
         StagingFiles = 11,
-        ApplyingStagedFiles = 12
+        ApplyingStagedFiles = 12,
+        ProgressIndicator = 13
     }
 }

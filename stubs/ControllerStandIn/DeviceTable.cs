@@ -226,7 +226,7 @@ namespace ControllerStandIn
 
         /// <summary>Device discovery on a trunk of a supervisor: start marks it running; the first list
         /// reports it still running (1), the next one finished (0); cancel stops it. The list holds one
-        /// entry per field device on the trunk, in the layout HandleDeviceDiscovery (054) reads.</summary>
+        /// entry per field device on the trunk, in the layout 001 (ModMain.GetDiscoveredDevices) and 054 read.</summary>
         IEnumerable<IDataTypeValue> Discovery(string supervisor, uint command, uint trunk)
         {
             var key = supervisor + "/$MSTP:" + trunk + ":";
@@ -239,9 +239,9 @@ namespace ControllerStandIn
             var devices = objects.Values.Where(o => o.Reference.StartsWith(key) && o.Reference.EndsWith(":8:4194303")).ToList();
             var entries = devices.Select(d => (IDataTypeValue)new List(new[]
             {
-                Value(d, ObjectName), Null.Instance, Value(d, MacAddress), new UnsignedShort((ushort)trunk), Value(d, ObjectIdentifier),
-                Value(d, ModelNumber), Value(d, SystemStatus), Null.Instance, Value(d, ObjectName), Value(d, ControllerNumber),
-                Null.Instance, Null.Instance, Null.Instance, Value(d, ModelName), Null.Instance,
+                Value(d, ObjectName), Null.Instance, Value(d, MacAddress), Value(d, ModelNumber), Value(d, SystemStatus),
+                new UnsignedShort((ushort)trunk), Null.Instance, Null.Instance, Value(d, ObjectName), Value(d, ObjectIdentifier),
+                Value(d, ControllerNumber), Null.Instance, Null.Instance, Null.Instance, Value(d, ModelName), Null.Instance,
             }));
             return new IDataTypeValue[]
             {

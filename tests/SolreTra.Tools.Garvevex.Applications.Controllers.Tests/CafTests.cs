@@ -39,7 +39,7 @@ public class CafTests
     }
 
     [Fact]
-    public void CreatesTheDefaultCafAndAddsAChildDeviceAndAPointWithUndoAndRedo()
+    public void CreatesTheDefaultCafAndAddsAChildDeviceAHardwarePointAndASensorWithUndoAndRedo()
     {
         using (var packages = new Packages())
         {
@@ -52,15 +52,22 @@ public class CafTests
 
             var child = bus.AddChildDevice(caf.DeviceModels.Single(m => m.ModelName == "NS8000"));
             var point = caf.Objects.Add(child.Object, (SolreTra.Tools.Garvevex.Constants.ClassSet)628);
-            var name = point.Properties[SolreTra.Tools.Garvevex.Constants.AttributeSet.Name].AsString();
-            name.Value = "Supply temperature";
-
-            Assert.Equal("Supply temperature", bus.Devices.Single().Points.Single().Name);
-            caf.UndoRedo.Undo();
-            Assert.Equal("", bus.Devices.Single().Points.Single().Name);
-            caf.UndoRedo.Redo();
-            Assert.Equal("Supply temperature", bus.Devices.Single().Points.Single().Name);
             Assert.StartsWith(child.Object.Reference + ".", point.Reference);
+            Assert.Single(bus.Devices.Single().Points);
+
+            // A sensor on the control sequence, with its hardware point on the controller.
+            var sensor = caf.ControlSequences.Single().Blocks.AddSensor("Supply temperature", caf.Signals.Single());
+            Assert.Same(sensor.Object, caf.ControlSequences.Single().Blocks.Sensors.Single().Object);
+            Assert.Equal("Supply temperature", sensor.HardwarePoint.Description);
+            Assert.Equal(caf.Device.Object, sensor.HardwarePoint.Device.Object);
+
+            using (caf.UndoRedo.StartTransaction("Rename"))
+                sensor.Name = "Zone temperature";
+            Assert.Equal("Zone temperature", sensor.HardwarePoint.Name);
+            caf.UndoRedo.Undo();
+            Assert.Equal("", sensor.HardwarePoint.Name);
+            caf.UndoRedo.Redo();
+            Assert.Equal("Zone temperature", sensor.HardwarePoint.Name);
         }
     }
 

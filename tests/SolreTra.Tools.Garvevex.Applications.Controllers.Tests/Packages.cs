@@ -31,6 +31,9 @@ public sealed class Packages : IDisposable
     static string Prop(A id, string type, string value, bool configurable = true) =>
         $"<propertyDefn id='{(int)id}' type='{type}'{(configurable ? " c='1'" : "")}>{(type == "string" ? "<uniqueProp><stringProp/></uniqueProp>" : "")}<{type}>{value}</{type}></propertyDefn>";
 
+    static string Array(A id, string type) =>
+        $"<propertyDefn id='{(int)id}' type='array' c='1'><uniqueProp><arrayProp type='{type}' size='0'/></uniqueProp><array/></propertyDefn>";
+
     static string Common => "<propertyDefn id='75' type='BACoid' c='1'><BACoid id='0'>0</BACoid></propertyDefn>" + Prop(A.FullyReferenced, "string", "") + Prop(A.Name, "string", "") + Prop(A.Description, "string", "");
 
     // Device 8, control sequence 575, sensor/actuator bus 972, child device 627 with analog points 628.
@@ -39,10 +42,19 @@ public sealed class Packages : IDisposable
         $"<objectClass id='8' classVersion='1.0'><propertyDefns>{Common}{Prop(A.ModelName, "string", "")}{Prop(A.AcsVersion, "unsignedByte", "0")}{Prop(A.DmcsVersion, "unsignedByte", "0")}</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
         $"<objectClass id='398' classVersion='1.0'><propertyDefns>{Common}</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
         $"<objectClass id='575' classVersion='1.0' superClassid='398'><propertyDefns>{Common}{Prop(A.StandardsVersion, "string", "")}{Prop(A.Locale, "enum", "7")}{Prop(A.ControlProgramConnectionStatus, "boolean", "0")}" +
-        $"<propertyDefn id='{(int)A.blockList}' type='array' c='1'><uniqueProp><arrayProp type='BACoid' size='0'/></uniqueProp><array/></propertyDefn>" + $"</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
+        $"<propertyDefn id='{(int)A.blockList}' type='array' c='1'><uniqueProp><arrayProp type='BACoid' size='0'/></uniqueProp><array/></propertyDefn>" +
+        $"<propertyDefn id='{(int)A.blockPositionList}' type='listof' c='1'><uniqueProp><listofProp type='struct'><uniqueProp><structProp>" +
+        "<structElementProp name='x' type='unsignedShort'/><structElementProp name='y' type='unsignedShort'/><structElementProp name='category' type='unsignedShort'/>" +
+        "</structProp></uniqueProp></listofProp></uniqueProp><listof/></propertyDefn>" + $"</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
         $"<objectClass id='972' classVersion='1.0'><propertyDefns>{Common}</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
         $"<objectClass id='627' classVersion='1.0'><propertyDefns>{Common}{Prop(A.ModelName, "string", "")}</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
-        $"<objectClass id='628' classVersion='1.0' bacnetClassid='0'><propertyDefns>{Common}</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
+        $"<objectClass id='628' classVersion='1.0' bacnetClassid='0'><propertyDefns>{Common}{Prop(A.PresentValue, "float", "0")}</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
+        // Logic block 535, sensor primitive 556 and its output port class 527.
+        $"<objectClass id='535' classVersion='1.0'><propertyDefns>{Common}</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
+        $"<objectClass id='556' classVersion='1.0' superClassid='535'><propertyDefns>{Common}{Prop(A.ParentAlias, "string", "")}{Array(A.Signals, "unsignedShort")}{Array(A.exposedPorts, "enum")}" +
+        $"{Array(A.HardwareReference, "attrref")}{Array(A.SourceMaxValues, "unsignedShort")}" +
+        $"<propertyDefn id='{(int)A.outputs}' type='unsignedShort' k='1'><unsignedShort>0</unsignedShort></propertyDefn><propertyDefn id='{(int)A.PropertyList}' type='unsignedShort' k='1'><unsignedShort>0</unsignedShort></propertyDefn></propertyDefns><viewDefns/><commandDefns/></objectClass>" +
+        $"<objectClass id='527' classVersion='1.0'><propertyDefns>{Common}{Prop(A.attribute, "enum", "0")}</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
         "</objectClasses>";
 
     static string Obj(string reference, int classId, string oid, string extra = "") =>
@@ -106,7 +118,7 @@ public sealed class Packages : IDisposable
 
         var release = BundleWriter.Directory("",
             File(".identifier", ident("release", true)), File(".timestamp", "637000000000000000"), File(".version", "3.0"),
-            BundleWriter.Directory("signals", File(".feature", "signals"), File("signals.xml", "<signals/>")),
+            BundleWriter.Directory("signals", File(".feature", "signals"), File("signals.xml", "<signals><class id='628' sensorPortClass='527'><signal id='1' type='0' coupling='false'/></class></signals>")),
             BundleWriter.Directory("default", File(".feature", "default-application"), File("default.caf.xml", defaultCaf ?? Caf(version, standard))));
 
         // Device packages: the controller (root, with its sensor/actuator bus) and a sensor that can be its child.

@@ -8,10 +8,11 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Handlers
     public partial class HandleDeviceDiscovery
     {
         /// <summary>
-        /// Turns the discovered list into results. Each entry is a list of: device name, system name,
-        /// MS/TP MAC address, network number, BACoid, model, system status, wireless MAC address,
-        /// display name, controller number, DHCP enabled, computer name, IP address (a list of four
-        /// bytes), model name and box flow objects. A Null value leaves its member unset.
+        /// Turns the discovered list into results. Each entry is a list of (in 001's layout,
+        /// ModMain.GetDiscoveredDevices): device name, system name, MS/TP MAC address, model, system
+        /// status, network number, (unused), wireless MAC address, display name, BACoid, controller
+        /// number, DHCP enabled, computer name, IP address (a list of four bytes), model name and box
+        /// flow objects. A Null value leaves its member unset.
         /// </summary>
         private IEnumerable<DeviceDiscoveryResult> AssembleResults(List discoveryValues)
         {
@@ -24,18 +25,18 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Handlers
                     DeviceObjectName = Text(0),
                     ControlSystemObjectName = Text(1),
                     MstpMacAddress = Convert.ChangeType<uint>(e[2]),
-                    BACnetNetworkNumber = Convert.ChangeType<uint>(e[3]),
-                    BACoid = (BACoid)e[4],
-                    FieldControllerModel = Convert.ChangeType<uint?>(e[5]),
-                    JalberioSystemStatus = Convert.ChangeType<uint?>(e[6]),
+                    FieldControllerModel = Convert.ChangeType<uint?>(e[3]),
+                    JalberioSystemStatus = Convert.ChangeType<uint?>(e[4]),
+                    BACnetNetworkNumber = Convert.ChangeType<uint>(e[5]),
                     WirelessMacAddress = Text(7),
                     DisplayName = Text(8),
-                    ControllerNumber = Convert.ChangeType<uint?>(e[9]),
-                    DhcpEnabled = Convert.ChangeType<bool?>(e[10]),
-                    ComputerName = Text(11),
-                    IpAddress = e[12] is Null ? null : this.GenerateIPAddress(Convert.ToListDataType(e[12])),
-                    ModelName = Text(13),
-                    BoxFlowObjects = this.GenerateBoxFlowList(e[14]),
+                    BACoid = (BACoid)e[9],
+                    ControllerNumber = Convert.ChangeType<uint?>(e[10]),
+                    DhcpEnabled = Convert.ChangeType<bool?>(e[11]),
+                    ComputerName = Text(12),
+                    IpAddress = e[13] is Null ? null : this.GenerateIPAddress(Convert.ToListDataType(e[13])),
+                    ModelName = Text(14),
+                    BoxFlowObjects = this.GenerateBoxFlowList(e[15]),
                 });
             }
 
