@@ -56,6 +56,9 @@ namespace ControllerStandIn
             ObjectName, Description, ModelNumber, FirmwareRevision, BootVersion, 0, 0, 0, 0, 0, ObjectIdentifier, 0, 0, 0, 0,
             SystemStatus, 0, 0, 0, 0, 0, ControllerNumber, 0, 0, 0, 0, 0, 4128, 4129, 3671, 4400,
         };
+        // A device whose bus mode is an enum other than 1 (FC bus native) answers ACS, DMCS, standard
+        // and bus mode from position 21 (054 reads them there, 001 as its MSTP layout).
+        static readonly uint[] FcBusNativeLayout = ControllerInformationLayout.Take(21).Concat(new uint[] { 4128, 4129, 3671, 4400 }).ToArray();
         const uint ActivateFiles = 5651, GetControllerInformation = 678,
             StartDiscovery = 671, CancelDiscovery = 672, GetDiscoveredList = 673;
         const uint Operational = 6;
@@ -198,7 +201,7 @@ namespace ControllerStandIn
                         results = Enumerable.Empty<IDataTypeValue>();
                         break;
                     case GetControllerInformation:
-                        results = ControllerInformationLayout.Select(p => Value(obj, p)).ToList();
+                        results = (Value(obj, 4400) is EnumMember mode && mode.Member != 1 ? FcBusNativeLayout : ControllerInformationLayout).Select(p => Value(obj, p)).ToList();
                         break;
                     case GetCapabilities:
                     case StartSession:

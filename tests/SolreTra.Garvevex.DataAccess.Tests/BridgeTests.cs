@@ -1,5 +1,9 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
+using System.IO.Compression;
+using System.Security.Cryptography;
+using System.Text;
 using System.Xml;
 using SolreTra.Garvevex.DataAccess;
 using SolreTra.Garvevex.DataAccess.UIBridge;
@@ -12,6 +16,7 @@ namespace SolreTra.Garvevex.DataAccess.Tests
     {
         public readonly DataAccessBridge Bridge = new DataAccessBridge();
         public readonly string StartResult;
+        public readonly string Caf;
         readonly string dir = Path.Combine(Path.GetTempPath(), "dataaccess-" + Guid.NewGuid().ToString("N"));
 
         public BridgeFixture()
@@ -22,11 +27,37 @@ namespace SolreTra.Garvevex.DataAccess.Tests
                 "<object ref='SITE:NAE1' type='server' classid='185' name='NAE1'/>" +
                 "<object ref='SITE:NAE1/$MSTP:1:4:8:4194303'><property id='77'><c:string>AHU-1</c:string></property>" +
                 "<property id='1000000'><c:enum set='425'>5</c:enum></property><property id='70'><c:string>MS-FEC1610-0</c:string></property>" +
-                "<property id='75'><c:BACoid id='8'>1004</c:BACoid></property><property id='847'><c:enum set='25'>0</c:enum></property>" +
+                "<property id='75'><c:BACoid id='8'>1004</c:BACoid></property><property id='44'><c:string>10.1.0.2000</c:string></property>" +
+                "<property id='4128'><c:unsignedByte>3</c:unsignedByte></property><property id='4129'><c:unsignedByte>2</c:unsignedByte></property><property id='847'><c:enum set='25'>0</c:enum></property>" +
                 "<property id='2858'><c:unsignedByte>4</c:unsignedByte></property><property id='6056'><c:unsignedLong>1004</c:unsignedLong></property>" +
                 "<property id='4400'><c:enum set='1222'>0</c:enum></property><property id='2390'><c:string>old</c:string></property></object>" +
+                "<object ref='SITE:NAE1/$MSTP:1:4:3003:0'><property id='3030'><c:unsignedByte>2</c:unsignedByte></property><property id='3029'><c:unsignedByte>3</c:unsignedByte></property></object>" +
                 "</table>");
             Directory.CreateDirectory(Path.Combine(dir, "packages"));
+            // A device package as the device cache reads it from DocPath/DevicePackages: device data, licenses and
+            // meta.xml, whose Sha256Hash is that of the salt and the files in name order (meta.xml without its hash).
+            var files = new SortedDictionary<string, string>(StringComparer.Ordinal)
+            {
+                ["FEC.xml"] = "<Hardware><FieldController><CodeNumber>MS-FEC1610-0</CodeNumber><HardwareDisableCapability>1</HardwareDisableCapability>" +
+                    "<ACSVersion>3</ACSVersion><DMCSVersion>2</DMCSVersion><FCBusCommunicationIdentifier>0</FCBusCommunicationIdentifier>" +
+                    "<TransferToDeviceType>2</TransferToDeviceType></FieldController></Hardware>",
+                ["licenses.xml"] = "<Licenses><License version='1'>FEC-Standard</License></Licenses>",
+                ["meta.xml"] = "<PackageInfo Name='FEC' PackageType='Device' BuildNumber='1.0.0.1' BuildDateTime='2020-01-01T00:00:00' Sha256Hash=\"@SHA256HASH@\"/>",
+            };
+            using (var sha = SHA256.Create())
+                files["meta.xml"] = files["meta.xml"].Replace("@SHA256HASH@", BitConverter.ToString(sha.ComputeHash(
+                    Encoding.ASCII.GetBytes("SALT_PLACEHOLDER" + string.Concat(files.Values)))).Replace("-", ""));
+            // The CAF 001 sends for download actions: the controller (model, DMCS and ACS version) without its model number.
+            Caf = Path.Combine(dir, "app.caf");
+            using (var zip = ZipFile.Open(Caf, ZipArchiveMode.Create))
+            using (var writer = new StreamWriter(zip.CreateEntry("app.xml").Open()))
+                writer.Write("<objects xmlns='http://solretra.com/GarvevexIII/2002/3/Core'><object ref='8-1' classid='8'><property id='3059'><data><string>MS-FEC1610-0</string></data></property>" +
+                    "<property id='3058'><data><unsignedByte>2</unsignedByte></data></property><property id='3029'><data><unsignedByte>3</unsignedByte></data></property></object></objects>");
+            Directory.CreateDirectory(Path.Combine(dir, "DevicePackages"));
+            using (var zip = ZipFile.Open(Path.Combine(dir, "DevicePackages", "fec.zip"), ZipArchiveMode.Create))
+                foreach (var file in files)
+                    using (var writer = new StreamWriter(zip.CreateEntry(file.Key).Open()))
+                        writer.Write(file.Value);
             string[] settings =
             {
                 "da.AssemblyPath*" + dir, "da.DocPath*" + dir, "da.DataSourceAddressResolution.FunctionFile*" + Path.Combine(dir, "Function.xml"),
@@ -118,7 +149,10 @@ namespace SolreTra.Garvevex.DataAccess.Tests
             Assert.Equal("OK", f.Request(Blank(FunctionId.StartDeviceDiscovery)).SelectSingleNode("/Response/StatusResult/@Name").Value);
             var list = f.Request(Blank(FunctionId.GetDiscoveredDeviceList));
             Assert.Equal("1", list.SelectSingleNode("/Response/command/parameters/parameter[1]/data/enum").InnerText);
-            Assert.Equal("AHU-1", list.SelectSingleNode("/Response/command/parameters/parameter[4]/data/list/listElement[1]/list/listElement[1]/string").InnerText);
+            // ModMain.GetDiscoveredDevices reads each device by position: 0 name, 2 MAC, 3 model, 9 BACoid ("id:instance").
+            var device = list.SelectSingleNode("/Response/command/parameters/parameter[4]/data/list/listElement[1]/list").ChildNodes;
+            Assert.Equal(new[] { "AHU-1", "4", "5", "8:1004" }, new[] { device[0].InnerText, device[2].InnerText, device[3].InnerText,
+                device[9].FirstChild.Attributes["id"].Value + ":" + device[9].InnerText });
             Assert.Equal("OK", f.Request(Blank(FunctionId.CancelDeviceDiscovery)).SelectSingleNode("/Response/StatusResult/@Name").Value);
         }
 
@@ -128,18 +162,28 @@ namespace SolreTra.Garvevex.DataAccess.Tests
             Connected();
             var info = f.Request("<?xml version=\"1.0\"?><Request><Function Id=\"" + (ushort)FunctionId.GetControllerInfo +
                 "\" Ref=\"00000000-0000-0000-0000-000000000000\"><unsignedShort>4</unsignedShort><unsignedShort>255</unsignedShort></Function></Request>");
-            Assert.Equal("AHU-1", info.SelectSingleNode("/Response/list/listElement[1]/string").InnerText);
-            // BuildGetControllerPackageDataRequest: model, ACS and DMCS version; no package of the model is installed.
+            // ClsControllerInfo.ParseXML: fewer than 27 elements is the MSTP layout, ACS and DMCS version at 22 and 23.
+            var elements = info.SelectNodes("/Response/list/listElement");
+            Assert.True(elements.Count < 27);
+            Assert.Equal(new[] { "AHU-1", "3", "2" }, new[] { elements[0].InnerText, elements[21].InnerText, elements[22].InnerText });
+            // BuildGetControllerPackageDataRequest: model, ACS and DMCS version; FieldControllerPackage(result) reads the package found.
             var package = f.Request("<?xml version=\"1.0\"?><Request><Function Id=\"" + (ushort)FunctionId.GetControllerPackageData +
                 "\" Ref=\"00000000-0000-0000-0000-000000000000\"><command id=\"1\"><parameters>" + Parameter(1, "<string>MS-FEC1610-0</string>") +
                 Parameter(2, "<string>3</string>") + Parameter(3, "<string>2</string>") + "</parameters></command></Function></Request>");
-            Assert.Null(package.SelectSingleNode("/Response/FieldControllerPackage/Hardware"));
-            // BuildGetDownloadActionsRequest without a CAF: the radio actions of the controller at MAC 4.
+            var controller = package.FirstChild.FirstChild["Hardware"]["FieldController"];
+            Assert.Equal(new[] { "0", "2", "1" }, new[] { controller["FCBusCommunicationIdentifier"].InnerText,
+                controller["TransferToDeviceType"].InnerText, controller["HardwareDisableCapability"].InnerText });
+            Assert.Equal("FEC-Standard", package.FirstChild.FirstChild["Licenses"].FirstChild.InnerText);
+            // BuildGetDownloadActionsRequest with the CAF: the device (read by MAC) fits its family and ACS version, the CAF lacks the model number.
             var actions = f.Request("<Request><Function Ref=\"{{}}\" Id=\"" + (ushort)FunctionId.GetDownloadActions + "\"><command id=\"1\"><parameters>" +
-                Parameter(1, "<string></string>") + Parameter(2, "<string>4</string>") + Parameter(3, "<string>1004</string>") + "</parameters></command></Function></Request>");
-            var loadActions = (Synchronization.Validation.DeviceLoadActions)new System.Xml.Serialization.XmlSerializer(typeof(Synchronization.Validation.DeviceLoadActions))
-                .Deserialize(new XmlNodeReader(actions.FirstChild.FirstChild));
-            Assert.Equal((ushort)4, loadActions.LoadActions[0].MacAddress);
+                Parameter(1, "<string>" + f.Caf + "</string>") + Parameter(2, "<string>4</string>") + Parameter(3, "<string>1004</string>") + "</parameters></command></Function></Request>");
+            // 001's DeviceLoadActions reads LoadActions/DeviceLoadAction and takes the one on the FC bus.
+            var action = actions.SelectSingleNode("/Response/DeviceLoadActions/LoadActions/DeviceLoadAction[BusType='FCBus']");
+            Assert.Equal("4", action["MacAddress"].InnerText);
+            // DownloadRules.CanDownloadApplication: main code Unfeasible, and CannotDownloadApplicationDetail tells why.
+            var mainCode = action.SelectSingleNode("Actions/DeviceAction[@Type='TransferMainCodeToDevice']");
+            Assert.Equal("Unfeasible", mainCode["Neccessity"].InnerText);
+            Assert.Contains("not found in CAF file", mainCode["Details"].InnerText);
         }
 
         [Fact]

@@ -1,11 +1,11 @@
 namespace SolreTra.Garvevex.DataAccess.DeviceData
 {
-    /// <summary>How a field controller on the FC bus is addressed.</summary>
+    /// <summary>How a field controller on the FC bus is addressed: by MAC (the data link MAC address) or by instance number.</summary>
     public enum FcBusCommunicationIdentifierSet : ushort
     {
         MacAddress = 0,
         InstanceNumber = 1,
-        DatalinkMacAddress = 2,
+        DatalinkMacAddress = MacAddress,
     }
 
     /// <summary>The identifier a device takes on the FC bus by default.</summary>
