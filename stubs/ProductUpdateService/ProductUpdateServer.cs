@@ -171,15 +171,10 @@ namespace ProductUpdateService
                     result = proxies;
                     return 200;
                 case "PUT proxies":
-                case "POST proxies":
                     proxies = JToken.Parse(body);
                     result = proxies;
                     return 200;
-                case "GET connectionoptions":
-                    result = connectionOptions;
-                    return 200;
                 case "PUT connectionoptions":
-                case "POST connectionoptions":
                     connectionOptions = JToken.Parse(body);
                     result = connectionOptions;
                     return 200;

@@ -23,14 +23,11 @@ namespace Schematrix
 
         public string DestinationPath { get; set; } = string.Empty;
 
-        public string ArchivePathName { get; private set; }
-
-        public RarArchiveEntry CurrentFile => entries?.Current;
+        private RarArchiveEntry CurrentFile => entries?.Current;
 
         public void Open(string archivePathName, OpenMode openMode)
         {
             Close();
-            ArchivePathName = archivePathName;
             archive = RarArchive.Open(archivePathName);
             entries = archive.Entries.GetEnumerator();
         }

@@ -10,6 +10,7 @@ using Evvedor.Common.Logging;
 using Evvedor.Common.Service;
 using Evvedor.Ui;
 using Evvedor.Ui.Comparer;
+using Evvedor.Ui.CultureSettings;
 using Evvedor.Ui.HtmlConverter;
 using Evvedor.Ui.Properties;
 using Evvedor.Ui.Services;
@@ -150,6 +151,62 @@ namespace Evvedor.Ui.Tests
             csv["Action"] = "Activated";
             Assert.Equal("Product,Action," + Environment.NewLine + "\"Tool \"\"X\"\", Pro\",Activated," + Environment.NewLine, csv.Export());
         }
+
+        // Settings, language: the languages offered are en-US and the culture-named folders beside the
+        // program; the chosen one is saved for the user and read back.
+        [Fact]
+        public void LanguagesComeFromCultureFoldersAndTheChoiceIsSaved()
+        {
+            string folder = Path.GetDirectoryName(typeof(LanguageHelper).Assembly.Location);
+            string culture = Path.Combine(folder, "de-DE"), other = Path.Combine(folder, "notaculture");
+            Directory.CreateDirectory(culture);
+            Directory.CreateDirectory(other);
+            try
+            {
+                var languages = new CultureSetting().GetAllLanguage().Select(l => l.Key).ToList();
+                Assert.Contains("de-DE", languages);
+                Assert.Contains("en-US", languages);
+                Assert.DoesNotContain("notaculture", languages);
+
+                new CultureSetting().SaveUserDisplayLanguagePreference("de-DE");
+                Assert.Equal("de-DE", new CultureSetting().UserLanguagePreference);
+            }
+            finally
+            {
+                Directory.Delete(culture);
+                Directory.Delete(other);
+                File.Delete(SettingsFile);
+            }
+        }
+
+        // Software terms: the accepted version is kept for the user; the program starts without asking
+        // only while it equals the version of its configuration.
+        [Fact]
+        public void AcceptedTermsVersionIsKept()
+        {
+            try
+            {
+                Assert.Equal(string.Empty, new CultureSetting().AcceptedSoftwareTermsVersion);
+                new CultureSetting().SaveAcceptedSoftwareTermsVersion("7");
+                Assert.Equal("7", new CultureSetting().AcceptedSoftwareTermsVersion);
+            }
+            finally
+            {
+                File.Delete(SettingsFile);
+            }
+        }
+
+        // Settings, proxy: stored proxy credentials that the licence service does not confirm are dropped.
+        [Fact]
+        public void ProxyCredentialsTheLicenceServiceCannotConfirmAreDropped()
+        {
+            CredentialUtility.SetCredentials("SMProxyCredentials", "user", "secret", CredentialManagement.PersistanceType.LocalComputer);
+
+            Assert.False(CommonMethods.ValidateStoredCredentials());
+            Assert.Equal(string.Empty, CredentialUtility.GetCredential("SMProxyCredentials").Username);
+        }
+
+        private static string SettingsFile => Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "CultureSettings.xml");
 
         private static void Write(Stream stream, byte[] data)
         {

@@ -185,11 +185,10 @@ namespace Evvedor.Ui.CultureSettings
         {
             get
             {
-                // DoubleBackSlashOperator holds a single backslash, so this gives
                 // <LocalApplicationData>\CultureSettings.xml, one file per Windows user.
-                return Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
-                       + SamConstants.DoubleBackSlashOperator +
-                       SamConstants.CultureSettingsFileName;
+                // Path.Combine gives the same path on Windows, and a usable one under Mono.
+                return Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData),
+                       SamConstants.CultureSettingsFileName);
             }
         }
 

@@ -6,9 +6,6 @@ namespace Evvedor.Ui.Events
     {
         public SwmEventArgs(string eventName)
         {
-            this.EventName = eventName;
         }
-
-        public string EventName { get; }
     }
 }

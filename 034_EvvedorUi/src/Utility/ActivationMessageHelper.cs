@@ -232,7 +232,7 @@ namespace Evvedor.Ui.Utility
 
         private void MultipleActivationForInvalidFileSelectionMsg()
         {
-            MessageForInvalidFileSelectionDialog activationMessageDlg = new MessageForInvalidFileSelectionDialog(Resource.SAM_WindowTitleForActivationError, this.responseMessageDictionary);
+            ActivationMessageDialog activationMessageDlg = new ActivationMessageDialog(Resource.SAM_WindowTitleForActivationError, this.responseMessageDictionary);
             activationMessageDlg.ShowMessage();
         }
 

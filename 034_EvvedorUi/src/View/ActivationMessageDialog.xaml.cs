@@ -6,7 +6,7 @@ using Evvedor.Ui.ViewModel;
 namespace Evvedor.Ui.View
 {
     /// <summary>
-    /// Lists the outcome of each licence of a multiple activation.
+    /// Lists the outcome of each licence of a multiple activation, or the selected activation files that could not be used.
     /// </summary>
     public partial class ActivationMessageDialog : Window
     {

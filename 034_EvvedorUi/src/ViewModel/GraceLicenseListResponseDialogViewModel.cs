@@ -16,16 +16,10 @@ namespace Evvedor.Ui.ViewModel
         public GraceLicenseListResponseDialogViewModel(ObservableCollection<FeatureInventory> featureInventories, IDictionary<string, StackableQuantity> cacheData)
         {
             this.FeatureInventories = featureInventories;
-            this.CacheData = cacheData;
             this.CloseDialogCommand = new BaseCommand(this.CloseDialog);
         }
 
         public ObservableCollection<FeatureInventory> FeatureInventories { get; }
-
-        /// <summary>
-        /// The licensed quantities of the stackable features before the grace period started.
-        /// </summary>
-        public IDictionary<string, StackableQuantity> CacheData { get; }
 
         public Action CloseDialogBox { get; set; }
 

@@ -717,7 +717,7 @@ namespace Evvedor.Ui.ViewModel
             try
             {
                 var connectionStatus = licensingManager.GetConnectionStatus(UserProfile.ProxyCredential);
-                if (connectionStatus.ConnectionStatus != 1)
+                if (connectionStatus.ConnectionStatus != (int)ApiConstants.ClientRequestStatus.Success)
                 {
                     requireCredential = true;
                 }
