@@ -652,7 +652,7 @@ Partial Public Class CAF_Abstract
             If Not nodeNames Is Nothing Then
                 If nodeNames.HasChildNodes Then
                     For Each elemObject In nodeNames.ChildNodes
-                        pId_Value = elemObject.Attributes.Item("id").Value
+                        pId_Value = elemObject.Attributes.ItemOf("id").Value
                         If pId_Value = "2390" Then
                             mstrSystemName = elemObject.ChildNodes(0).InnerText
                             Exit For

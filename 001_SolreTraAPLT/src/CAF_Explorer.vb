@@ -298,7 +298,7 @@ Public Class CAF_Explorer
                         ' objectid is only overwritten on the ObjectRef path, never when the
                         ' object was found through AttributeName.
                         If SetObjectIDAttribute = True Then
-                            objects.Attributes.Item("objectid").Value = ObjectValue
+                            objects.Attributes.ItemOf("objectid").Value = ObjectValue
                         End If
 
                     End If

@@ -797,7 +797,7 @@ Public Class ClsControllerInfo
                 If ModelEnum > 0 Then
                     ' This runs after the loop because ModelEnum is known only once position 3 has
                     ' been read. A ModelEnum of 0 means no model name.
-                    ModelName = GetDeviceModelName(CInt(ModelEnum))
+                    ModelName = ClsEnum.GetDeviceModelName(CInt(ModelEnum))
                 Else
                     ModelName = String.Empty
                 End If
@@ -805,7 +805,7 @@ Public Class ClsControllerInfo
                 '' GET SYSTEM STATUS DESCRIPTION IF AVAILABLE
                 If JALBERIOSystemStatus > 0 Then
                     ' A status of 0 gets no description lookup.
-                    JALBERIOSystemStatusDescription = GetJALBERIOSystemStatusDescription(JALBERIOSystemStatus)
+                    JALBERIOSystemStatusDescription = ClsEnum.GetJALBERIOSystemStatusDescription(JALBERIOSystemStatus)
                 Else
                     JALBERIOSystemStatusDescription = String.Empty
                 End If

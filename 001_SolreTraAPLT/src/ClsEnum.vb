@@ -24,7 +24,7 @@ Public Class ClsEnum
     ''' One instance serves every ClsEnum call. The path is fixed, so all lookups read the same
     ''' en-US dictionary file.
     ''' </summary>
-    Friend Shared m_MSEA_Dictionary As New DataTypes.MSEADictionaryXML("C:\ProgramData\SolreTra\APLT\ProgramData\MSEADictionary\MSEADictionary_en_US.xml")
+    Friend Shared m_MSEA_Dictionary As New SolreTra.MSEADictionaryXML(DICTIONARY_FILENAME)
 
     ' THIS ENUM MAY NEED AN UPDATE IF THE DEVICE STATUS ENUM AND THE BACKGROUND DOWNLOAD STATUS 
     ' ENUMS IS CHANGED. DEVICE STATUS ENUM SET ID 498, SELECTOR DEVICE STATUS ENUM SETID 556

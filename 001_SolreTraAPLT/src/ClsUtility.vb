@@ -266,9 +266,9 @@ Public Class ClsUtility
                 value = listElement.ChildNodes(0).InnerText
                 ' With an id attribute the result is "id:text"; for example, id 8 and text
                 ' "AI-1" give "8:AI-1". Without one it is the text alone.
-                If listElement.ChildNodes(0).Attributes.Item("id") IsNot Nothing Then
+                If listElement.ChildNodes(0).Attributes.ItemOf("id") IsNot Nothing Then
                     name = listElement.ChildNodes(0).InnerText
-                    id = listElement.ChildNodes(0).Attributes.Item("id").Value
+                    id = listElement.ChildNodes(0).Attributes.ItemOf("id").Value
                     value = id & ":" & name
                 End If
             End If

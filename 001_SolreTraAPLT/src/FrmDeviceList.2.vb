@@ -108,9 +108,9 @@ Partial Public Class FrmDeviceList
             ' count. An index out of range throws and is passed to ErrHnd, and the lines after it
             ' do not run.
             TscIncludeFirmware.SelectedIndex = pInitSettings.IncludeFirmware
-            ' The button is checked only for the NonAdaptive preference. Every other preference
+            ' The button is checked only for the never-multicast preference (0). Every other preference
             ' leaves it unchecked.
-            tsbNeverMulticast.Checked = pInitSettings.TransferPreference = TransferPreference.NonAdaptive
+            tsbNeverMulticast.Checked = pInitSettings.TransferPreference = 0
 
             'init device list
             p_DeviceList.Clear()

@@ -266,7 +266,7 @@ Partial Public Class FrmMain
                                                             myOperation = pobjControllerInfo.LoadOperation.FindByID(2)
                                                             If myOperation IsNot Nothing Then
                                                                 If myOperation.IsRequired AndAlso myOperation.oSelected Then
-                                                                    pobjControllerInfo.OperationType = OperationType.APPLICATION_LOADING
+                                                                    pobjControllerInfo.OperationType = SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.APPLICATION_LOADING
                                                                     pobjControllerInfo.MultiDowloading = True
                                                                     ' pobjControllerInfo is refilled by
                                                                     ' UpdateFromDatarow for every row, so the batch list
@@ -280,7 +280,7 @@ Partial Public Class FrmMain
                                                             End If
                                                         End If
                                                     Else
-                                                        pobjControllerInfo.OperationType = OperationType.BACNET_UPLOAD
+                                                        pobjControllerInfo.OperationType = SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.BACNET_UPLOAD
                                                         pobjControllerInfo.MultiDowloading = True
                                                         p_controllersInfo.Add(pobjControllerInfo.ShallowCopy)
 
@@ -288,7 +288,7 @@ Partial Public Class FrmMain
                                                         .DownloadStartTime = Date.Now
                                                     End If
                                                 Else
-                                                    pobjControllerInfo.OperationType = OperationType.Info
+                                                    pobjControllerInfo.OperationType = SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.Info
                                                     pobjControllerInfo.MultiDowloading = True
                                                     p_controllersInfo.Add(pobjControllerInfo.ShallowCopy)
 

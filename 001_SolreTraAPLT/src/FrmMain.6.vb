@@ -577,8 +577,8 @@ Partial Public Class FrmMain
                         Dim operationScanComplete As Boolean = False
 
                         If Not operationScanComplete Then
-                            loadOperationToScan = OperationType.Binary
-                            Dim dtRowOperation_Binary As DataSet_Info.dtOperationRow = pobjControllerInfo.LoadOperation.FindByID(OperationType.Binary)
+                            loadOperationToScan = SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.Binary
+                            Dim dtRowOperation_Binary As DataSet_Info.dtOperationRow = pobjControllerInfo.LoadOperation.FindByID(SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.Binary)
                             If ((dtRowOperation_Binary IsNot Nothing) AndAlso (dtRowOperation_Binary.IsRequired = True) AndAlso (dtRowOperation_Binary.oSelected = True)) Then
                                 pobjControllerInfo.OperationType = loadOperationToScan
                                 Call DownloadOperation(pobjControllerInfo)
@@ -591,8 +591,8 @@ Partial Public Class FrmMain
 
 
                         If Not operationScanComplete Then
-                            loadOperationToScan = OperationType.Logic
-                            Dim dtRowOperation_Logic As DataSet_Info.dtOperationRow = pobjControllerInfo.LoadOperation.FindByID(OperationType.Logic)
+                            loadOperationToScan = SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.Logic
+                            Dim dtRowOperation_Logic As DataSet_Info.dtOperationRow = pobjControllerInfo.LoadOperation.FindByID(SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.Logic)
                             If ((dtRowOperation_Logic IsNot Nothing) AndAlso (dtRowOperation_Logic.IsRequired = True) AndAlso (dtRowOperation_Logic.oSelected = True)) Then
                                 pobjControllerInfo.OperationType = loadOperationToScan
                                 Call DownloadOperation(pobjControllerInfo)
@@ -603,16 +603,16 @@ Partial Public Class FrmMain
 
 
                         If Not operationScanComplete Then
-                            loadOperationToScan = OperationType.Attribute
-                            Dim dtRowOperation_Attribute As DataSet_Info.dtOperationRow = pobjControllerInfo.LoadOperation.FindByID(OperationType.Attribute)
+                            loadOperationToScan = SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.Attribute
+                            Dim dtRowOperation_Attribute As DataSet_Info.dtOperationRow = pobjControllerInfo.LoadOperation.FindByID(SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.Attribute)
                             If ((dtRowOperation_Attribute IsNot Nothing) AndAlso (dtRowOperation_Attribute.IsRequired = True) AndAlso (dtRowOperation_Attribute.oSelected = True)) Then
                                 ' The Attribute operation maps to ObjectProperty when transferring
                                 ' to the computer.
                                 Select Case p_ToolMode
                                     Case EnuToolMode.TransferToDevice
-                                        pobjControllerInfo.OperationType = OperationType.Attribute
+                                        pobjControllerInfo.OperationType = SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.Attribute
                                     Case EnuToolMode.TransferToComputer
-                                        pobjControllerInfo.OperationType = OperationType.ObjectProperty
+                                        pobjControllerInfo.OperationType = SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.ObjectProperty
                                 End Select
 
                                 Call DownloadOperation(pobjControllerInfo)

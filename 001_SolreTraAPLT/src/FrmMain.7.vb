@@ -580,7 +580,7 @@ Partial Public Class FrmMain
 
     End Sub
     Private Sub MnuTestCheckSpecialChars_Click(sender As Object, e As EventArgs) Handles mnuTestCheckSpecialChars.Click
-        Dim MSEADic As New MSEADictionaryXML("C:\ProgramData\SolreTra\APLT\ProgramData\MSEADictionary\MSEADictionary_en_US.xml")
+        Dim MSEADic As New MSEADictionaryXML(DICTIONARY_FILENAME)
         Dim msea = MSEADic.GetMSEAStringFromDictionary("425", "198")
         MsgBox(msea)
     End Sub

@@ -252,44 +252,44 @@ Partial Public Class FrmMain
 
                             ' The first argument is the slot: 0 boot, 1 main, 2 application, 3
                             ' extension, 4 radio.
-                            If devPlan.FilePlans.ContainsKey(FileOid.Boot) Then
-                                Dim objFilePlan As DevicePlanFile = devPlan.FilePlans(FileOid.Boot)
+                            If devPlan.FilePlans.ContainsKey(FileOid.BootCode) Then
+                                Dim objFilePlan As DevicePlanFile = devPlan.FilePlans(FileOid.BootCode)
                                 If objFilePlan.Scheduled Then
                                     p_drDeviceList.ForceBootDownload = True
                                     p_drDeviceList.BootDownloadLocked = True
                                     pobjControllerInfo.InserUpdateLoadOperationDT(0, pobjControllerInfo.BootCodeVersion, "Not Started", EnuOperationType.DownloadBootCode, True)
                                 End If
                             End If
-                            If devPlan.FilePlans.ContainsKey(FileOid.Main) Then
-                                Dim objFilePlan As DevicePlanFile = devPlan.FilePlans(FileOid.Main)
+                            If devPlan.FilePlans.ContainsKey(FileOid.MainCode) Then
+                                Dim objFilePlan As DevicePlanFile = devPlan.FilePlans(FileOid.MainCode)
                                 If objFilePlan.Scheduled Then
                                     p_drDeviceList.ForceMainDownload = True
                                     p_drDeviceList.MainDownloadLocked = True
                                     pobjControllerInfo.InserUpdateLoadOperationDT(1, pobjControllerInfo.FirmwareVersion, "Not Started", EnuOperationType.DownloadMainCode, True)
                                 End If
                             End If
-                            If devPlan.FilePlans.ContainsKey(FileOid.Application) Then
-                                Dim objFilePlan As DevicePlanFile = devPlan.FilePlans(FileOid.Application)
+                            If devPlan.FilePlans.ContainsKey(FileOid.Moi) Then
+                                Dim objFilePlan As DevicePlanFile = devPlan.FilePlans(FileOid.Moi)
                                 If objFilePlan.Scheduled Then
                                     pobjControllerInfo.InserUpdateLoadOperationDT(2, p_CAFVersion, "Not Started", EnuOperationType.DownloadApplication, True)
                                 End If
                             End If
                             ' Application and ApplicationX both use slot 2 with identical
                             ' arguments.
-                            If devPlan.FilePlans.ContainsKey(FileOid.ApplicationX) Then
-                                Dim objFilePlan As DevicePlanFile = devPlan.FilePlans(FileOid.ApplicationX)
+                            If devPlan.FilePlans.ContainsKey(FileOid.Mao) Then
+                                Dim objFilePlan As DevicePlanFile = devPlan.FilePlans(FileOid.Mao)
                                 If objFilePlan.Scheduled Then
                                     pobjControllerInfo.InserUpdateLoadOperationDT(2, p_CAFVersion, "Not Started", EnuOperationType.DownloadApplication, True)
                                 End If
                             End If
-                            If devPlan.FilePlans.ContainsKey(FileOid.Extension1) Then
-                                Dim objFilePlan As DevicePlanFile = devPlan.FilePlans(FileOid.Extension1)
+                            If devPlan.FilePlans.ContainsKey(FileOid.RemotePackage) Then
+                                Dim objFilePlan As DevicePlanFile = devPlan.FilePlans(FileOid.RemotePackage)
                                 If objFilePlan.Scheduled Then
                                     pobjControllerInfo.InserUpdateLoadOperationDT(3, p_CAFVersion, "Not Started", EnuOperationType.DownloadRemotePackage, True)
                                 End If
                             End If
-                            If devPlan.FilePlans.ContainsKey(FileOid.Radio) Then
-                                Dim objFilePlan As DevicePlanFile = devPlan.FilePlans(FileOid.Radio)
+                            If devPlan.FilePlans.ContainsKey(FileOid.RadioCode) Then
+                                Dim objFilePlan As DevicePlanFile = devPlan.FilePlans(FileOid.RadioCode)
                                 If objFilePlan.Scheduled Then
                                     pobjControllerInfo.InserUpdateLoadOperationDT(4, p_CAFVersion, "Not Started", EnuOperationType.DownloadRadioCode, True)
                                 End If

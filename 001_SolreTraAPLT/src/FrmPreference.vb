@@ -218,7 +218,7 @@ Public Class FrmPreference
                     .IncludeFirmware = CmbIncludeFirmware.SelectedIndex
                     .TransferPreference = If(ChkNeverMulticast.Checked, 0, 2)
 
-                    .MaxNumbParallelDownload = GetUSht(nudMaxNumbParallelDownload.Value, 0, 0)
+                    .MaxNumbParallelDownload = GetUSht(nudMaxNumbParallelDownload.Value, 0US, 0US)
 
                     'Column Selection Panel
                     .ActivateAfterTransferColumnShow = chkActivateAfterTransferShow.Checked
@@ -230,7 +230,7 @@ Public Class FrmPreference
                     'Advanced Panel
                     .DeleteTmpCafFiles = ChkDeleteTmpCafFiles.Checked
 
-                    .MaxNumberOfAttempts = GetUSht(NudMaxNumberOfAttempts.Value, 0, 0)
+                    .MaxNumberOfAttempts = GetUSht(NudMaxNumberOfAttempts.Value, 0US, 0US)
 
                 End With
             End If

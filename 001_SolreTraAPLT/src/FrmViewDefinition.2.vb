@@ -5,7 +5,6 @@ Imports JALBERIO.tools.garveVex.Objects
 Partial Public Class FrmViewDefinition
     Inherits System.Windows.Forms.Form
 
-    Friend Property IsViewDefinitionChanged As Boolean = False
     Friend Sub New()
         MyBase.New()
         Try
@@ -121,6 +120,7 @@ Partial Public Class FrmViewDefinition
 
             InitGridView(dgvView)
             InitGridView(dgvViewCol)
+            LoadObjectASttributeDT()
 
             ' Each dirty flag is cleared before its save button is updated, and each edit-mode
             ' flag before its mode is applied, because the flag value is what gets passed in.

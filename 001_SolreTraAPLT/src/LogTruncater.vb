@@ -12,7 +12,7 @@ Public Class LogTruncater
     Private Latch As Boolean = True
     Private OpenedStream As Stream
 
-    Public Overrides Function OnFileOpened(underlyingStream As Stream, encoding As Encoding) As Stream
+    Public Overrides Function OnFileOpened(path As String, underlyingStream As Stream, encoding As Encoding) As Stream
         OpenedStream = underlyingStream
         ' The latch limits truncation to the first open. Later reopens keep their contents.
         If Latch Then
@@ -20,7 +20,7 @@ Public Class LogTruncater
             Latch = False
         End If
 
-        Return MyBase.OnFileOpened(underlyingStream, encoding)
+        Return MyBase.OnFileOpened(path, underlyingStream, encoding)
     End Function
 
     Public Sub Truncate()

@@ -7,7 +7,7 @@ Imports SolreTra.Tools.Garvevex.Constants
 
 Module ModCAFApi
 #Region "Const"
-    Const BUNDLES_PATH = "C:\ProgramData\SolreTra\APLT\ProgramData\Bundles"
+    ReadOnly BUNDLES_PATH As String = IO.Path.Combine(APP_DATA_FOLDER, "Bundles")
 #End Region
 
 #Region "Friend Variables"

@@ -97,7 +97,7 @@ Friend Module ModExcel_xlsx
           Dim currentiColumnIndex As Integer = 0
 
           'if row index != expected, create rows 'til index is reached
-          If (currentiRowIndex + 1) = row.RowIndex Then
+          If (currentiRowIndex + 1) = row.RowIndex.Value Then
 
             Dim cell As Cell = row.GetFirstChild(Of Cell)()
 

@@ -987,7 +987,7 @@ Module ModMain
     Private Function GetConfigParams(Filename As String) As String()
 
         ' Read the parameters from the configuration file.
-        Dim data() As String = IO.File.ReadAllLines(Filename)
+        Dim data() As String = System.IO.File.ReadAllLines(Filename)
         Dim params As New List(Of String)(data.Count)
 
         Try
@@ -2352,7 +2352,7 @@ Module ModMain
 
             If result Then
                 Dim rtfName As String = pGlobalInfo.AppPath & "\ReleaseHistory.rtf"
-                If IO.File.Exists(rtfName) Then
+                If System.IO.File.Exists(rtfName) Then
                     Dim relHist As New FrmReleaseHistory
                     If Not relHist Is Nothing Then
                         relHist.ShowDialog()
@@ -2497,7 +2497,7 @@ Module ModMain
                     End If
                 Next
 
-                If IO.File.Exists(filename) Then Kill(filename)
+                If System.IO.File.Exists(filename) Then Kill(filename)
                 dsExportData.WriteXml(filename)
 
                 tViews.Clear()
@@ -2527,7 +2527,7 @@ Module ModMain
 
                 Dim dsImportData As New RefData_DS
 
-                If IO.File.Exists(filename) Then
+                If System.IO.File.Exists(filename) Then
 
                     Dim isValid As Boolean = False
                     Dim xmlDoc As New XmlDocument
@@ -2659,7 +2659,7 @@ Module ModMain
         Dim res As Integer = -99
         Try
 
-            If IO.File.Exists(filename) Then
+            If System.IO.File.Exists(filename) Then
 
                 Dim CCTAttribTemplateXMLDoc As New XmlDocument
                 CCTAttribTemplateXMLDoc.XmlResolver = Nothing

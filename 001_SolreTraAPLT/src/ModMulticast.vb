@@ -193,7 +193,7 @@ Module ModMulticast
       ' Create a Command Engine Soap Adapter to execute Soap commands on a Command Engine servers
       Await ResetConnection_Async().ConfigureAwait(False)
       If Not p_IsHTTP Then
-        p_SoapAdapter = New GarvevexSoapAdapter(logFactory.CreateLogger(Of GarvevexSoapAdapter), New Garvevex.Components.Soap.SoapClient(New HttpClient(_HttpClientHandler), logFactory.CreateLogger(Of Garvevex.Components.Soap.SoapClient)))
+        p_SoapAdapter = New GarvevexSoapAdapter(logFactory.CreateLogger(Of GarvevexSoapAdapter), New Global.Garvevex.Components.Soap.SoapClient(New HttpClient(_HttpClientHandler), logFactory.CreateLogger(Of Global.Garvevex.Components.Soap.SoapClient)))
         ' NetworkCredential.Password gives p_Password as the plain string that Login takes.
         Dim autoLogoutSoapContext As AutoLogoutSoapContext = Await p_SoapAdapter.Login(GarvevexSoapAdapter.CreateHttpsWebServicePrefix(p_Host), p_UserName, New System.Net.NetworkCredential("", p_Password).Password, CancelToken)
         p_SoapAdapter.UseDefaultContext(autoLogoutSoapContext)
@@ -201,7 +201,7 @@ Module ModMulticast
         '
       Else
         '
-        p_SoapAdapter = New LegacyGarvevexSoapAdapter(logFactory.CreateLogger(Of GarvevexSoapAdapter), New Garvevex.Components.Soap.SoapClient(New HttpClient(_HttpClientHandler), logFactory.CreateLogger(Of Garvevex.Components.Soap.SoapClient)))
+        p_SoapAdapter = New LegacyGarvevexSoapAdapter(logFactory.CreateLogger(Of GarvevexSoapAdapter), New Global.Garvevex.Components.Soap.SoapClient(New HttpClient(_HttpClientHandler), logFactory.CreateLogger(Of Global.Garvevex.Components.Soap.SoapClient)))
         Dim autoLogoutSoapContext As AutoLogoutSoapContext = Await p_SoapAdapter.Login(LegacyGarvevexSoapAdapter.CreateHttpWebServicePrefix(p_Host), p_UserName, New System.Net.NetworkCredential("", p_Password).Password, CancelToken)
         p_SoapAdapter.UseDefaultContext(autoLogoutSoapContext)
         p_Bus = New SolreTra.Tools.Switchboard.Bus(p_SoapAdapter, logFactory)
@@ -335,7 +335,7 @@ Module ModMulticast
   ''' </summary>
   Friend Async Function DiscoverControllerList_Async() As Task
     Try
-      pdiscoveryStatus = DiscoveryStatus.InProgress
+      pdiscoveryStatus = SolreTra.Garvevex.DataAccess.Synchronization.Common.DiscoveryStatus.InProgress
       pdiscoveryStatusDescr = "Discovery in progress"
       pstrStatusLabel = pdiscoveryStatusDescr
 
@@ -431,7 +431,7 @@ Module ModMulticast
                   .DisplayName = discoveredController.DisplayName
                   .DeviceBACoid = discoveredController.BACoid.ToString()
                   .Instancenumber = discoveredController.BACnetInstanceNumber
-                  .ControllerNumber = GetUInt(discoveredController.ControllerNumber, 0, 0)
+                  .ControllerNumber = GetUInt(discoveredController.ControllerNumber, 0UI, 0UI)
                   .DHCPenabled = GetBln(discoveredController.DhcpEnabled, False, False)
                   .ComputerName = discoveredController.ComputerName
                   .IPAddress = GetStr(discoveredController.IpAddress, "", "")
@@ -596,13 +596,13 @@ Module ModMulticast
   End Sub
 
   Private Function GetFilePreference(value As Integer) As FilePreference
-    Dim filePref As FilePreference = FilePreference.Include
+    Dim filePref As FilePreference = FilePreference.Always
     Try
       ' Converting an Integer to an enum accepts any value, so a number outside the FilePreference
       ' members is passed on unchanged.
       filePref = CType(value, FilePreference)
     Catch ex As Exception
-      filePref = FilePreference.Exclude
+      filePref = FilePreference.Never
       ErrHnd(Reflection.MethodBase.GetCurrentMethod().ReflectedType.FullName, Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, False)
     End Try
     Return filePref
@@ -620,7 +620,7 @@ Module ModMulticast
         ' close when they end. An archive with no entries throws at Entries(0), and nothing is
         ' added.
         If (cafFilename.EndsWith(".caf", StringComparison.InvariantCultureIgnoreCase)) Then
-          Using archive As New IO.Compression.ZipArchive(inStream, IO.Compression.ZipArchiveMode.Read)
+          Using archive As New System.IO.Compression.ZipArchive(inStream, System.IO.Compression.ZipArchiveMode.Read)
             Dim entry = archive.Entries(0)
             Using entryStream = entry.Open()
               fromInfo = New Caf(entryStream, p_PackageManager)
@@ -726,7 +726,7 @@ Module ModMulticast
       If (IsValidIPAddress(ipString)) Then
         ' Set array the value
         Dim parts As String() = Split(ipString, ".")
-        Dim newArray As New SolreTra.Tools.Garvevex.DataTypes.Array(DataType.UnsignedByte)
+        Dim newArray As New SolreTra.Tools.Garvevex.DataTypes.Array(SolreTra.Tools.Garvevex.DataTypes.DataType.UnsignedByte)
         resultArray = newArray.Add(New UnsignedByte(CByte(parts(0)))).Add(New UnsignedByte(CByte(parts(1)))).Add(New UnsignedByte(CByte(parts(2)))).Add(New UnsignedByte(CByte(parts(3))))
       End If
     Catch ex As Exception
@@ -747,7 +747,7 @@ Module ModMulticast
         ' are set to 10 whatever the user chose.
         Dim loadPlannerSetting As LoadPlannerOptions = New LoadPlannerOptions() With {.IncludeFirmwareImages = GetFilePreference(p_IncludeFirmware),
                 .TransferPreference = GetTransferPreference(p_TransferPreference),
-                .IncludeWirelessFirmwareImages = FilePreference.Exclude,
+                .IncludeWirelessFirmwareImages = FilePreference.Never,
                 .MulticastMstpManagerBackgroundDeviceLimitOverride = 10,
                 .MulticastMstpSubordinateBackgroundDeviceLimitOverride = 10
         }
@@ -878,7 +878,7 @@ Module ModMulticast
               If (IsNumeric(getdeviceinforesp.SystemStatus)) Then
                 ' Since the ControllerInformation class does not handle correctly the ConditionDetailState (ProtocolPointConfig),
                 ' chnage the system status to avoid Conversion error is cInt() is larger the vbInteger.
-                pobjControllerInfo.JALBERIOSystemStatus = GetUSht(CType(getdeviceinforesp.SystemStatus, Long?), 0, 0)
+                pobjControllerInfo.JALBERIOSystemStatus = GetUSht(CType(getdeviceinforesp.SystemStatus, Long?), 0US, 0US)
                 pobjControllerInfo.JALBERIOSystemStatusDescription = ClsEnum.GetJALBERIOSystemStatusDescription(GetInt(CType(getdeviceinforesp.SystemStatus, Long?), 0, 0))
               End If
 

@@ -5,9 +5,10 @@ Friend Module ModPublicConst
     Friend Const APP_NAME As String = "APLT"
     Friend Const APP_DESCRIPTION As String = "Application Parameters Loading Tool"
     Friend Const APP_GUID As String = "0550BB5D-DF4F-4FC3-ACF8-434144D47042"
-    Friend Const CONFIGURATION_FILE As String = "C:\ProgramData\SolreTra\APLT\ProgramData\ApplicationConfiguration.properties"
-    Friend Const APP_REFDATA_FILE As String = "C:\ProgramData\SolreTra\APLT\ProgramData\RefData.xml"
-    Friend Const DICTIONARY_FILENAME As String = "C:\ProgramData\SolreTra\APLT\ProgramData\MSEADictionary\MSEADictionary_en_US.xml"
+    Friend ReadOnly APP_DATA_FOLDER As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "SolreTra", "APLT", "ProgramData")
+    Friend ReadOnly CONFIGURATION_FILE As String = IO.Path.Combine(APP_DATA_FOLDER, "ApplicationConfiguration.properties")
+    Friend ReadOnly APP_REFDATA_FILE As String = IO.Path.Combine(APP_DATA_FOLDER, "RefData.xml")
+    Friend ReadOnly DICTIONARY_FILENAME As String = IO.Path.Combine(APP_DATA_FOLDER, "MSEADictionary", "MSEADictionary_en_US.xml")
     Friend Const ALSO_CHECK_CCT_LICENSE As Boolean = False
 
 #Region "Startup form constants"

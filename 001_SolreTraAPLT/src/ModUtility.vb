@@ -2826,7 +2826,7 @@ Module ModUtility
     ''' Reads the text of child ChildNodeIndex's own child ChildChildNodeIndex; any missing level
     ''' yields "".
     ''' </summary>
-    Friend Function GetChildChildNodeInnerText(ByRef Node As XmlNode, ByVal ChildNodeIndex As Integer, ByVal ChildChildNodeIndex As Integer) As String
+    Friend Function GetChildChildNodeInnerText(ByRef Node As XmlNode, ByVal ChildNodeIndex As Integer, Optional ByVal ChildChildNodeIndex As Integer = 0) As String
         Dim ChildNode As XmlNode = ModUtility.GetChildNode(Node, ChildNodeIndex)
         Dim ChildChildNode As XmlNode = ModUtility.GetChildNode(ChildNode, ChildChildNodeIndex)
         Return ModUtility.GetNodeInnerText(ChildChildNode)

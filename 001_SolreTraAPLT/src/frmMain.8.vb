@@ -297,29 +297,29 @@ Partial Public Class FrmMain
         GetSupervisoryList()
     End Sub
 
-    Private Sub TxtHostName_handleInitText(sender As Object, e As EventArgs)
+    Private Sub TxtHostName_handleInitText(sender As Object, e As EventArgs) Handles cmbNxEPassthru_HostName.Enter
         Try
             ' This text must match the placeholder set in TxtNxEPassthru_HostName_TextChanged, or
             ' the placeholder is treated as a real host name.
-            If DirectCast(sender, System.Windows.Forms.TextBox).Text = "Enter Host Name or IP Address" Then
+            If DirectCast(sender, System.Windows.Forms.Control).Text = "Enter Host Name or IP Address" Then
                 ' Clear the text when the TextBox receives focus
-                DirectCast(sender, System.Windows.Forms.TextBox).Text = String.Empty
-                DirectCast(sender, System.Windows.Forms.TextBox).Font = New Font(DirectCast(sender, System.Windows.Forms.TextBox).Font.Name, DirectCast(sender, System.Windows.Forms.TextBox).Font.Size, FontStyle.Italic)
+                DirectCast(sender, System.Windows.Forms.Control).Text = String.Empty
+                DirectCast(sender, System.Windows.Forms.Control).Font = New Font(DirectCast(sender, System.Windows.Forms.Control).Font.Name, DirectCast(sender, System.Windows.Forms.Control).Font.Size, FontStyle.Italic)
             Else
-                DirectCast(sender, System.Windows.Forms.TextBox).Font = New Font(DirectCast(sender, System.Windows.Forms.TextBox).Font.Name, DirectCast(sender, System.Windows.Forms.TextBox).Font.Size, FontStyle.Regular)
+                DirectCast(sender, System.Windows.Forms.Control).Font = New Font(DirectCast(sender, System.Windows.Forms.Control).Font.Name, DirectCast(sender, System.Windows.Forms.Control).Font.Size, FontStyle.Regular)
             End If
         Catch ex As Exception
             ErrHnd(System.Reflection.MethodBase.GetCurrentMethod().ReflectedType.FullName, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, False)
         End Try
     End Sub
 
-    Private Sub TxtNxEPassthru_HostName_TextChanged(sender As Object, e As EventArgs)
+    Private Sub TxtNxEPassthru_HostName_TextChanged(sender As Object, e As EventArgs) Handles cmbNxEPassthru_HostName.TextChanged
         Try
-            If DirectCast(sender, System.Windows.Forms.TextBox).Text.Length = 0 Then
-                DirectCast(sender, System.Windows.Forms.TextBox).Font = New Font(DirectCast(sender, System.Windows.Forms.TextBox).Font.Name, DirectCast(sender, System.Windows.Forms.TextBox).Font.Size, FontStyle.Italic)
-                DirectCast(sender, System.Windows.Forms.TextBox).Text = "Enter Host Name or IP Address"
+            If DirectCast(sender, System.Windows.Forms.Control).Text.Length = 0 Then
+                DirectCast(sender, System.Windows.Forms.Control).Font = New Font(DirectCast(sender, System.Windows.Forms.Control).Font.Name, DirectCast(sender, System.Windows.Forms.Control).Font.Size, FontStyle.Italic)
+                DirectCast(sender, System.Windows.Forms.Control).Text = "Enter Host Name or IP Address"
             Else
-                DirectCast(sender, System.Windows.Forms.TextBox).Font = New Font(DirectCast(sender, System.Windows.Forms.TextBox).Font.Name, DirectCast(sender, System.Windows.Forms.TextBox).Font.Size, FontStyle.Regular)
+                DirectCast(sender, System.Windows.Forms.Control).Font = New Font(DirectCast(sender, System.Windows.Forms.Control).Font.Name, DirectCast(sender, System.Windows.Forms.Control).Font.Size, FontStyle.Regular)
             End If
 
         Catch ex As Exception

@@ -142,6 +142,13 @@ Public Module mCAF_XML
     Time_Value = 50
     Trend_Log = 20
     Trend_Log_Multiple_27 = 27 '2022-11-28
+    ' Names the CAF loading uses for the device and bus classes above
+    STE_NIO_I_NET_200_Device_Board_Model_S_NAE35_DIO_NIO_SSDIO_SAFU_SAOU_ = Dev_JCIIOModulesOnSABus
+    NIM_Device = Dev_RomutecIOModulesOnSABus
+    SA_Bus = Bus_FC_SA
+    RCM_Classic_Device = DevNet_RCM
+    Smart_Sensor = DevNet_Sens
+    Field_Application_Module = DevNet_VSD
   End Enum
 
   ''' <summary>
