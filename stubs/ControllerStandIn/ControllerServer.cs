@@ -16,6 +16,7 @@ using System.Security.Cryptography.X509Certificates;
 using System.Text;
 using System.Threading.Tasks;
 using System.Xml.Linq;
+using SolreTra.Tools.Garvevex.DataTypes.Serializers;
 
 namespace ControllerStandIn
 {
@@ -175,11 +176,16 @@ namespace ControllerStandIn
                         return Response(name, table.Command((string)operation.Element(Monitoring + "reference"), Request("commandRequest")));
                     case "GetNavView":
                         var reference = (string)operation.Element(Monitoring + "reference") ?? "";
-                        var nodes = (string)operation.Element(Monitoring + "recursiveDepth") == "0" && reference == ""
+                        var host = (string)operation.Element(Monitoring + "recursiveDepth") == "0" && reference == "";
+                        var nodes = host
                             ? table.Children("").Take(1)
                             : reference == "" ? table.Children("") : table.Children(table.Find(reference).Reference);
-                        return Response(name, nodes.Select(o => new XElement(Monitoring + "node", new XAttribute("type", o.Type), new XAttribute("reference", o.Reference),
-                            new XAttribute("classid", o.ClassId ?? ""), new XAttribute("itemName", o.Name ?? ""))));
+                        XElement Node(DeviceObject o, object children) => new XElement(XmlSerializingExtensions.CoreNamespace + "node", o.Type == null ? null : new XAttribute("type", o.Type),
+                            new XAttribute("reference", o.Reference), new XAttribute("classid", o.ClassId ?? "0"), new XAttribute("itemName", o.Name ?? ""), children);
+                        // A navView (Core, as 067 reads it) whose node is the one asked for, its children under it.
+                        var children = nodes.Select(o => Node(o, null)).ToList();
+                        return Response(name, new XElement(XmlSerializingExtensions.CoreNamespace + "navView", host ? children[0]
+                            : Node(reference == "" ? new DeviceObject { Reference = "", Type = "site" } : table.Find(reference), children)));
                 }
             }
             else if (Is(path, "DeviceServices/Device.asmx"))

@@ -86,9 +86,11 @@ namespace NativeMce
                 switch (id)
                 {
                     case 167:
-                        // Connect: parameter 5 names the trunk the devices are on.
+                        // Connect: parameter 5 names the trunk the devices are on; over BACnet/IP (parameter 1 = 3) the
+                        // network number of the router (parameter 10) does: network N is trunk N of the table.
                         var parameters = command.Descendants(Core + "data").Select(d => d.Elements().First()).ToList();
-                        trunk = parameters.Count > 4 ? ushort.Parse(parameters[4].Value) : (ushort)0;
+                        int at = parameters.Count > 9 && parameters[0].Value == "3" ? 9 : 4;
+                        trunk = parameters.Count > at ? ushort.Parse(parameters[at].Value) : (ushort)0;
                         connected = 1;
                         outXml = Status();
                         break;
@@ -131,26 +133,40 @@ namespace NativeMce
 
         /// <summary>
         /// The table's form of a field device reference "/$MSTP:trunk:address:class:instance": the
-        /// address is the MAC ("mac.router" keeps the MAC; "i.N" is the device whose object
-        /// identifier has instance N); a command goes to the device object (class 8, instance 4194303).
+        /// address is the MAC ("mac.router" keeps the MAC; "i.N" is the device of the connected trunk whose
+        /// object identifier has instance N); a command goes to the device object (class 8, instance 4194303).
         /// </summary>
         string Device(string reference, bool deviceObject)
         {
             string[] parts = reference == null ? new string[0] : reference.Split(':');
             int at = Array.IndexOf(parts, parts.FirstOrDefault(p => p.EndsWith("/$MSTP")));
+            // "/$MSTP:1:7" names the field device itself: its device object.
+            if (at >= 0 && parts.Length == at + 3)
+                return Device(reference + ":8:4194303", true);
             if (at < 0 || parts.Length < at + 5)
                 return reference;
             string address = parts[at + 2];
             if (address.StartsWith("i."))
             {
-                var device = table.Children(network).FirstOrDefault(o => o.Reference.Contains("/$MSTP:" + parts[at + 1] + ":")
+                // By instance the device is found on the connected trunk (over BACnet/IP: the router's network):
+                // the device object (MAC 0-255) whose object identifier has that instance.
+                var device = Enumerable.Range(0, 256).Select(m => Object(network + "/$MSTP:" + trunk + ":" + m + ":8:4194303")).FirstOrDefault(o => o != null
                     && o.Properties.TryGetValue(DeviceTable.ObjectIdentifier, out var id) && id.AsXml().Value == address.Substring(2));
                 if (device != null)
+                {
+                    parts[at + 1] = trunk.ToString();
                     address = device.Reference.Substring(device.Reference.IndexOf("/$MSTP:") + 7).Split(':')[1];
+                }
             }
             address = address.Split('.')[0];
             string head = string.Join(":", parts.Take(at + 2));
             return deviceObject ? head + ":" + address + ":8:4194303" : head + ":" + address + ":" + parts[at + 3] + ":" + parts[at + 4];
+        }
+
+        DeviceObject Object(string reference)
+        {
+            try { return table.Find(reference); }
+            catch (DeviceTableException) { return null; }
         }
 
         /// <summary>The network status: connected (1) or not (0), detail, trunk type, network number, MAC.</summary>

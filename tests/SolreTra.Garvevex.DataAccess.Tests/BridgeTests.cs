@@ -5,6 +5,8 @@ using System.IO.Compression;
 using System.Security.Cryptography;
 using System.Text;
 using System.Xml;
+using System.Xml.Linq;
+using ControllerStandIn;
 using SolreTra.Garvevex.DataAccess;
 using SolreTra.Garvevex.DataAccess.UIBridge;
 using Xunit;
@@ -154,6 +156,40 @@ namespace SolreTra.Garvevex.DataAccess.Tests
             Assert.Equal(new[] { "AHU-1", "4", "5", "8:1004" }, new[] { device[0].InnerText, device[2].InnerText, device[3].InnerText,
                 device[9].FirstChild.Attributes["id"].Value + ":" + device[9].InnerText });
             Assert.Equal("OK", f.Request(Blank(FunctionId.CancelDeviceDiscovery)).SelectSingleNode("/Response/StatusResult/@Name").Value);
+        }
+
+        /// <summary>BuildBACnetRouterConnectRequest: connection type 3, trunk 0, the router's network number 1 (parameter 10).</summary>
+        [Fact]
+        public void DiscoverBehindABACnetRouter()
+        {
+            Assert.Equal("1", Status(f.Request(Connect().Replace(Parameter(1, "<enum>0</enum>"), Parameter(1, "<enum>3</enum>")).Replace(
+                Parameter(5, "<unsignedShort>1</unsignedShort>"), Parameter(5, "<unsignedShort>0</unsignedShort>")).Replace(
+                Parameter(10, "<unsignedShort>0</unsignedShort>"), Parameter(10, "<unsignedShort>1</unsignedShort>")))));
+            Assert.Equal("OK", f.Request(Blank(FunctionId.StartDeviceDiscovery)).SelectSingleNode("/Response/StatusResult/@Name").Value);
+            var device = f.Request(Blank(FunctionId.GetDiscoveredDeviceList)).SelectSingleNode("/Response/command/parameters/parameter[4]/data/list/listElement[1]/list");
+            Assert.Equal("AHU-1", device.FirstChild.InnerText);
+            // Over BACnet/IP 001 addresses a device by its instance ("/$MSTP:0:i.N").
+            Assert.Equal("AHU-1", f.Request("<?xml version=\"1.0\"?><Request><Function Id=\"" + (ushort)FunctionId.GetAttribute + "\" Ref=\"{00000000-0000-0000-0000-000000000000}\">" +
+                "<item propertyList=\"77\" reference=\"/$MSTP:0:i.1004:8:4194303\" /></Function></Request>").SelectSingleNode("//property/data/string").InnerText);
+        }
+
+        /// <summary>NxE login (BuildGetSupervisorListRequest, then BuildGetSupervisorListNewRequest) against the controller stand-in over HTTP.</summary>
+        [Fact]
+        public void NxELoginListsSupervisorsAndTrunks()
+        {
+            f.Request("<?xml version=\"1.0\"?><Request><Function Id=\"" + (ushort)FunctionId.CloseCommsConnection + "\" Ref=\"00000000-0000-0000-0000-000000000000\"></Function></Request>");
+            const string S = "<string xmlns:ns1=\"http://www.w3.org/2001/XMLSchema-instance\">";
+            using (var server = new ControllerServer(DeviceTable.Load(XElement.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "devices.xml"))), 0))
+            {
+                var supervisors = f.Request("<?xml version=\"1.0\"?><Request Mode=\"1\" ><Function Id=\"" + (ushort)FunctionId.GetSupervisorList + "\" Ref=\"00000000-0000-0000-0000-000000000000\">" +
+                    S + "127.0.0.1</string>" + S + server.Port + "</string>" + S + "operator</string>" + S + "Stand-in#1</string>" +
+                    "<boolean xmlns:ns1=\"http://www.w3.org/2001/XMLSchema-instance\">true</boolean></Function></Request>");
+                Assert.Equal("SITE:NAE1", supervisors.SelectSingleNode("/Response/listof/list/listElement[1]").InnerText);
+                // ModMain.GetTrunkList: trunk number, type (195 or 343 kept), network number, name.
+                var trunk = f.Request("<?xml version=\"1.0\"?><Request><Function Id=\"" + (ushort)FunctionId.GetSupervisorListNew + "\" Ref=\"00000000-0000-0000-0000-000000000000\">" +
+                    S + "SITE:NAE1</string></Function></Request>").SelectSingleNode("/Response/listof/list/listElement[4]/listof/list").ChildNodes;
+                Assert.Equal(new[] { "1", "195", "FC Bus 1" }, new[] { trunk[0].InnerText, trunk[1].InnerText, trunk[3].InnerText });
+            }
         }
 
         [Fact]

@@ -41,7 +41,10 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
 
         internal UnprocessedXml GetSupervisorList(string host, string port, string userName, string password, Communication.LoginScheme scheme)
         {
-            return new UnprocessedXml(remote.GetSupervisorList(host, port, userName, password, GarvevexIII.Security.LoginScheme.Automatic));
+            // The client's flag (001: true = HTTP) comes as Local, false as Domain: the login goes to the port given in that scheme.
+            var uriScheme = scheme == Communication.LoginScheme.Local ? GarvevexIII.Security.LoginScheme.HTTP
+                : scheme == Communication.LoginScheme.Domain ? GarvevexIII.Security.LoginScheme.HTTPS : GarvevexIII.Security.LoginScheme.Automatic;
+            return new UnprocessedXml(remote.GetSupervisorList(host, port, userName, password, uriScheme));
         }
 
         internal UnprocessedXml GetSupervisorList()

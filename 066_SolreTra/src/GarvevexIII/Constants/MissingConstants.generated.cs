@@ -186,7 +186,7 @@ namespace SolreTra.GarvevexIII.Constants {
 		ATTR_OFFSET_DST = 3004,
 		ATTR_OFFSET_STD = 3005,
 		AT_NETWORK_ADDRESS = 3006,
-		AT_TRUNK_NUMBER = 3007,
+		AT_TRUNK_NUMBER = 549,
 		AggregationConvention = 3008,
 		AttrNone = 65535,
 		BACnetEnumNames = 3009,
