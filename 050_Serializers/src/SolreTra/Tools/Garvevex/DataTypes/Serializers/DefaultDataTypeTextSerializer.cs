@@ -99,7 +99,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes.Serializers
             // positions never shift.
             this.Builder.Append('.');
 
-            // Month, day and day of week use DateOctet.Any as their unknown marker rather than a
+            // Month, day and day of week use their Any member as the unknown marker rather than a
             // missing value, so they are compared to it instead of tested with HasValue.
             if (value.Month.Equals(Month.Any))
                 this.Builder.Append('*');
