@@ -228,6 +228,15 @@ Module ModMulticast
     End Try
   End Function
 
+  ''' <summary>
+  ''' The command engine's native DLL exists only on Windows: elsewhere the MCE stand-in answers
+  ''' from the devices of the data layer's devices.xml.
+  ''' </summary>
+  Private Function StandInMce() As IMceNativeMethods
+    Dim table = ControllerStandIn.DeviceTable.Load(XElement.Load(Path.Combine(Path.GetDirectoryName(CONFIGURATION_FILE), "DataAccess", "devices.xml")))
+    Return New MceStandIn.ManagedMceNativeMethods(table, table.Children("").Select(Function(o) o.Reference).FirstOrDefault())
+  End Function
+
   Friend Async Function ConnectViaBACnetRouter_Async() As Task
     Try
       pobjConnectionStatus.ConnectionStatusCode = ConnectionStatus.InProgress
@@ -246,6 +255,9 @@ Module ModMulticast
       ' Create a Command Engine Soap Adapter to execute Soap commands on a Command Engine server
       Await ResetConnection_Async().ConfigureAwait(False)
       ' Create a Command Engine Soap Adapter to execute Soap commands on a Command Engine server
+      If Environment.OSVersion.Platform <> PlatformID.Win32NT Then
+        p_CommandEngineAdapter = New GarvevexCommandEngineAdapter(StandInMce(), logFactory, System.Net.IPAddress.Parse(p_ConnectionParam.InterfaceAddress), UInt16.Parse(p_ConnectionParam.UDPPort.ToString()), System.Net.IPAddress.Parse(p_ConnectionParam.IPAddress), UInt16.Parse(p_ConnectionParam.NetworkNumber.ToString()))
+      Else
       p_CommandEngineAdapter = GarvevexCommandEngineAdapter.RoutedBACnetIP(
         logFactory,
         System.Net.IPAddress.Parse(p_ConnectionParam.InterfaceAddress),
@@ -253,6 +265,7 @@ Module ModMulticast
         System.Net.IPAddress.Parse(p_ConnectionParam.IPAddress),
         UInt16.Parse(p_ConnectionParam.NetworkNumber.ToString())
       )
+      End If
       Await p_CommandEngineAdapter.Validate(ModMulticast.CancelToken)
       p_Bus = New SolreTra.Tools.Switchboard.Bus(p_CommandEngineAdapter, logFactory)
 
@@ -303,11 +316,15 @@ Module ModMulticast
       ' Create a Command Engine Soap Adapter to execute Soap commands on a Command Engine server
       Await ResetConnection_Async().ConfigureAwait(False)
       ' Create a Command Engine Soap Adapter to execute Soap commands on a Command Engine server
+      If Environment.OSVersion.Platform <> PlatformID.Win32NT Then
+        p_CommandEngineAdapter = New GarvevexCommandEngineAdapter(StandInMce(), logFactory, System.Net.IPAddress.Parse(p_ConnectionParam.InterfaceAddress), UInt16.Parse(p_ConnectionParam.UDPPort.ToString()), Nothing, 0)
+      Else
       p_CommandEngineAdapter = GarvevexCommandEngineAdapter.DirectBACnetIP(
         logFactory,
         System.Net.IPAddress.Parse(p_ConnectionParam.InterfaceAddress),
         UInt16.Parse(p_ConnectionParam.UDPPort.ToString())
       )
+      End If
       Await p_CommandEngineAdapter.Connect(ModMulticast.CancelToken)
       p_Bus = New SolreTra.Tools.Switchboard.Bus(p_CommandEngineAdapter, logFactory)
 

@@ -1,0 +1,104 @@
+Imports System.IO
+Imports System.Threading
+Imports System.Windows.Forms
+Imports SolreTra.APLT
+Imports Xunit
+
+''' <summary>
+''' Runs the program's main window on its own UI thread, as a user starts it: on a private X
+''' display (Xvfb) when none is set, with the shipped ProgramData installed where the program
+''' reads it (CommonApplicationData).
+''' </summary>
+Public Class AppFixture
+    Implements IDisposable
+
+    Private ReadOnly xvfb As Process
+    Private ReadOnly uiThread As Thread
+    Private ReadOnly ready As New ManualResetEventSlim(False)
+    Public Main As FrmMain
+    Public StartError As Exception
+
+    Public Sub New()
+        If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then
+            Dim number As Integer = 90 + New Random().Next(800)
+            While File.Exists("/tmp/.X" & number & "-lock") : number += 1 : End While
+            xvfb = Process.Start(New ProcessStartInfo("Xvfb", ":" & number & " -screen 0 1400x900x24 -nolisten tcp") With {.UseShellExecute = False})
+            Environment.SetEnvironmentVariable("DISPLAY", ":" & number)
+            Dim waited As Integer = 0
+            While Not File.Exists("/tmp/.X11-unix/X" & number) AndAlso waited < 300 : Thread.Sleep(100) : waited += 1 : End While
+        End If
+        InstallProgramData()
+        uiThread = New Thread(Sub()
+                                  Try
+                                      Main = New FrmMain()
+                                      AddHandler Main.Shown, Sub() ready.Set()
+                                      Application.Run(Main)
+                                  Catch ex As Exception
+                                      StartError = ex
+                                      ready.Set()
+                                  End Try
+                              End Sub)
+        uiThread.SetApartmentState(ApartmentState.STA)
+        uiThread.IsBackground = True
+        uiThread.Start()
+        ready.Wait(TimeSpan.FromSeconds(60))
+        If Main Is Nothing Then Throw New InvalidOperationException("The main window did not start", StartError)
+    End Sub
+
+    Private Shared Sub InstallProgramData()
+        Dim target As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "SolreTra", "APLT", "ProgramData")
+        Dim source As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "..", "..", "001_SolreTraAPLT", "ProgramData"))
+        For Each file As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
+            Dim dest As String = Path.Combine(target, file.Substring(source.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(dest))
+            IO.File.Copy(file, dest, True)
+        Next
+    End Sub
+
+    ''' <summary>Runs an action on the UI thread.</summary>
+    Public Function Ui(Of T)(action As Func(Of T)) As T
+        Return CType(Main.Invoke(action), T)
+    End Function
+
+    Public Sub Ui(action As Action)
+        Main.Invoke(action)
+    End Sub
+
+    ''' <summary>Waits (at most the given seconds) until the condition, checked on the UI thread, holds.</summary>
+    Public Function WaitFor(condition As Func(Of Boolean), seconds As Integer) As Boolean
+        Dim limit As Date = Date.Now.AddSeconds(seconds)
+        While Date.Now < limit
+            If Ui(condition) Then Return True
+            Thread.Sleep(200)
+        End While
+        Return Ui(condition)
+    End Function
+
+    ''' <summary>A private member of the main window (the embedded device list, the host list editor).</summary>
+    Public Function Member(Of T)(name As String) As T
+        Return CType(GetType(FrmMain).GetProperty(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Main), T)
+    End Function
+
+    Public ReadOnly Property DeviceList As FrmDeviceList
+        Get
+            Return Member(Of FrmDeviceList)("MobjControllerList")
+        End Get
+    End Property
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            Ui(Sub()
+                   ModMain.p_ForceFormClose = True
+                   Main.Close()
+               End Sub)
+        Catch ex As Exception
+        End Try
+        uiThread.Join(TimeSpan.FromSeconds(10))
+        If xvfb IsNot Nothing AndAlso Not xvfb.HasExited Then xvfb.Kill()
+    End Sub
+End Class
+
+<CollectionDefinition("app")>
+Public Class AppCollection
+    Implements ICollectionFixture(Of AppFixture)
+End Class
