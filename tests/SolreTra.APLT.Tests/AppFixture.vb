@@ -43,6 +43,12 @@ Public Class AppFixture
         uiThread.Start()
         ready.Wait(TimeSpan.FromSeconds(60))
         If Main Is Nothing Then Throw New InvalidOperationException("The main window did not start", StartError)
+        ' The user closes the start's no-licence notice (the licence stand-in refuses).
+        Ui(Sub()
+               For Each notice As FrmNoLicense In Application.OpenForms.OfType(Of FrmNoLicense)().ToList()
+                   notice.Close()
+               Next
+           End Sub)
     End Sub
 
     Private Shared Sub InstallProgramData()

@@ -22,7 +22,7 @@ Public Class AttributeTests
                  f.Main.rabBluetooth.Checked = True
                  f.Main.btnNext.PerformClick()
              End Sub)
-        Assert.True(f.WaitFor(Function() ModMain.p_ConnectionStatus = 1 AndAlso f.Main.lblTitle.Text.EndsWith("Connected"), 60))
+        Assert.True(f.WaitFor(Function() ModMain.p_ConnectionStatus = 1 AndAlso f.Main.lblTitle.Text.EndsWith("Connected"), 60), f.Ui(Function() ModMain.p_ConnectionStatus & "|" & f.Main.ssStatusLabel.Text & "|" & String.Join(",", Application.OpenForms.Cast(Of Form).Select(Function(x) x.Text & ":" & x.Visible))))
         f.Ui(Sub() f.DeviceList.btnDiscovery.PerformClick())
         Assert.True(f.WaitFor(Function() f.DeviceList.btnDiscovery.Enabled AndAlso f.DeviceList.Utils_DS.DeviceList.Rows.Count >= 2, 180))
         Return f.Ui(Function()
@@ -34,15 +34,12 @@ Public Class AttributeTests
     End Function
 
     Private Sub Disconnect()
-        f.Ui(Sub()
-                 For i As Integer = 1 To 3
-                     If f.Main.ntabMain.SelectedTab IsNot f.Main.tpgStep0 Then
-                         f.Main.btnPrevious.Enabled = True
-                         f.Main.btnPrevious.PerformClick()
-                     End If
-                 Next
-             End Sub)
-        Assert.True(f.WaitFor(Function() ModMain.p_ConnectionStatus = 0, 30))
+        ' Back to step 0 one step at a time, as a user does: step 2 reads the controllers again first.
+        For i As Integer = 1 To 3
+            If f.WaitFor(Function() f.Main.ntabMain.SelectedTab Is f.Main.tpgStep0 OrElse f.Main.btnPrevious.Enabled, 60) AndAlso
+               f.Ui(Function() f.Main.ntabMain.SelectedTab IsNot f.Main.tpgStep0) Then f.Ui(Sub() f.Main.btnPrevious.PerformClick())
+        Next
+        Assert.True(f.WaitFor(Function() ModMain.p_ConnectionStatus = 0 AndAlso f.Main.btnNext.Enabled, 30))
     End Sub
 
     ''' <summary>A view (combo index 1 or 2) whose one column is a string property of the device object.</summary>
