@@ -373,6 +373,8 @@ Partial Public Class FrmMain
             ssStatusLabel.Text = pstrStatusLabel
             tmrRefreshUI.Enabled = True
             ShowWaitSignal(True)
+            ' Only the devices this discovery finds are listed (as after an update, FrmMain.9.vb).
+            ClearDiscoveredDevicesList()
             StartBackgroundWorker(bgwStartDeviceDiscoveryRequest)
         Catch ex As Exception
             ErrHnd(MethodBase.GetCurrentMethod().ReflectedType.FullName, MethodBase.GetCurrentMethod().Name, ex.Message, False)

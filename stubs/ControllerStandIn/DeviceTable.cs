@@ -46,7 +46,7 @@ namespace ControllerStandIn
         public const uint UnknownObject = 33055, UnknownProperty = 32, UnsupportedCommand = 45, InvalidCredentials = 0;
         // Property ids: BACnet ones and those the code reads by number.
         public const uint Description = 28, FirmwareRevision = 44, ModelName = 70, ObjectIdentifier = 75, ObjectName = 77,
-            SystemStatus = 847, BootVersion = 884, MacAddress = 2858, ControllerNumber = 6056;
+            SystemStatus = 847, BootVersion = 884, MacAddress = 2858, ControllerNumber = 6056, NewInstanceNumber = 65530;
         // The model number is read by position only (command 678, discovery): the table keeps it under its own id.
         public const uint ModelNumber = 1000000;
         // Command 678 answers these properties in this order (0: nothing); the positions follow
@@ -180,7 +180,12 @@ namespace ControllerStandIn
             }
             lock (gate)
                 foreach (var (obj, id, value) in writes)
+                {
                     obj.Properties[id] = value;
+                    // A device takes a new instance number (001 writes it as 65530) as the instance of its object identifier.
+                    if (id == NewInstanceNumber && obj.Properties.TryGetValue(ObjectIdentifier, out var identifier) && identifier is BACoid oid)
+                        obj.Properties[ObjectIdentifier] = new BACoid(oid.Class, (int)SolreTra.Tools.Garvevex.DataTypes.Convert.ChangeType<uint>(value));
+                }
             return new XElement("WritePropertyMultipleResult", new XElement("StatusCode", 0));
         }
 

@@ -1,0 +1,155 @@
+Imports SolreTra.APLT
+Imports System.Windows.Forms
+Imports Xunit
+
+''' <summary>
+''' The device list's jobs on the stand-in's controllers: device info, adding a device by hand,
+''' the peer reference picker, and the update of a controller's instance number.
+''' </summary>
+<Collection("app")>
+Public Class DeviceListTests
+    Implements IDisposable
+    Private ReadOnly f As AppFixture
+
+    Public Sub New(fixture As AppFixture)
+        f = fixture
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CloseDialogs(f)
+    End Sub
+
+    ''' <summary>Connects by Bluetooth in the given mode and discovers the stand-in's devices.</summary>
+    Private Sub ConnectAndDiscover(toolMode As RadioButton)
+        f.Ui(Sub()
+                 toolMode.Checked = True
+                 f.Main.rabBluetooth.Checked = True
+                 f.Main.btnNext.PerformClick()
+             End Sub)
+        Assert.True(f.WaitFor(Function() ModMain.p_ConnectionStatus = 1 AndAlso f.Main.lblTitle.Text.EndsWith("Connected"), 60), f.Ui(Function() ModMain.p_ConnectionStatus & "|" & f.Main.ssStatusLabel.Text))
+        f.Ui(Sub() f.DeviceList.btnDiscovery.PerformClick())
+        Assert.True(f.WaitFor(Function() f.DeviceList.btnDiscovery.Enabled AndAlso f.DeviceList.Utils_DS.DeviceList.Rows.Count >= 2, 180))
+    End Sub
+
+    ''' <summary>Back to step 0 one step at a time, as a user does.</summary>
+    Private Sub BackToStart()
+        For i As Integer = 1 To 3
+            If f.WaitFor(Function() f.Main.ntabMain.SelectedTab Is f.Main.tpgStep0 OrElse f.Main.btnPrevious.Enabled, 60) AndAlso
+               f.Ui(Function() f.Main.ntabMain.SelectedTab IsNot f.Main.tpgStep0) Then f.Ui(Sub() f.Main.btnPrevious.PerformClick())
+        Next
+        Assert.True(f.WaitFor(Function() ModMain.p_ConnectionStatus = 0 AndAlso f.Main.btnNext.Enabled, 30))
+    End Sub
+
+    ''' <summary>The user clicks a cell of the grid row of the device with the MAC address.</summary>
+    Private Sub SelectRow(mac As Integer)
+        f.Ui(Sub()
+                 Dim grid = f.DeviceList.dgvMain
+                 Dim row = grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CInt(CType(r.DataBoundItem, Data.DataRowView)("MACAddress")) = mac)
+                 grid.ClearSelection()
+                 grid.CurrentCell = row.Cells(f.DeviceList.dgvMain_DeviceName.Index)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ShowsTheDeviceInfoReadFromTheController()
+        ConnectAndDiscover(f.Main.RabMode_TransferToDevice)
+        Try
+            SelectRow(4)
+            f.Ui(Sub() f.DeviceList.btnGetDeviceInfo.PerformClick())
+            Dim info = WaitForm(Of FrmDeviceInfo)(f)
+            ' The firmware version comes only from the controller (discovery does not give it).
+            Assert.Equal("AHU-1|MS-FEC1610-0|1004|10.1.0.2000", f.Ui(Function() info.txtDeviceName.Text & "|" & info.txtModelName.Text & "|" & info.txtInstanceNumber.Text & "|" & info.txtMainCodeVersion.Text))
+            f.Ui(Sub() info.btnCancel.PerformClick())
+            Assert.True(f.WaitFor(Function() info.IsDisposed, 30))
+        Finally
+            CloseDialogs(f)
+            BackToStart()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PicksAPeerReferenceForAStructColumn()
+        ConnectAndDiscover(f.Main.RabMode_ReadWriteAttr)
+        ' A view whose one column is the peer reference (a STRUCT, property 748), next after the views there are.
+        Dim index As Integer = f.Ui(Function() pRefData_DS.tView.Rows.Count)
+        Try
+            f.Ui(Sub()
+                     pRefData_DS.tView.AddtViewRow(index + 1, "Peers", True, index + 1)
+                     pRefData_DS.tViewColumn.AddtViewColumnRow(100, index + 1, "Peer", "", "", 748, 0, "STRUCT", "", "", 255, "", 1, 8, 4194303, 0, "", "", "", 0)
+                     f.DeviceList.LoadViewCombo(True)
+                     f.DeviceList.TscViewCombo.SelectedIndex = index
+                 End Sub)
+            Dim column As Integer = f.Ui(Function() f.DeviceList.dgvMain.Columns("_dgv_v" & (index + 1) & "_c100").Index)
+            Dim row As Integer = f.Ui(Function() f.DeviceList.dgvMain.Rows.Cast(Of DataGridViewRow).First(Function(r) CInt(CType(r.DataBoundItem, Data.DataRowView)("MACAddress")) = 7).Index)
+            ' The user double-clicks the cell.
+            Post(f, Sub() GetType(DataGridView).GetMethod("OnCellMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.DeviceList.dgvMain,
+                     New Object() {New DataGridViewCellMouseEventArgs(column, row, 1, 1, New MouseEventArgs(MouseButtons.Left, 2, 1, 1, 0))}))
+            Dim peer = WaitForm(Of FrmPeerReference)(f)
+            f.Ui(Sub()
+                     peer.TxtDevInstanceNumber.Text = "1004"
+                     peer.CmbObjectIdentifier.Text = "AV"
+                     peer.TxtObjectIdentifierInstance.Text = "3"
+                     peer.btnOK.PerformClick()
+                 End Sub)
+            Assert.True(f.WaitFor(Function() f.DeviceList.dgvMain.Rows(row).Cells(column).Value.ToString = "Device:1004|AV:3", 30), f.Ui(Function() f.DeviceList.dgvMain.Rows(row).Cells(column).Value.ToString))
+        Finally
+            CloseDialogs(f)
+            f.Ui(Sub()
+                     pRefData_DS.tViewColumn.FindByID(100)?.Delete()
+                     pRefData_DS.tView.FindByID(index + 1)?.Delete()
+                     pRefData_DS.AcceptChanges()
+                     f.DeviceList.LoadViewCombo(True)
+                 End Sub)
+            BackToStart()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WritesANewInstanceNumberThatTheNextDiscoveryShows()
+        ConnectAndDiscover(f.Main.RabMode_ReadWriteAttr)
+        Try
+            ' The user types the new instance number into the row; the row is queued as a licensed plan leaves it.
+            Dim row As Utils_DS.DeviceListRow = f.Ui(Function()
+                                                         f.DeviceList.TscViewCombo.SelectedIndex = 0
+                                                         Dim r As Utils_DS.DeviceListRow = f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 4")(0)
+                                                         r.Selected = True
+                                                         r.ProcessStatus = CInt(ProcessStatus.InQueue)
+                                                         r.InstanceNumber = 1104
+                                                         Return r
+                                                     End Function)
+            f.Ui(Sub() GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.Main.btnWriteAttribute, New Object() {EventArgs.Empty}))
+            Assert.True(f.WaitFor(Function() f.Main.ssStatusLabel.Text = "Writing Process Completed", 60), f.Ui(Function() f.Main.ssStatusLabel.Text & "|" & row.Status))
+            Assert.Equal("Done|1104", f.Ui(Function() row.Status & "|" & row.Orig_InstNumber))
+            ' Back to the device list (the write leaves step 2), a new discovery refreshes the grid from the controllers.
+            f.Ui(Sub() f.Main.btnPrevious.PerformClick())
+            Assert.True(f.WaitFor(Function() f.Main.m_CurrentStep = 1 AndAlso f.DeviceList.btnDiscovery.Enabled, 60))
+            f.Ui(Sub() f.DeviceList.btnDiscovery.PerformClick())
+            Assert.True(f.WaitFor(Function() f.DeviceList.btnDiscovery.Enabled AndAlso f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 4").FirstOrDefault() IsNot row, 60), f.Ui(Function() f.Main.ssStatusLabel.Text))
+            Assert.Equal("1104", f.Ui(Function() f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 4")(0)("InstanceNumber").ToString))
+        Finally
+            BackToStart()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AddsADeviceByHand()
+        ConnectAndDiscover(f.Main.RabMode_TransferToDevice)
+        Try
+            Post(f, Sub() f.DeviceList.tsbAdd.PerformClick())
+            Dim add = WaitForm(Of FrmAddDevice)(f)
+            f.Ui(Sub()
+                     add.txtDeviceName.Text = "VAV-9"
+                     add.txtMACAddress.Text = "9"
+                     add.btnOK.PerformClick()
+                 End Sub)
+            Assert.True(f.WaitFor(Function() f.DeviceList.Utils_DS.DeviceList.Select("DeviceName = 'VAV-9'").Length = 1, 30))
+            Assert.Equal("9|1008|False", f.Ui(Function()
+                                                   Dim r = f.DeviceList.Utils_DS.DeviceList.Select("DeviceName = 'VAV-9'")(0)
+                                                   Return r("MACAddress").ToString & "|" & r("InstanceNumber").ToString & "|" & r("Discovered").ToString
+                                               End Function))
+        Finally
+            CloseDialogs(f)
+            BackToStart()
+        End Try
+    End Sub
+End Class
