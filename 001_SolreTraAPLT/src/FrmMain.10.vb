@@ -252,6 +252,11 @@ Partial Public Class FrmMain
                     pobjDownloadLog.InitLogFile()
                     Select Case p_ToolActionType
                         Case EnuToolActionType.Download, EnuToolActionType.Upload
+                            ' The status poll follows the transfers: once nothing runs, its tick ends the pass (retry or result)
+                            ' on the rows of the list, as the poll pushes them.
+                            If Not (pInitSettings.EnableMulticastDownload AndAlso p_ToolMode = EnuToolMode.TransferToDevice) Then p_DeviceList = MobjControllerList.Utils_DS.DeviceList
+                            pobjCommandStatus.NeedRefresh = True
+                            tmrRefreshDownloadStatus.Enabled = True
                             DownloadMultiDevices_Groups()
                         Case EnuToolActionType.ReadAttribute, EnuToolActionType.WriteAttribute
                             ReadWriteAttrMultiDevices()
@@ -444,6 +449,11 @@ Partial Public Class FrmMain
     Private Sub TmrRecoverProcess_Tick(sender As Object, e As EventArgs) Handles TmrRecoverProcess.Tick
         Try
             TmrRecoverProcess.Enabled = False
+            ' A stop asked for during the failed pass ends the process as cancelled, not with another attempt.
+            If p_IsStopDownloading Then
+                DownloadMultiDevices(p_CurrentDeviceModelName)
+                Exit Sub
+            End If
             p_RecoverProcess = True
             tmrRefreshUI.Enabled = True
             ShowWaitSignal(True)
