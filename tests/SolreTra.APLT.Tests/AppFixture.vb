@@ -21,7 +21,7 @@ Public Class AppFixture
     Public Sub New()
         If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then
             Dim number As Integer = 90 + New Random().Next(800)
-            While File.Exists("/tmp/.X" & number & "-lock") : number += 1 : End While
+            While File.Exists("/tmp/.X" & number & "-lock") OrElse File.Exists("/tmp/.X11-unix/X" & number) : number += 1 : End While
             xvfb = Process.Start(New ProcessStartInfo("Xvfb", ":" & number & " -screen 0 1400x900x24 -nolisten tcp") With {.UseShellExecute = False})
             Environment.SetEnvironmentVariable("DISPLAY", ":" & number)
             Dim waited As Integer = 0
