@@ -26,6 +26,8 @@ Partial Public Class FrmMain
             LoadRefData()
             p_ConfigurationFile = CONFIGURATION_FILE
             InitializeBridge(p_ConfigurationFile)
+            ' The multicast process: the logger factory its adapters are made with.
+            InitMulticastProcess()
 
             ' 3. Installed licences and the application licence
             p_InstalledLicense = SwMonetarization.GetLicenseDatatable()
@@ -347,7 +349,8 @@ Partial Public Class FrmMain
             pstrStatusLabel = "Disconnecting..."
             ssStatusLabel.Text = pstrStatusLabel
             If pInitSettings.EnableMulticastDownload AndAlso p_ToolMode = EnuToolMode.TransferToDevice Then
-                ResetConnection_Async().GetAwaiter().GetResult()
+                ' On the pool: its awaits must not come back to this (waiting) UI thread.
+                Task.Run(Function() ResetConnection_Async()).Wait()
             End If
             If Not bgwDisconnect.IsBusy Then bgwDisconnect.RunWorkerAsync()
         Catch ex As Exception

@@ -849,7 +849,7 @@ Module ModMain
                 End Try
                 ' Takes the first load action whose BusType equals the FCBus name. If none
                 ' matches, p_DeviceLoadAction is Nothing when it is passed to DownloadRules.
-                p_DeviceLoadAction = p_DeviceLoadActions.LoadActions.DeviceLoadAction.FirstOrDefault(Function(x) x.BusType.Equals(BusType.FCBus.ToString))
+                p_DeviceLoadAction = p_DeviceLoadActions.LoadActions.DeviceLoadAction.FirstOrDefault(Function(x) x.BusType.Equals(NameOf(BusType.FCBus)))
 
                 If Not DownloadRules.CanDownloadApplication(p_DeviceLoadAction) Then
                     p_CAF_is_valid_for_device_Error = DownloadRules.CannotDownloadApplicationDetail(p_DeviceLoadAction)
