@@ -7,10 +7,11 @@ Imports System.Xml
 Public Class FrmCAFObjSelector
     Inherits System.Windows.Forms.Form
 
-    Private WithEvents btnOpen As New Button With {.Text = "Open CAF...", .Dock = DockStyle.Top}
-    Private ReadOnly dgvObjects As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .MultiSelect = False, .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill}
+    Friend WithEvents btnOpen As New Button With {.Text = "Open CAF...", .Dock = DockStyle.Top}
+    Friend ReadOnly OpenFileDialog As New OpenFileDialog With {.Filter = "CAF files (*.caf)|*.caf|All files (*.*)|*.*"}
+    Friend ReadOnly dgvObjects As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .MultiSelect = False, .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill}
     Private ReadOnly pnlButtons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .Height = 36}
-    Private ReadOnly btnOK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK}
+    Friend ReadOnly btnOK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK}
     Private ReadOnly btnCancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel}
     Private ReadOnly mdtObjects As New DataTable
 
@@ -46,12 +47,11 @@ Public Class FrmCAFObjSelector
     End Sub
 
     Private Sub BtnOpen_Click(sender As Object, e As EventArgs) Handles btnOpen.Click
-        Using dlg As New OpenFileDialog With {.Filter = "CAF files (*.caf)|*.caf|All files (*.*)|*.*", .InitialDirectory = pInitSettings.ImportFolderPath}
-            If dlg.ShowDialog(Me) = DialogResult.OK Then
-                CAFFilename = dlg.FileName
-                LoadObjects(CAFFilename)
-            End If
-        End Using
+        OpenFileDialog.InitialDirectory = pInitSettings.ImportFolderPath
+        If OpenFileDialog.ShowDialog(Me) = DialogResult.OK Then
+            CAFFilename = OpenFileDialog.FileName
+            LoadObjects(CAFFilename)
+        End If
     End Sub
 
     ''' <summary>

@@ -80,6 +80,8 @@ Partial Public Class FrmViewDefinition
         Finally
             mblnIsViewColObjPropertyComboLoading = False
         End Try
+        ' The combo stays hidden (designer): the column takes the object's first property, its default value.
+        If cmbViewCol_PropertyID.Items.Count > 0 Then cmbViewCol_PropertyID.SelectedIndex = 0
     End Sub
 
     Private Sub CmbViewCol_PropertyID_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbViewCol_PropertyID.SelectedIndexChanged
@@ -97,10 +99,12 @@ Partial Public Class FrmViewDefinition
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Marks a malformed name (the box is read-only: focus is not held in it; the browse button mends it, saving refuses it).
+    ''' </summary>
     Private Sub TxtViewCol_AttributeName_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles txtViewCol_AttributeName.Validating
         If txtViewCol_AttributeName.Text.Length > 0 AndAlso Not AttributeNamePattern.IsMatch(txtViewCol_AttributeName.Text) Then
             ErrorProvider.SetError(txtViewCol_AttributeName, "The attribute name must read like AV:1331 (AV, BV or MV, a colon and the instance).")
-            e.Cancel = True
         Else
             ErrorProvider.SetError(txtViewCol_AttributeName, "")
         End If

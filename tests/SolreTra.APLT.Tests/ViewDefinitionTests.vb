@@ -52,13 +52,10 @@ Friend Module UiDialogs
     ''' <summary>Closes what a failed test left open: message boxes, file dialogs, forms over the main window.</summary>
     Friend Sub CloseDialogs(f As AppFixture)
         For i As Integer = 1 To 5
-            Dim open As Boolean = f.Ui(Function()
-                                           Dim top As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Visible AndAlso x IsNot f.Main AndAlso x.Modal)
-                                           If top Is Nothing Then Return False
-                                           top.DialogResult = DialogResult.Cancel
-                                           Return True
-                                       End Function)
-            If Not open Then Exit Sub
+            Dim top As Form = f.Ui(Function() Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Visible AndAlso x IsNot f.Main AndAlso x.Modal))
+            If top Is Nothing Then Exit Sub
+            ' Posted: a form may ask on closing (save changes?), the next round answers that box.
+            Post(f, Sub() top.DialogResult = DialogResult.Cancel)
             Threading.Thread.Sleep(300)
         Next
     End Sub
@@ -87,14 +84,7 @@ Public Class ViewDefinitionTests
 
     Private Function Open() As FrmViewDefinition
         Post(f, Sub() f.Main.mnuAdminViewDefinition.PerformClick())
-        Dim vd = WaitForm(Of FrmViewDefinition)(f)
-        ' The program keeps view 1 as the fixed basic view; the shipped RefData.xml names it 0 for now
-        ' (asked of aplt), so a stand-in view 1 comes first (the form's copy only: the tests close with Cancel).
-        If f.Ui(Function() vd.RefData_DS.tView.FindByID(1) Is Nothing) Then f.Ui(Sub()
-                                                                                   vd.tsbView_Add.PerformClick()
-                                                                                   vd.tsbView_Save.PerformClick()
-                                                                               End Sub)
-        Return vd
+        Return WaitForm(Of FrmViewDefinition)(f)
     End Function
 
     Private Sub CancelAndWait(vd As FrmViewDefinition)
@@ -108,9 +98,13 @@ Public Class ViewDefinitionTests
                  vd.txtView_Name.Text = name
                  vd.tsbView_Save.PerformClick()
              End Sub)
-        ' The user then picks the saved view in the grid.
+        Return PickView(vd, name)
+    End Function
+
+    ''' <summary>The user picks the (last) view of that name in the grid.</summary>
+    Private Function PickView(vd As FrmViewDefinition, name As String) As Integer
         Return f.Ui(Function()
-                        Dim id As Integer = CInt(vd.RefData_DS.tView.Select("Name = '" & name & "'").Single()("ID"))
+                        Dim id As Integer = CInt(vd.RefData_DS.tView.Select("Name LIKE '" & name & "'").Last()("ID"))
                         Dim row = vd.dgvView.Rows.Cast(Of DataGridViewRow).Single(Function(r) CType(r.DataBoundItem, DataRowView)("ID").Equals(id))
                         vd.dgvView.CurrentCell = row.Cells(0)
                         vd.dgvView.ClearSelection()
@@ -170,18 +164,23 @@ Public Class ViewDefinitionTests
         CancelAndWait(vd)
     End Sub
 
-    <Fact>
-    Public Sub ImportsACCTAttributeTemplateAsAView()
+    ''' <summary>Imports a CCT attribute template with one selected attribute (AV 1331, property 85).</summary>
+    Private Sub ImportCCTTemplate(vd As FrmViewDefinition)
         Dim file As String = TempFile(".xml")
         IO.File.WriteAllText(file,
             "<Template xmlns='urn:cct'><Attributes>" &
             "<Attribute selected='true'><Element Name='Supply Temp'/><BacOid Class='2' Id='1331'/><object ref='AHU.AV1331'><property id='85'><data><float>0</float></data></property></object></Attribute>" &
             "<Attribute selected='false'><Element Name='Not taken'/><BacOid Class='5' Id='7'/><object ref='AHU.BV7'><property id='85'><data><float>0</float></data></property></object></Attribute>" &
             "</Attributes></Template>")
-        Dim vd = Open()
         Post(f, Sub() vd.TsbView_ImpCCTAttrTemplate.PerformClick())
         AnswerFile(f, vd.OpenFileDialog, file)
         Assert.Contains("successfully", AnswerMessage(f, DialogResult.OK))
+    End Sub
+
+    <Fact>
+    Public Sub ImportsACCTAttributeTemplateAsAView()
+        Dim vd = Open()
+        ImportCCTTemplate(vd)
         Dim columns = f.Ui(Function()
                                Dim view = vd.RefData_DS.tView.Select("Name LIKE 'Imported CCT Attr. Template*'").Last()
                                Return vd.RefData_DS.tViewColumn.Select("View_ID = " & view("ID").ToString)
@@ -191,6 +190,61 @@ Public Class ViewDefinitionTests
         Assert.Equal(1331, CInt(column("ObjectInstance")))
         Assert.Equal(85, CInt(column("PropertyID")))
         Assert.Equal("FLOAT", column("DataType"))
+        CancelAndWait(vd)
+    End Sub
+
+    <Fact>
+    Public Sub ExportsTheColumnsOfAViewAsAMapTemplate()
+        Dim file As String = TempFile(".json")
+        Dim vd = Open()
+        ImportCCTTemplate(vd)
+        PickView(vd, "Imported CCT Attr. Template*")
+        f.Ui(Sub() vd.tabMain.SelectedTab = vd.tbpColumnDef)
+        Post(f, Sub() vd.tsmViewCol_ExportAttrTemplateMAP.PerformClick())
+        AnswerFile(f, vd.SaveFileDialog, file)
+        Assert.Contains("successfully", AnswerMessage(f, DialogResult.OK))
+        Dim json As String = IO.File.ReadAllText(file)
+        Assert.Contains("""Creator"": ""MAP""", json)
+        Assert.Contains("""ID"": 1331,", json)
+        Assert.Contains("""ClassId"": 2,", json)
+        Assert.Contains("""Attribute"": ""85""", json)
+        Assert.Contains("""Name"": ""Supply Temp""", json)
+        CancelAndWait(vd)
+    End Sub
+
+    <Fact>
+    Public Sub BrowsesACAFForTheAttributeOfAColumn()
+        Dim caf As String = TempFile(".caf")
+        Using zip As New IO.Compression.ZipArchive(IO.File.Create(caf), IO.Compression.ZipArchiveMode.Create)
+            Using writer As New StreamWriter(zip.CreateEntry("caf.xml").Open())
+                writer.Write("<objects xmlns='urn:caf'><object classid='2' objectid='1331' ref='AHU.2_1331'>" &
+                             "<property id='2390'><data><string>Supply Temp</string></data></property></object>" &
+                             "<object classid='575' objectid='1' ref='8-1/575_1'/></objects>")
+            End Using
+        End Using
+        Dim vd = Open()
+        AddView(vd, "Browsed view")
+        f.Ui(Sub()
+                 vd.tabMain.SelectedTab = vd.tbpColumnDef
+                 vd.tsbViewCol_Add.PerformClick()
+             End Sub)
+        Post(f, Sub() vd.btnAttributeName_Browse.PerformClick())
+        Dim selector = WaitForm(Of FrmCAFObjSelector)(f)
+        Post(f, Sub() selector.btnOpen.PerformClick())
+        AnswerFile(f, selector.OpenFileDialog, caf)
+        Assert.True(f.WaitFor(Function() selector.dgvObjects.Rows.Count = 1, 10), "The AV object is not listed")
+        f.Ui(Sub()
+                 selector.dgvObjects.CurrentCell = selector.dgvObjects.Rows(0).Cells(0)
+                 selector.btnOK.PerformClick()
+             End Sub)
+        Assert.True(f.WaitFor(Function() Not selector.Visible, 10))
+        Assert.Equal({"AV:1331", "3113", "FLOAT"}, f.Ui(Function() {vd.txtViewCol_AttributeName.Text, vd.txtViewCol_PropertyID.Text, vd.txtViewCol_DataType.Text}))
+
+        f.Ui(Sub() vd.tsbViewCol_Save.PerformClick())
+        Dim column = f.Ui(Function() vd.RefData_DS.tViewColumn.Select("AttributeName = 'AV:1331'").Single())
+        Assert.Equal("Supply Temp", column("ObjectName"))
+        Assert.Equal("AHU.2_1331", column("ObjectReference"))
+        Assert.Equal(3113, CInt(column("PropertyID")))
         CancelAndWait(vd)
     End Sub
 End Class
