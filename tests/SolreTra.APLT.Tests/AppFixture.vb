@@ -7,7 +7,7 @@ Imports Xunit
 ''' <summary>
 ''' Runs the program's main window on its own UI thread, as a user starts it: on a private X
 ''' display (Xvfb) when none is set, with the shipped ProgramData installed where the program
-''' reads it (CommonApplicationData).
+''' reads it (CommonApplicationData), and a fresh user profile (its settings and RefData copy).
 ''' </summary>
 Public Class AppFixture
     Implements IDisposable
@@ -15,10 +15,12 @@ Public Class AppFixture
     Private ReadOnly xvfb As Process
     Private ReadOnly uiThread As Thread
     Private ReadOnly ready As New ManualResetEventSlim(False)
+    Private ReadOnly userProfile As String = Path.Combine(Path.GetTempPath(), "aplt-user-" & Guid.NewGuid().ToString("N"))
     Public Main As FrmMain
     Public StartError As Exception
 
     Public Sub New()
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", userProfile)
         If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then
             Dim number As Integer = 90 + New Random().Next(800)
             While File.Exists("/tmp/.X" & number & "-lock") OrElse File.Exists("/tmp/.X11-unix/X" & number) : number += 1 : End While
@@ -101,6 +103,7 @@ Public Class AppFixture
         End Try
         uiThread.Join(TimeSpan.FromSeconds(10))
         If xvfb IsNot Nothing AndAlso Not xvfb.HasExited Then xvfb.Kill()
+        If Directory.Exists(userProfile) Then Directory.Delete(userProfile, True)
     End Sub
 End Class
 
