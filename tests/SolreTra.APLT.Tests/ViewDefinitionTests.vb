@@ -188,6 +188,7 @@ Public Class ViewDefinitionTests
         Dim column = Assert.Single(columns)
         Assert.Equal("Supply Temp", column("ObjectName"))
         Assert.Equal(1331, CInt(column("ObjectInstance")))
+        Assert.Equal("AV:1331", column("AttributeName"))
         Assert.Equal(85, CInt(column("PropertyID")))
         Assert.Equal("FLOAT", column("DataType"))
         CancelAndWait(vd)
