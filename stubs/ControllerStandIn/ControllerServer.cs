@@ -173,7 +173,15 @@ namespace ControllerStandIn
                     case "WritePropertyMultiple":
                         return new XElement(Monitoring + name + "Response", Qualified(table.Write(Request("writeRequest")), Monitoring));
                     case "SendCommand":
-                        return Response(name, table.Command((string)operation.Element(Monitoring + "reference"), Request("commandRequest")));
+                        // The data layer's pass-through (046) sends its command unqualified: it is read as Core.
+                        var command = Request("commandRequest");
+                        foreach (var e in command.DescendantsAndSelf().Where(e => e.Name.Namespace != XmlSerializingExtensions.CoreNamespace))
+                            e.Name = XmlSerializingExtensions.CoreNamespace + e.Name.LocalName;
+                        // Its answer carries the command's id (or user id), as a device answers it.
+                        var answer = table.Command((string)operation.Element(Monitoring + "reference"), command);
+                        if (answer.Attribute("id") == null && answer.Attribute("userId") == null)
+                            answer.Add(command.Attributes().Where(a => a.Name == "id" || a.Name == "userId").Select(a => new XAttribute(a)));
+                        return Response(name, answer);
                     case "GetNavView":
                         var reference = (string)operation.Element(Monitoring + "reference") ?? "";
                         var host = (string)operation.Element(Monitoring + "recursiveDepth") == "0" && reference == "";

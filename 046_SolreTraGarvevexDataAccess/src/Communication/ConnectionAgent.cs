@@ -143,10 +143,12 @@ namespace SolreTra.Garvevex.DataAccess
             return adapter.GetConnectionStatus();
         }
 
-        /// <summary>Sends a command without parameters to a device.</summary>
+        /// <summary>Sends a command without parameters of its own to a device.</summary>
         internal Command SendCommand(string reference, int commandId)
         {
-            var command = new Command { ID = (ushort)commandId, Parameters = new CommandParameter[0] };
+            // Through a supervisor the command names the trunk it runs on (as 054's device discovery sends it).
+            var parameters = GetServiceAdaptor() is WSAdapter ? new[] { new CommandParameter { Value = Trunk } } : new CommandParameter[0];
+            var command = new Command { ID = (ushort)commandId, Parameters = parameters };
             return Command.Deserialize(GetServiceAdaptor().SendCommand(reference, command.Serialize()));
         }
 
