@@ -48,18 +48,19 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Common
         Deleted = 10,
     }
 
-    /// <summary>The phases a load goes through.</summary>
+    /// <summary>The phases a load goes through. A command takes only 0 to 5 (Command.OperPhase), so the phases the
+    /// code sets come first; the media and activate phases are only looked for.</summary>
     public enum OperationPhase
     {
         NotStarted = 0,
         PreparingForLoad,
         TransferringFiles,
         TransferComplete,
+        OperationComplete,
         Media,
         DuringMedia,
         Activate,
         DuringActivate,
-        OperationComplete,
     }
 
     /// <summary>The status a device reports while loading.</summary>
