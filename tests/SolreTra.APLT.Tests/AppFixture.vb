@@ -87,6 +87,15 @@ Public Class AppFixture
         Return CType(GetType(FrmMain).GetProperty(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Main), T)
     End Function
 
+    ''' <summary>Back to step 0 one step at a time, as a user does: step 2 reads the controllers again first.</summary>
+    Public Sub BackToStart()
+        For i As Integer = 1 To 3
+            If WaitFor(Function() Main.ntabMain.SelectedTab Is Main.tpgStep0 OrElse Main.btnPrevious.Enabled, 60) AndAlso
+               Ui(Function() Main.ntabMain.SelectedTab IsNot Main.tpgStep0) Then Ui(Sub() Main.btnPrevious.PerformClick())
+        Next
+        Assert.True(WaitFor(Function() ModMain.p_ConnectionStatus = 0 AndAlso Main.btnNext.Enabled, 30))
+    End Sub
+
     Public ReadOnly Property DeviceList As FrmDeviceList
         Get
             Return Member(Of FrmDeviceList)("MobjControllerList")

@@ -33,15 +33,6 @@ Public Class AttributeTests
                     End Function)
     End Function
 
-    Private Sub Disconnect()
-        ' Back to step 0 one step at a time, as a user does: step 2 reads the controllers again first.
-        For i As Integer = 1 To 3
-            If f.WaitFor(Function() f.Main.ntabMain.SelectedTab Is f.Main.tpgStep0 OrElse f.Main.btnPrevious.Enabled, 60) AndAlso
-               f.Ui(Function() f.Main.ntabMain.SelectedTab IsNot f.Main.tpgStep0) Then f.Ui(Sub() f.Main.btnPrevious.PerformClick())
-        Next
-        Assert.True(f.WaitFor(Function() ModMain.p_ConnectionStatus = 0 AndAlso f.Main.btnNext.Enabled, 30))
-    End Sub
-
     ''' <summary>A view (combo index 1 or 2) whose one column is a string property of the device object.</summary>
     Private Sub ChooseView(index As Integer, propertyId As Integer)
         f.Ui(Sub()
@@ -68,7 +59,7 @@ Public Class AttributeTests
             Assert.True(f.WaitFor(Function() f.Main.ssStatusLabel.Text = "Reading Process Completed", 60), f.Ui(Function() f.Main.ssStatusLabel.Text))
             Assert.Equal("VAV-7", f.Ui(Function() row("_v2_c1").ToString))
         Finally
-            Disconnect()
+            f.BackToStart()
         End Try
     End Sub
 
@@ -85,7 +76,7 @@ Public Class AttributeTests
             Assert.True(f.WaitFor(Function() f.Main.ssStatusLabel.Text = "Reading Process Completed", 60))
             Assert.Equal("Box 4", f.Ui(Function() row("_v3_c2").ToString))
         Finally
-            Disconnect()
+            f.BackToStart()
         End Try
     End Sub
 
@@ -98,7 +89,7 @@ Public Class AttributeTests
             Assert.True(f.WaitFor(Function() f.Main.ssStatusLabel.Text = "Applying Commands Completed", 60), f.Ui(Function() f.Main.ssStatusLabel.Text & "|" & row.Status))
             Assert.Equal("5|Done", f.Ui(Function() row.ProcessStatus & "|" & row.Status))
         Finally
-            Disconnect()
+            f.BackToStart()
         End Try
     End Sub
 End Class

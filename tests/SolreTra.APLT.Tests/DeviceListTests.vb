@@ -31,15 +31,6 @@ Public Class DeviceListTests
         Assert.True(f.WaitFor(Function() f.DeviceList.btnDiscovery.Enabled AndAlso f.DeviceList.Utils_DS.DeviceList.Rows.Count >= 2, 180))
     End Sub
 
-    ''' <summary>Back to step 0 one step at a time, as a user does.</summary>
-    Private Sub BackToStart()
-        For i As Integer = 1 To 3
-            If f.WaitFor(Function() f.Main.ntabMain.SelectedTab Is f.Main.tpgStep0 OrElse f.Main.btnPrevious.Enabled, 60) AndAlso
-               f.Ui(Function() f.Main.ntabMain.SelectedTab IsNot f.Main.tpgStep0) Then f.Ui(Sub() f.Main.btnPrevious.PerformClick())
-        Next
-        Assert.True(f.WaitFor(Function() ModMain.p_ConnectionStatus = 0 AndAlso f.Main.btnNext.Enabled, 30))
-    End Sub
-
     ''' <summary>The user clicks a cell of the grid row of the device with the MAC address.</summary>
     Private Sub SelectRow(mac As Integer)
         f.Ui(Sub()
@@ -63,7 +54,7 @@ Public Class DeviceListTests
             Assert.True(f.WaitFor(Function() info.IsDisposed, 30))
         Finally
             CloseDialogs(f)
-            BackToStart()
+            f.BackToStart()
         End Try
     End Sub
 
@@ -100,7 +91,7 @@ Public Class DeviceListTests
                      pRefData_DS.AcceptChanges()
                      f.DeviceList.LoadViewCombo(True)
                  End Sub)
-            BackToStart()
+            f.BackToStart()
         End Try
     End Sub
 
@@ -127,7 +118,7 @@ Public Class DeviceListTests
             Assert.True(f.WaitFor(Function() f.DeviceList.btnDiscovery.Enabled AndAlso f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 4").FirstOrDefault() IsNot row, 60), f.Ui(Function() f.Main.ssStatusLabel.Text))
             Assert.Equal("1104", f.Ui(Function() f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 4")(0)("InstanceNumber").ToString))
         Finally
-            BackToStart()
+            f.BackToStart()
         End Try
     End Sub
 
@@ -149,7 +140,7 @@ Public Class DeviceListTests
                                                End Function))
         Finally
             CloseDialogs(f)
-            BackToStart()
+            f.BackToStart()
         End Try
     End Sub
 End Class

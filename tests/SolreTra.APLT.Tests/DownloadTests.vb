@@ -53,14 +53,6 @@ Public Class DownloadTests
         Return file
     End Function
 
-    Private Sub Disconnect()
-        For i As Integer = 1 To 3
-            If f.WaitFor(Function() f.Main.ntabMain.SelectedTab Is f.Main.tpgStep0 OrElse f.Main.btnPrevious.Enabled, 60) AndAlso
-               f.Ui(Function() f.Main.ntabMain.SelectedTab IsNot f.Main.tpgStep0) Then f.Ui(Sub() f.Main.btnPrevious.PerformClick())
-        Next
-        Assert.True(f.WaitFor(Function() ModMain.p_ConnectionStatus = 0 AndAlso f.Main.btnNext.Enabled, 30))
-    End Sub
-
     <Fact>
     Public Sub DownloadPlanStopsAtTheLicenceCheckOfEachRow()
         Try
@@ -69,7 +61,7 @@ Public Class DownloadTests
             Assert.StartsWith("-99|", rowState())
             Assert.Contains("|INVALID LICENSE|", rowState())
         Finally
-            Disconnect()
+            f.BackToStart()
             IO.File.Delete(caf)
         End Try
     End Sub
@@ -92,7 +84,7 @@ Public Class DownloadTests
             f.Ui(Sub() f.DeviceList.btnDiscovery.PerformClick())
             Assert.True(f.WaitFor(Function() f.DeviceList.btnDiscovery.Enabled AndAlso f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 7").Length = 1, 120), f.Ui(Function() f.Main.ssStatusLabel.Text))
         Finally
-            Disconnect()
+            f.BackToStart()
             pInitSettings.EnableMulticastDownload = False
         End Try
         Assert.Null(ModMulticast.p_CommandEngineAdapter)

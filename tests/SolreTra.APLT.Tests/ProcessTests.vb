@@ -38,14 +38,6 @@ Public Class ProcessTests
         Return row
     End Function
 
-    Private Sub Disconnect()
-        For i As Integer = 1 To 3
-            If f.WaitFor(Function() f.Main.ntabMain.SelectedTab Is f.Main.tpgStep0 OrElse f.Main.btnPrevious.Enabled, 60) AndAlso
-               f.Ui(Function() f.Main.ntabMain.SelectedTab IsNot f.Main.tpgStep0) Then f.Ui(Sub() f.Main.btnPrevious.PerformClick())
-        Next
-        Assert.True(f.WaitFor(Function() ModMain.p_ConnectionStatus = 0 AndAlso f.Main.btnNext.Enabled, 30))
-    End Sub
-
     ''' <summary>A click of a button that the licensed plan would have enabled.</summary>
     Private Sub Click(button As Button)
         f.Ui(Sub() GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(button, New Object() {EventArgs.Empty}))
@@ -63,7 +55,7 @@ Public Class ProcessTests
             Assert.Equal("2|False", f.Ui(Function() row.Attempt & "|" & f.Main.picResult.Visible))
         Finally
             pInitSettings.MaxNumberOfAttempts = limit
-            Disconnect()
+            f.BackToStart()
         End Try
     End Sub
 
@@ -78,7 +70,7 @@ Public Class ProcessTests
             ' The failed row was not planned again for its second attempt; the window stays open.
             Assert.Equal("False|True", f.Ui(Function() ModMain.p_RecoverProcess & "|" & f.Main.Visible))
         Finally
-            Disconnect()
+            f.BackToStart()
         End Try
     End Sub
 
