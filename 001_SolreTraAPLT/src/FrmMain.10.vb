@@ -241,9 +241,15 @@ Partial Public Class FrmMain
                     ssStatusLabel.Text = pstrStatusLabel
                     tmrRefreshUI.Enabled = True
                     ShowWaitSignal(True)
-                    p_InstanceNumbersAndCafs.Clear()
-                    PopulateDeviceGroup()
-                    GetMultiControllersInfo_Groups()
+                    ' A multicast transfer to device first writes the instance numbers the user changed (FrmMain.9.vb).
+                    If pInitSettings.EnableMulticastDownload AndAlso p_ToolMode = EnuToolMode.TransferToDevice Then
+                        p_DeviceList = MobjControllerList.Utils_DS.DeviceList.Copy
+                        StartBackgroundWorker(BgwUpdateInstanceNumber)
+                    Else
+                        p_InstanceNumbersAndCafs.Clear()
+                        PopulateDeviceGroup()
+                        GetMultiControllersInfo_Groups()
+                    End If
 
                 Case 3
                     ntabMain.SelectedTab = tpgStep1
@@ -411,6 +417,16 @@ Partial Public Class FrmMain
     Private Sub BgwRefreshGridAfterUpdate_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles BgwRefreshGridAfterUpdate.RunWorkerCompleted
         Try
             GetDiscoveredDeviceListCompleted(pallDiscoveredDevices, 0)
+            ' The user's rows (selection, files, settings) go back over the rediscovered ones; a written row
+            ' (p_UpdatedRows, by controller number) takes what its controller now answers as its original.
+            For Each dr As Utils_DS.DeviceListRow In MobjControllerList.Utils_DS.DeviceList.Rows
+                If p_UpdatedRows.ContainsKey(dr.ControllerNumber) Then
+                    p_UpdatedRows(dr.ControllerNumber).Orig_InstNumber = dr.Orig_InstNumber
+                    p_UpdatedRows(dr.ControllerNumber).DeviceObject = dr.DeviceObject
+                End If
+            Next
+            MobjControllerList.Utils_DS.DeviceList.Merge(p_DeviceList)
+            MobjControllerList.Utils_DS.DeviceList.AcceptChanges()
             p_InstanceNumbersAndCafs.Clear()
             PopulateDeviceGroup()
             GetMultiControllersInfo_Groups()

@@ -46,7 +46,8 @@ namespace ControllerStandIn
         public const uint UnknownObject = 33055, UnknownProperty = 32, UnsupportedCommand = 45, InvalidCredentials = 0;
         // Property ids: BACnet ones and those the code reads by number.
         public const uint Description = 28, FirmwareRevision = 44, ModelName = 70, ObjectIdentifier = 75, ObjectName = 77,
-            SystemStatus = 847, BootVersion = 884, MacAddress = 2858, ControllerNumber = 6056, NewInstanceNumber = 65530;
+            SystemStatus = 847, BootVersion = 884, MacAddress = 2858, ControllerNumber = 6056, NewInstanceNumber = 65530,
+            IpAddress = 1135, DhcpEnabled = 1138;
         // The model number is read by position only (command 678, discovery): the table keeps it under its own id.
         public const uint ModelNumber = 1000000;
         // Command 678 answers these properties in this order (0: nothing); the positions follow
@@ -118,10 +119,23 @@ namespace ControllerStandIn
             var key = reference != null && reference.StartsWith("/") && localSupervisor != null ? localSupervisor + reference : reference;
             lock (gate)
             {
-                if (key == null || !objects.TryGetValue(key, out var obj))
+                if (key == null || !objects.TryGetValue(ByInstance(key), out var obj))
                     throw new DeviceTableException(UnknownObject, "Unknown object " + reference, reference);
                 return obj;
             }
+        }
+
+        /// <summary>A BACnet/IP device named by its instance ("/$MSTP:trunk:i.N:...") is the device on that trunk
+        /// whose object identifier has instance N: the key under its MAC address (the key itself when none has).</summary>
+        string ByInstance(string key)
+        {
+            int at = key.IndexOf(":i."), end = at < 0 ? -1 : key.IndexOf(':', at + 3);
+            if (at < 0 || key.LastIndexOf("/$MSTP:", at) < 0)
+                return key;
+            string head = key.Substring(0, at + 1), instance = end < 0 ? key.Substring(at + 3) : key.Substring(at + 3, end - at - 3);
+            var device = objects.Values.FirstOrDefault(o => o.Reference.StartsWith(head) && o.Reference.EndsWith(":8:4194303")
+                && o.Properties.TryGetValue(ObjectIdentifier, out var id) && id is BACoid oid && oid.Instance.ToString() == instance);
+            return device == null ? key : head + device.Reference.Substring(head.Length).Split(':')[0] + (end < 0 ? "" : key.Substring(end));
         }
 
         bool Exists(string reference, string localSupervisor)
@@ -234,7 +248,8 @@ namespace ControllerStandIn
 
         /// <summary>Device discovery on a trunk of a supervisor: start marks it running; the first list
         /// reports it still running (1), the next one finished (0); cancel stops it. The list holds one
-        /// entry per field device on the trunk, in the layout 001 (ModMain.GetDiscoveredDevices) and 054 read.</summary>
+        /// entry per field device on the trunk, in the layout 001 (ModMain.GetDiscoveredDevices) and 054 read;
+        /// a device that holds an IP address (a BACnet/IP controller) gives it with its DHCP setting.</summary>
         IEnumerable<IDataTypeValue> Discovery(string supervisor, uint command, uint trunk)
         {
             var key = supervisor + "/$MSTP:" + trunk + ":";
@@ -249,7 +264,7 @@ namespace ControllerStandIn
             {
                 Value(d, ObjectName), Null.Instance, Value(d, MacAddress), Value(d, ModelNumber), Value(d, SystemStatus),
                 new UnsignedShort((ushort)trunk), Null.Instance, Null.Instance, Value(d, ObjectName), Value(d, ObjectIdentifier),
-                Value(d, ControllerNumber), Null.Instance, Null.Instance, Null.Instance, Value(d, ModelName), Null.Instance,
+                Value(d, ControllerNumber), Value(d, DhcpEnabled), Null.Instance, Value(d, IpAddress), Value(d, ModelName), Null.Instance,
             }));
             return new IDataTypeValue[]
             {
