@@ -735,8 +735,11 @@ Public Class ClsControllerInfo
     Public Sub ParseXML(xmlString As String)
         Try
             ' ClearData runs first so nothing from an earlier reply survives a shorter or error
-            ' reply. It also leaves OperationType at 3, not the 2 set by the constructor.
+            ' reply. It also leaves OperationType at 3, not the 2 set by the constructor. The
+            ' addresses the request was sent with are not in the reply and are kept.
+            Dim macAddr As UInt32 = MacAddress, routerMacAddr As Byte = RouterMacAddress, origInstNumber As UInt64 = Orig_InstNumber
             ClearData()
+            MacAddress = macAddr : RouterMacAddress = routerMacAddr : Orig_InstNumber = origInstNumber
             Dim elementDeviceInfo As System.Xml.XmlNode
             Dim xmlDocument = New System.Xml.XmlDocument()
             ' With no resolver, LoadXml does not fetch external DTDs or entities named in the

@@ -19,16 +19,17 @@ Public Class DeviceListTests
         CloseDialogs(f)
     End Sub
 
-    ''' <summary>Connects by Bluetooth in the given mode and discovers the stand-in's devices.</summary>
-    Private Sub ConnectAndDiscover(toolMode As RadioButton)
+    ''' <summary>Connects by Bluetooth (or direct Ethernet) in the given mode and discovers the stand-in's devices.</summary>
+    Private Sub ConnectAndDiscover(toolMode As RadioButton, Optional directEthernet As Boolean = False)
         f.Ui(Sub()
                  toolMode.Checked = True
                  f.Main.rabBluetooth.Checked = True
+                 If directEthernet Then f.Main.rabDirectEthernet.Checked = True : f.Main.cmbDirectEthernet_NetworkInterface.SelectedItem = "127.0.0.1" : f.Main.txtDirectEthernet_UDPPort.Text = "47808"
                  f.Main.btnNext.PerformClick()
              End Sub)
         Assert.True(f.WaitFor(Function() ModMain.p_ConnectionStatus = 1 AndAlso f.Main.lblTitle.Text.EndsWith("Connected"), 60), f.Ui(Function() ModMain.p_ConnectionStatus & "|" & f.Main.ssStatusLabel.Text))
         f.Ui(Sub() f.DeviceList.btnDiscovery.PerformClick())
-        Assert.True(f.WaitFor(Function() f.DeviceList.btnDiscovery.Enabled AndAlso f.DeviceList.Utils_DS.DeviceList.Rows.Count >= 2, 180))
+        Assert.True(f.WaitFor(Function() f.DeviceList.btnDiscovery.Enabled AndAlso f.DeviceList.Utils_DS.DeviceList.Rows.Count >= If(directEthernet, 1, 2), 180))
     End Sub
 
     ''' <summary>The user clicks a cell of the grid row of the device with the MAC address.</summary>
@@ -50,8 +51,25 @@ Public Class DeviceListTests
             Dim info = WaitForm(Of FrmDeviceInfo)(f)
             ' The firmware version comes only from the controller (discovery does not give it).
             Assert.Equal("AHU-1|MS-FEC1610-0|1004|10.1.0.2000", f.Ui(Function() info.txtDeviceName.Text & "|" & info.txtModelName.Text & "|" & info.txtInstanceNumber.Text & "|" & info.txtMainCodeVersion.Text))
-            f.Ui(Sub() info.btnCancel.PerformClick())
+            ' OK takes the shown values (the device address as read from the row) back into the row.
+            f.Ui(Sub() info.btnOK.PerformClick())
             Assert.True(f.WaitFor(Function() info.IsDisposed, 30))
+            Assert.Equal("AHU-1", f.Ui(Function() f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 4")(0)("DeviceName").ToString))
+        Finally
+            CloseDialogs(f)
+            f.BackToStart()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ShowsTheNetworkSettingsOfAnIPController()
+        ConnectAndDiscover(f.Main.RabMode_TransferToDevice, True)
+        Try
+            SelectRow(20)
+            f.Ui(Sub() f.DeviceList.btnGetDeviceInfo.PerformClick())
+            Dim info = WaitForm(Of FrmDeviceInfo)(f)
+            ' The reply's IP layout: controller number, address, mask, and the router nested in a list.
+            Assert.Equal("2020|127.0.0.1|255.0.0.0|127.0.0.254", f.Ui(Function() info.txtControllerNumber.Text & "|" & info.txtIPAddress.Text & "|" & info.txtIPMask.Text & "|" & info.txtIPRouter.Text))
         Finally
             CloseDialogs(f)
             f.BackToStart()
