@@ -51,11 +51,12 @@ namespace ControllerStandIn
         // The model number is read by position only (command 678, discovery): the table keeps it under its own id.
         public const uint ModelNumber = 1000000;
         // Command 678 answers these properties in this order (0: nothing); the positions follow
-        // HandleGetControllerInformation (054): 21 controller number, 27-30 ACS, DMCS, standard, bus mode.
+        // HandleGetControllerInformation (054): 21 controller number, 27-30 ACS, DMCS, standard, bus mode;
+        // 22-26 an IP controller's DHCP, address, mask and router as 001 (ClsControllerInfo, IP layout) reads them.
         static readonly uint[] ControllerInformationLayout =
         {
             ObjectName, Description, ModelNumber, FirmwareRevision, BootVersion, 0, 0, 0, 0, 0, ObjectIdentifier, 0, 0, 0, 0,
-            SystemStatus, 0, 0, 0, 0, 0, ControllerNumber, 0, 0, 0, 0, 0, 4128, 4129, 3671, 4400,
+            SystemStatus, 0, 0, 0, 0, 0, ControllerNumber, DhcpEnabled, 0, IpAddress, 1136, 1137, 4128, 4129, 3671, 4400,
         };
         // A device whose bus mode is an enum other than 1 (FC bus native) answers ACS, DMCS, standard
         // and bus mode from position 21 (054 reads them there, 001 as its MSTP layout).
