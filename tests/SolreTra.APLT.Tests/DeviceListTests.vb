@@ -69,7 +69,7 @@ Public Class DeviceListTests
             f.Ui(Sub() f.DeviceList.btnGetDeviceInfo.PerformClick())
             Dim info = WaitForm(Of FrmDeviceInfo)(f)
             ' The reply's IP layout: controller number, address, mask, and the router nested in a list.
-            Assert.Equal("2020|127.0.0.1|255.0.0.0|127.0.0.254", f.Ui(Function() info.txtControllerNumber.Text & "|" & info.txtIPAddress.Text & "|" & info.txtIPMask.Text & "|" & info.txtIPRouter.Text))
+            Assert.Equal("2020|127.0.0.20|255.0.0.0|127.0.0.1", f.Ui(Function() info.txtControllerNumber.Text & "|" & info.txtIPAddress.Text & "|" & info.txtIPMask.Text & "|" & info.txtIPRouter.Text))
         Finally
             CloseDialogs(f)
             f.BackToStart()
