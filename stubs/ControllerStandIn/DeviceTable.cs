@@ -196,7 +196,8 @@ namespace ControllerStandIn
             lock (gate)
                 foreach (var (obj, id, value) in writes)
                 {
-                    obj.Properties[id] = value;
+                    // A device keeps a property's own type: a list written as a listof (001 writes its router so) stays a list.
+                    obj.Properties[id] = value is ListOf items && obj.Properties[id] is List ? new List(items) : value;
                     // A device takes a new instance number (001 writes it as 65530) as the instance of its object identifier.
                     if (id == NewInstanceNumber && obj.Properties.TryGetValue(ObjectIdentifier, out var identifier) && identifier is BACoid oid)
                         obj.Properties[ObjectIdentifier] = new BACoid(oid.Class, (int)SolreTra.Tools.Garvevex.DataTypes.Convert.ChangeType<uint>(value));
