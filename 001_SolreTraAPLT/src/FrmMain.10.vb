@@ -28,6 +28,9 @@ Partial Public Class FrmMain
             InitializeBridge(p_ConfigurationFile)
             ' The multicast process: the logger factory its adapters are made with.
             InitMulticastProcess()
+            ' The device packages the multicast plan reads (its CAFs and planner); switching the
+            ' multicast download on asks for a restart.
+            If pInitSettings.EnableMulticastDownload Then BgwLoadPackages.RunWorkerAsync()
 
             ' 3. Installed licences and the application licence
             p_InstalledLicense = SwMonetarization.GetLicenseDatatable()

@@ -556,7 +556,9 @@ Partial Public Class FrmMain
 
         If pInitSettings.EnableMulticastDownload AndAlso p_ToolMode = EnuToolMode.TransferToDevice Then
             ' In multicast transfer to device, device info is fetched only after the discovered
-            ' list has been applied to the grid.
+            ' list has been applied to the grid. The worker writes the rows the grid shows: the grid
+            ' takes them in once it has finished (Mono's grid breaks when changed from another thread).
+            MobjControllerList.DeviceList_BS.RaiseListChangedEvents = False
             StartBackgroundWorker(BgwGetDiscoveredDeviceInfo)
         End If
 

@@ -437,6 +437,8 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub BgwGetDiscoveredDeviceInfo_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles BgwGetDiscoveredDeviceInfo.RunWorkerCompleted
+        MobjControllerList.DeviceList_BS.RaiseListChangedEvents = True
+        MobjControllerList.DeviceList_BS.ResetBindings(False)
         MobjControllerList.dgvMain.Refresh()
     End Sub
 
