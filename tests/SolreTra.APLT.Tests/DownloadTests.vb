@@ -68,6 +68,18 @@ Public Class DownloadTests
         End Try
     End Sub
 
+    ''' <summary>With multicast on: connects by Direct Ethernet and discovers until the device with the MAC address is listed.</summary>
+    Friend Shared Sub ConnectAndDiscoverMulticast(f As AppFixture, mac As Integer)
+        f.Ui(Sub()
+                 f.Main.RabMode_TransferToDevice.Checked = True
+                 f.Main.rabDirectEthernet.Checked = True
+                 f.Main.btnNext.PerformClick()
+             End Sub)
+        Assert.True(f.WaitFor(Function() f.Main.lblTitle.Text.EndsWith("Connected"), 60), f.Ui(Function() f.Main.ssStatusLabel.Text))
+        f.Ui(Sub() f.DeviceList.btnDiscovery.PerformClick())
+        Assert.True(f.WaitFor(Function() f.DeviceList.btnDiscovery.Enabled AndAlso f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = " & mac).Length = 1 AndAlso Not f.Main.BgwGetDiscoveredDeviceInfo.IsBusy, 120), f.Ui(Function() f.Main.ssStatusLabel.Text))
+    End Sub
+
     ''' <summary>
     ''' Multicast (the setting on): the connection goes through the command engine adapter (its
     ''' stand-in off Windows), discovery through the bus, and the disconnect resets the adapter.
@@ -76,15 +88,8 @@ Public Class DownloadTests
     Public Sub MulticastConnectsDiscoversAndDisconnects()
         pInitSettings.EnableMulticastDownload = True
         Try
-            f.Ui(Sub()
-                     f.Main.RabMode_TransferToDevice.Checked = True
-                     f.Main.rabDirectEthernet.Checked = True
-                     f.Main.btnNext.PerformClick()
-                 End Sub)
-            Assert.True(f.WaitFor(Function() f.Main.lblTitle.Text.EndsWith("Connected"), 60), f.Ui(Function() f.Main.ssStatusLabel.Text))
+            ConnectAndDiscoverMulticast(f, 7)
             Assert.NotNull(ModMulticast.p_Bus)
-            f.Ui(Sub() f.DeviceList.btnDiscovery.PerformClick())
-            Assert.True(f.WaitFor(Function() f.DeviceList.btnDiscovery.Enabled AndAlso f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 7").Length = 1 AndAlso Not f.Main.BgwGetDiscoveredDeviceInfo.IsBusy, 120), f.Ui(Function() f.Main.ssStatusLabel.Text))
         Finally
             f.BackToStart()
             pInitSettings.EnableMulticastDownload = False

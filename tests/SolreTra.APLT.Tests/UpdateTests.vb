@@ -17,14 +17,7 @@ Public Class UpdateTests
     Public Sub WritesTheNewInstanceNumberAndRefreshesTheGrid()
         pInitSettings.EnableMulticastDownload = True
         Try
-            f.Ui(Sub()
-                     f.Main.RabMode_TransferToDevice.Checked = True
-                     f.Main.rabDirectEthernet.Checked = True
-                     f.Main.btnNext.PerformClick()
-                 End Sub)
-            Assert.True(f.WaitFor(Function() f.Main.lblTitle.Text.EndsWith("Connected"), 60), f.Ui(Function() f.Main.ssStatusLabel.Text))
-            f.Ui(Sub() f.DeviceList.btnDiscovery.PerformClick())
-            Assert.True(f.WaitFor(Function() f.DeviceList.btnDiscovery.Enabled AndAlso Not f.Main.BgwGetDiscoveredDeviceInfo.IsBusy AndAlso f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 4").Length = 1, 120), f.Ui(Function() f.Main.ssStatusLabel.Text))
+            DownloadTests.ConnectAndDiscoverMulticast(f, 4)
             ' The user selects AHU-1 (a BACnet/IP controller with DHCP on), types its new instance number, turns DHCP off and goes on.
             f.Ui(Sub()
                      Dim r As Utils_DS.DeviceListRow = f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 4")(0)
