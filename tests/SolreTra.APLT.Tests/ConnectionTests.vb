@@ -45,17 +45,20 @@ Public Class ConnectionTests
         Assert.Equal("FEC-IP-20", f.Ui(Function() f.DeviceList.Utils_DS.DeviceList.Select("InstanceNumber = 2020")(0)("DeviceName").ToString))
     End Sub
 
+    ''' <summary>The BACnet router page set to the stand-in: 127.0.0.1, port 47808, network 1 (its trunk 1).</summary>
+    Friend Shared Sub SetStandInRouter(f As AppFixture)
+        f.Main.cmbBACnetRouter_NetworkInterface.SelectedItem = "127.0.0.1"
+        f.Main.txtBACnetRouter_AddressByte1.Text = "127"
+        f.Main.txtBACnetRouter_AddressByte2.Text = "0"
+        f.Main.txtBACnetRouter_AddressByte3.Text = "0"
+        f.Main.txtBACnetRouter_AddressByte4.Text = "1"
+        f.Main.txtBACnetRouter_UDPPort.Text = "47808"
+        f.Main.txtBACnetRouter_NetworkNumber.Text = "1"
+    End Sub
+
     <Fact>
     Public Sub ConnectsThroughABACnetRouterDiscoversAndDisconnects()
-        ConnectDiscoverAndStepBack(f.Main.rabBACnetRouter, Sub()
-                                                               f.Main.cmbBACnetRouter_NetworkInterface.SelectedItem = "127.0.0.1"
-                                                               f.Main.txtBACnetRouter_AddressByte1.Text = "127"
-                                                               f.Main.txtBACnetRouter_AddressByte2.Text = "0"
-                                                               f.Main.txtBACnetRouter_AddressByte3.Text = "0"
-                                                               f.Main.txtBACnetRouter_AddressByte4.Text = "1"
-                                                               f.Main.txtBACnetRouter_UDPPort.Text = "47808"
-                                                               f.Main.txtBACnetRouter_NetworkNumber.Text = "1"
-                                                           End Sub)
+        ConnectDiscoverAndStepBack(f.Main.rabBACnetRouter, Sub() SetStandInRouter(f))
         Assert.Equal("AHU-1", f.Ui(Function() f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 4")(0)("DeviceName").ToString))
     End Sub
 

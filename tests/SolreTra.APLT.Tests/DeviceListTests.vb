@@ -42,13 +42,18 @@ Public Class DeviceListTests
              End Sub)
     End Sub
 
+    ''' <summary>The user selects the device's row and asks for its device info, read from the controller.</summary>
+    Private Function OpenDeviceInfo(mac As Integer) As FrmDeviceInfo
+        SelectRow(mac)
+        f.Ui(Sub() f.DeviceList.btnGetDeviceInfo.PerformClick())
+        Return WaitForm(Of FrmDeviceInfo)(f)
+    End Function
+
     <Fact>
     Public Sub ShowsTheDeviceInfoReadFromTheController()
         ConnectAndDiscover(f.Main.RabMode_TransferToDevice)
         Try
-            SelectRow(4)
-            f.Ui(Sub() f.DeviceList.btnGetDeviceInfo.PerformClick())
-            Dim info = WaitForm(Of FrmDeviceInfo)(f)
+            Dim info = OpenDeviceInfo(4)
             ' The firmware version comes only from the controller (discovery does not give it).
             Assert.Equal("AHU-1|MS-FEC1610-0|1004|10.1.0.2000", f.Ui(Function() info.txtDeviceName.Text & "|" & info.txtModelName.Text & "|" & info.txtInstanceNumber.Text & "|" & info.txtMainCodeVersion.Text))
             ' OK takes the shown values (the device address as read from the row) back into the row.
@@ -65,9 +70,7 @@ Public Class DeviceListTests
     Public Sub ShowsTheNetworkSettingsOfAnIPController()
         ConnectAndDiscover(f.Main.RabMode_TransferToDevice, True)
         Try
-            SelectRow(20)
-            f.Ui(Sub() f.DeviceList.btnGetDeviceInfo.PerformClick())
-            Dim info = WaitForm(Of FrmDeviceInfo)(f)
+            Dim info = OpenDeviceInfo(20)
             ' The reply's IP layout: controller number, address, mask, and the router nested in a list.
             Assert.Equal("2020|127.0.0.20|255.0.0.0|127.0.0.1", f.Ui(Function() info.txtControllerNumber.Text & "|" & info.txtIPAddress.Text & "|" & info.txtIPMask.Text & "|" & info.txtIPRouter.Text))
         Finally

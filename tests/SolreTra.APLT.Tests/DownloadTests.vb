@@ -135,14 +135,7 @@ Public Class DownloadTests
         InstallPackages()
         pInitSettings.EnableMulticastDownload = True
         Try
-            f.Ui(Sub()
-                     f.Main.cmbBACnetRouter_NetworkInterface.SelectedItem = "127.0.0.1"
-                     f.Main.txtBACnetRouter_AddressByte1.Text = "127"
-                     f.Main.txtBACnetRouter_AddressByte2.Text = "0"
-                     f.Main.txtBACnetRouter_AddressByte3.Text = "0"
-                     f.Main.txtBACnetRouter_AddressByte4.Text = "1"
-                     f.Main.txtBACnetRouter_NetworkNumber.Text = "1"
-                 End Sub)
+            f.Ui(Sub() ConnectionTests.SetStandInRouter(f))
             Dim rowState = PlanRow(f.Main.rabBACnetRouter, 7, Packages.Caf("2", "2.1").Replace("FEC2611", "MS-VMA1610-0").Replace("<string>8-1", "<string>8-1007").Replace("</objects>",
                 "<object ref='8-1/307_1' classid='307' objectid='1'><property id='60050'><data><string>8-1007/307_1</string></data></property></object></objects>"))
             Assert.True(f.WaitFor(Function() ModMain.p_ProcessStep = 6, 120), rowState())
