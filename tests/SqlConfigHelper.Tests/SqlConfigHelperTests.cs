@@ -10,11 +10,13 @@ namespace JALBERIO.Setup.SqlConfigHelper.Tests
     // Runs the built SqlConfigHelper.exe under Mono as the installer does.
     public class SqlConfigHelperTests
     {
-        static int Run(out string output, params string[] args)
+        // locale: LC_ALL of the process, whose culture gives 033 the user's LCID under Mono.
+        static int Run(out string output, string locale, params string[] args)
         {
             var exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SqlConfigHelper.exe");
             var info = new ProcessStartInfo("mono", "\"" + exe + "\" " + string.Join(" ", Array.ConvertAll(args, a => "\"" + a + "\"")))
             { UseShellExecute = false, RedirectStandardOutput = true };
+            info.EnvironmentVariables["LC_ALL"] = locale;
             using (var p = Process.Start(info))
             {
                 output = p.StandardOutput.ReadToEnd();
@@ -32,8 +34,25 @@ namespace JALBERIO.Setup.SqlConfigHelper.Tests
             using (var server = new SqlServerTds.TdsServer(serverName.Replace("LOCALHOSTNAME", Environment.MachineName), edition))
             {
                 var log = Path.Combine(Path.GetTempPath(), "sqlconfighelper_" + Guid.NewGuid().ToString("N") + ".log");
-                Assert.Equal(0, Run(out _, "/connectionstring", $"Data Source=tcp:127.0.0.1,{server.Port};User ID=sa;Password=x;Connect Timeout=5", "/logfile", log));
+                Assert.Equal(0, Run(out _, "C", "/connectionstring", $"Data Source=tcp:127.0.0.1,{server.Port};User ID=sa;Password=x;Connect Timeout=5", "/logfile", log));
                 Assert.StartsWith(expectedLog, File.ReadAllText(log));
+            }
+        }
+
+        [Theory]
+        [InlineData("de_DE.UTF-8", "lcid: 1031\nlangid: 1\n", 1)]
+        [InlineData("C", "lcid: 127\nSQL does not support that language\n", 0)]
+        public void LocalExpressInstanceTakesTheUsersLanguageAndLocksSa(string locale, string expectedLog, short runningLanguage)
+        {
+            // A local Express default instance; the invariant culture (LC_ALL=C) has LCID 127, which its language table lacks.
+            using (var server = new SqlServerTds.TdsServer(Environment.MachineName, 4))
+            {
+                var log = Path.Combine(Path.GetTempPath(), "sqlconfighelper_" + Guid.NewGuid().ToString("N") + ".log");
+                Assert.Equal(0, Run(out _, locale, "/connectionstring", $"Data Source=tcp:127.0.0.1,{server.Port};User ID=sa;Password=x;Connect Timeout=5", "/logfile", log));
+                Assert.Equal(expectedLog + "Setting SA password to random value\n", File.ReadAllText(log));
+                Assert.Equal(runningLanguage, server.RunningLanguage);
+                Assert.True(Guid.TryParse(server.SaPassword, out _));
+                Assert.True(server.SaDisabled);
             }
         }
 
@@ -44,7 +63,7 @@ namespace JALBERIO.Setup.SqlConfigHelper.Tests
         [InlineData(-5, "/connectionstring", "Server=x", "/logfile")]
         public void MissingSwitchesEndWithTheirExitCodes(int expected, params string[] args)
         {
-            Assert.Equal(expected & 0xFF, Run(out var output, args) & 0xFF); // Unix keeps the low byte of a negative exit code
+            Assert.Equal(expected & 0xFF, Run(out var output, "C", args) & 0xFF); // Unix keeps the low byte of a negative exit code
             Assert.StartsWith("ERROR - The ", output);
         }
 
@@ -57,7 +76,7 @@ namespace JALBERIO.Setup.SqlConfigHelper.Tests
             var port = ((IPEndPoint)listener.LocalEndpoint).Port;
             listener.Stop();
             var log = Path.Combine(Path.GetTempPath(), "sqlconfighelper_" + Guid.NewGuid().ToString("N") + ".log");
-            Assert.Equal(0xFF, 0xFF & Run(out _, "/connectionstring", $"Data Source=tcp:127.0.0.1,{port};User ID=sa;Password=x;Connect Timeout=3", "/logfile", log));
+            Assert.Equal(0xFF, 0xFF & Run(out _, "C", "/connectionstring", $"Data Source=tcp:127.0.0.1,{port};User ID=sa;Password=x;Connect Timeout=3", "/logfile", log));
             Assert.StartsWith("ERROR - ", File.ReadAllText(log));
         }
     }
