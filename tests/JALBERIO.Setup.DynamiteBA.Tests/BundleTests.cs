@@ -20,9 +20,11 @@ namespace JALBERIO.Setup.DynamiteBA.Tests
             { UseShellExecute = false, RedirectStandardError = true, RedirectStandardOutput = true };
             using (var p = Process.Start(info))
             {
-                p.StandardOutput.ReadToEnd();
-                p.StandardError.ReadToEnd();
-                Assert.True(p.WaitForExit(60000));
+                p.StandardOutput.ReadToEndAsync();
+                p.StandardError.ReadToEndAsync();
+                var ended = p.WaitForExit(60000);
+                if (!ended) p.Kill();
+                Assert.True(ended, "setup did not end");
                 log = File.ReadAllText(logFile);
                 return p.ExitCode;
             }
@@ -57,6 +59,14 @@ namespace JALBERIO.Setup.DynamiteBA.Tests
             RunBundle(out var log, "", "-quiet /PDIR /SQLSERVER db1");
             Assert.Contains("Right-Operand was required but not provided.", log);
             Assert.DoesNotContain("Planned package", log);
+        }
+
+        [Fact]
+        public void SilentResumeAfterRebootAppliesAndEnds()
+        {
+            Assert.Equal(0, RunBundle(out var log, "--resume Reboot", "-quiet"));
+            Assert.Contains("FullName: JALBERIO.Setup.DynamiteBA.Sequence.Resume.Silent.ResumeStrategy", log);
+            Assert.Contains("Executed package: GarvevexServer, action: Install", log);
         }
 
         [Fact]

@@ -23,6 +23,14 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Resume.Silent
             this.bundleLog = bundleLog;
             this.commandAction = commandAction;
             this.conditionContainer = conditionContainer;
+
+            // The engine is disposed once a run completes, as the other silent strategies do.
+            engine.Status.Complete += Engine_Complete;
+        }
+
+        void Engine_Complete(object sender, CompleteEventArgs e)
+        {
+            engine.Dispose();
         }
 
         public void Load(string[] args = null)
