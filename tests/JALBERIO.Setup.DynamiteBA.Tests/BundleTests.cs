@@ -49,7 +49,7 @@ namespace JALBERIO.Setup.DynamiteBA.Tests
         public void UndefinedSwitchIsReportedAndNothingIsPlanned()
         {
             RunBundle(out var log, "", "-quiet /SQLSERVER db1 /BOGUS 1");
-            Assert.Contains("Operator Parameter, was not set.", log);
+            Assert.Contains("Operator Parameter bogus, was not set.", log);
             Assert.DoesNotContain("Planned package", log);
         }
 
@@ -57,7 +57,7 @@ namespace JALBERIO.Setup.DynamiteBA.Tests
         public void SwitchWithoutItsValueIsReported()
         {
             RunBundle(out var log, "", "-quiet /PDIR /SQLSERVER db1");
-            Assert.Contains("Right-Operand was required but not provided.", log);
+            Assert.Contains("Right-Operand was required but not provided: PDIR.", log);
             Assert.DoesNotContain("Planned package", log);
         }
 

@@ -15,7 +15,8 @@ namespace JALBERIO.Setup.Stick.Tests
         [Fact]
         public void RepeatedSwitchIsRefused()
         {
-            Assert.Throws<DuplicateParameterException>(() => new ParameterCollection(new TestEngine()) { new StringParameter("PDIR") }.Map(new[] { "/PDIR", "x", "/PDIR", "y" }));
+            var refused = Assert.Throws<DuplicateParameterException>(() => new ParameterCollection(new TestEngine()) { new StringParameter("PDIR") }.Map(new[] { "/PDIR", "x", "/PDIR", "y" }));
+            Assert.Equal("More than one value specified for Parameter /PDIR!", refused.Message);
         }
 
         [Fact]

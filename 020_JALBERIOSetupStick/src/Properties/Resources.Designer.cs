@@ -309,7 +309,7 @@ namespace JALBERIO.Setup.Stick.Properties {
         }
         
         /// <summary>
-        ///   Recherche une chaîne localisée semblable à More than one value specified for Parameter !.
+        ///   Recherche une chaîne localisée semblable à More than one value specified for Parameter {0}!.
         /// </summary>
         public static string DuplicateParameterException {
             get {
@@ -813,7 +813,7 @@ namespace JALBERIO.Setup.Stick.Properties {
         }
         
         /// <summary>
-        ///   Recherche une chaîne localisée semblable à Right-Operand was required but not provided..
+        ///   Recherche une chaîne localisée semblable à Right-Operand was required but not provided: {0}..
         /// </summary>
         public static string MissingRequiredParameter {
             get {
@@ -1384,7 +1384,7 @@ namespace JALBERIO.Setup.Stick.Properties {
         }
         
         /// <summary>
-        ///   Recherche une chaîne localisée semblable à Operator Parameter, was not set..
+        ///   Recherche une chaîne localisée semblable à Operator Parameter {0}, was not set..
         /// </summary>
         public static string UndefinedParameterException {
             get {
