@@ -89,7 +89,7 @@ namespace Evvedor.Service.LicenseService
             // only ends the pump via Application.Exit; the endpoint keeps running.
             if (!ThalesValidator.ValidateThalesLibraries())
             {
-                this.logWriter.Error("Thales assembly validation failed.", null);
+                this.logWriter.Error(MethodBase.GetCurrentMethod().DeclaringType.Name, "Thales assembly validation failed.", (object[])null);
                 Application.Exit();
             }
         }
