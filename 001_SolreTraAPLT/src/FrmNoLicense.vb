@@ -21,6 +21,7 @@ Public Class FrmNoLicense
         Me.AcceptButton = btnOK
         Me.Controls.Add(lblMessage)
         Me.Controls.Add(btnOK)
+        AddHandler btnOK.Click, Sub() Close()
     End Sub
 
     Private Sub FrmNoLicense_Load(sender As Object, e As EventArgs) Handles Me.Load

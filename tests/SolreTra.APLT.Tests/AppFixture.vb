@@ -45,12 +45,9 @@ Public Class AppFixture
         uiThread.Start()
         ready.Wait(TimeSpan.FromSeconds(60))
         If Main Is Nothing Then Throw New InvalidOperationException("The main window did not start", StartError)
-        ' The user closes the start's no-licence notice (the licence stand-in refuses).
-        Ui(Sub()
-               For Each notice As FrmNoLicense In Application.OpenForms.OfType(Of FrmNoLicense)().ToList()
-                   notice.Close()
-               Next
-           End Sub)
+        ' The user closes the start's no-licence notice with its OK (the licence stand-in refuses).
+        Ui(Sub() Application.OpenForms.OfType(Of FrmNoLicense)().Single().AcceptButton.PerformClick())
+        Assert.True(WaitFor(Function() Not Application.OpenForms.OfType(Of FrmNoLicense)().Any(), 30), "The no-licence notice's OK did not close it")
     End Sub
 
     Private Shared Sub InstallProgramData()
