@@ -166,19 +166,19 @@ Public Class ClsCommandStatus
                 With row
                     .Selected = False
                     ' Table column names double as the XML attribute names. A missing
-                    ' attribute makes Item return Nothing, so .Value throws and the Catch ends
+                    ' attribute makes ItemOf return Nothing, so .Value throws and the Catch ends
                     ' the loop. Rows already added stay in the table.
-                    .Progress = ClsUtility.GetUShort(node.Attributes.Item(mdtStatusTable.ProgressColumn.ColumnName).Value, 0, 0)
-                    .CommandState = GetInt(node.Attributes.Item(mdtStatusTable.CommandStateColumn.ColumnName).Value, 0, 0)
-                    .StatusMessage = node.Attributes.Item(mdtStatusTable.StatusMessageColumn.ColumnName).Value
-                    .StatusEnumValue = GetInt(node.Attributes.Item(mdtStatusTable.StatusEnumValueColumn.ColumnName).Value, 0, 0)
-                    .Operation = GetInt(node.Attributes.Item(mdtStatusTable.OperationColumn.ColumnName).Value, 0, 0)
-                    .NetworkNumber = ClsUtility.GetUShort(node.Attributes.Item(mdtStatusTable.NetworkNumberColumn.ColumnName).Value, 0, 0)
-                    .MacAddress = ClsUtility.GetUShort(node.Attributes.Item(mdtStatusTable.MacAddressColumn.ColumnName).Value, 0, 0)
-                    .ProductCode = node.Attributes.Item(mdtStatusTable.ProductCodeColumn.ColumnName).Value
-                    .CommandId = ClsUtility.GetULong(node.Attributes.Item(mdtStatusTable.CommandIdColumn.ColumnName).Value, 0UL, 0UL)
-                    .RouterMacAddress = ClsUtility.GetUShort(node.Attributes.Item(mdtStatusTable.RouterMacAddressColumn.ColumnName).Value, 0, 0)
-                    .InstanceNumber = GetUInt(node.Attributes.Item(mdtStatusTable.InstanceNumberColumn.ColumnName).Value, 0UI, 0UI)
+                    .Progress = ClsUtility.GetUShort(node.Attributes.ItemOf(mdtStatusTable.ProgressColumn.ColumnName).Value, 0, 0)
+                    .CommandState = GetInt(node.Attributes.ItemOf(mdtStatusTable.CommandStateColumn.ColumnName).Value, 0, 0)
+                    .StatusMessage = node.Attributes.ItemOf(mdtStatusTable.StatusMessageColumn.ColumnName).Value
+                    .StatusEnumValue = GetInt(node.Attributes.ItemOf(mdtStatusTable.StatusEnumValueColumn.ColumnName).Value, 0, 0)
+                    .Operation = GetInt(node.Attributes.ItemOf(mdtStatusTable.OperationColumn.ColumnName).Value, 0, 0)
+                    .NetworkNumber = ClsUtility.GetUShort(node.Attributes.ItemOf(mdtStatusTable.NetworkNumberColumn.ColumnName).Value, 0, 0)
+                    .MacAddress = ClsUtility.GetUShort(node.Attributes.ItemOf(mdtStatusTable.MacAddressColumn.ColumnName).Value, 0, 0)
+                    .ProductCode = node.Attributes.ItemOf(mdtStatusTable.ProductCodeColumn.ColumnName).Value
+                    .CommandId = ClsUtility.GetULong(node.Attributes.ItemOf(mdtStatusTable.CommandIdColumn.ColumnName).Value, 0UL, 0UL)
+                    .RouterMacAddress = ClsUtility.GetUShort(node.Attributes.ItemOf(mdtStatusTable.RouterMacAddressColumn.ColumnName).Value, 0, 0)
+                    .InstanceNumber = GetUInt(node.Attributes.ItemOf(mdtStatusTable.InstanceNumberColumn.ColumnName).Value, 0UI, 0UI)
                     ' Once one running row has set the flag, later rows cannot clear it, so
                     ' the check is skipped.
                     If Not m_NeedRefresh Then

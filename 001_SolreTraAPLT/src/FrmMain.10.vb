@@ -247,6 +247,9 @@ Partial Public Class FrmMain
                     ' A multicast transfer to device first writes the instance numbers the user changed (FrmMain.9.vb).
                     If pInitSettings.EnableMulticastDownload AndAlso p_ToolMode = EnuToolMode.TransferToDevice Then
                         p_DeviceList = MobjControllerList.Utils_DS.DeviceList.Copy
+                        ' A new plan: its planners are downloaded from the first (DownloadMultiDevices advances the index first).
+                        p_PlannerList.Clear()
+                        p_LoadPlannerIndex = -1
                         StartBackgroundWorker(BgwUpdateInstanceNumber)
                     Else
                         p_InstanceNumbersAndCafs.Clear()
@@ -266,6 +269,8 @@ Partial Public Class FrmMain
                             ' The status poll follows the transfers: once nothing runs, its tick ends the pass (retry or result)
                             ' on the rows of the list, as the poll pushes them.
                             If Not (pInitSettings.EnableMulticastDownload AndAlso p_ToolMode = EnuToolMode.TransferToDevice) Then p_DeviceList = MobjControllerList.Utils_DS.DeviceList
+                            ' The transfer slots of the rows whose transfer type takes them (ClsDownload.StartDownLoad).
+                            pobjDownload.InitDownload()
                             pobjCommandStatus.NeedRefresh = True
                             tmrRefreshDownloadStatus.Enabled = True
                             DownloadMultiDevices_Groups()

@@ -1,8 +1,15 @@
 // The download manager of the stand-in's supervisors: the file transfer sessions of 052
-// (DownloadManagerTransfers). Files written to a field device are kept and read back by uploads.
+// (DownloadManagerTransfers) and of the data layer (046). Files written to a field device are kept and
+// read back by uploads; a device's object file that was never written is made of its own objects.
 using System;
 using System.Collections.Generic;
+using System.IO;
+using System.IO.Compression;
 using System.Linq;
+using System.Xml;
+using System.Xml.Linq;
+using SolreTra.GarvevexIII.MoiConversions;
+using SolreTra.Tools.Garvevex.DataTypes.Serializers;
 using SolreTra.Tools.Garvevex.DataTypes;
 using Convert = SolreTra.Tools.Garvevex.DataTypes.Convert;
 
@@ -16,6 +23,7 @@ namespace ControllerStandIn
         const uint NoError = 1, UnableToConnectToDeviceObject = 47, UnspecifiedFileRequested = 56, NoValidSession = 60;
         const uint UploadLoad = 5, BackgroundLoad = 7;
         const int BlockSize = 256;
+        const uint ObjectFile = 3, FullyReferenced = 60050;
         // The file a legacy load writes, by load type (052 DownloadManagerLegacyWriteJob).
         static readonly Dictionary<uint, uint> LegacyLoadFile = new Dictionary<uint, uint> { { 1, 1 }, { 2, 2 }, { 3, 3 }, { 4, 2 }, { 6, 24 } };
 
@@ -24,6 +32,8 @@ namespace ControllerStandIn
             public List<string> Devices;
             public List<uint> Macs;
             public List<(uint File, byte[] Data)> Files;
+            // What the files are (the session's match list): the model and versions of the application.
+            public List<(uint Property, IDataTypeValue Value)> Names;
             public int File, Offset;
             public uint Status = ReadyForNextBlock;
             public bool Upload;
@@ -48,9 +58,12 @@ namespace ControllerStandIn
                 case StartSession:
                     return Start(manager, supervisor, list);
                 case GetTrunkStatus:
-                    return new[] { new List(sessions.SelectMany(s => s.Value.Macs.Select(mac => (IDataTypeValue)new List(new IDataTypeValue[]
+                    // Per device: session, MAC, status and error, the device's system status, file index and count, percent;
+                    // numbers, as 046's Manager reads them (052 takes them too).
+                    return new[] { new List(sessions.SelectMany(s => s.Value.Macs.Zip(s.Value.Devices, (mac, device) => (IDataTypeValue)new List(new IDataTypeValue[]
                     {
-                        new UnsignedLong(s.Key), new UnsignedLong(mac), State(s.Value.Status, NoError), Null.Instance,
+                        new UnsignedLong(s.Key), new UnsignedLong(mac), new List(new IDataTypeValue[] { new UnsignedShort((ushort)s.Value.Status), new UnsignedShort((ushort)NoError) }),
+                        new UnsignedShort(Convert.ChangeType<ushort>(Value(objects[device], SystemStatus))),
                         new List(new IDataTypeValue[] { new UnsignedShort((ushort)s.Value.File), new UnsignedShort((ushort)s.Value.Files.Count) }),
                         new UnsignedShort(Percent(s.Value)),
                     })))) };
@@ -62,7 +75,12 @@ namespace ControllerStandIn
                     if (session.Offset >= file.Data.Length)
                     {
                         foreach (var device in session.Devices)
+                        {
                             deviceFiles[device][file.File] = file.Data;
+                            // The device runs what was written: it answers the versions the session named, in its own types.
+                            foreach (var (property, value) in session.Names.Where(n => objects[device].Properties.ContainsKey(n.Property)))
+                                objects[device].Properties[property] = (IDataTypeValue)Convert.ChangeType(value, objects[device].Properties[property].GetType());
+                        }
                         NextFile(session, ToDeviceSuccessful);
                     }
                     return new[] { State(Ok, NoError) };
@@ -79,6 +97,28 @@ namespace ControllerStandIn
                     foreach (var finished in sessions.Where(s => s.Value.Status == ToDeviceSuccessful || s.Value.Status == ToComputerSuccessful).ToList())
                         sessions.Remove(finished.Key);
                     return Enumerable.Empty<IDataTypeValue>();
+            }
+        }
+
+        /// <summary>The object file (archive.moz) of a device no application was written to: its own objects that
+        /// name their place in an application (property 60050), with their BACnet properties, encoded as 048 encodes an
+        /// application, compressed.</summary>
+        byte[] Objects(string device)
+        {
+            var prefix = device.Substring(0, device.Length - "8:4194303".Length);
+            var application = new XElement(Core + "objects", objects.Values.Where(o => o.Reference.StartsWith(prefix) && o.Properties.ContainsKey(FullyReferenced))
+                .Select(o => (Object: o, Id: (BACoid)o.Properties[ObjectIdentifier])).Select(o => new XElement(Core + "object",
+                    new XAttribute("ref", o.Object.Properties[FullyReferenced].AsXml().Value), new XAttribute("classid", (int)o.Id.Class), new XAttribute("objectid", o.Id.Instance),
+                    o.Object.Properties.Where(p => p.Key <= ushort.MaxValue).Select(p => new XElement(Core + "property", new XAttribute("id", p.Key), new XElement(Core + "data", p.Value.AsXml()))))));
+            var xml = new XmlDocument();
+            xml.LoadXml(application.ToString());
+            using (var moi = new MemoryStream())
+            using (var moz = new MemoryStream())
+            {
+                MoiConversion.XmlToMoi(xml, moi, default(MoiConversionType), out _, out _);
+                using (var gzip = new GZipStream(moz, CompressionMode.Compress))
+                    moi.WriteTo(gzip);
+                return moz.ToArray();
             }
         }
 
@@ -103,10 +143,13 @@ namespace ControllerStandIn
                 return new[] { State(Failed, UnableToConnectToDeviceObject) };
             foreach (var device in devices.Where(d => !deviceFiles.ContainsKey(d)))
                 deviceFiles[device] = new Dictionary<uint, byte[]>();
-            var session = new Session { Devices = devices, Macs = macs, Upload = load == UploadLoad };
+            var session = new Session { Devices = devices, Macs = macs, Upload = load == UploadLoad, Names = Convert.ToListDataType(list[3])
+                .Select(n => Convert.ToListDataType(n)).Select(n => (Convert.ToEnumMember(n[0]).Member, n[1])).ToList() };
             if (session.Upload)
             {
                 var wanted = Convert.ToListDataType(list[7]).Select(f => Convert.ChangeType<uint>(f)).ToList();
+                if (wanted.Contains(ObjectFile) && !deviceFiles[devices[0]].ContainsKey(ObjectFile))
+                    deviceFiles[devices[0]][ObjectFile] = Objects(devices[0]);
                 if (!wanted.All(deviceFiles[devices[0]].ContainsKey))
                     return new[] { State(Failed, UnspecifiedFileRequested) };
                 session.Files = wanted.Select(f => (f, deviceFiles[devices[0]][f])).ToList();

@@ -110,14 +110,15 @@ namespace NativeMce
                         outXml = Plain(Answer(command, table.Command(network, command)));
                         break;
                     default:
-                        // A device runs its commands whatever object of it they are sent to.
-                        outXml = Plain(Answer(command, table.Command(Device(reference, true), command, network)));
+                        // A device runs its commands whatever object of it they are sent to; the engine's own
+                        // download manager ("Bluetooth DL.DownloadManager") is that of the supervisor.
+                        outXml = Plain(Answer(command, table.Command(reference.EndsWith("DL.DownloadManager") ? network : Device(reference, true), command, network)));
                         break;
                 }
             }
             catch (DeviceTableException e)
             {
-                outXml = new XElement("command", new XElement("error", new XAttribute("code", e.Code))).ToString();
+                outXml = Plain(Answer(command, new XElement("command", new XElement("error", new XAttribute("code", e.Code)))));
             }
             return 0;
         }

@@ -24,6 +24,9 @@ public sealed class Packages : IDisposable
 
     public void Dispose() => System.IO.Directory.Delete(root, true);
 
+    // The device family the packages written next are for (a CAF's DMCS version).
+    public string DeviceFamily { get; set; } = Family;
+
     // Signs and adds one more package, read by the next Load.
     public void Add(string name, DirectoryEntry<WritableFileEntry> package) =>
         System.IO.File.WriteAllBytes(Path.Combine(root, "Packages", name + ".bundle"), Write(package, CompressionMethod.Deflate, signer));
@@ -98,7 +101,7 @@ public sealed class Packages : IDisposable
     void WriteVersion(string version, string standard, string classCache, string defaultCaf, string validationsDll)
     {
         string ident(string type, bool release) =>
-            $"*domain=control\n*type={type}\n*device-family={Family}\n*device-version={version}" + (release ? $"\n*standard-version={standard}" : "");
+            $"*domain=control\n*type={type}\n*device-family={DeviceFamily}\n*device-version={version}" + (release ? $"\n*standard-version={standard}" : "");
         var translationsDll = typeof(SolreTra.Tools.Garvevex.Plugins.Translations.Implementations.TranslationsPlugin).Assembly.Location;
 
         var common = BundleWriter.Directory("",
@@ -124,7 +127,7 @@ public sealed class Packages : IDisposable
         // Device packages: the controller (root, with its sensor/actuator bus) and a sensor that can be its child.
         foreach (var (model, info) in new[] { ("FEC2611", RootModel), ("NS8000", ChildModel) })
             System.IO.File.WriteAllBytes(Path.Combine(root, "Packages", model + ".bundle"), Write(BundleWriter.Directory("",
-                File(".identifier", $"*domain=control\n*type=device\n*device-type=FEC\n*model={model}\n*device-family={Family}\n*device-version={Version}"),
+                File(".identifier", $"*domain=control\n*type=device\n*device-type=FEC\n*model={model}\n*device-family={DeviceFamily}\n*device-version={Version}"),
                 File(".timestamp", "637000000000000000"), File(".version", "3.0"),
                 BundleWriter.Directory("info", File(".feature", "device-info"), File("info.xml", info))), CompressionMethod.Deflate, signer));
         System.IO.File.WriteAllBytes(Path.Combine(root, "Packages", $"common-{version}.bundle"), Write(common, CompressionMethod.Deflate, signer));

@@ -15,7 +15,7 @@ namespace SolreTra.Garvevex.DataAccess.DataSourceAddressResolution
         /// Default mode of the resolver; Function.xml needs a matching entry.
         /// </summary>
         Unknown,
-        /// <summary>Commands to a device (uploads and downloads).</summary>
-        CommandRequest,
+        /// <summary>Commands to a device (uploads): UploadAgent sends them as this function id, SendCommand's.</summary>
+        CommandRequest = FunctionId.SendCommand,
     }
 }

@@ -51,8 +51,8 @@ namespace SolreTra.Garvevex.DataAccess
 
         internal ushort RouterMacAddress { get; private set; } = 0xFF;
 
-        /// <summary>The device id of the bus master of the connection.</summary>
-        internal string BusMasterId { get; private set; } = string.Empty;
+        /// <summary>The device id of the bus master of the connection; none is known (a command without a device id is not for it).</summary>
+        internal string BusMasterId { get; private set; }
 
         /// <summary>The adapter of the current (or last) connection; the pass-through one before any.</summary>
         internal IServiceAdapter GetServiceAdaptor()

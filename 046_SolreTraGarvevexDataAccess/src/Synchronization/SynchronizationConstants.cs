@@ -6,7 +6,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization
         /// <summary>Commands of the load manager.</summary>
         internal enum SynchronizeCommand : ushort
         {
-            START_DOWNLOAD_SESSION = 230,
+            START_DOWNLOAD_SESSION = 670,
             DOWNLOAD_NEXT_BLOCK = 232,
             UPLOAD_NEXT_BLOCK = 233,
         }
@@ -20,12 +20,12 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization
         }
     }
 
-    /// <summary>The positions of the answer parameters of a start-download-session command.</summary>
+    /// <summary>The positions of the answer parameters of a start-download-session command (0 is its status).</summary>
     internal enum StartDownloadSessionProperties
     {
-        LoadManagerReference = 0,
-        LoadSessionId = 1,
-        TransferSize = 2,
+        LoadManagerReference = 1,
+        LoadSessionId = 2,
+        TransferSize = 3,
     }
 
     /// <summary>The code a download transfers, as the session request numbers it.</summary>

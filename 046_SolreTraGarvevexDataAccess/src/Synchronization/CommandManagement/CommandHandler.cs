@@ -1057,10 +1057,8 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
                                     break;
 
                                 case "StatusEnumValue":
-                                    // Direct unboxing is used here, so callers must pass values
-                                    // whose boxed type is exactly ushort. An enum value such as
-                                    // LoadAction throws InvalidCastException, which is caught and
-                                    // logged below.
+                                    // Direct unboxing: callers pass a ushort or a LoadAction
+                                    // (a ushort enum).
                                     commandObject.StatusEnumValue = (ushort)columnValue;
                                     break;
 

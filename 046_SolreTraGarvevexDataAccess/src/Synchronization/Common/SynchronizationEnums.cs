@@ -6,10 +6,10 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Common
         TRFFHND = 0,
         TRFFDWN,
         TRFFGPL2UPL,
-        APPLICATION_LOADING,
+        /// <summary>3: the command handler takes operation 3 as the upload.</summary>
+        TransferApplicationToComputer,
         BACNET_UPLOAD,
         TransferApplicationToDevice,
-        TransferApplicationToComputer,
         TransferBootCodeToDevice,
         TransferMainCodeToDevice,
         TransferRadioCodeToDevice,
@@ -27,8 +27,10 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Common
         Attribute,
         ObjectProperty,
         Binary,
-        Info,
         Logic,
+        /// <summary>001's names of the application download and (Transfer to Computer) upload.</summary>
+        APPLICATION_LOADING = TransferApplicationToDevice,
+        Info = TransferApplicationToComputer,
     }
 
     /// <summary>The states of a command (7 completed, 8 failed, 9 aborted, as the clients read them).</summary>
@@ -63,27 +65,27 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Common
         DuringActivate,
     }
 
-    /// <summary>The status a device reports while loading.</summary>
+    /// <summary>The status a device reports while loading: the download manager's numbers (052 reads the same).</summary>
     public enum LoadStatus
     {
-        OK = 0,
-        NotApplicable,
-        Error,
-        ReadyForNextBlock,
-        ReadyForNextFile,
-        RetrievingDeviceStatus,
-        TransferComplete,
-        TransferToDeviceInProgress,
-        TransferToDeviceSuccessful,
-        TransferToDeviceFailed,
-        SeededTransferToDeviceSuccessful,
-        TransferToComputerInProgress,
-        TransferToComputerSuccessful,
-        TransferToComputerFailed,
+        OK = 1,
+        NotApplicable = 7,
+        Error = 0,
+        ReadyForNextBlock = 4,
+        ReadyForNextFile = 15,
+        RetrievingDeviceStatus = 2,
+        TransferComplete = 5,
+        TransferToDeviceInProgress = 3,
+        TransferToDeviceSuccessful = 10,
+        TransferToDeviceFailed = 11,
+        SeededTransferToDeviceSuccessful = 14,
+        TransferToComputerInProgress = 6,
+        TransferToComputerSuccessful = 12,
+        TransferToComputerFailed = 13,
     }
 
-    /// <summary>The steps of a load a command handler goes through.</summary>
-    public enum LoadAction
+    /// <summary>The steps of a load a command handler goes through (a command's StatusEnumValue, a ushort).</summary>
+    public enum LoadAction : ushort
     {
         InitDownload = 0,
         StartingDownloadSession,
@@ -101,23 +103,23 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Common
         Failed,
     }
 
-    /// <summary>What a download task transfers.</summary>
+    /// <summary>What a download task transfers: the load type a download session names (052's DownloadManagerLoadType).</summary>
     public enum DownloadType
     {
         Undefined = 0,
-        BootCode,
-        MainCode,
-        MainCodeAndDeleteApplication,
-        RadioCode,
-        Objects,
-        Background,
+        BootCode = 1,
+        MainCode = 4,
+        MainCodeAndDeleteApplication = 2,
+        RadioCode = 6,
+        Objects = 3,
+        Background = 7,
     }
 
-    /// <summary>Which rows a command status query returns.</summary>
+    /// <summary>Which rows a command status query returns (001 asks for 1, the entire set, and ends a pass when none is left).</summary>
     public enum StatusType
     {
-        EntireSet = 0,
-        ModifiedCurrent,
+        EntireSet = 1,
+        ModifiedCurrent = 0,
     }
 
     /// <summary>What a user does to a submitted command.</summary>

@@ -57,6 +57,9 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Common
                 EnableLogic = Value(p, 10) as bool?,
                 DeviceName = Convert.ToString(Value(p, 11), CultureInfo.InvariantCulture),
             };
+            // An application upload reads the controller's object file (the upload makes the CAF of it).
+            if (Operation == OperationType.TransferApplicationToComputer)
+                AppParam.FilesToTransfer = new GarvevexListOf { new GarvevexBACoid(SolreTra.GarvevexIII.Constants.ClassId.CID_OBJTYPE_FILE, (uint)FileOid.Moi) };
             TargetNetworkNumber = UShort(Value(p, 7), 0);
             PanId = UShort(Value(p, 8), 0);
             ScheduledDate = serverTimestamp;
@@ -107,7 +110,8 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Common
             return tasks[current];
         }
 
-        internal ushort GetCurrentTaskIndex { get { return (ushort)Math.Max(current, 0); } }
+        /// <summary>The number of the task taken last, from 1 (DownloadAgent: a task is pending while it is below the count).</summary>
+        internal ushort GetCurrentTaskIndex { get { return (ushort)(current + 1); } }
 
         internal ushort GetTasksCount { get { return (ushort)tasks.Count; } }
     }

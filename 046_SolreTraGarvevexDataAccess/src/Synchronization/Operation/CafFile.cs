@@ -163,12 +163,14 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Operation
                 SetValue(BusObject, MacAddressAttr, updates.MacAddress?.ToString(CultureInfo.InvariantCulture));
             }
             AdjustXmlForDownload(CafDocument, parameterFile, null);
-            string moiFile = Path.Combine(directory, Path.GetFileNameWithoutExtension(fileName) + ".moi");
+            string moiFile = Path.Combine(directory, "archive.moi");
             string errorObj;
             ushort errorAttr;
             Status status = CafFileUtilities.XmlToMoi(CafDocument, moiFile, default(MoiConversionType), out errorObj, out errorAttr);
             if (status != Status.Succeeded)
                 throw new ApplicationException(string.Format(CultureInfo.InvariantCulture, "The object file could not be made: {0} at {1}, attribute {2}", status, errorObj, errorAttr));
+            // Beside it archive.moz, the compressed form a download sends (and PopulateMapDownloadData keeps).
+            new Common.Compression.GZipFile(Path.ChangeExtension(moiFile, "moz")).Compress(moiFile);
             return moiFile;
         }
 
