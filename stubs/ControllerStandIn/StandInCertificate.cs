@@ -23,7 +23,12 @@ namespace ControllerStandIn
         public static X509Certificate2 LoadOrCreate(string path)
         {
             if (!File.Exists(path))
-                File.WriteAllBytes(path, Create());
+            {
+                // written aside and moved: test processes that start at once share the file, and none may read it half written
+                var written = path + "." + Guid.NewGuid().ToString("N");
+                File.WriteAllBytes(written, Create());
+                try { File.Move(written, path); } catch (IOException) { File.Delete(written); }
+            }
             var certificate = new X509Certificate2(path, Password, X509KeyStorageFlags.Exportable);
             Trust(certificate);
             return certificate;

@@ -74,7 +74,9 @@ namespace Evvedor.Downloader.Tests
             var file = Path.Combine(Folder, "b.zip");
             wrapper.AddDownloadItemToQueue("B", "1.0", "Product B", url, file, 2);
             wrapper.StartDownload(Args("B"));
-            WaitFor("B", w => w.Progress > 0);
+            var live = DownloadManager.Instance.Downloads[DownloadManager.Instance.Downloads.FindDownloadItemIndex("B", "1.0")];
+            // Each segment has data before the pause, so none is asked again from its start.
+            WaitFor("B", w => w.State == "Working" && live.Segments.All(s => s.Transferred > 0));
 
             Assert.Equal(ProductUpdateResponseCode.SUCCESS, DownloadWrapper.PauseDownload(Args("B")).StatusCode);
             var paused = WaitFor("B", w => w.State == "Paused");
@@ -83,7 +85,6 @@ namespace Evvedor.Downloader.Tests
             var reloaded = ProductDownloadDb.LoadDownloadItems().Single(d => (string)d.ExtendedProperties["ProductName"] == "B");
             Assert.Equal(DownloaderState.Paused, reloaded.State);
             Assert.Equal(paused.Transferred, reloaded.Transferred.ToFileSizeFormat());
-            var live = DownloadManager.Instance.Downloads[DownloadManager.Instance.Downloads.FindDownloadItemIndex("B", "1.0")];
             DownloadManager.Instance.RemoveDownload(live);
             ranges.Clear();
             reloaded.Start();
@@ -203,9 +204,10 @@ namespace Evvedor.Downloader.Tests
         private void Answer(HttpListenerContext context)
         {
             var response = context.Response;
-            response.KeepAlive = false;
             try
             {
+                // inside the try: on a context that the listener's stop closed it throws, and the finally must still count it done
+                response.KeepAlive = false;
                 if (context.Request.Url.AbsolutePath != "/package.zip")
                 {
                     response.StatusCode = 404;
