@@ -1609,7 +1609,7 @@ Module ModUtility
     ''' nothing is reported. CancelAsync throws unless the worker has WorkerSupportsCancellation set
     ''' to True.
     ''' </summary>
-    Friend Sub StartBackgroundWorker(ByRef bgw As BackgroundWorker)
+    Friend Sub StartBackgroundWorker(ByVal bgw As BackgroundWorker)
     Try
         If bgw.IsBusy Then
             If bgw.CancellationPending Then
