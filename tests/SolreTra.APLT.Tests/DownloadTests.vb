@@ -228,10 +228,14 @@ Public Class DownloadTests
 
     ''' <summary>
     ''' Multicast through a BACnet router: the plan of VAV-7 with its CAF ends the row at the licence
-    ''' check of its device package (the licence server's stand-in refuses).
+    ''' check of its device package (the licence server's stand-in refuses). Then the multicast
+    ''' download behind the licence check: the plan a licensed user gets (the program's
+    ''' planner over VAV-7 and its CAF, with the download licence granted) takes the place of the
+    ''' refused one and the row is in queue; Download submits the group's schedule through the command
+    ''' engine, the transfer reaches the device, and the row ends Done.
     ''' </summary>
     <Fact>
-    Public Sub MulticastPlanStopsAtTheLicenceCheckOfTheDevicePackage()
+    Public Sub MulticastPlanStopsAtTheLicenceCheckAndTheLicensedPlanEndsDone()
         InstallPackages()
         pInitSettings.EnableMulticastDownload = True
         Try
@@ -240,27 +244,6 @@ Public Class DownloadTests
             Assert.True(f.WaitFor(Function() ModMain.p_ProcessStep = 6, 120), rowState())
             Assert.StartsWith("-1|", rowState())
             Assert.Contains("|LICENSE REQUIREMENT MISS", rowState())
-        Finally
-            f.BackToStart()
-            pInitSettings.EnableMulticastDownload = False
-            IO.File.Delete(caf)
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' The multicast download behind the licence check: the plan a licensed user gets (the program's
-    ''' planner over VAV-7 and its CAF, with the download licence granted) takes the place of the
-    ''' refused one and the row is in queue; Download submits the group's schedule through the command
-    ''' engine, the transfer reaches the device, and the row ends Done.
-    ''' </summary>
-    <Fact>
-    Public Sub MulticastDownloadEndsDone()
-        InstallPackages()
-        pInitSettings.EnableMulticastDownload = True
-        Try
-            f.Ui(Sub() ConnectionTests.SetStandInRouter(f))
-            Dim rowState = PlanRow(f.Main.rabBACnetRouter, 7, MulticastCaf)
-            Assert.True(f.WaitFor(Function() ModMain.p_ProcessStep = 6, 120), rowState())
             Dim planner As New SolreTra.Tools.Garvevex.DeviceLoading.LoadPlanner(New SolreTra.Tools.Garvevex.DeviceLoading.LoadPlannerOptions(), ModMulticast.p_Bus, ModMulticast.p_ControlDataCache,
                                                                                    New TrivialLicenseSource(SolreTra.Tools.Packaging.Licensing.LicenseQueryStatus.Licensed), ModMulticast.logFactory)
             Using zip As New IO.Compression.ZipArchive(IO.File.OpenRead(caf))
