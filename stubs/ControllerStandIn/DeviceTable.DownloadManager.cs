@@ -1,17 +1,19 @@
 // The download manager of the stand-in's supervisors: the file transfer sessions of 052
 // (DownloadManagerTransfers) and of the data layer (046). Files written to a field device are kept and
-// read back by uploads; a device's object file that was never written is made of its own objects.
+// read back by uploads; a written object file becomes the device's objects, one never written is made of them.
 using System;
 using System.Collections.Generic;
 using System.IO;
 using System.IO.Compression;
 using System.Linq;
+using System.Text;
 using System.Xml;
 using System.Xml.Linq;
 using SolreTra.GarvevexIII.MoiConversions;
 using SolreTra.Tools.Garvevex.DataTypes.Serializers;
 using SolreTra.Tools.Garvevex.DataTypes;
 using Convert = SolreTra.Tools.Garvevex.DataTypes.Convert;
+using Status = SolreTra.GarvevexIII.Constants.Status;
 
 namespace ControllerStandIn
 {
@@ -23,7 +25,7 @@ namespace ControllerStandIn
         const uint NoError = 1, UnableToConnectToDeviceObject = 47, UnspecifiedFileRequested = 56, NoValidSession = 60;
         const uint UploadLoad = 5, BackgroundLoad = 7;
         const int BlockSize = 256;
-        const uint ObjectFile = 3, FullyReferenced = 60050;
+        const uint ObjectFile = 3, FullyReferenced = 60050, MoiReference = 0x7f0f;
         // The file a legacy load writes, by load type (052 DownloadManagerLegacyWriteJob).
         static readonly Dictionary<uint, uint> LegacyLoadFile = new Dictionary<uint, uint> { { 1, 1 }, { 2, 2 }, { 3, 3 }, { 4, 2 }, { 6, 24 } };
 
@@ -41,6 +43,8 @@ namespace ControllerStandIn
 
         readonly Dictionary<uint, Session> sessions = new Dictionary<uint, Session>();
         readonly Dictionary<string, Dictionary<uint, byte[]>> deviceFiles = new Dictionary<string, Dictionary<uint, byte[]>>();
+        // The classes the devices know (a class cache, objectClasses of the table's XML): what an object file is read with.
+        XElement classes;
         uint lastSession;
 
         static IDataTypeValue State(uint status, uint error) => new List(new IDataTypeValue[] { new EnumMember(status), new EnumMember(error) });
@@ -77,6 +81,8 @@ namespace ControllerStandIn
                         foreach (var device in session.Devices)
                         {
                             deviceFiles[device][file.File] = file.Data;
+                            if (file.File == ObjectFile)
+                                Run(device, file.Data);
                             // The device runs what was written: it answers the versions the session named, in its own types.
                             foreach (var (property, value) in session.Names.Where(n => objects[device].Properties.ContainsKey(n.Property)))
                                 objects[device].Properties[property] = (IDataTypeValue)Convert.ChangeType(value, objects[device].Properties[property].GetType());
@@ -119,6 +125,35 @@ namespace ControllerStandIn
                 using (var gzip = new GZipStream(moz, CompressionMode.Compress))
                     moi.WriteTo(gzip);
                 return moz.ToArray();
+            }
+        }
+
+        /// <summary>The inverse of <see cref="Objects"/>: the device runs the object file written to it. Its objects, read
+        /// (048) with the classes of the table, go under the device as class:instance (the one with the device's own identifier
+        /// is the device object) and take the properties written, their MOI reference (0x7f0f) as their place in the
+        /// application (60050). A table without classes keeps the file only.</summary>
+        void Run(string device, byte[] moz)
+        {
+            if (classes == null)
+                return;
+            var prefix = device.Substring(0, device.Length - "8:4194303".Length);
+            var xml = new XmlDocument();
+            using (var moi = new MemoryStream())
+            {
+                using (var gzip = new GZipStream(new MemoryStream(moz), CompressionMode.Decompress))
+                    gzip.CopyTo(moi);
+                moi.Position = 0;
+                if (MoiConversion.MoiToXml(moi, new MemoryStream(), new MemoryStream(Encoding.UTF8.GetBytes(classes.ToString())), out _, out _, xml) != Status.Succeeded)
+                    return;
+            }
+            foreach (var o in XElement.Parse(xml.OuterXml).Elements(Core + "object").Where(o => o.Attribute("objectid") != null))
+            {
+                var id = new BACoid((ClassId)(int)o.Attribute("classid"), (int)o.Attribute("objectid"));
+                var reference = id.Equals(Value(objects[device], ObjectIdentifier)) ? device : prefix + (int)id.Class + ":" + id.Instance;
+                if (!objects.TryGetValue(reference, out var obj))
+                    objects[reference] = obj = new DeviceObject { Reference = reference, Properties = { [ObjectIdentifier] = id } };
+                foreach (var p in o.Elements(Core + "property"))
+                    obj.Properties[(uint)p.Attribute("id") == MoiReference ? FullyReferenced : (uint)p.Attribute("id")] = p.Element(Core + "data").Elements().First().ToDataTypeValue();
             }
         }
 

@@ -73,12 +73,14 @@ namespace ControllerStandIn
         readonly HashSet<string> runningDiscoveries = new HashSet<string>();
 
         /// <summary>Loads a table from its XML: user elements (name, id, password) and object elements
-        /// (ref, type, classid, name) holding property elements (id) with one Core data type value.</summary>
+        /// (ref, type, classid, name) holding property elements (id) with one Core data type value; the classes its devices
+        /// know (a Core objectClasses element, as a class cache) read the object files written to them.</summary>
         public static DeviceTable Load(XElement root)
         {
             var table = new DeviceTable();
             foreach (var user in root.Elements("user"))
                 table.users[(string)user.Attribute("name")] = ((int)user.Attribute("id"), (string)user.Attribute("password"));
+            table.classes = root.Element(Core + "objectClasses");
             foreach (var o in root.Elements("object"))
             {
                 var obj = new DeviceObject { Reference = (string)o.Attribute("ref"), Type = (string)o.Attribute("type"), ClassId = (string)o.Attribute("classid"), Name = (string)o.Attribute("name") };

@@ -127,6 +127,7 @@ Public Class DownloadTests
             StartLicensed(f, 7, ModMain.EnuOperationType.DownloadApplication, f.Main.BtnDownload)
             Assert.True(f.WaitFor(Function() rowState().StartsWith("5|") AndAlso f.Main.picResult.Visible, 120), rowState())
             Assert.Contains("<unsignedByte>3</unsignedByte>", ModMain.mobjBridge.Request(ModMain.BuildReadAttrRequest("/$MSTP:1:7:8:4194303", "4128")))
+            Assert.Contains("<unsignedByte>3</unsignedByte>", ModMain.mobjBridge.Request(ModMain.BuildReadAttrRequest("/$MSTP:1:7:8:4194303", "3029")))
         Finally
             f.BackToStart()
             IO.File.Delete(caf)
