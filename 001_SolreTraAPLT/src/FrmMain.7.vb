@@ -129,6 +129,11 @@ Partial Public Class FrmMain
 
                         .Save("")
                     End With
+
+                    ' The data layer's engine threads keep the process alive until it stops; the
+                    ' disconnect request goes out first.
+                    While bgwDisconnect.IsBusy : Application.DoEvents() : End While
+                    mobjBridge.Stop()
                 Else
                     e.Cancel = True
 

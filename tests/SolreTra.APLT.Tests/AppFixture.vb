@@ -22,12 +22,9 @@ Public Class AppFixture
     Public Sub New()
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", userProfile)
         If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then
-            Dim number As Integer = 90 + New Random().Next(800)
-            While File.Exists("/tmp/.X" & number & "-lock") OrElse File.Exists("/tmp/.X11-unix/X" & number) : number += 1 : End While
-            xvfb = Process.Start(New ProcessStartInfo("Xvfb", ":" & number & " -screen 0 1400x900x24 -nolisten tcp") With {.UseShellExecute = False})
-            Environment.SetEnvironmentVariable("DISPLAY", ":" & number)
-            Dim waited As Integer = 0
-            While Not File.Exists("/tmp/.X11-unix/X" & number) AndAlso waited < 300 : Thread.Sleep(100) : waited += 1 : End While
+            Dim display As String = Nothing
+            xvfb = StartXvfb(display)
+            Environment.SetEnvironmentVariable("DISPLAY", display)
         End If
         InstallProgramData()
         uiThread = New Thread(Sub()
@@ -49,6 +46,17 @@ Public Class AppFixture
         Ui(Sub() Application.OpenForms.OfType(Of FrmNoLicense)().Single().AcceptButton.PerformClick())
         Assert.True(WaitFor(Function() Not Application.OpenForms.OfType(Of FrmNoLicense)().Any(), 30), "The no-licence notice's OK did not close it")
     End Sub
+
+    ''' <summary>Starts a private X display (Xvfb) and waits until it takes clients.</summary>
+    Public Shared Function StartXvfb(ByRef display As String) As Process
+        Dim number As Integer = 90 + New Random().Next(800)
+        While File.Exists("/tmp/.X" & number & "-lock") OrElse File.Exists("/tmp/.X11-unix/X" & number) : number += 1 : End While
+        Dim server As Process = Process.Start(New ProcessStartInfo("Xvfb", ":" & number & " -screen 0 1400x900x24 -nolisten tcp") With {.UseShellExecute = False})
+        display = ":" & number
+        Dim waited As Integer = 0
+        While Not File.Exists("/tmp/.X11-unix/X" & number) AndAlso waited < 300 : Thread.Sleep(100) : waited += 1 : End While
+        Return server
+    End Function
 
     Private Shared Sub InstallProgramData()
         Dim target As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "SolreTra", "APLT", "ProgramData")
