@@ -58,9 +58,18 @@ Public Class AppFixture
         Return server
     End Function
 
+    ''' <summary>The folder of the README's install that the program reads its Excel templates and manual from.</summary>
+    Public Shared ReadOnly InstalledAppFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "SolreTra", "APLT", "1.0.0", "APLT")
+
+    ''' <summary>The README's install: ProgramData, then the Excel templates and the user manual.</summary>
     Private Shared Sub InstallProgramData()
-        Dim target As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "SolreTra", "APLT", "ProgramData")
-        Dim source As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "..", "..", "001_SolreTraAPLT", "ProgramData"))
+        Dim part As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "..", "..", "001_SolreTraAPLT"))
+        CopyFolder(Path.Combine(part, "ProgramData"), Path.Combine(Path.GetDirectoryName(Path.GetDirectoryName(InstalledAppFolder)), "ProgramData"))
+        CopyFolder(Path.Combine(part, "Templates"), Path.Combine(InstalledAppFolder, "Templates"))
+        CopyFolder(Path.Combine(part, "Docs"), Path.Combine(InstalledAppFolder, "Docs"))
+    End Sub
+
+    Public Shared Sub CopyFolder(source As String, target As String)
         For Each file As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
             Dim dest As String = Path.Combine(target, file.Substring(source.Length + 1))
             Directory.CreateDirectory(Path.GetDirectoryName(dest))

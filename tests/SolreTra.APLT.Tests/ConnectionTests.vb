@@ -115,6 +115,35 @@ Public Class ConnectionTests
         Return hosts.FindIndex(Function(r) r("Description").ToString = description)
     End Function
 
+    ''' <summary>Logs in to the listed host as the stand-in's operator (the Login button).</summary>
+    Private Sub LogIn(description As String)
+        f.Ui(Sub()
+                 f.Main.cmbNxEPassthru_HostName.SelectedIndex = HostIndex(description)
+                 f.Main.txtNxEPassthru_UserName.Text = "operator"
+                 f.Main.txtNxEPassthru_Password.Text = "Stand-in#1"
+                 f.Main.btnNxEPassthru_Login.PerformClick()
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub LoginToAHostWhereNothingListensNamesTheFailure()
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim description As String = "Nothing on " & CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        listener.Stop()
+        f.Ui(Sub() f.Main.rabNxEPassthru.Checked = True)
+        AddHost(description, CInt(description.Split(" "c).Last()))
+        Try
+            LogIn(description)
+            Dim message As String = "The NxE pass-through connection failed (host, login or supervisory device)"
+            Assert.True(f.WaitFor(Function() f.Main.ErrorProvider.GetError(f.Main.txtNxEPassthru_UserName) = message, 60), f.Ui(Function() f.Main.ErrorProvider.GetError(f.Main.txtNxEPassthru_UserName)))
+        Finally
+            CloseDialogs(f)
+            RemoveHost(description)
+            f.Ui(Sub() f.Main.rabBluetooth.Checked = True)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub LogsInToNxEConnectsThroughTheTrunkAndDiscovers()
         Dim table As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "SolreTra", "APLT", "ProgramData", "DataAccess", "devices.xml")
@@ -123,12 +152,7 @@ Public Class ConnectionTests
             f.Ui(Sub() f.Main.rabNxEPassthru.Checked = True)
             AddHost(description, server.Port)
             Try
-                f.Ui(Sub()
-                         f.Main.cmbNxEPassthru_HostName.SelectedIndex = HostIndex(description)
-                         f.Main.txtNxEPassthru_UserName.Text = "operator"
-                         f.Main.txtNxEPassthru_Password.Text = "Stand-in#1"
-                         f.Main.btnNxEPassthru_Login.PerformClick()
-                     End Sub)
+                LogIn(description)
                 ' The supervisory devices of the login, then the trunks of the first one.
                 Assert.True(f.WaitFor(Function() f.Main.cmbNxEPassthru_Trunk.Items.Count > 0 AndAlso f.Main.btnNxEPassthru_Login.Enabled, 60), f.Ui(Function() HostIndex(description) & "|" & ModMain.p_Host & ":" & ModMain.p_Port & "|" & f.Main.cmbNxEPassthru_SupervDevice.Items.Count & "|" & ModMain.p_GetSupervisoryDeviceListStatus & "|" & f.Main.ErrorProvider.GetError(f.Main.txtNxEPassthru_UserName)))
                 Assert.Equal("SITE:NAE1", ModMain.p_SupervDeviceReference)

@@ -12,13 +12,8 @@ Public Class ExcelTests
 
     Public Sub New(fixture As AppFixture)
         f = fixture
-        ' The shipped export templates, installed where the program looks for them.
-        Dim target As String = f.Ui(Function() ModMain.pInitSettings.GetTemplatePath())
-        Dim source As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "..", "..", "001_SolreTraAPLT", "Templates"))
-        Directory.CreateDirectory(target)
-        For Each template As String In Directory.GetFiles(source)
-            If Not File.Exists(target & "\" & Path.GetFileName(template)) Then File.Copy(template, target & "\" & Path.GetFileName(template))
-        Next
+        ' The templates of the README's install, in the all-users folder that the window names after the test host here.
+        AppFixture.CopyFolder(Path.Combine(AppFixture.InstalledAppFolder, "Templates"), f.Ui(Function() ModMain.pInitSettings.GetTemplatePath()))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

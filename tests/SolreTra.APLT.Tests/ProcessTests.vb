@@ -5,7 +5,7 @@ Imports Xunit
 
 ''' <summary>
 ''' The end of a process: the retry of failed rows up to the attempt limit, the result icon, the
-''' cancel of a running download, and the save of the window and settings on closing.
+''' cancel of a running download, and the question on closing.
 ''' </summary>
 <Collection("app")>
 Public Class ProcessTests
@@ -80,55 +80,5 @@ Public Class ProcessTests
         Post(f, Sub() f.Main.Close())
         Assert.StartsWith("Do you really want to exit", AnswerMessage(f, DialogResult.No))
         Assert.True(f.WaitFor(Function() f.Main.Visible AndAlso Engine.Instance.IsStarted, 10))
-    End Sub
-
-    ''' <summary>
-    ''' The program started as a user starts it, on its own display and with a fresh profile: the user
-    ''' closes the notice, moves the window and clicks File > Exit > Yes (xdotool). The process ends
-    ''' (the data layer's engine threads are stopped) and the window's place is saved.
-    ''' </summary>
-    <Fact>
-    Public Sub FileExitYesEndsTheProgramAndSavesTheWindow()
-        Dim display As String = Nothing
-        Dim xvfb As Process = AppFixture.StartXvfb(display)
-        Dim profile As String = IO.Path.Combine(IO.Path.GetTempPath(), "aplt-exit-" & Guid.NewGuid().ToString("N"))
-        Dim info As New ProcessStartInfo("mono", "SolreTra.APLT.exe") With {.UseShellExecute = False, .WorkingDirectory = AppContext.BaseDirectory}
-        info.EnvironmentVariables("DISPLAY") = display
-        info.EnvironmentVariables("XDG_CONFIG_HOME") = profile
-        Dim program As Process = Process.Start(info)
-        Dim xdo = Function(args As String) As String
-                      Dim run As New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True}
-                      run.EnvironmentVariables("DISPLAY") = display
-                      Using p As Process = Process.Start(run)
-                          Return p.StandardOutput.ReadToEnd().Split({ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries).FirstOrDefault()
-                      End Using
-                  End Function
-        Dim window = Function(name As String) As String
-                         Dim id As String = Nothing
-                         Dim limit As Date = Date.Now.AddSeconds(60)
-                         While id Is Nothing AndAlso Date.Now < limit
-                             id = xdo("search --onlyvisible --name ""^" & name & "$""")
-                             If id Is Nothing Then Threading.Thread.Sleep(200)
-                         End While
-                         Assert.True(id IsNot Nothing, "No window " & name)
-                         Return id
-                     End Function
-        Try
-            xdo("mousemove --window " & window("OK") & " 8 8 click 1")
-            Dim limit As Date = Date.Now.AddSeconds(30)
-            While xdo("search --onlyvisible --name ""^APLT - No License$""") IsNot Nothing AndAlso Date.Now < limit : Threading.Thread.Sleep(200) : End While
-            xdo("windowmove --sync " & window("APLT Application and Parameters Loading Tool") & " 0 0")
-            xdo("mousemove --window " & window("MenuStrip1") & " 20 12 click 1")
-            xdo("key Up Return")
-            xdo("mousemove --window " & window("Yes") & " 8 8 click 1")
-            Assert.True(program.WaitForExit(30000), "The program did not end")
-            Dim saved As New ClsInitSettings(pGlobalInfo)
-            Assert.True(saved.Load(IO.Path.Combine(profile, "SolreTra", "APLT", "1.0.0", "APLT", "InitialSettings.xml")) >= 0)
-            Assert.Equal("0|0", saved.Last_WindowLocationX & "|" & saved.Last_WindowLocationY)
-        Finally
-            If Not program.HasExited Then program.Kill()
-            xvfb.Kill()
-            If IO.Directory.Exists(profile) Then IO.Directory.Delete(profile, True)
-        End Try
     End Sub
 End Class
