@@ -58,6 +58,12 @@ Public Class AppFixture
         Return server
     End Function
 
+    ''' <summary>Ends the X display with a TERM signal, so that it removes its lock and socket files.</summary>
+    Public Shared Sub StopXvfb(server As Process)
+        If Not server.HasExited Then Process.Start("kill", CStr(server.Id)).WaitForExit()
+        server.WaitForExit(10000)
+    End Sub
+
     ''' <summary>The folder of the README's install that the program reads its Excel templates and manual from.</summary>
     Public Shared ReadOnly InstalledAppFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "SolreTra", "APLT", "1.0.0", "APLT")
 
@@ -125,7 +131,7 @@ Public Class AppFixture
         Catch ex As Exception
         End Try
         uiThread.Join(TimeSpan.FromSeconds(10))
-        If xvfb IsNot Nothing AndAlso Not xvfb.HasExited Then xvfb.Kill()
+        If xvfb IsNot Nothing Then StopXvfb(xvfb)
         If Directory.Exists(userProfile) Then Directory.Delete(userProfile, True)
     End Sub
 End Class

@@ -89,7 +89,7 @@ Public Class MenuTests
             Assert.Equal("0|0", saved.Last_WindowLocationX & "|" & saved.Last_WindowLocationY)
         Finally
             If Not program.HasExited Then program.Kill()
-            xvfb.Kill()
+            AppFixture.StopXvfb(xvfb)
             If IO.Directory.Exists(profile) Then IO.Directory.Delete(profile, True)
         End Try
     End Sub
