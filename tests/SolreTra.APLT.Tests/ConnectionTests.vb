@@ -129,10 +129,11 @@ Public Class ConnectionTests
     Public Sub LoginToAHostWhereNothingListensNamesTheFailure()
         Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         listener.Start()
-        Dim description As String = "Nothing on " & CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        Dim port As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
         listener.Stop()
+        Dim description As String = "Nothing on " & port
         f.Ui(Sub() f.Main.rabNxEPassthru.Checked = True)
-        AddHost(description, CInt(description.Split(" "c).Last()))
+        AddHost(description, port)
         Try
             LogIn(description)
             Dim message As String = "The NxE pass-through connection failed (host, login or supervisory device)"
