@@ -122,6 +122,8 @@ namespace Evvedor.Downloader.Tests
             var attempts = 2;
             DownloadWrapper.GetDownloadManagerList(ref expiry, ref attempts, true, false, url);
             Assert.Equal(3, attempts);
+            // the restart only starts the retried attempt, so its end is waited for before the next list
+            DownloadManager.Instance.Downloads[DownloadManager.Instance.Downloads.FindDownloadItemIndex("D", "1.0")].WaitForConclusion();
             var item = WaitFor("D", w => w.State == "EndedWithError");
             var list = DownloadWrapper.GetDownloadManagerList(ref expiry, ref attempts, true, false, url);
 
