@@ -372,16 +372,19 @@ Partial Public Class FrmMain
 
             Dim instanceNumber As UInteger = CUInt(p_drDeviceList.InstanceNumber)
             ' Only the first CAF for an instance number is kept. A repeated number leaves the
-            ' dictionary and the row's ProcessStatus unchanged.
-            If Not p_InstanceNumbersAndCafs.ContainsKey(instanceNumber) Then
-                p_InstanceNumbersAndCafs.Add(CUInt(p_drDeviceList.InstanceNumber), ctrlCaf)
-                p_drDeviceList.ProcessStatus = 3
-                ' Accepting the row's table before the merge means the grid list takes it in as
-                ' unchanged data.
-                p_drDeviceList.Table.AcceptChanges()
-                MobjControllerList.Utils_DS.DeviceList.Merge(p_drDeviceList.Table)
-                MobjControllerList.Utils_DS.DeviceList.AcceptChanges()
-            End If
+            ' dictionary and the row's ProcessStatus unchanged. The row is one the grid shows, so it
+            ' changes on the grid's thread (Mono's grid breaks when changed from another thread).
+            Invoke(New MethodInvoker(Sub()
+                                         If Not p_InstanceNumbersAndCafs.ContainsKey(instanceNumber) Then
+                                             p_InstanceNumbersAndCafs.Add(CUInt(p_drDeviceList.InstanceNumber), ctrlCaf)
+                                             p_drDeviceList.ProcessStatus = 3
+                                             ' Accepting the row's table before the merge means the grid list takes it in as
+                                             ' unchanged data.
+                                             p_drDeviceList.Table.AcceptChanges()
+                                             MobjControllerList.Utils_DS.DeviceList.Merge(p_drDeviceList.Table)
+                                             MobjControllerList.Utils_DS.DeviceList.AcceptChanges()
+                                         End If
+                                     End Sub))
 
         Catch ex As Exception
             ErrHnd(System.Reflection.MethodBase.GetCurrentMethod().ReflectedType.FullName, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, False)

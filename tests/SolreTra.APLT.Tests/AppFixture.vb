@@ -113,7 +113,9 @@ Public Class AppFixture
             If WaitFor(Function() Main.ntabMain.SelectedTab Is Main.tpgStep0 OrElse Main.btnPrevious.Enabled, 60) AndAlso
                Ui(Function() Main.ntabMain.SelectedTab IsNot Main.tpgStep0) Then Ui(Sub() Main.btnPrevious.PerformClick())
         Next
-        Assert.True(WaitFor(Function() ModMain.p_ConnectionStatus = 0 AndAlso Main.btnNext.Enabled, 30))
+        Assert.True(WaitFor(Function() ModMain.p_ConnectionStatus = 0 AndAlso Main.btnNext.Enabled, 30),
+                    Ui(Function() "Not back at the start: step " & ModMain.p_ProcessStep & ", connection status " & ModMain.p_ConnectionStatus & ", status " & Main.ssStatusLabel.Text &
+                                            ", open windows: " & String.Join(", ", Application.OpenForms.Cast(Of Form)().Select(Function(w) w.Text))))
     End Sub
 
     Public ReadOnly Property DeviceList As FrmDeviceList

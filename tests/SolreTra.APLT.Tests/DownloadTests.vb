@@ -199,7 +199,7 @@ Public Class DownloadTests
     ''' Installs, as a release of the tools does, signed packages (signed with the test's own
     ''' certificate) for a CAF of device version 2: the common and release packages (with the class
     ''' of the field bus object 307) and the device package of MS-VMA1610-0, whose download needs a
-    ''' licence. The program then loads them as at its start (switching the multicast download on asks for a restart).
+    ''' licence and sends the object file compressed, as the controller reads it. The program then loads them as at its start (switching the multicast download on asks for a restart).
     ''' </summary>
     Private Shared Sub InstallPackages()
         Using written As New Packages()
@@ -208,7 +208,7 @@ Public Class DownloadTests
                 BundleWriter.File(".timestamp", "637000000000000000"), BundleWriter.File(".version", "3.0"), BundleWriter.File(".license", "download = ""APLT"" @ ""3.0"";"),
                 BundleWriter.Directory("info", BundleWriter.File(".feature", "device-info"), BundleWriter.File("info.xml",
                     "<DeviceInfo><Device><ModelName>MS-VMA1610-0</ModelName><PortType set='1'>1</PortType><ACSVersion>2</ACSVersion><DMCSVersion>65</DMCSVersion>" &
-                    "<ClassWhenRoot set='1'>8</ClassWhenRoot><CanBeRootDevice>true</CanBeRootDevice></Device><TransferToDeviceType>1</TransferToDeviceType><Push><File id='3' strategy='caf-to-archive'/></Push><Pull/></DeviceInfo>"))))
+                    "<ClassWhenRoot set='1'>8</ClassWhenRoot><CanBeRootDevice>true</CanBeRootDevice></Device><TransferToDeviceType>1</TransferToDeviceType><Push><File id='3' strategy='caf-to-archive' compression='gzip'/></Push><Pull/></DeviceInfo>"))))
             Dim loaded = written.Load(Packages.ClassCache.Replace("</objectClasses>", "<objectClass id='307' classVersion='1.0'><propertyDefns><propertyDefn id='75' type='BACoid' c='1'><BACoid id='0'>0</BACoid></propertyDefn>" &
                 "<propertyDefn id='60050' type='string' c='1'><uniqueProp><stringProp/></uniqueProp><string></string></propertyDefn><propertyDefn id='2858' type='unsignedByte' c='1'><unsignedByte>0</unsignedByte></propertyDefn></propertyDefns><viewDefns/><commandDefns/></objectClass></objectClasses>"), Nothing, Nothing, ("2", "2.1"))
             ' The folder the packages and the certificate were written to, installed with the tools' own installer.
