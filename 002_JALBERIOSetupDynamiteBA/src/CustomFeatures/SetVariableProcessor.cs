@@ -83,9 +83,9 @@ namespace JALBERIO.Setup.DynamiteBA.CustomFeatures
                     else if (engine.NumericVariables.Contains(varName))
                     {
                         string previous = engine.StringVariables[varName];
-                        // The value is parsed as a 32-bit int and widened, so text such as
-                        // "5000000000" or "abc" throws here even though the variable holds a long.
-                        engine.NumericVariables[varName] = (long)int.Parse(value);
+                        // The value is parsed as a 64-bit long, matching the variable, so text
+                        // such as "abc" throws here.
+                        engine.NumericVariables[varName] = long.Parse(value);
                         this.log.LogMessage("Overriding engine variable '" + varName + "' with '" + value + "' from '" + previous + "'");
                     }
                     else
