@@ -345,6 +345,10 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Standard.Full
                     }
                     this.engine.StringVariables["SQLSERVER"] = dcView.Model.ServerName;
                 }
+                else
+                {
+                    this.engine.NumericVariables["SqlExpress"] = (long)1;
+                }
             }
             else if (view.GetType().Equals(typeof(UpgradeDatabaseConnectionView)))
             {
