@@ -68,6 +68,8 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Standard.Silent
                     {new GenericBooleanParameter("ALLOWREBOOT", SetAllowReboot)};
                 // map and parameters are the same collection.
                 ParameterCollection map = parameters;
+                bool hasSqlView = false;
+                bool skipSqlExpress = false;
 
                 foreach (var tab in customizations.UIData.Tabs)
                 {
@@ -85,9 +87,10 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Standard.Silent
                             map.Add(new StringParameter("SQLTIMEOUT"));
 
                             //Skip SQL Express if it is not wanted or a SQL instance already exists
-                            if (!sqlViewData.InstallSqlExpress || environment.LocalSqlInstances.Any() || engine.StringVariables.Contains("SQLSERVER"))
+                            hasSqlView = true;
+                            if (!sqlViewData.InstallSqlExpress || environment.LocalSqlInstances.Any())
                             {
-                                engine.DisablePackage("SqlExpress");
+                                skipSqlExpress = true;
                             }
                         }
                         else if (uiElement.GetType() == typeof(CustomPath))
@@ -106,6 +109,10 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Standard.Silent
                     // Parameters must be mapped before Execute so the values reach the engine; on
                     // a parameter error nothing runs and the engine is disposed.
                     map.Map(args);
+                    if (skipSqlExpress || (hasSqlView && engine.StringVariables.Contains("SQLSERVER")))
+                    {
+                        engine.DisablePackage("SqlExpress");
+                    }
                     Execute(commandAction);
                 }
                 catch (DuplicateParameterException ex)
