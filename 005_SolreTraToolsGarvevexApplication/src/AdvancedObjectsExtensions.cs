@@ -118,8 +118,8 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             {
                 if (HardwarePoint.BacNetClasses.Contains(obj.Class.BacNetClassId.Value))
                 {
-                    // BacNetClassId.Value is read on the parent without a HasValue check.
-                    if (HardwarePoint.BacNetClasses.Contains(obj.Parent.Class.BacNetClassId.Value))
+                    // BacNetClassId.Value is read on the parent only after a HasValue check.
+                    if (obj.Parent.Class.BacNetClassId.HasValue && HardwarePoint.BacNetClasses.Contains(obj.Parent.Class.BacNetClassId.Value))
                     {
                         return new GenericInterfaces.ExtensionAttributePoint(obj);
                     }
