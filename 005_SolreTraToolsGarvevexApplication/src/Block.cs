@@ -586,10 +586,10 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
             HandlePortAddition(port);
 
             // Only ControlPointPrimative blocks also place the port on their own diagram. It is
-            // filed under DataInputs for a generic input attribute and under DataOutputs
+            // filed under DataInputs for an input port class and under DataOutputs
             // otherwise.
             if (Object.ClassId == ClassSet.ControlPointPrimative) {
-                var folderNameSet = portAttribute.IsInputPortAttribute() ? FolderNameSet.DataInputs : FolderNameSet.DataOutputs;
+                var folderNameSet = portClass.IsInputBlockClass() ? FolderNameSet.DataInputs : FolderNameSet.DataOutputs;
                 AsDiagram().AddObjectToDiagram(port.Object, folderNameSet);
             }
 
