@@ -59,14 +59,14 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 							var hwpCovIncrement = hwPointObject.Properties[AttributeSet.CovIncrement] as PropertyHandler;
 							var covIncrement = point.GetCovIncrement(measurementSystem);
 							if (hwpCovIncrement != null && covIncrement.HasValue) { hwpCovIncrement.AsFloat().Value = covIncrement.Value; }
-							else
+							else if (hwpCovIncrement != null)
 							{
-								// This fallback is used when the point has no CoV increment
-								// attribute or the definition gives no increment. If the precision
+								// This fallback is used when the point has a CoV increment
+								// attribute but the definition gives no increment. If the precision
 								// is missing from the table, TryGetValue leaves the value at 0 and
 								// 0 is written.
 								GenericInterfaces.GenericPointModel.CovIncrementsFromDisplayPrecision.TryGetValue((DisplayPrecisionSet)hwp.DisplayPrecision.Value, out float value);
-								hwPointObject.Properties[AttributeSet.CovIncrement].AsFloat().Value = value;
+								hwpCovIncrement.AsFloat().Value = value;
 							}
 							
 							// set hw-point high and low limits...
