@@ -344,7 +344,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             }
 
             //relocate the children
-            foreach (var item in Object.Children)
+            foreach (var item in Object.Children.ToList())
             {
                 // Each child is moved under the root device's object before this device is
                 // deleted, so the recursive delete below no longer reaches them.
