@@ -231,7 +231,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             var validPortAttributes = new List<AttributeSet>();
             // PortType and ClassWhenRoot/ClassWhenChild are evaluated here in the constructor. So
             // portType, classWhenRoot and classWhenChild must already be assigned at this point.
-            if (PortType == PortTypeSet.Native)
+            if (portType.Value != null && PortType == PortTypeSet.Native)
             {
                 if (ClassWhenRoot.HasValue)
                 {
@@ -328,7 +328,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
         /// Hashes only ModelName, so it stays consistent with Equals. The constant factor does not
         /// change which models collide.
         /// </summary>
-        public override int GetHashCode() => unchecked(17 * 486187739) + this.ModelName.GetHashCode();
+        public override int GetHashCode() => unchecked(17 * 486187739) + (this.ModelName?.GetHashCode() ?? 0);
 
         public static bool operator ==(DeviceModel a, DeviceModel b)
         {
