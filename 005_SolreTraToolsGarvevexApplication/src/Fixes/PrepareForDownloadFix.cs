@@ -32,8 +32,10 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Fixes {
                     continue;
 
                 // Every device object is expected to carry property 4129. If it is absent, the
-                // next line throws a NullReferenceException.
+                // device is skipped.
                 var nfcModeProp = objectNode.Content.FirstOrDefault(n => n.Name == "property" && n.Attributes["id"] == "4129");
+                if (nfcModeProp == null)
+                    continue;
                 // Reads the text three levels down inside the property, and throws if that text is
                 // not an integer.
                 var controlFlavor = Int32.Parse(nfcModeProp.Content[0].Content[0].Content.Text);
