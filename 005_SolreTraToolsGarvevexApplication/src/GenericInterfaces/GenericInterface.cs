@@ -295,7 +295,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
                 // any property is written, so a rejected model leaves the object unchanged. If
                 // value is null, the first check has already dereferenced it, so the
                 // null-conditional chain here only guards the nested elements.
-                value?.Element?.Device?.Communication?.SensorActuatorBus?.BACnetMstp.ThrowOnNull(() => new Exception("Only generic interfaces with an MSTP-based sensor actuator bus defined are supported."));
+                (value?.Element?.Device?.Communication?.SensorActuatorBus?.BACnetMstp).ThrowOnNull(() => new Exception("Only generic interfaces with an MSTP-based sensor actuator bus defined are supported."));
 
                 // The object name is set from the model's interface name before the device
                 // information is written, so the two always agree after an assignment.
