@@ -255,7 +255,8 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
     /// <returns>True if there is not an instance already defined for the type of object; false otherwise.</returns>
     public bool CheckInstanceAvailable(ClassSet classId, int instance)
     {
-      return this.ReferenceCounts.CanTake(classId, instance);
+      var classdata = this.Classes.GetClass(classId).BacNetClassId ?? classId;
+      return this.ReferenceCounts.CanTake(classdata, instance);
     }
 
     private void UpdateReference(string oldReference, string newReference)
