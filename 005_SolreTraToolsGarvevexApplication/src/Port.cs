@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 
@@ -380,9 +381,9 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             if (defaultValue != null)
             {
                 float floatVal;
-                // float.TryParse uses the current culture, so a decimal separator can parse
-                // differently on different machines. A default that fails to parse is skipped.
-                if (float.TryParse(defaultValue.Content, out floatVal))
+                // The default is parsed with the invariant culture, so it reads the same on every
+                // machine. A default that fails to parse is skipped.
+                if (float.TryParse(defaultValue.Content, NumberStyles.Float, CultureInfo.InvariantCulture, out floatVal))
                 {
                     this.Object.Properties[(AttributeSet)3113].AsFloat().Value = floatVal;
                 }
@@ -569,7 +570,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     {
                         return null;
                     }
-                    return (EnumSet)this.Object.Properties[(AttributeSet)931].AsEnum().Value.Member;
+                    return (EnumSet?)this.Object.Properties[(AttributeSet)931]?.AsEnum()?.Value.Member;
                 }
                 set
                 {
@@ -795,7 +796,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     {
                         return null;
                     }
-                    return (EnumSet)this.Block.Object.Properties[(AttributeSet)931].AsEnum().Value.Member;
+                    return (EnumSet?)this.Block.Object.Properties[(AttributeSet)931]?.AsEnum()?.Value.Member;
                 }
                 set
                 {
