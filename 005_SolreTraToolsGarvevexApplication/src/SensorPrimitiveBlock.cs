@@ -287,7 +287,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 var physicalPortA = this.HardwarePoint.PhysicalPortA;
                 // A null port, port model or signal list skips the check, so only an explicit list
                 // that lacks the signal is rejected.
-                if (physicalPortA?.PortModel.Signals?.Contains(value.SignalId) == false)
+                if (physicalPortA?.PortModel?.Signals?.Contains(value.SignalId) == false)
                 {
                     throw new Exception("The given signal is not supported. The package data for the port doesn't list the given signal.");
                 }
