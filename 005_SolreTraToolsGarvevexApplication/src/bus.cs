@@ -65,10 +65,9 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
     public ChildDevice AddChildDevice(DeviceModel deviceModel)
     {
       // ensure this bus is a SA bus && the root device supports child devices
-      (this.Model.Type == MstpDataLinkBusTypeSet.SensorActuator).ThrowOnFalse(() => new Exception(@"Child devices can only be added to a Sensor/Actuator (SA) Bus."));
-      // This check dereferences Model, so a bus built outside a factory (Model null) fails here
-      // with a null reference rather than falling back to the instance guess used by the Type
-      // property.
+      (this.Type == MstpDataLinkBusTypeSet.SensorActuator).ThrowOnFalse(() => new Exception(@"Child devices can only be added to a Sensor/Actuator (SA) Bus."));
+      // This check reads the Type property, so a bus built outside a factory (Model null) falls
+      // back to the instance guess.
       this.ParentDevice.Model.CanBeParentDevice.ThrowOnFalse(() => new Exception(@"The root device cannot have child devices."));
 
       // make sure the device model can be added
