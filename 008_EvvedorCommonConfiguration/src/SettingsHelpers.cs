@@ -23,7 +23,7 @@ namespace Evvedor.Common.Configuration
         private static System.Configuration.Configuration settingsConfig;
 
         /// <summary>
-        /// If no client settings section exists, this is null.
+        /// If no client settings section exists, this is an empty collection.
         /// </summary>
         private static readonly SettingElementCollection Setting = GetSettings();
 
@@ -133,10 +133,10 @@ namespace Evvedor.Common.Configuration
                 if (sectionGroup.IsDeclared)
                 {
                     foreach (var section in sectionGroup.Sections)
-                        settings = section as ClientSettingsSection;
+                        settings = section as ClientSettingsSection ?? settings;
                 }
             }
-            if (settings == null) return null;
+            if (settings == null) return new SettingElementCollection();
             return settings.Settings;
         }
     }
