@@ -520,8 +520,8 @@ namespace SolreTra.Garvevex.BACnet
         /// <returns> A BACnetValue. </returns>
         public BACnetValue ReadAnyCS(byte expectedTagNumber)
         {
-            // Each nesting level expects its inner context tags to be numbered one higher than its
-            // own, e.g. tag 2 wraps tag 3, which wraps tag 4.
+            // Each nesting level reads its inner context tags with the tag numbers they carry,
+            // which need not follow the outer tag number.
             IList<BACnetValue> values = new List<BACnetValue>();
             var foundStructure = false;
             ReadOpenTag(expectedTagNumber);
@@ -536,8 +536,16 @@ namespace SolreTra.Garvevex.BACnet
                 }
                 else if (nextClass == TagClass.ContextSpecific)
                 {
-                    values.Add(ReadAnyCS((byte) (expectedTagNumber + 1)));
-                    foundStructure = true;
+                    var nestedTag = PeekAtTagNumberCS();
+                    if (PeekForOpen())
+                    {
+                        values.Add(ReadAnyCS(nestedTag));
+                        foundStructure = true;
+                    }
+                    else
+                    {
+                        values.Add(BACnetValue.FromOctetString(ReadOctetStringCS(nestedTag)));
+                    }
                 }
                 else
                 {
