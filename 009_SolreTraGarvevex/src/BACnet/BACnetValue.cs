@@ -180,7 +180,10 @@ namespace SolreTra.Garvevex.BACnet
             // Goes through decimal so the double shows the short decimal form of the float, for
             // example 0.1f gives 0.1 rather than 0.100000001490116.
             if (tagType == SolreTra.Garvevex.BACnet.TagType.Real)
-                return (double)Convert.ToDecimal(value);
+            {
+                try { return (double)Convert.ToDecimal(value); }
+                catch (OverflowException) { return (float)value; }
+            }
 
             return (double)value;
         }
@@ -361,6 +364,9 @@ namespace SolreTra.Garvevex.BACnet
         {
             // The hash comes from the payload alone, so values with the same payload under
             // different tags collide but stay consistent with Equals.
+            if (tagType == SolreTra.Garvevex.BACnet.TagType.JalberioList)
+                return EnumerableHelper.GetHashCode((IList<BACnetValue>)value);
+
             if (value != null)
                 return value.GetHashCode();
 
