@@ -210,8 +210,7 @@ namespace SolreTra.Garvevex.BACnet
 
         public void WriteEnumAP(uint value)
         {
-            // Values above 65535 are truncated to their low two octets, since this overload always
-            // writes either one or two octets.
+            // Values are written in the fewest octets that hold them, from one up to four.
             if (value <= byte.MaxValue)
             {
                 this.WriteApplicationHeader(TagType.Enumerated, 1);
@@ -219,8 +218,22 @@ namespace SolreTra.Garvevex.BACnet
                 return;
             }
 
-            this.WriteApplicationHeader(TagType.Enumerated, 2);
-            this.WriteBigEndian(value, 2);
+            if (value <= ushort.MaxValue)
+            {
+                this.WriteApplicationHeader(TagType.Enumerated, 2);
+                this.WriteBigEndian(value, 2);
+                return;
+            }
+
+            if (value > 0xffffff)
+            {
+                this.WriteApplicationHeader(TagType.Enumerated, 4);
+                this.WriteBigEndian(value, 4);
+                return;
+            }
+
+            this.WriteApplicationHeader(TagType.Enumerated, 3);
+            this.WriteBigEndian(value, 3);
         }
 
 		public void WriteEnumAP(Enum val)
