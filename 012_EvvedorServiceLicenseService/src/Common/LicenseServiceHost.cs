@@ -88,7 +88,10 @@ namespace Evvedor.Service.LicenseService.Common
                 ////Enable meta data publishing, this helps in generating the proxy in the client side.
                 var metadataSettings = ServiceHost.Description.Behaviors.Find<ServiceMetadataBehavior>() ?? new ServiceMetadataBehavior();
                 metadataSettings.HttpGetEnabled = false;
-                ServiceHost.Description.Behaviors.Add(metadataSettings);
+                if (!ServiceHost.Description.Behaviors.Contains(typeof(ServiceMetadataBehavior)))
+                {
+                    ServiceHost.Description.Behaviors.Add(metadataSettings);
+                }
 
                 ServiceHost.Description.Behaviors.Add(EndpointSettings.ThrottlingBehavior);
                 ServiceHost.AddServiceEndpoint(typeof(ILicenseManager), EndpointSettings.ServiceBinding,EndpointSettings.ClientEndPointAddress);
@@ -109,7 +112,7 @@ namespace Evvedor.Service.LicenseService.Common
             {
                 if (ServiceHost != null)
                 {
-                    ServiceHost.Close();
+                    ServiceHost.Abort();
                 }
 
                 logWriter.Fatal("StartServiceEndPoint", "Error- {0}, Servicehost Closed.", ex.Message);
@@ -159,8 +162,10 @@ namespace Evvedor.Service.LicenseService.Common
                     this.channelListenerFaulted = false;
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                this.channelListenerFaulted = false;
+                logWriter.Warning("OnChannelListenerFaulted", "OnChannelListenerFaulted error occurred, Error: {0}", ex.Message);
             }
         }
 
