@@ -88,10 +88,9 @@ namespace SentinelRMSDecode.Interface
         public static FileVersionInfo GetLibVersion()
         {
             
-            // Resolved as a path relative to the current directory, not by the DLL search order
-            // P/Invoke uses, so the version read may come from a different file than the one
-            // loaded.
-            FileVersionInfo lib_info = FileVersionInfo.GetVersionInfo(LibraryName);
+            // Resolved against the application base directory, the first place the DLL search
+            // order P/Invoke uses looks, so the version read matches the copy loaded from there.
+            FileVersionInfo lib_info = FileVersionInfo.GetVersionInfo(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, LibraryName));
             return lib_info;
         }
 
