@@ -35,10 +35,9 @@ namespace Evvedor.Ui.Common
                 return false;
             }
 
-            // RelativeOrAbsolute lets TryCreate accept a relative string, but reading Scheme on a
-            // relative Uri throws, so a non-absolute input can raise here instead of returning
-            // false.
-            return Uri.TryCreate(uri, UriKind.RelativeOrAbsolute, out Uri uriResult)
+            // Absolute makes TryCreate reject a relative string, so Scheme is only read on an
+            // absolute Uri and a non-absolute input returns false.
+            return Uri.TryCreate(uri, UriKind.Absolute, out Uri uriResult)
                 && (uriResult.Scheme == Uri.UriSchemeHttp || uriResult.Scheme == Uri.UriSchemeHttps);
         }
 
