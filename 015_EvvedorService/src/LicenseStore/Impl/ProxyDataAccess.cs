@@ -182,11 +182,12 @@ namespace Evvedor.Service.LicenseStore.Impl
             }
             catch (XmlException ex)
             {
-                // An empty file gives this message; the file is rewritten with defaults, but the
-                // cached document stays null on this call.
+                // An empty file gives this message; the file is rewritten with defaults and then
+                // read again into the cached document.
                 if (ex.Message == "Root element is missing.")
                 {
                     this.CreateProxySettingStore();
+                    this.xProxySettings = XDocument.Parse(Encoding.UTF8.GetString(EvvedorSecurity.Unprotect(File.ReadAllBytes(this.ProxySettingPath))));
                 }              
             }
             catch (FileNotFoundException)
