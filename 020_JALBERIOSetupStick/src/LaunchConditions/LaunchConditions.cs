@@ -340,8 +340,8 @@ namespace JALBERIO.Setup.Stick.LaunchConditions
             try
             {
                 // Windows Installer holds this global mutex while it is executing an installation.
-                // Only Synchronize rights are requested, which is enough to wait on it.
-                var mutex = Mutex.OpenExisting("Global\\_MSIExecute", MutexRights.Synchronize);
+                // Synchronize rights are requested to wait on it and Modify rights to release it.
+                var mutex = Mutex.OpenExisting("Global\\_MSIExecute", MutexRights.Synchronize | MutexRights.Modify);
                 // Acquiring the mutex within 500 ms means no installation is running. It is
                 // released at once so that Windows Installer is not blocked.
                 var evaluation = mutex.WaitOne(500, false);
