@@ -37,9 +37,11 @@ namespace JALBERIO.Setup.Stick.SQL
                        if (System.Environment.Is64BitOperatingSystem && w32Value == null)
                        {
                            w64Value = LookupKey(@"Software\Microsoft\Microsoft SQL Server\Instance Names\SQL", x, RegistryView.Registry64);
-                           // If the instance is missing from both views, the version lookup
-                           // returns null and ToString throws, which aborts the whole enumeration.
-                           currentVersion = new System.Version(LookupKey(@"Software\Microsoft\Microsoft SQL Server\" + w64Value + @"\MSSQLServer\CurrentVersion", "CurrentVersion", RegistryView.Registry64).ToString());
+                           // If the instance is missing from both views, the default version is kept.
+                           if (w64Value != null)
+                           {
+                               currentVersion = new System.Version(LookupKey(@"Software\Microsoft\Microsoft SQL Server\" + w64Value + @"\MSSQLServer\CurrentVersion", "CurrentVersion", RegistryView.Registry64).ToString());
+                           }
                        }
 
                        // The default instance MSSQLSERVER is addressed as plain "localhost"; a
