@@ -29,7 +29,7 @@ namespace JALBERIO.Setup.Stick.Strategies
             // These handlers read ViewContainer and ProgressView only when an event fires. Both
             // are set further down, so the engine must not raise events during construction.
             this.engine.Status.ElevationFailed += (o, e) => this.ViewContainer.Abort();
-            this.engine.Status.Progress += (o, e) => this.ProgressView.UpdateProgress(this.engine.Status.NumberOfSteps, this.engine.Status.StepNumber, this.engine.Status.PercentComplete, e.Message, e.IsRollback);
+            this.engine.Status.Progress += (o, e) => { if (this.ProgressView != null) this.ProgressView.UpdateProgress(this.engine.Status.NumberOfSteps, this.engine.Status.StepNumber, this.engine.Status.PercentComplete, e.Message, e.IsRollback); };
             // A failed completion shows the exception view and skips Finished. A successful one
             // unlocks the container and then lets the progress view finish.
             this.engine.Status.Complete += (o, e) =>
@@ -41,7 +41,7 @@ namespace JALBERIO.Setup.Stick.Strategies
                 }
 
                 this.ViewContainer.IsLocked = false;
-                this.ProgressView.Finished(e.RestartRequired, e.Message);
+                if (this.ProgressView != null) this.ProgressView.Finished(e.RestartRequired, e.Message);
             };
 
             this.ViewContainer = viewContainer;
