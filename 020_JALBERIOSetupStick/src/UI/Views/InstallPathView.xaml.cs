@@ -122,7 +122,7 @@ namespace JALBERIO.Setup.Stick.UI.Views
 
                 // The drive is matched on the first character of the path, so a path that matches
                 // no drive letter makes Single throw, and the catch reports that message.
-                var drive = (from x in DriveInfo.GetDrives() where x.Name[0] == path[0] select x).Single();
+                var drive = (from x in DriveInfo.GetDrives() where char.ToUpperInvariant(x.Name[0]) == char.ToUpperInvariant(path[0]) select x).Single();
                 if (drive.IsReady)
                 {
                     if (drive.AvailableFreeSpace >= totalInstalledSize)
