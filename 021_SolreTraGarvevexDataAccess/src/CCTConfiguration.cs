@@ -1131,10 +1131,10 @@ namespace SolreTra.Garvevex.DataAccess
             errMsg = string.Empty;
             foreach (ConfigAttribute attr in AttributesMap.Values)
             {
-                // A parameter is unset only when its value is exactly empty. Whitespace counts as
+                // A parameter is unset only when its value is null or empty. Whitespace counts as
                 // set. Entries whose defaults are "", such as da.DocPath, fail until they are
                 // supplied through setProperty.
-                if (attr.isRequired && attr.Value.Equals(string.Empty))
+                if (attr.isRequired && string.IsNullOrEmpty(attr.Value))
                 {
                     errMsg = "The " + attr.Name + " is a required configuration parameter, " +
                              "but it has not been specified";
