@@ -85,7 +85,7 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes
 		}
 
 		/// <summary>
-		/// Opens both requestMessage and Request but closes only one element here. Function must be
+		/// Opens both requestMessage and Request and closes both here. Function must be
 		/// set, or Serialize is called on null.
 		/// </summary>
 		void IXmlSerializable.WriteXml(XmlWriter wrtr)
@@ -96,6 +96,7 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes
 			wrtr.WriteAttributeString("SessionId", SessionId);
 			function.Serialize(wrtr);
 			
+			wrtr.WriteEndElement();
 			wrtr.WriteEndElement();
 		}
 
