@@ -40,10 +40,17 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes.SimpleDataTypes
 
         public override void ChangeItem(int oldIndex, int newIndex)
         {
-            // Only the list changes, and the new index is appended at the end, so its original
-            // position is not kept.
+            // Only the list changes, and the new index takes the original position of the old one.
+            var position = this.Items.IndexOf(oldIndex);
             this.RemoveItem(oldIndex);
-            this.AddItem(newIndex);
+            if (position >= 0)
+            {
+                this.Items.Insert(position, newIndex);
+            }
+            else
+            {
+                this.AddItem(newIndex);
+            }
         }
     }
 }
