@@ -34,8 +34,8 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes.SimpleDataTypes
         }
 
         /// <summary>
-        /// Swimlanes are equal by state alone. GetHashCode also mixes in the item count, so two
-        /// equal lanes can hash differently once their counts differ.
+        /// Swimlanes are equal by state alone. GetHashCode likewise uses the state alone, so
+        /// equal lanes always hash the same.
         /// </summary>
         public override bool Equals(Swimlane<T> other)
         {
@@ -48,7 +48,7 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes.SimpleDataTypes
             {
                 // The state is copied to a local before hashing.
                 var result = this.state;
-                return (result.GetHashCode()*397) ^ this.items.Count.GetHashCode();
+                return result.GetHashCode();
             }
         }
 
