@@ -63,7 +63,8 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                 if (typenode.Attributes.Item(attribpos).Name.ToLower() == "dt:type")
                 {
                   Type columnvalueClrType = GetDataType(typenode.Attributes.Item(attribpos).Value.Trim());
-                  col.DataType = columnvalueClrType;
+                  if (columnvalueClrType != null)
+                    col.DataType = columnvalueClrType;
                   break;
                 }
               }
@@ -113,8 +114,10 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                   System.Reflection.MemberInfo getMethod = cvClrType.GetMethod("Parse", new Type[] { typeof(string) });
                   if (getMethod != null)
                   {
+                    object[] parseArgs = cvClrType.GetMethod("Parse", new Type[] { typeof(string), typeof(IFormatProvider) }) != null
+                      ? new object[] { cvValue, System.Globalization.CultureInfo.InvariantCulture } : new object[] { cvValue };
                     newrow[col.ColumnName] = cvClrType.InvokeMember("Parse", System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.Public |
-                      System.Reflection.BindingFlags.DeclaredOnly | System.Reflection.BindingFlags.IgnoreCase | System.Reflection.BindingFlags.InvokeMethod, null, null, new object[] { cvValue });
+                      System.Reflection.BindingFlags.DeclaredOnly | System.Reflection.BindingFlags.IgnoreCase | System.Reflection.BindingFlags.InvokeMethod, null, null, parseArgs);
                   }
                   else
                   {
@@ -156,7 +159,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
       editorStylesheetStringBuilder.Append(@"<xsl:stylesheet xmlns:xsl=""http://www.w3.org/1999/XSL/Transform"" version=""1.0"" xmlns:rs=""urn:schemas-microsoft-com:rowset"" xmlns:z=""#RowsetSchema"">");
       editorStylesheetStringBuilder.Append(@"<xsl:output method=""xml"" indent=""yes""/>");
       editorStylesheetStringBuilder.Append(@"<xsl:param name=""tablename""/>");
-      editorStylesheetStringBuilder.Append(@"<xsl:template match=""NewDataSet"">");
+      editorStylesheetStringBuilder.Append(@"<xsl:template match=""/*"">");
       editorStylesheetStringBuilder.Append(@"<rs:data>");
       editorStylesheetStringBuilder.Append(@"<xsl:for-each select=""./node()[local-name(.)=$tablename]"">");
       editorStylesheetStringBuilder.Append(@"<z:row>");
