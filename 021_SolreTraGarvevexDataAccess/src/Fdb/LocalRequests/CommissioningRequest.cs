@@ -157,14 +157,21 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
             }
             catch (Exception exc)
             {
-                // A pass-through status is returned as it is. Any other exception replaces the
-                // input's parameters with a single status, which requires the input to be castable
-                // to FunctionInstance.
+                // A pass-through status is returned as it is. Any other exception is stored on a
+                // container's StatusRollup, or replaces a function instance's parameters with a
+                // single status.
                 if ((combinedResult = HandleExceptionFromServiceAdaptor(exc)) == null)
                 {
                     combinedResult = new StatusResult(Status.ExceptionDuringRequest, exc.ToString());
-                    ((FunctionInstance)input).Parameters = new object[1];
-                    ((object[])((FunctionInstance)input).Parameters)[0] = new StatusResult(combinedResult);
+                    if (input is TransactionContainer failedContainer)
+                    {
+                        failedContainer.StatusRollup = new StatusResult(combinedResult);
+                    }
+                    else
+                    {
+                        ((FunctionInstance)input).Parameters = new object[1];
+                        ((object[])((FunctionInstance)input).Parameters)[0] = new StatusResult(combinedResult);
+                    }
                 }
             }
 
