@@ -392,9 +392,10 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                 m_sqlParameter.Direction = ParameterDirection.Output;
 
                 myReader = m_sqlCommand.ExecuteReader();
-                // For an ExecuteReader call, @status may not be set before the reader is closed,
-                // so a failure reported only there can read here as null and pass the check.
-                status = (string)m_sqlCommand.Parameters["@status"].Value;
+                // For an ExecuteReader call, @status is not set before the reader is closed,
+                // so the reader is closed before the status is read.
+                myReader.Close();
+                status = m_sqlCommand.Parameters["@status"].Value as string;
 
                 // Any non-empty status counts as failure; null or an empty string means success.
                 if(!string.IsNullOrEmpty(status))
