@@ -64,6 +64,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
             m_sqlParameter = m_sqlCommand.Parameters.Add("@ItemId", SqlDbType.NVarChar, 400);
             m_sqlParameter.Value = itemReference;
             StatusResult result = new StatusResult();
+            myReader = null;
 
             try
             {
@@ -87,9 +88,9 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
             }
             finally
             {
-                // Runs even when ExecuteReader threw, so myReader may still hold a reader from an
-                // earlier call at this point.
-                myReader.Close();
+                // Runs even when ExecuteReader threw, so myReader may still be null at this point.
+                if (myReader != null)
+                    myReader.Close();
             }
 
             return result;
@@ -203,6 +204,12 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
             m_sqlParameter = m_sqlCommand.Parameters.Add("@ErrorMessage", SqlDbType.NVarChar, 128);
             m_sqlParameter.Direction = ParameterDirection.Output;
             m_sqlCommand.ExecuteScalar();
+            object errorMessage = m_sqlCommand.Parameters["@ErrorMessage"].Value;
+            if (errorMessage is String && (String)errorMessage != "")
+            {
+                Trace.WriteLine(TraceLevel.Error, "spu_RemoveSystem error: " + (String)errorMessage, className, "RemoveSystem");
+                return Status.FDB_INTERNAL_DB_ERROR;
+            }
 
             return Status.FDC_SUCCESS;
         }
