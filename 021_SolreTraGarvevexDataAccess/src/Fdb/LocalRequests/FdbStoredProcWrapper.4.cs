@@ -166,12 +166,16 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                                     break;
                             }
                             // Unlike the dotted case, a slash parent that isn't found gets no
-                            // database lookup and no p attribute. parentRef has already changed,
-                            // so a later sibling with the same parent also gets no p.
+                            // database lookup and no p attribute. A later sibling with the same
+                            // parent also gets no p.
                             if (j != -1)
                             {
                                 parentItemId = (Guid)idArrayList[j];
                                 xmlWriter.WriteAttributeString("p", parentItemId.ToString());
+                            }
+                            else
+                            {
+                                parentRef = null;
                             }
                         }
 
