@@ -349,6 +349,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests {
                 case "listof" :
                 case "array" :
                     level++;
+                    try {
                     Guid structItemGuid = WriteAddToDataSet(itemId,attributeId, datatype,simple);
                     WriteAddToDataSetInstances(itemId);
 
@@ -369,12 +370,15 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests {
                         attributeId = WriteDataSetItemValues(childNode, structItemGuid, itemId, attr, false);
                         childNode = childNode.NextSibling;
                     }
+                    } finally {
                     level--;
+                    }
 
                     break;
 
                 case "struct" :
                     level++;
+                    try {
                     attributeId = WriteAddToDataSet(itemId,attributeId, datatype, simple);
                     WriteAddToDataSetInstances(itemId);
                     // Everything below a struct is non-simple, so each member takes the next
@@ -388,7 +392,9 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests {
                         attributeId = WriteDataSetItemValues(child, attributeId, itemId, attr, simple);
                         child = child.NextSibling;
                     }
+                    } finally {
                     level--;
+                    }
 
                     break;
                 #region structElement
