@@ -646,8 +646,8 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
             m_sqlCommand.ExecuteScalar();
 
             // The error message output may be DBNull when the procedure sets none, in which case
-            // this cast throws.
-            errorMessage = (string)m_sqlCommand.Parameters["@ErrorMessage"].Value;
+            // an empty message is returned.
+            errorMessage = Convert.ToString(m_sqlCommand.Parameters["@ErrorMessage"].Value);
             // The session id produced by the import replaces this wrapper's session, so every
             // later call on this instance uses the new session.
             sessionId = (Guid)m_sqlCommand.Parameters["@SessionId"].Value;
