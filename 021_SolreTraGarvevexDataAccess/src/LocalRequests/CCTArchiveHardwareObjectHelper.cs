@@ -1,3 +1,4 @@
+using System.Linq;
 using System.Xml;
 
 namespace SolreTra.Garvevex.DataAccess.LocalRequests
@@ -138,11 +139,11 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
         private static int RemoveSelectedNodes(XmlDocument doc, XmlNamespaceManager nsMgr, string query)
         {
             int count = 0;
-            // SelectNodes returns a snapshot, so removing nodes inside the loop doesn't change the
+            // The matches are copied to a list first, so removing nodes inside the loop doesn't change the
             // list being iterated.
             XmlNodeList nodeList = doc.SelectNodes(query, nsMgr);
 
-            foreach (XmlNode node in nodeList)
+            foreach (XmlNode node in nodeList.Cast<XmlNode>().ToList())
             {
                 // The count is compared by qualified name, so elements carrying a prefix such as
                 // "x:object" are removed but not counted.
