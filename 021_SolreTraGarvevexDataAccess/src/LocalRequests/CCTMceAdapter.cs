@@ -194,8 +194,8 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
 
       internal virtual void Stop(bool abort)
       {
-          // This serializes Stop with SendCommand and GetControllerInfo. ReadAttributes and
-          // WriteAttributes do not take this lock.
+          // This serializes Stop with ReadAttributes, WriteAttributes, SendCommand and
+          // GetControllerInfo.
           lock (this)
           {
               // Without abort this does nothing when not started, so a second Stop has no effect.
@@ -228,6 +228,8 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
 
       public UnprocessedXml ReadAttributes( GarvevexItems items )
       {
+          lock (this)
+          {
           if( !isStarted )
               throw new ApplicationException( className + " Not Started" );
 
@@ -272,6 +274,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
           CCTConfiguration.printDebugMessage(invalidClassFixOutXml, "ZZZ", "read attributes");
 
           return new UnprocessedXml(invalidClassFixOutXml);
+          }
       }
 
       public string SendCommand(string reference, string InXml)
@@ -312,6 +315,8 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
 
       public string WriteAttributes( params ObjectInstance[] objsToWrite )
       {
+          lock (this)
+          {
           if (!isStarted)
               throw new ApplicationException(className + " Not Started");
 
@@ -359,6 +364,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
           Marshal.ThrowExceptionForHR(ret);
 
           return result;
+          }
       }
 
         /// <summary>
