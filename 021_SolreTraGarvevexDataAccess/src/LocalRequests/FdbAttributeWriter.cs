@@ -377,7 +377,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                                 {
                                     if( bacnetValue )
                                     {
-                                        AttributeInstance enumSetIdAttr = new AttributeInstance( (ClassAttr)931, new CustomSerializableGarvevexEnum( (ushort)90, (ushort)0 ) );
+                                        AttributeInstance enumSetIdAttr = new AttributeInstance( (ClassAttr)931, new CustomSerializableGarvevexEnum( (ushort)90, (ushort)90 ) );
                                         obj.AppendAttributes( new AttributeInstance[]{
                                             enumSetIdAttr
                                         } );
