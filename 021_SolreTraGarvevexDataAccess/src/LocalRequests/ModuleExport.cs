@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Collections.Specialized;
 using System.Data.SqlClient;
 using System.IO;
+using System.Text.RegularExpressions;
 using System.Xml;
 using SolreTra.Garvevex.DataAccess.Fdb.LocalRequests;
 using SolreTra.Garvevex.DataAccess.RequestManagement;
@@ -238,7 +239,8 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
 
             // Extract the lead string into a local variable
             string leadString = GetLeadElementString(doc);
-            // The lead plus its trailing '.' is removed from the whole serialized XML, text
+            // The lead plus its trailing '.' is removed from the whole serialized XML wherever it
+            // is not the tail of a longer name, text
             // content included, not just from ref attributes. An empty lead would turn the
             // replacement into removing every '.', which is why it is skipped.
             string toReplace = leadString + ".";
@@ -249,7 +251,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                 string searchDoc = doc.OuterXml;
                 string newDoc;
 
-                newDoc = searchDoc.Replace(toReplace, "");
+                newDoc = Regex.Replace(searchDoc, "(?<![\\w./-])" + Regex.Escape(toReplace), "");
 
                 // Before reloading the document take a step to get rid of the old document.
                 doc.RemoveAll();
@@ -620,8 +622,8 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
         }
 
         /// <summary>
-        /// A conversion status other than NoError is only traced, not thrown, so the caller
-        /// continues with a possibly bad .moi file.
+        /// A conversion status other than NoError is traced and thrown, so the caller does not
+        /// continue with a bad .moi file.
         /// </summary>
         static void WriteMOIFile(XmlDocument doc, string fname)
         {
@@ -640,6 +642,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                 if(ret != Status.NoError)
                 {
                     Trace.WriteLine(System.Diagnostics.TraceLevel.Error, "Conversion to moi failed - errorAttr: " + errorAttrId.ToString() + " | errorObj: " + errorObjId.ToString(), "ModuleExport", "WriteMOIFile");
+                    throw new ApplicationException("Conversion to moi failed: " + ret.ToString());
                 }
             }
             catch(Exception e)
