@@ -44,7 +44,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
 
 		public static SqlAttributeCache Find(Guid item)
 		{
-			for (index = 0; index != list.Count; index++)
+			for (index = 0; list != null && index != list.Count; index++)
 				if (((SqlAttributeCache)list[index]).itemId == item)
 					return (SqlAttributeCache)list[index];
 
@@ -64,12 +64,12 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
 		public static SqlAttributeCache Next(Guid item, Guid id)
 		{
 			// If the next one is what we want, return it
-			if ((((SqlAttributeCache)list[index]).attributeId == id) &&
+			if (list != null && index >= 0 && index < list.Count && (((SqlAttributeCache)list[index]).attributeId == id) &&
 				(((SqlAttributeCache)list[index]).itemId == item))
 				return Next();
 
 			//Search for anything
-			for (index = 0; index != list.Count; index++)
+			for (index = 0; list != null && index != list.Count; index++)
 				if ((((SqlAttributeCache)list[index]).attributeId == id) &&
 					(((SqlAttributeCache)list[index]).itemId == item))
 					return Next();
@@ -79,7 +79,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
 
 		public static SqlAttributeCache Next(Guid item, int attrNumber)
 		{
-			for (index = 0; index != list.Count; index++)
+			for (index = 0; list != null && index != list.Count; index++)
 				if ((((SqlAttributeCache)list[index]).itemId == item) &&
 					(((SqlAttributeCache)list[index]).attrNumber == attrNumber))
 					return (SqlAttributeCache)list[index];
