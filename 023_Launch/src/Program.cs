@@ -35,9 +35,9 @@ namespace Launch
 
       if( configProvided )
       {
-        // A rooted path is used without an existence check, so a missing absolute file fails later
-        // in ReadAllLines rather than with the message box.
-        if( Path.IsPathRooted( configFile ) )
+        // A rooted path is used only if it exists, so a missing absolute file is reported with the
+        // message box.
+        if( Path.IsPathRooted( configFile ) && File.Exists( configFile ) )
         {
           configLocation = configFile;
         }
