@@ -228,7 +228,8 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Present.Full
                 }
                 else
                 {
-                    // Keeping the database sets KEEPGRAPHDATA and leaves REMOVEDB as it was.
+                    // Keeping the database sets KEEPGRAPHDATA and sets REMOVEDB to false.
+                    engine.StringVariables["REMOVEDB"] = false.ToString();
                     engine.StringVariables["KEEPGRAPHDATA"] = "yes";
                 }
             }
