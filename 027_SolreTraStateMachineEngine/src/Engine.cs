@@ -223,7 +223,10 @@ namespace SolreTra.StateMachineEngine
 				ManualResetEvent[] evs = new ManualResetEvent[list.Count];
 				list.CopyTo(evs);
 				WaitHandle[] handles = evs;
-				WaitHandle.WaitAll(handles);
+				foreach ( WaitHandle handle in handles )
+				{
+					handle.WaitOne();
+				}
 			}
 
 			// Workers are what drain machine queues, so they stop only after every machine has
