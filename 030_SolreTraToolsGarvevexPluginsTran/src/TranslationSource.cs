@@ -54,7 +54,13 @@ namespace SolreTra.Tools.Garvevex.Plugins.Translations.Implementations
             {
                 // Set 800 uses the ids of the sets as its member ordinals, so its keys are the
                 // ids; if set 800 cannot be read, GetSet returns null here.
-                foreach (var entry in GetSet(800))
+                var allSets = GetSet(800);
+                if (allSets == null)
+                {
+                    return false;
+                }
+
+                foreach (var entry in allSets)
                 {
                     setOfSets.Add(entry.Key);
                 }
