@@ -114,7 +114,7 @@ namespace SolreTra.Tools.Garvevex.Objects.Elements
       public override int GetHashCode()
       {
          int hash = 13;
-         hash = (hash * 31) + this.Content.GetHashCode();
+         hash = (hash * 31) + (this.Content == null ? 0 : this.Content.GetHashCode());
          foreach (KeyValuePair<DomName, string> val in this.Attributes)
          {
             hash = (hash * 31) + val.Key.GetHashCode();
