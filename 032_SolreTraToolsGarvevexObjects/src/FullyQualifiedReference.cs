@@ -60,7 +60,7 @@ namespace SolreTra.Tools.Garvevex.Objects
             {
                 // Format is part of the hash so it follows the same kind-specific equality as
                 // Equals.
-                return ((17 * 486187739) + this.Format.GetHashCode()) * 486187739 + this.Value.GetHashCode();
+                return ((17 * 486187739) + this.Format.GetHashCode()) * 486187739 + (this.Value?.GetHashCode() ?? 0);
             }
         }
 
