@@ -192,9 +192,9 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers {
                set = State.Translation.GetSet(enumSet);
             }
 
-            // The array is sized by Size, but one slot is filled per dictionary entry; a null Size
-            // throws here, and more entries than Size overflow the array.
-            var values = new string[prop.Size.Value];
+            // The array is sized by the larger of Size and the dictionary entry count, and one
+            // slot is filled per dictionary entry.
+            var values = new string[Math.Max(prop.Size ?? 0, prop.Dictionary.Entries.Count)];
             var i = 0;
             prop.Dictionary.Entries.ForEach(
                   t => {
