@@ -230,13 +230,13 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                     }
 
                     // Recreates the elements beyond the default count that the forward step
-                    // deleted. The handler is created before the saved value is written back into
-                    // its slot.
+                    // deleted. The saved value is written back into its slot before the handler
+                    // is created.
                     for (var i = defaultListCount.Value; i <= maxIndex; i++)
                     {
+                        listContainer[i] = valuesSaved[i];
                         var handler = CreatePropertyHandlerAtIndex(i, listContainer);
                         PropertyHandlers.Add(handler);
-                        listContainer[i] = valuesSaved[i];
                     }
 
                     if (!elementExists.Value)
@@ -343,8 +343,11 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             Optional<bool> elementExists = Optional.NotDefined;
             Optional<IValue> value = Optional.NotDefined;
 
-            // Unlike the other editing operations, this step runs without its own transaction and
-            // without EnsureRootElementIsPresent.
+            // Like the other editing operations, this step runs in its own transaction after
+            // EnsureRootElementIsPresent.
+            using (State.UndoRedo.StartTransaction("undoredo.insert.at.index", index))
+            {
+            EnsureRootElementIsPresent();
             State.UndoRedo.Do(new Undoable(State, () =>
             {
                 if (!elementExists.IsDefined)
@@ -386,6 +389,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 
                 NotifyValueChanged();
             }, "undoredo.insert.at.index", index));
+            }
         }
 
         private void Clear()
