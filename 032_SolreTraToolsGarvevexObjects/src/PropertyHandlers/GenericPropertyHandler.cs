@@ -46,12 +46,12 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
          get
          {
             // An absent slot counts as default without reading it. Otherwise the stored value is
-            // compared with Equals, which throws if Value is null.
+            // compared with object.Equals, which also accepts null values.
             if ( !ValueContainer.Contains( Indexer ) )
             {
                return true;
             }
-            return Value.Equals( Default );
+            return object.Equals( Value, Default );
          }
       }
 
@@ -174,10 +174,10 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
          bool ensureRootPropertyElementIsPresent = false;
          // When PruneOnDefault is set, a value equal to the default is removed from the container,
          // and any other value forces the root element. When it is off, nothing is pruned and only
-         // non-default values force the root element. value.Equals requires a non-null value.
+         // non-default values force the root element. object.Equals also accepts a null value.
          if ( ValueContainer.PruneOnDefault )
          {
-            if ( hasDefault && value.Equals( defValue ) )
+            if ( hasDefault && object.Equals( value, defValue ) )
             {
                canPruneValue = true;
             }
@@ -190,7 +190,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
          else
          {
             canPruneValue = false;
-            if ( !hasDefault || !value.Equals( defValue ) )
+            if ( !hasDefault || !object.Equals( value, defValue ) )
             {
                ensureRootPropertyElementIsPresent = true;
             }
