@@ -75,9 +75,9 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                 // Max count has been exceeded
                 if ((listProp.Limit != null) && (listProp.Limit < size))
                 {
-                    // Exceeding the limit is reported at Information severity, so it does not stop
-                    // the edit on its own.
-                    var limitFailure = new Failure("failure.list.of.limit.exceeded", Severity.Information, State.Strings, this, listProp.Limit);
+                    // Exceeding the limit is reported at Error severity, so the list fails
+                    // validation.
+                    var limitFailure = new Failure("failure.list.of.limit.exceeded", Severity.Error, State.Strings, this, listProp.Limit);
                     // The suggestion removes from the end until Count equals Limit, keeping the
                     // first Limit items; with Limit 3 and 5 items it drops items 4 and 5.
                     limitFailure.AddSuggestions(new Suggestion("suggestion.size.truncate", State.Strings,
