@@ -96,7 +96,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         // This check is independent of the limit checks, so a single value can produce both a
         // limit failure and a zero failure.
         if (zeroAllowed.HasValue && !zeroAllowed.Value
-                                 && AreEqual(0, Convert.ToDouble(Value)))
+                                 && Value != null && AreEqual(0, Convert.ToDouble(Value)))
         {
           Failure v_2 = new Failure(
               "failure.numeric.range.zero.not.allowed",
