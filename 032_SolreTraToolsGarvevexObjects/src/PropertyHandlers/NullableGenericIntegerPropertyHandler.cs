@@ -71,7 +71,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                     {
                         // If the low limit is itself zero, this correction would set the same
                         // forbidden value again.
-                        fFailure.AddSuggestions(new SolreTra.Tools.Validations.Suggestion[] { new SolreTra.Tools.Validations.Suggestion("suggestion.numeric.range.set.value.to.low.limit", State.Strings, new System.Action(() => this.Value = (T)System.Convert.ChangeType(fLLimit, this.Value.GetType())), fLLimit) });
+                        fFailure.AddSuggestions(new SolreTra.Tools.Validations.Suggestion[] { new SolreTra.Tools.Validations.Suggestion("suggestion.numeric.range.set.value.to.low.limit", State.Strings, new System.Action(() => this.Value = (T)System.Convert.ChangeType(fLLimit, this.Value?.GetType() ?? System.Nullable.GetUnderlyingType(typeof(T)) ?? typeof(T))), fLLimit) });
                     }
                     fResult.Add(fFailure);
                 }
