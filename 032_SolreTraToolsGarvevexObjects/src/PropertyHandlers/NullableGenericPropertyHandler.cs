@@ -149,7 +149,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         /// <returns>The custom data type value.</returns>
         protected T Get()
         {
-            if (ValueContainer.Contains(Indexer))
+            if (ValueContainer.Contains(Indexer) && ValueContainer[Indexer] != null)
             {
                 ObjectElementWithContent container = (ObjectElementWithContent) ValueContainer[Indexer];
                 //the hex data handler is assigned to the string classes. SO we need to verify that we support the value type we received.
@@ -167,7 +167,8 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                 return ElementToValue(container);
             }
 
-            // An empty slot falls back to the per-index default without creating an element.
+            // An empty or null slot falls back to the per-index default without creating an
+            // element.
             return Default;
         }
 
@@ -249,7 +250,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
 
         private void SetKnowingIfValueCanBePruned(T value, bool valueIsNull, bool canPruneNullValue, bool caPruneValue)
         {
-            bool containsIndex = ValueContainer.Contains(Indexer);
+            bool containsIndex = ValueContainer.Contains(Indexer) && ValueContainer[Indexer] != null;
             // The exact type is compared, so a subclass of TObjectElementValue stored here is
             // replaced rather than updated in place.
             bool elementIsTheSameType = containsIndex && ValueContainer[Indexer].GetType() == typeof(TObjectElementValue);
