@@ -57,8 +57,9 @@ namespace SolreTra.Tools.Garvevex.Objects
                 ReleaseCallbacks.Remove(releaseCallback);
                 releaseCallback();
             });
-            // The handler's entry stays in the dictionary after this, so a second Unwatch of the
-            // same handler passes the check and runs the handler's callbacks again.
+            // The handler's entry leaves the dictionary here, so a second Unwatch of the
+            // same handler fails the check and throws.
+            PropertyHandlers.Remove(handler);
             handler.RemoveWatchSet(this);
         }
         /// <summary>
@@ -76,6 +77,7 @@ namespace SolreTra.Tools.Garvevex.Objects
                 ReleaseCallbacks.Remove(releaseCallback);
                 releaseCallback();
             });
+            PropertyHandlers.Remove(handler);
             handler.RemoveWatchSet(this);
             return true;
         }
