@@ -99,8 +99,8 @@ namespace Evvedor.Ui
         #endregion
         private void AppStartup(object sender, StartupEventArgs e)
         {
-            // A relative path, resolved against the current working directory.
-            _notifyIcon.Icon = new Drawing.Icon(@"Resources/sam.ico");
+            // A path resolved against the application's base directory.
+            _notifyIcon.Icon = new Drawing.Icon(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Resources", "sam.ico"));
             _notifyIcon.Text = "Software Manager";
             _notifyIcon.Visible = true;
             _notifyIcon.Click += new EventHandler(NotifyIcon_Click);            
@@ -130,12 +130,12 @@ namespace Evvedor.Ui
         private void ValidateAssembly()
         {
             bool fileValidationSucceeded = true;
-            // The service folders are found by replacing every "App" in the install path with
-            // "Svc" and "NextGenService".
+            // The service folders are found by replacing "App" in the last folder name of the
+            // install path with "Svc" and "NextGenService".
             string installDirectory = Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly().Location);
             Version productVersion = new VersionUtility().ProductVersion;
-            string svcDirectory = installDirectory.Replace("App", "Svc");
-            string nextgenServicesDirectory = installDirectory.Replace("App", "NextGenService");
+            string svcDirectory = Path.Combine(Path.GetDirectoryName(installDirectory), Path.GetFileName(installDirectory).Replace("App", "Svc"));
+            string nextgenServicesDirectory = Path.Combine(Path.GetDirectoryName(installDirectory), Path.GetFileName(installDirectory).Replace("App", "NextGenService"));
             // GetFiles throws if either folder is missing; Union drops duplicate paths.
             string[] allFiles = Directory.GetFiles(svcDirectory, "Evvedor.*.exe")
                                 .Union(Directory.GetFiles(nextgenServicesDirectory, "Evvedor.*.exe"))
@@ -147,7 +147,7 @@ namespace Evvedor.Ui
 
                 // Only the major version is compared, so a newer major version or any minor
                 // difference passes.
-                if (fileVersion.Major < productVersion.Major)
+                if (fileVersion != null && fileVersion.Major < productVersion.Major)
                 {
                     logWriter.Error("SwmApiClient", $"Incompatible file Detected, installed version {fileVersion.Major}, Software Manager version is {productVersion.Major}.");
                     fileValidationSucceeded = false;
