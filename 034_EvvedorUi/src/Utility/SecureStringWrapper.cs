@@ -87,7 +87,7 @@ namespace Evvedor.Ui.Utility
                 for (int i = 0; i < bytesCopied; i++)
                 {
                     // Copy the encrypted data to the manage memory
-                    this._bytes[i] = (byte)(*pointer + 1);
+                    this._bytes[i] = *pointer;
                     pointer++;
                 }
 
