@@ -128,7 +128,13 @@ namespace Evvedor.Ui.ViewModel
             }
             catch (Exception)
             {
-                Clipboard.SetText(string.Empty);
+                try
+                {
+                    Clipboard.SetText(string.Empty);
+                }
+                catch (Exception)
+                {
+                }
             }
         }
     }
