@@ -637,7 +637,7 @@ namespace Evvedor.Ui.ViewModel
 
                 licensingManager.SetProxyDetails(new ProxySettingRequest()
                 {
-                    ProxyHostUrl = proxyHostUrl.Trim(),
+                    ProxyHostUrl = proxyHostUrl?.Trim(),
                     ProxyPortNo = ProxyPortNo,
                     IsManual = IsManualConfiguration
                 });
