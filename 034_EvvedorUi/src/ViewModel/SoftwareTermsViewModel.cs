@@ -140,8 +140,14 @@ namespace Evvedor.Ui.ViewModel
             }
             catch (Exception)
             {
-                // If the first SetText threw, this call may throw too, and it is not caught here.
-                Clipboard.SetText(string.Empty);
+                // If the first SetText threw, this call may throw too; that failure is ignored.
+                try
+                {
+                    Clipboard.SetText(string.Empty);
+                }
+                catch (Exception)
+                {
+                }
             }
         }
     }
