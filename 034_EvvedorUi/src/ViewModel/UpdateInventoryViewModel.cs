@@ -616,8 +616,8 @@ namespace Evvedor.Ui.ViewModel
                                 IsProductUpToDate = previousAvailableversionsforDownload.Count > 0 ? false : true,
                                 IsProductEOL = newerVersionOfUpdate.IsProductEOL,
                                 IsInstalledProdDiscontinue = previousAvailableversionsforDownload.AsEnumerable().Count() > 0 ? previousAvailableversionsforDownload.AsEnumerable().Where(x => x.IsProductEOL).Count() > 0 ? true : false : false,
-                                InstalledProductVersion = previousAvailableversionsforDownload.AsEnumerable().Count() > 0 ? previousAvailableversionsforDownload.AsEnumerable().Where(x => x.IsProductInstalled).FirstOrDefault().ProductVersion.ToString() : newerVersionOfUpdate.UpdateVersion,
-                                InstalledProductReleaseOn = previousAvailableversionsforDownload.AsEnumerable().Count() > 0 ? previousAvailableversionsforDownload.AsEnumerable().Where(x => x.IsProductInstalled).FirstOrDefault().ReleaseDate.ToString() : UiHelper.FormatActionDate(newerVersionOfUpdate.PublishDate.ToString(CultureInfo.InvariantCulture), true),
+                                InstalledProductVersion = previousAvailableversionsforDownload.AsEnumerable().Count() > 0 ? previousAvailableversionsforDownload.AsEnumerable().Where(x => x.IsProductInstalled).FirstOrDefault()?.ProductVersion.ToString() : newerVersionOfUpdate.UpdateVersion,
+                                InstalledProductReleaseOn = previousAvailableversionsforDownload.AsEnumerable().Count() > 0 ? previousAvailableversionsforDownload.AsEnumerable().Where(x => x.IsProductInstalled).FirstOrDefault()?.ReleaseDate.ToString() : UiHelper.FormatActionDate(newerVersionOfUpdate.PublishDate.ToString(CultureInfo.InvariantCulture), true),
                                 PreviousAvailableVersionsForDownload = new ObservableCollection<ProductUpdateViewDetails>(previousAvailableversionsforDownload),
                                 FeatureNameVersions = new ObservableCollection<FeatureNameVersion>(newerVersionOfUpdate.FeatureNameVersions),
                             });
