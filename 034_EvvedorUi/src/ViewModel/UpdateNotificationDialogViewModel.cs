@@ -632,7 +632,10 @@ namespace Evvedor.Ui.ViewModel
 
                     if (!IsRetryDownload)
                     {
-                        productUpdateViewDetails.DownloadLocation = string.Format("{0}{1}{2}.zip", productUpdateViewDetails.DownloadLocation, "\\", fileName);
+                        if (!selectLocation)
+                        {
+                            productUpdateViewDetails.DownloadLocation = string.Format("{0}{1}{2}.zip", productUpdateViewDetails.DownloadLocation, "\\", fileName);
+                        }
                     }
                     else if (Directory.Exists(fileName))
                     {
@@ -822,9 +825,15 @@ namespace Evvedor.Ui.ViewModel
                 {
                     TimeSpan timeOut = TimeSpan.FromMilliseconds(10000);
 
-                    ServiceController service = new ServiceController(serviceName);
-                    service.Stop();
-                    service.WaitForStatus(ServiceControllerStatus.Stopped, timeOut);
+                    ServiceController service = ServiceController.GetServices().FirstOrDefault(s => string.Equals(s.ServiceName, serviceName, StringComparison.OrdinalIgnoreCase));
+                    if (service != null && service.Status != ServiceControllerStatus.Stopped)
+                    {
+                        if (service.Status != ServiceControllerStatus.StopPending)
+                        {
+                            service.Stop();
+                        }
+                        service.WaitForStatus(ServiceControllerStatus.Stopped, timeOut);
+                    }
 
                     isServiceStopped = true;
                 }
