@@ -36,7 +36,7 @@ namespace Evvedor.Service.NextGen.Api.Middlewares
         private readonly IList<string> getActionMethods = new List<string>
         {
             "GetLockingCode",
-            "licenses"
+            "GetAllLicenses"
         };
 
         public RequestValidationMiddleware(RequestDelegate next, ILoggerFactory loggerFactory)
