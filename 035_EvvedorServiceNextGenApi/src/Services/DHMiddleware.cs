@@ -15,6 +15,7 @@ namespace Evvedor.Service.NextGen.Api.Services
         private readonly RequestDelegate _next;
         private readonly ILogger<DHMiddleware> _log;
         private byte[] _publicKey;
+        private readonly object _keyLock = new object();
 
         public DHMiddleware(RequestDelegate next, ILoggerFactory loggerFactory)
         {
@@ -30,9 +31,13 @@ namespace Evvedor.Service.NextGen.Api.Services
                 .Any(s => context.Request.Path.StartsWithSegments("/sm/api/v1/" + s)))
             {
                 // Add NextGenPublicKey in the response header
+                byte[] responsePublicKey = null;
                 context.Response.OnStarting(() =>
                 {
-                    context.Response.Headers.Add("NextGenPublicKey", Convert.ToBase64String(_publicKey));
+                    if (responsePublicKey != null)
+                    {
+                        context.Response.Headers.Add("NextGenPublicKey", Convert.ToBase64String(responsePublicKey));
+                    }
                     return Task.CompletedTask;
                 });
 
@@ -51,7 +56,12 @@ namespace Evvedor.Service.NextGen.Api.Services
                     // Encrypt response body
                     if (context.Request.Headers.TryGetValue("MldaPublicKey", out StringValues mldaPublicKeyForgeAPIEncString))
                     {
-                        byte[] aesKey = DeriveAesKey(Convert.FromBase64String(mldaPublicKeyForgeAPIEncString!), "<PREPEND_SECRET>", "<APPEND_SECRET>");
+                        byte[] aesKey;
+                        lock (_keyLock)
+                        {
+                            aesKey = DeriveAesKey(Convert.FromBase64String(mldaPublicKeyForgeAPIEncString!), "<PREPEND_SECRET>", "<APPEND_SECRET>");
+                            responsePublicKey = _publicKey;
+                        }
 
                         byte[] cipherBytes;
                         byte[] ivBytes = new byte[16];
@@ -62,6 +72,12 @@ namespace Evvedor.Service.NextGen.Api.Services
 
                         context.Response.ContentLength = cipherBytes.Length;
                         await context.Response.Body.WriteAsync(cipherBytes, 0, cipherBytes.Length);
+                    }
+                    else
+                    {
+                        context.Response.Body = originalBodyStream;
+                        responseBodyStream.Seek(0, SeekOrigin.Begin);
+                        await responseBodyStream.CopyToAsync(originalBodyStream);
                     }
                 }
             }
