@@ -8,15 +8,15 @@ using SolreTra.Tools.Garvevex.Classes.Helpers;
 namespace SolreTra.Tools.Garvevex.Classes.Elements
  {
     /// <summary>
-    /// Tag "bits". Set is stored as the "set" attribute through the EnumSet handler itself, with no
-    /// int cast. ToNode writes back every attribute, not a chosen subset.
+    /// Tag "bits". Set is stored as the "set" attribute through the int handler, cast to and from
+    /// EnumSet. ToNode writes back every attribute, not a chosen subset.
     /// </summary>
     [ElementName("bits", false)]        // must be an exact match
     public class Bits : ClassDataElementWithContent, IValue // mask structure
      {
         // CUSTOM PROPERTIES
 
-        public EnumSet? Set { get => AttributePropertyHandler<EnumSet>.Get("set", this); set => AttributePropertyHandler<EnumSet>.Set("set", this, value); }
+        public EnumSet? Set { get => (EnumSet?)AttributePropertyHandler<int>.Get("set", this); set => AttributePropertyHandler<int>.Set("set", this, (int?)value); }
 
         // PRIMARY CONSTRUCTORS
 
