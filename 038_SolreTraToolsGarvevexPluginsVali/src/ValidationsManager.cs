@@ -41,8 +41,8 @@ namespace SolreTra.Tools.Garvevex.Plugins.Validations
                 {
                     var parameters = method.GetParameters();
 
-                    // A parameterless qualifying method reaches parameters[0] here and throws.
-                    if ((parameters.Length >= 3 || typeof(IValidatableObject).IsAssignableFrom(parameters[0].ParameterType))
+                    // Only methods taking one or two parameters qualify.
+                    if ((parameters.Length > 0 && parameters.Length < 3 && typeof(IValidatableObject).IsAssignableFrom(parameters[0].ParameterType))
                         && (parameters.Length != 2 || typeof(PropertyHandler).IsAssignableFrom(parameters[1].ParameterType)))
                     {
                         var classes = method.GetCustomAttributes<GarvevexClassAttribute>().Select(attr => attr.Id);
