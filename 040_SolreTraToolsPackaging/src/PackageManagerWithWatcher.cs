@@ -405,7 +405,17 @@ namespace SolreTra.Tools.Packaging
                 // is keyed separately from file events.
                 CacheFileEvent(
                     path,
-                    (eventPath) => ReloadPackagesInDirectory(eventPath, extension),
+                    (eventPath) =>
+                    {
+                        if (extension == "bundle")
+                        {
+                            ReloadPackagesInDirectory(eventPath, extension);
+                        }
+                        else
+                        {
+                            LoadCertificatesFromDirectory(new DirectoryInfo(Path.GetFullPath(eventPath)));
+                        }
+                    },
                     oneMinuteFileWatcherCacheItemPolicy
                     );
             };
@@ -473,7 +483,15 @@ namespace SolreTra.Tools.Packaging
         private bool StopWatchingDirectoryForFileUpdates(string path, string extension)
         {
             var fullPath = Path.GetFullPath(path);
-            return StopWatchingFileForUpdates($"{fullPath}/*.{extension}");
+            var watchedPath = $"{fullPath}/*.{extension}";
+            IFileSystemWatcher watcher;
+            if (!this.packageWatchers.TryGetValue(watchedPath, out watcher))
+            {
+                return false;
+            }
+            watcher.Dispose();
+            this.packageWatchers.Remove(watchedPath);
+            return true;
         }
 
         private bool StopWatchingFileForUpdates(string filePath)
