@@ -560,8 +560,9 @@ namespace SolreTra.Tools.Packaging {
 			/// <returns>An integer hash code.</returns>
 			public override int GetHashCode() {
 				int hashCode = 13;
-				// Sorting by key makes "a=1;b=2" and "b=2;a=1" hash alike.
-				foreach (var kvp in this.OrderBy(kvp => kvp.Key)) {
+				// Sorting by key, then value, makes "a=1;b=2" and "b=2;a=1", or "a=1;a=2" and
+				// "a=2;a=1", hash alike.
+				foreach (var kvp in this.OrderBy(kvp => kvp.Key, StringComparer.Ordinal).ThenBy(kvp => kvp.Value, StringComparer.Ordinal)) {
 					// unchecked lets the multiply wrap on overflow instead of throwing in a
 					// checked build.
 					hashCode = unchecked(hashCode * 31 + kvp.Key.GetHashCode());
