@@ -68,7 +68,7 @@ namespace SolreTra.Tools.Packaging.Bundles
                 throw new ArgumentException("identifier cannot be null or empty");
             }
 
-            using (RSACryptoServiceProvider rsa = new RSACryptoServiceProvider())
+            using (RSACryptoServiceProvider rsa = new RSACryptoServiceProvider(2048))
             {
                 return new RsaCertificate(identifier, rsa.ExportParameters(includePrivateParameters: true));
             }
