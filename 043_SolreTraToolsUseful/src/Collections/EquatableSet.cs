@@ -237,11 +237,12 @@ namespace SolreTra.Tools.Useful.Collections
         public bool ValueEquals(IEnumerable<T> other)
         {
             // Counts the items of a plain sequence, so duplicates in other count twice: {1,2}
-            // against [1,1] fails on cnt != Count even though every item is contained.
+            // against [1,1] fails on the repeated item even though every item is contained.
             var cnt = 0;
+            var seen = new HashSet<T>(Comparer);
             foreach (var item in other)
             {
-                if (!Contains(item))
+                if (!Contains(item) || !seen.Add(item))
                     return false;
                 // Stops early once other has more items than this set, without walking the rest of
                 // a long or endless sequence.
