@@ -90,7 +90,7 @@ namespace SolreTra.Tools.Useful.Collections
 
             foreach (var pair in values)
             {
-                this.AddRange(pair.Key, pair.Values);
+                this.AddRange(pair.Key, pair.Values, addEmptyKey: true);
             }
         }
 
