@@ -1222,7 +1222,7 @@ namespace SolreTra.Tools.Useful.Collections {
       public override void Clear() {
         Source.KeyMapping.Clear();
         if (Source.Entries.Next != null)
-          Source.Entries.RemoveTo(Source.Entries.GetLastElement());
+          Source.Entries.Next.RemoveTo(Source.Entries.GetLastElement());
         Source.LastEntry = Source.Entries;
         Source.LastAccessed = null;
         Source.LastAccessedIndex = -1;
