@@ -149,12 +149,12 @@ namespace SolreTra.Tools.Useful.Common
                 return object.Equals(this.Value, other.Value);
             }
 
-            // Comparing to a bare T also matches undefined objects whose default Value equals obj,
-            // e.g. an undefined Optional<int> against 0.
+            // Comparing to a bare T matches only defined objects whose Value equals obj,
+            // so an undefined Optional<int> does not equal 0.
             if (obj is T)
             {
                 T other = (T)obj;
-                return object.Equals(this.Value, other);
+                return this.IsDefined && object.Equals(this.Value, other);
             }
 
             return false;
