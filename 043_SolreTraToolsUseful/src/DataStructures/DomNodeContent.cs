@@ -106,7 +106,19 @@ namespace SolreTra.Tools.Useful.DataStructures
         public DomNode this[int index]
         {
             get => this.childNodes[index];
-            set => this.childNodes[index] = value;
+            set
+            {
+                // Same single-parent rule as Add; the replaced node is detached.
+                var old = this.childNodes[index];
+                if (!ReferenceEquals(old, value) && value.Parent != null)
+                {
+                    throw new ArgumentException("The new child must not have a parent.", nameof(value));
+                }
+
+                this.childNodes[index] = value;
+                old.Parent = null;
+                value.Parent = this.Parent;
+            }
         }
 
         /// <summary>
