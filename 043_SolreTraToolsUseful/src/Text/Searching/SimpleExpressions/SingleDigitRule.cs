@@ -17,7 +17,7 @@ namespace SolreTra.Tools.Useful.Text.Searching.SimpleExpressions
                 return null;
             }
 
-            if (Char.GetUnicodeCategory(text[start]) == System.Globalization.UnicodeCategory.DecimalDigitNumber || text[start] == '%')
+            if (Char.GetUnicodeCategory(text[start]) == System.Globalization.UnicodeCategory.DecimalDigitNumber)
             {
                 end = start + 1;
 
