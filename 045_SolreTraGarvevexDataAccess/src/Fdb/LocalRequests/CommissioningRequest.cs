@@ -123,7 +123,11 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
             // The container is passed as its base type so the ref overload below can handle it,
             // and the same container comes back with its statuses filled in.
             TransactionNode workingCopy = container;
-            EditMultiple( ref workingCopy );
+            StatusResult editStatus = EditMultiple( ref workingCopy );
+            if ( editStatus != null && editStatus.Code != Status.Good )
+            {
+                ( (TransactionContainer)workingCopy ).StatusRollup = new StatusResult( editStatus );
+            }
             return (TransactionContainer)workingCopy;
         }
 
