@@ -202,6 +202,8 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
 
             // Columns are read by position 0 to 6, so the procedure's column order must match.
             // GetString throws on a NULL column.
+            try
+            {
             while (reader.Read())
             {
                 GarvevexList discoveryEntry = new GarvevexList();
@@ -222,7 +224,11 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                 discoveryList.Add(discoveryEntry);
             }
 
-            reader.Close();
+            }
+            finally
+            {
+                reader.Close();
+            }
 
             // The discovery list fills the last slot only after the reader has been fully
             // consumed.
@@ -416,6 +422,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                             result.Note = "CAF File Version " + applicationVersion.ToString() + " is greater than CCT version " + FdcStaticData.DatabaseVersion.ToString() + ".  Cannot open CAF.";
 
                             Trace.WriteLine(TraceLevel.Warning, "CAF File Version " + applicationVersion.ToString() + " is greater than CCT version " + FdcStaticData.DatabaseVersion.ToString() + ".  Cannot open CAF.", className, "CreateSystemFromCIF");
+                            FDBRollbackTransaction(transaction);
                             return result;
                         }
                     }
@@ -434,6 +441,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                             applicationVersion.ToString(2), acsVersion, dmcsVersion, e.Message);
                         result.Note = msg;
                         Trace.WriteLine(TraceLevel.Error, msg, className, "CreateSystemFromCIF");
+                        FDBRollbackTransaction(transaction);
                         return result;
                     }
                 }
@@ -444,6 +452,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                     string msg = string.Format("CAF File Version not found.  Cannot open CAF.", new object());
                     result.Note = msg;
                     Trace.WriteLine(TraceLevel.Error, msg, className, "CreateSystemFromCIF");
+                    FDBRollbackTransaction(transaction);
                     return result;
                 }
 
