@@ -387,11 +387,12 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                 m_sqlParameter.Direction = ParameterDirection.Output;
 
                 myReader = m_sqlCommand.ExecuteReader();
+                // Output parameters are only available once the reader is closed
+                myReader.Close();
 
-                // The output is read while the reader is still open, and the value may not be
-                // filled in until the reader is closed. A DBNull value throws InvalidCastException
-                // at this cast. Any non-empty status is treated as a failure.
-                statusMsg = (string) m_sqlCommand.Parameters["@status"].Value;
+                // The output is read after the reader is closed. A DBNull value is treated as no
+                // status. Any non-empty status is treated as a failure.
+                statusMsg = m_sqlCommand.Parameters["@status"].Value as string;
 
                 if (!String.IsNullOrEmpty(statusMsg))
                 {
