@@ -174,9 +174,10 @@ namespace SolreTra.Garvevex.DataAccess.Communication
 
                 case FunctionId.GetSupervisorList:
                     // If nothing is connected, a temporary Ethernet connection is opened just for
-                    // this call. The finally block below disconnects even when a connection
-                    // already existed before the call.
-                    if (!ConnectionAgent.Instance.IsConnected)
+                    // this call. The finally block below disconnects only that temporary
+                    // connection.
+                    bool openedSupervisorConnection = !ConnectionAgent.Instance.IsConnected;
+                    if (openedSupervisorConnection)
                     {
                         //Client will send ETHERNET_BUS for both local and remote ip connections
                         //Default with ETHERNET since WS API only support ETHERNET
@@ -222,7 +223,10 @@ namespace SolreTra.Garvevex.DataAccess.Communication
                         {
                             // Disconnect runs after the return value has been computed, on both
                             // the success and the exception paths.
-                            ConnectionAgent.Instance.Disconnect();
+                            if (openedSupervisorConnection)
+                            {
+                                ConnectionAgent.Instance.Disconnect();
+                            }
                         }
                     }
                     else
@@ -232,7 +236,8 @@ namespace SolreTra.Garvevex.DataAccess.Communication
                 case FunctionId.GetSupervisorListNew:
                     // This case opens and closes a temporary connection in the same way as
                     // GetSupervisorList.
-                    if (!ConnectionAgent.Instance.IsConnected)
+                    bool openedSupervisorConnectionNew = !ConnectionAgent.Instance.IsConnected;
+                    if (openedSupervisorConnectionNew)
                     {
                         //Client will send ETHERNET_BUS for both local and remote ip connections
                         //Default with ETHERNET since WS API only support ETHERNET
@@ -252,7 +257,10 @@ namespace SolreTra.Garvevex.DataAccess.Communication
                         }
                         finally
                         {
-                            ConnectionAgent.Instance.Disconnect();
+                            if (openedSupervisorConnectionNew)
+                            {
+                                ConnectionAgent.Instance.Disconnect();
+                            }
                         }
                     }
                     else
