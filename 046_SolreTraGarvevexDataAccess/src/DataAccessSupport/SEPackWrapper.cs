@@ -20,7 +20,7 @@ namespace SolreTra.Garvevex.DataAccess.DataAccessSupport
         private const int BufferInitialSize = 256000;
         private const int ReturnSuccess = 0;
         private static readonly Regex UnsafeArgumentCharacters =
-            new Regex(@"[""\\]");
+            new Regex(@"(\\*)""");
         #endregion
 
         #region Private Fields
@@ -186,16 +186,16 @@ namespace SolreTra.Garvevex.DataAccess.DataAccessSupport
             for (int i = 0; i < args.Length; i++)
             {
                 string s = args[i];
-                // Insert a backslash before any internal backslash or quote
+                // Double any backslashes that precede a quote, then insert a backslash before the quote
                 escapedArgs[i] = UnsafeArgumentCharacters.Replace(s,
-                    match => @"\" + match.Value);
+                    match => match.Groups[1].Value + match.Groups[1].Value + @"\""");
 
                 // Surround the whole argument with quotes, if there are any spaces
                 if (escapedArgs[i].Contains(" "))
                 {
                     // Example: the argument a"b c becomes a\"b c, and because it contains a space
                     // it is then wrapped as "a\"b c".
-                    escapedArgs[i] = @"""" + escapedArgs[i] + @"""";
+                    escapedArgs[i] = @"""" + Regex.Replace(escapedArgs[i], @"\\+$", m => m.Value + m.Value) + @"""";
                 }
             }
 
