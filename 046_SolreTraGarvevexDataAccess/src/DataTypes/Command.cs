@@ -451,8 +451,8 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes
 				// content back into 65532.
 				if (this.elementId.ToString().Equals("65532"))
 				{
-					wrtr.WriteAttributeString("xsi:nil", "1");
-					wrtr.WriteAttributeString("xmlns:xsi", "http://www.w3.org/2001/XMLSchema-instance");
+					wrtr.WriteAttributeString("xmlns", "xsi", "http://www.w3.org/2000/xmlns/", "http://www.w3.org/2001/XMLSchema-instance");
+					wrtr.WriteAttributeString("xsi", "nil", "http://www.w3.org/2001/XMLSchema-instance", "1");
 				}
 				else
 					wrtr.WriteString(this.elementId.ToString());
