@@ -147,7 +147,7 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes
             }
             // This constructor sets hasId, and the check on the id attribute below then overrides
             // it.
-            retVal = new CommandParameter(0xFFFF,null);
+            retVal = new CommandParameter(0,null);
             // This puts the reader on the parameter element before its attributes are read.
             rdr.MoveToContent();
             tempString = rdr.GetAttribute("id");
