@@ -188,17 +188,10 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes
         /// <returns>Hash code.</returns>
         public override int GetHashCode()
         {
-            // The hash is computed over the reference string, the attribute id and the first
-            // non-null of name, item name, BACnet oid, address and device BACnet oid, concatenated
-            // as text.
+            // The hash is computed over the reference string and the attribute id, the same
+            // fields that Equals compares, concatenated as text.
             return (reference.ToString()
-                     +attrId.ToString()
-                     + (dictionaryAttrName != null ? dictionaryAttrName.ToString()
-                         : (refUserName ?? null) != null ? refUserName.ToString()
-                         : (bacOid?.ToString() ?? null) != null ? bacOid.ToString()
-                         : (devNetworkAddress ?? null) != null ? devNetworkAddress
-                         : (devBacOid?.ToString() ?? null) != null ? devBacOid.ToString()
-                         : "")).GetHashCode();
+                     +attrId.ToString()).GetHashCode();
         }
 
         /// <summary>
@@ -302,8 +295,9 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes
                 retAttrRef.attrId=ushort.Parse(idStr);
             }
 
-            // All attributes must be read before ReadInnerXml. That call moves the reader past the
-            // element, and attributes read afterwards would come from a different node.
+            // All attributes must be read before ReadElementContentAsString. That call moves the
+            // reader past the element, and attributes read afterwards would come from a different
+            // node.
             retAttrRef.dictionaryAttrName=rdr.GetAttribute("name");
             retAttrRef.ReferenceUserName=rdr.GetAttribute("itemName");
             retAttrRef.DeviceNetworkAddress=rdr.GetAttribute("address");
@@ -324,7 +318,7 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes
 
             // The element content becomes the reference string. This call also advances the reader
             // to the node after </attrref>.
-            retAttrRef.reference=rdr.ReadInnerXml();
+            retAttrRef.reference=rdr.ReadElementContentAsString();
 
             return retAttrRef;
         }
