@@ -532,11 +532,12 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes
             if (!rdr.IsEmptyElement)
             {
                 List<AttributeInstance> attrList = new List<AttributeInstance>();
+                int objDepth = rdr.Depth;
 
                 // Skips the start tag and any content before the first <property>. The consecutive
                 // <property> elements are then read as one block, and the loop stops at the first
                 // node that is not one.
-                while (rdr.Read())
+                while (rdr.Read() && !(rdr.MoveToContent() == XmlNodeType.EndElement && rdr.Depth == objDepth))
                     if (rdr.IsStartElement("property"))
                     {
                         while (rdr.IsStartElement("property"))
