@@ -148,7 +148,7 @@ namespace SolreTra.Garvevex.DataAccess.DeviceData
 							// packages is null if the cache has not been initialised yet;
 							// isAnExistingPackage above calls GetPackages first, which initialises
 							// it.
-							packages.Add(devicePackage);
+							packages = new List<DevicePackage>(packages) { devicePackage };
 						}
 						else
 						{
@@ -364,7 +364,7 @@ namespace SolreTra.Garvevex.DataAccess.DeviceData
 		public IEnumerable<DeviceResource> GetPossibleResourcesByProductCode(string productCode, byte? deviceFamily, byte? deviceVersion = null)
 		{
 			var package = GetLatestPackageByProductCodeAndVersions(productCode, deviceFamily, deviceVersion);
-			if (package == null)
+			if (package?.DeviceData == null)
 			{
 				return Enumerable.Empty<DeviceResource>();
 			}
@@ -617,20 +617,19 @@ namespace SolreTra.Garvevex.DataAccess.DeviceData
 					var packageVersion = package.PackageInfo.BuildNumber;
 					var packageBuildDateTime = package.PackageInfo.BuildDateTime;
 
-					// An exact match takes over even if a newer revision was chosen earlier; its
-					// version is compared against the tracked values, which may come from that
-					// newer-revision package.
+					// An exact match takes over even if a newer revision was chosen earlier; the
+					// first exact match is taken outright and later ones are compared against it.
 					if (packageRevision == revision)
 					{
-						exactRevisionfound = true;
-
-						if (packageVersion.CompareTo(latestVersion) > 0 ||
+						if (!exactRevisionfound || packageVersion.CompareTo(latestVersion) > 0 ||
 							(packageVersion.CompareTo(latestVersion) == 0 && packageBuildDateTime.CompareTo(latestBuildDateTime) > 0))
 						{
 							latestVersion = packageVersion;
 							latestBuildDateTime = packageBuildDateTime;
 							latestPackage = package;
 						}
+
+						exactRevisionfound = true;
 					}
 
 					// Only revisions strictly above the requested one qualify; lower ones are
