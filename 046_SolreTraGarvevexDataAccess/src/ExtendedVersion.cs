@@ -99,7 +99,11 @@ namespace SolreTra.Garvevex.DataAccess {
 		public override int GetHashCode() {
 			unchecked {
 				int hash = 17;
-				for (int i = 0; i < this.PartCount; i++) {
+				int count = this.PartCount;
+				while (count > 0 && this[count - 1] == 0) {
+					count--;
+				}
+				for (int i = 0; i < count; i++) {
 					hash = hash * 23 + this[i].GetHashCode();
 				}
 				return hash;
