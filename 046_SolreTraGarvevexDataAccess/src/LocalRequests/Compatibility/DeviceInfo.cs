@@ -286,7 +286,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests.Compatibility
                 // Get the device family
                 var deviceObjectAttributes = DataRetrievalStrategy.ReadAttrValues(FcbMacAddr, DeviceObjectAttributeRequest);
                 // The cast throws if the device returns a non-byte DMCS value, and the catch then
-                // turns the whole result empty.
+                // logs the error and passes it on.
                 var deviceFamily = (byte?)deviceObjectAttributes[DmcsVersionReference];
                 // Get all device object children (SAB nodes)
                 var sabDevBACoidToProperties = SabDeviceBACoids.ToDictionary(bacoid => bacoid, bacoid => SabDeviceObjectProperties);
@@ -311,8 +311,8 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests.Compatibility
                     {
                         var deviceInfoReference = new Tuple<GarvevexBACoid, ushort>(sabDiBACoid, (ushort)ClassAttr.SABDI_DEVICE_INFO);
                         // The SABDI info struct carries the interface name and current protocol
-                        // version at fixed positions; a missing reference or wrong type throws and
-                        // empties the result.
+                        // version at fixed positions; a missing reference or wrong type throws, and
+                        // the error is passed on.
                         var deviceInfoStruct = (GarvevexStruct)sabdiProperties[deviceInfoReference];
                         // Add all matching SABDI device resources
                         var deviceInterface = (string)deviceInfoStruct[SabdiDeviceInfoInterfaceIndex];
@@ -327,12 +327,12 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests.Compatibility
             }
             catch (Exception ex)
             {
-                // Any failure is logged and turns into an empty set, so callers cannot tell an
-                // error from a device that needs no resources.
+                // Any failure is logged and passed on, so callers can tell an error from a
+                // device that needs no resources.
                 Trace.WriteLine(System.Diagnostics.TraceLevel.Error, "Could not determine resources needed for provisioning package due to exception: " + ex,
                     nameof(DeviceInfo), nameof(GetProvisioningResources));
+                throw;
             }
-            return Enumerable.Empty<DeviceResource>();
         }
 
         private static bool IsMacAddress(KeyValuePair<Tuple<GarvevexBACoid, ushort>, object> entry)

@@ -270,6 +270,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Validation
             out string details)
         {
             ExtendedVersion mainVersion = knownMainVersion;
+            IEnumerable<DeviceData.DeviceResource> cafResources;
             try
             {
                 // The device is read only when the caller passes no known main version.
@@ -294,6 +295,10 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Validation
                     details = string.Format(DetailString.GetString("PatchBuildRecommended"), FileOid.RemotePackage);
                     return DataTypes.NeccessityType.Unfeasible;
                 }
+
+                // Provisioning resources are taken from the CAF document rather than from the device,
+                // so the DeviceInfo address of 0 is not used to reach a device.
+                cafResources = new DeviceInfo(0) { DataRetrievalStrategy = new FileDataRetrievalStrategy(cafData) }.GetProvisioningResources();
             }
             catch (Exception ex)
             {
@@ -302,10 +307,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Validation
                 return DataTypes.NeccessityType.Unknown;
             }
 
-            // Provisioning resources are taken from the CAF document rather than from the device,
-            // so the DeviceInfo address of 0 is not used to reach a device.
-            var provisioningResources = new DeviceInfo(0) { DataRetrievalStrategy = new FileDataRetrievalStrategy(cafData) }.GetProvisioningResources()
-                                    .Select(resource => resource.GetProvisioningResource());
+            var provisioningResources = cafResources.Select(resource => resource.GetProvisioningResource());
 
             return GetRemotePackageNecessityAssumedFeasible(provisioningResources, macAddress, deviceInstanceNumber, communicationType, out details);
         }
