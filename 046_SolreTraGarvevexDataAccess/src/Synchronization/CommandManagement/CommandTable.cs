@@ -153,9 +153,8 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
             columnPanId.DefaultValue = 65535;
             Columns.Add(columnPanId);
 
-            // When set, DeleteCommands may remove the row once its State is Completed, Aborted or
-            // Failed. Rows marked Deleted keep their place until some other path moves them into
-            // one of those states.
+            // When set, DeleteCommands may remove the row once its State is Completed, Aborted,
+            // Failed or Deleted.
             columnRowToBeDeleted = new DataColumn("RowToBeDeleted", typeof(Boolean));
             columnRowToBeDeleted.AllowDBNull = false;
             columnRowToBeDeleted.DefaultValue = false;
@@ -237,7 +236,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
         }
 
         /// <summary>
-        /// Removes only rows that are both finished (Completed, Aborted or Failed) and flagged
+        /// Removes only rows that are both finished (Completed, Aborted, Failed or Deleted) and flagged
         /// RowToBeDeleted. A finished row without the flag stays in the table.
         /// </summary>
         internal void DeleteCommands()
@@ -247,11 +246,12 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
 
             try
             {
-                //Find the commands that are completed, failed or aborted
-                string selectStat = String.Format(CultureInfo.CurrentUICulture, "{0}={1} OR {2}={3} OR {4}={5}",
+                //Find the commands that are completed, failed, aborted or deleted
+                string selectStat = String.Format(CultureInfo.CurrentUICulture, "{0}={1} OR {2}={3} OR {4}={5} OR {6}={7}",
                         columnState.ColumnName, (int)CommandState.Completed,
                         columnState.ColumnName, (int)CommandState.Aborted,
-                        columnState.ColumnName, (int)CommandState.Failed);
+                        columnState.ColumnName, (int)CommandState.Failed,
+                        columnState.ColumnName, (int)CommandState.Deleted);
 
                 // The rows are selected before any is deleted, so deleting inside the loop does
                 // not disturb what is being enumerated.
@@ -264,7 +264,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
                         AgentLog.WriteTrace("CommandTable", "DeleteCommands",
                             String.Format(CultureInfo.CurrentUICulture, AgentString.Get("Trace0030"), cmd.DeviceGuid));
 
-                        lock (typeof(CommandTable))
+                        lock (this)
                         {
                             cmd.Delete();
                             // AcceptChanges right after Delete takes the row out of Rows at once.
@@ -324,8 +324,8 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
         }
 
         /// <summary>
-        /// Marks waiting commands Deleted and flags them. The rows stay in the table, because
-        /// DeleteCommands does not select the Deleted state.
+        /// Marks waiting commands Deleted and flags them. The rows stay in the table until
+        /// DeleteCommands removes them.
         /// </summary>
         private void DeleteWaitingCommands()
         {
@@ -824,9 +824,9 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
             //First select the commands that are in the same state
             //and which are scheduled on the same date and which perform
             //the same operation - download, verify, schedule, restart, or manufacture info.
-            string selectStmt = String.Format("{0}={1} AND {2}='{3}' AND {4}='{5}' AND {6}={7}",
+            string selectStmt = String.Format(CultureInfo.InvariantCulture, "{0}={1} AND {2}='{3}' AND {4}='{5}' AND {6}={7}",
                             columnState.ColumnName, (int)command.State,
-                            columnScheduledDate.ColumnName, command.ScheduledDate,
+                            columnScheduledDate.ColumnName, command.ScheduledDate.ToString("yyyy-MM-ddTHH:mm:ss.fffffff", CultureInfo.InvariantCulture),
                             columnProductCode.ColumnName, command.ProductCode,
                             columnOperation.ColumnName, (int)command.Operation);
 
