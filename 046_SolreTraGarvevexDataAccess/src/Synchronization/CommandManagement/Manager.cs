@@ -274,6 +274,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
 
             // NotApplicable entries never resolve to a handler, so the caller logs them as
             // unmatched.
+            lock (syncRoot)
             if (loadStatus != LoadStatus.NotApplicable)
             {
                 foreach (CommandHandler cmdHandler in cmdHandlers)
@@ -321,7 +322,10 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
         {
             // A full trunk status is requested while any handler has not yet reported being ready
             // for its next block.
-            return cmdHandlers.Any(cmdHandler => !cmdHandler.HasReadyForNextBlock);
+            lock (syncRoot)
+            {
+                return cmdHandlers.Any(cmdHandler => !cmdHandler.HasReadyForNextBlock);
+            }
         }
 
         /// <summary>
@@ -350,6 +354,11 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
                         // timer needs a positive interval.
                         if (emaInterval < 1) // positive value must be > 0
                             emaInterval = 1;
+
+                        // The timer cannot wait longer than Int32.MaxValue ms; a later command is
+                        // re-evaluated when this wait ends.
+                        if (emaInterval > int.MaxValue)
+                            emaInterval = int.MaxValue;
 
                         interval = emaInterval;
                     }
@@ -386,6 +395,12 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
 
                 if (cmd != null)
                 {
+                    if (cmd.ScheduledDate > DateTime.Now)
+                    {
+                        RescheduleTimer();
+                        return;
+                    }
+
                     if (cmd.Operation == OperationType.TransferMainCodeToDevice || cmd.Operation == OperationType.TransferMainAndRadioCodeToDevice ||
                         cmd.Operation == OperationType.TransferRadioCodeToDevice || cmd.Operation == OperationType.SimultaneousMainAndRadioTransferToDevice ||
                         cmd.Operation == OperationType.SeededMainAndRadioTransferToDevice)
@@ -637,14 +652,13 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
                 {
                     interleavedSeededDevice = countPerPanId[panIndex] / 2;
                 }
-                Command[] leftovers = null;
+                List<Command> leftovers = new List<Command>();
 
-                // The leftover array is sized from the expected count minus the seed value. Every
-                // non-seed command is written into it, so the number of seeds picked must equal
-                // seedValue.
+                // The leftover list starts with room for the expected count minus the seed value.
+                // Every non-seed command is added to it, so it grows when fewer seeds are picked.
                 if (countPerPanId[panIndex] > seedValue)
                 {
-                    leftovers = new Command[countPerPanId[panIndex] - seedValue];
+                    leftovers = new List<Command>(countPerPanId[panIndex] - seedValue);
                 }
 
                 int leftoverIndex = 0;
@@ -673,15 +687,15 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
                             {
                                 cmd.DownloadType = 2;
                             }
-                            leftovers[leftoverIndex++] = cmd;
+                            leftovers.Insert(leftoverIndex++, cmd);
                         }
                         commandIndex++;
                     }
                 }
-                if (leftovers != null)
+                if (leftovers.Count > 0)
                 {
                     // All leftovers in a PAN share one handler, started after that PAN's seeds.
-                    processActiveCommands(leftovers, command.Operation);
+                    processActiveCommands(leftovers.ToArray(), command.Operation);
                 }
             }
         }
@@ -810,7 +824,10 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
         /// </summary>
         private bool cmdHandlerAlreadyExists(Command command)
         {
-            return cmdHandlers.Any(cmdHandler => cmdHandler.isEqualTo(command));
+            lock (syncRoot)
+            {
+                return cmdHandlers.Any(cmdHandler => cmdHandler.isEqualTo(command));
+            }
         }
 
         /// <summary>
@@ -846,9 +863,8 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
         /// </summary>
         private void removeHandlerFromList(Command command)
         {
-            // Removal locks on the type rather than on syncRoot, so it is not serialized with
-            // addHandlerToList.
-            lock (typeof(Manager))
+            // Removal locks on syncRoot, so it is serialized with addHandlerToList.
+            lock (syncRoot)
             {
                 for (int count = 0; count < cmdHandlers.Count; count++)
                 {
@@ -895,7 +911,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
         /// </summary>
         private void CleanHandlerList()
         {
-            lock (typeof(Manager))
+            lock (syncRoot)
             {
                 // This walks backwards so RemoveAt does not shift handlers not yet visited. A
                 // handler is removed only when every one of its commands is detached from the
@@ -951,6 +967,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
         /// </summary>
         private CommandHandler GetActiveCommandHandler(Command[] commands)
         {
+            lock (syncRoot)
             foreach (CommandHandler cmdHandler in cmdHandlers)
             {
                 var upperBound = cmdHandler.ActiveCommands.GetUpperBound(0);
@@ -1034,8 +1051,11 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
             // new one.
             Commands.UpdateAll(CommandState.Failed, msg, OperationPhase.OperationComplete, true);
 
-            cmdHandlers.ForEach(cmdHandler => cmdHandler.CleanUp());
-            cmdHandlers.Clear();
+            lock (syncRoot)
+            {
+                cmdHandlers.ForEach(cmdHandler => cmdHandler.CleanUp());
+                cmdHandlers.Clear();
+            }
 
             trunkTimer.Enabled = false;
 
@@ -1184,10 +1204,13 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
             //The request did not work so we are going to clean up the handlers
             //If we dont do this the locks will never be released and the sync agent will not
             //continue to get commands
-            cmdHandlers.ForEach(cmdHandler => cmdHandler.CleanUp());
-            // All handlers are cleared and the trunk timer is stopped before rescheduling, so the
-            // manager timer can pick the next queued command.
-            cmdHandlers.Clear();
+            lock (syncRoot)
+            {
+                cmdHandlers.ForEach(cmdHandler => cmdHandler.CleanUp());
+                // All handlers are cleared and the trunk timer is stopped before rescheduling, so the
+                // manager timer can pick the next queued command.
+                cmdHandlers.Clear();
+            }
 
             AgentLog.WriteTrace(className, "activateTrunkStatus", AgentString.Get("Trace0069"));
 
