@@ -28,7 +28,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Validation
             catch (Exception e)
             {
                 Trace.WriteLine(System.Diagnostics.TraceLevel.Error, e, typeof (DetailString), "GetString");
-                return string.Format(GetString("ResourceNotFound"), resource);
+                return resource;
             }
         }
     }
