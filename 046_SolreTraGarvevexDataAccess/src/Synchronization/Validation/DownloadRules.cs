@@ -478,9 +478,9 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Validation
                 return DataTypes.NeccessityType.Unfeasible;
             }
 
-            // If the firmware version from the device does not parse, the out value is still used
-            // in the comparison below.
-            ExtendedVersion.TryParse(deviceInformation.FirmwareVersion, out ExtendedVersion deviceVersion);
+            // If the firmware version from the device does not parse, the comparison below is
+            // skipped and the result is Unknown.
+            bool deviceVersionParsed = ExtendedVersion.TryParse(deviceInformation.FirmwareVersion, out ExtendedVersion deviceVersion);
             var deviceCache = CacheFactory.Instance.DeviceCache;
             deviceCache.GetPackages();
             var currentDevicePackage = deviceCache.GetLatestPackageByProductCodeAndVersions(currentDeviceModelNumber, deviceFamily);
@@ -499,7 +499,12 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Validation
                 return DataTypes.NeccessityType.Unfeasible;
             }
 
-            ExtendedVersion.TryParse(currentDevicePackage.PackageInfo.BuildNumberString, out ExtendedVersion packageVersion);
+            if (!ExtendedVersion.TryParse(currentDevicePackage.PackageInfo.BuildNumberString, out ExtendedVersion packageVersion) || !deviceVersionParsed)
+            {
+                details = DetailString.GetString("ErrorDeterminingNecessity");
+                return DataTypes.NeccessityType.Unknown;
+            }
+
             var neccessityType = GetActionNeccessityByFirmwareVersion(packageVersion, deviceVersion, DeviceRole.SensorActuatorBus, out details);
             return neccessityType;
         }
