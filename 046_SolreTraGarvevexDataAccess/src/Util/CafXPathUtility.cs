@@ -33,7 +33,7 @@ namespace SolreTra.Garvevex.DataAccess.Util
         {
             // The reference is placed between single quotes as given, so it must not contain a
             // single quote.
-            return string.Format($"{ObjectExpression}[@ref='{reference}']");
+            return $"{ObjectExpression}[@ref='{reference}']";
         }
 
         internal static string FormatPropertyQuery(ClassAttr attr)
