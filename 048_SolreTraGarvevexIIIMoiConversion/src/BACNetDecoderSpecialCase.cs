@@ -142,8 +142,8 @@ namespace SolreTra.GarvevexIII.MoiConversions
             output.WriteEndElement(); // enum
 
             output.WriteEndElement(); //structElement
-            // The outer struct is left open here: the fourth structElement was closed, but the
-            // struct opened before it never was.
+            // The fourth structElement and the struct opened before it are both closed here.
+            output.WriteEndElement(); // struct
             reader.ReadCloseTag(tag);
 
             return true;
@@ -1176,6 +1176,8 @@ namespace SolreTra.GarvevexIII.MoiConversions
                         }
                 }
 
+                output.WriteEndElement(); // structElement
+                output.WriteEndElement(); // struct
                 reader.ReadCloseTag(tag);
                 result = true;
             }
@@ -1311,11 +1313,12 @@ namespace SolreTra.GarvevexIII.MoiConversions
                         break;
 
                     case 2:
-                        // Choice [2] is opened here but never closed inside this switch, so the
-                        // closing tag of [2] is still unread when the next iteration peeks.
+                        // Choice [2] wraps an application-tagged date and time, and its closing
+                        // tag is read before the next iteration peeks.
                         reader.ReadOpenTag(2);
                         var ltDate = reader.ReadDateAP();
                         var ltTime = reader.ReadTimeAP();
+                        reader.ReadCloseTag(2);
 
                         // The month is checked for the wildcard value 255 but the day and year are
                         // not, so a partially wildcarded date still goes through
