@@ -94,9 +94,6 @@ namespace SolreTra.GarvevexIII.MoiConversions
 
         break;
         case 2:
-          // This rewrites the first child of the caller's XML to 1, so the source document is
-          // changed by encoding.
-          dataNode.FirstChild.InnerText = 1.ToString();
           writer.WriteOpenCS( (Byte)1 );
           childNode = GetListElement( dataNode, 5 - indexOffset );
           writer.WriteUnsignedAP( Convert.ToUInt32( childNode.InnerText ) );
@@ -259,18 +256,17 @@ namespace SolreTra.GarvevexIII.MoiConversions
     }
 
     /// <summary>
-    /// Text that does not parse as a boolean true is read as an integer, with nonzero meaning true.
-    /// This lets "1" and "0" be used as well as "true".
+    /// Text that does not parse as a boolean is read as an integer, with nonzero meaning true.
+    /// This lets "1" and "0" be used as well as "true" and "false".
     /// </summary>
     static bool GetBoolean( string text )
     {
       Boolean b;
-      Boolean.TryParse( text, out b );
-      if( !b )
+      if( !Boolean.TryParse( text, out b ) )
       {
         return Convert.ToBoolean( Convert.ToInt32( text ) );
       }
-      return Convert.ToBoolean( text );
+      return b;
     }
 
     /// <summary>
