@@ -375,14 +375,19 @@ namespace SolreTra.GarvevexIII.MoiConversions
                             }
 
                             // attribute value
-                            output.WriteStartElement("data");
+                            // The content of the data element is built in a separate document first,
+                            // because the priority that follows it in the stream is an attribute of
+                            // property.
+                            var dataDoc = new XmlDocument();
+                            var dataOutput = dataDoc.CreateNavigator().AppendChild();
+                            dataOutput.WriteStartElement("data", "http://solretra.com/GarvevexIII/2002/3/Core");
 
                             // Special decoders get the first chance at the value. The generic
                             // decoder runs only when they return false, so a special decoder that
                             // returns false must not have consumed any input.
-                            if (!DecodeSpecialAttribute(currentAttrId, bacProp.UniqueProperty, reader, output, 0x02, useElementIndex, elementIndex))
+                            if (!DecodeSpecialAttribute(currentAttrId, bacProp.UniqueProperty, reader, dataOutput, 0x02, useElementIndex, elementIndex))
                             {
-                                AttributeWarning.WarningType wType = DecodeProperty(reader, bacProp.UniqueProperty, bacProp.Type, output, 2, RecoveryMode);
+                                AttributeWarning.WarningType wType = DecodeProperty(reader, bacProp.UniqueProperty, bacProp.Type, dataOutput, 2, RecoveryMode);
 
                                 if (wType != AttributeWarning.WarningType.None)
                                 {
@@ -392,13 +397,18 @@ namespace SolreTra.GarvevexIII.MoiConversions
                                 }
                             }
 
-                            output.WriteEndElement();
+                            dataOutput.WriteEndElement();
+                            dataOutput.Close();
 
                             // attribute priority
                             if (reader.PeekAtTagNumberCS() == 3)
                             {
                                 output.WriteAttributeString("priority", reader.ReadUnsignedCS(3).ToString());
                             }
+
+                            output.WriteStartElement("data");
+                            dataDoc.DocumentElement.WriteContentTo(output);
+                            output.WriteEndElement();
 
                             output.WriteEndElement();
                         }
