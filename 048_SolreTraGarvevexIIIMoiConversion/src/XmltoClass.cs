@@ -22,14 +22,16 @@ namespace SolreTra.GarvevexIII.MoiConversions
         public static BACNetClass[] XmlToClassTable(XmlDocument doc)
         {
             BACNetClass[] classTable = new BACNetClass[MAX_CLASS];
-            XmlNode root = doc.FirstChild;
+            XmlNode root = doc.DocumentElement;
             // The namespace manager is static, so XmlToClassInstance reuses the one bound to the
             // last document loaded here.
             nsmgr = new XmlNamespaceManager(doc.NameTable);
             nsmgr.AddNamespace("ns", root.NamespaceURI);
-            // Every child of the root must carry a numeric id attribute; a missing one throws.
+            // Every element child of the root must carry a numeric id attribute; a missing one throws.
             foreach (XmlNode n in root)
             {
+                if (n.NodeType != XmlNodeType.Element)
+                    continue;
                 int i = Convert.ToInt32(n.Attributes["id"].Value);
                 if (i < MAX_CLASS)
                     classTable[i] = new BACNetClass(n);
@@ -46,7 +48,7 @@ namespace SolreTra.GarvevexIII.MoiConversions
         public static BACNetClass XmlToClassInstance(XmlDocument doc, int classId)
         {
             BACNetClass classInstance = null;
-            XmlNode root = doc.FirstChild;
+            XmlNode root = doc.DocumentElement;
             if(nsmgr == null)
             {
                 nsmgr = new XmlNamespaceManager(doc.NameTable);
