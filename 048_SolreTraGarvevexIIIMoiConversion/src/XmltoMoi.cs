@@ -390,10 +390,9 @@ namespace SolreTra.GarvevexIII.MoiConversions
                     break;
                 case "boolean":
                     bool b;
-                    // "true" and "false" parse as text, in any letter case, but the value is true
-                    // only for lowercase "true"; otherwise the text must be an integer, where
-                    // nonzero is true.
-                    writer.WriteBooleanAP( bool.TryParse(dataNode.InnerText,out b)? dataNode.InnerText  == "true" :  Convert.ToBoolean(Convert.ToInt32(dataNode.InnerText)));
+                    // "true" and "false" parse as text, in any letter case; otherwise the text
+                    // must be an integer, where nonzero is true.
+                    writer.WriteBooleanAP( bool.TryParse(dataNode.InnerText,out b)? b :  Convert.ToBoolean(Convert.ToInt32(dataNode.InnerText)));
                     break;
                 case "unsignedlong":
                 case "unsignedshort":
