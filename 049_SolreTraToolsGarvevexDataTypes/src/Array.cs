@@ -95,7 +95,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes
             // elements must be assignable to that type. If the first element is a Null value,
             // ValueType becomes DataType.Null. An empty source makes First throw
             // InvalidOperationException.
-            ValueType = source.First().Type;
+            ValueType = (source.First() ?? Null.Instance).Type;
             // Same rule as the typed constructor, but checked against the type taken from the
             // first element. The first element always passes its own check.
             values = source.Select(v => v ?? Null.Instance).Select(GetValueWithTypeCheck).ToImmutableList();
