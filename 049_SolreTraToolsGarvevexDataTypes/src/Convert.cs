@@ -86,7 +86,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes
         {
             // The cast unboxes or downcasts whatever the non-generic overload returns. A null
             // input gives null or an empty list for reference targets. It gives an
-            // InvalidCastException for value-type targets, as decided there.
+            // InvalidCastException for non-nullable value-type targets, as decided there.
             return (T?)ChangeType(value, typeof(T));
         }
 
@@ -111,7 +111,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes
             if (value == null)
             {
                 // If type is value type
-                if (conversionType.IsValueType)
+                if (conversionType.IsValueType && Nullable.GetUnderlyingType(conversionType) == null)
                 {
                     // A null value has no value-type equivalent, so this throws instead of
                     // returning a default such as zero. The To* helpers below answer null
