@@ -106,7 +106,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes
             // with InvalidOperationException from First(), and a null source fails with
             // ArgumentNullException. If the first value is of type Null, ValueType becomes
             // DataType.Null.
-            ValueType = source.First().Type;
+            ValueType = (source.First() ?? Null.Instance).Type;
             values = source.Select(v => v ?? Null.Instance).Where(
                 (v, i) =>
                 {
