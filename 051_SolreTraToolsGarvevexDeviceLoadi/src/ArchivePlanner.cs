@@ -145,9 +145,9 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
             foreach (var devicePlan in _Devices)
                 readJobs.AddJob(devicePlan.MakeReadJob());
 
-            // No cancellation token is passed here, so cancellation only reaches the capability
-            // query above.
-            return await Bus.Submit(readJobs);
+            // The cancellation token is passed here too, so cancellation reaches the read jobs as
+            // well as the capability query above.
+            return await Bus.Submit(readJobs, cancellationToken);
         }
     }
 }
