@@ -257,6 +257,9 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
             if (_DeviceInfoFeature.SupportsCafWorkflow == false)
                 throw new InvalidOperationException("The device does not support the CAF workflow.");
 
+            if (_ControllerInformation.DmcsVersion == null)
+                throw new InvalidOperationException("The device did not report a DMCS version, so a CAF cannot be assembled.");
+
             // The flag is set before the file requests, so a throw from InternalRequestFile still
             // blocks a retry.
             CafRequested = true;
@@ -308,8 +311,8 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
 
             DateTime cafStart = DateTime.Now;
 
-            // The DMCS version is dereferenced with .Value without a check, so it must be present
-            // once the device has been calculated.
+            // The DMCS version is dereferenced with .Value without a check here; RequestCaf
+            // refuses a device that did not report one.
             Classes.Classes classData = MyPackageData.GetClassData(_ControllerInformation!.DmcsVersion.Value, _ControllerInformation.AcsVersion.Value);
             Caf assembledCaf = ArchiveToCaf(Device, moiStream, staticStream, dynamicStream, classData, packageManager, LogFactory);
             
