@@ -159,7 +159,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.DownloadManagerTransfers
             int hashCode = 2133465902;
             hashCode = hashCode * -1521134295 + Status.GetHashCode();
             hashCode = hashCode * -1521134295 + EqualityComparer<RemoteFieldDevice>.Default.GetHashCode(Device);
-            hashCode = hashCode * -1521134295 + EqualityComparer<IReadOnlyCollection<FileOid>>.Default.GetHashCode(Files);
+            hashCode = hashCode * -1521134295 + Files.Aggregate(17, (h, f) => h * 31 + EqualityComparer<FileOid>.Default.GetHashCode(f));
             hashCode = hashCode * -1521134295 + ProgressPercentage.GetHashCode();
             // A missing error hashes to 0.
             hashCode = hashCode * -1521134295 + DownloadManagerError.GetHashCode();
