@@ -302,6 +302,8 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.DownloadManagerTransfers.Handler
                 if (feedNow)
                 {
                         await FeedJobs(false, cancellationToken);
+                        while (Sessions.Count == 0 && (CurrentPendingList.Count > 0 || PendingJobsLists.Count > 0))
+                            await FeedJobs(false, cancellationToken);
                 }
                 else if ((ActivityWatch.ElapsedMilliseconds/1000) >= Request.InactivityTimeout)
                 {
