@@ -175,7 +175,19 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.SABusProvisioning
                 // here, so it is not counted twice; one with no image model is dropped too.
                 resources = resources.Where(r =>
                 {
-                    var modelName = DataCache.GetLatestInterfaceImageModel(new InterfaceIdentifier(r.Name, r.Version));
+                    InterfaceIdentifier id;
+
+                    try
+                    {
+                        id = new InterfaceIdentifier(r.Name, r.Version);
+                    }
+                    catch (ArgumentOutOfRangeException)
+                    {
+                        Log.LogWarning("{ResourceText} because we couldn't parse the version ({VersionText}) as a number", r.Text, r.VersionText);
+                        return false;
+                    }
+
+                    var modelName = DataCache.GetLatestInterfaceImageModel(id);
 
                     if (modelName == null)
                     {
