@@ -126,7 +126,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging
         {
             if (_HasValue)
             {
-                return this.Value.ToString();
+                return this.Value == null ? string.Empty : this.Value.ToString();
             }
             // An error code is shown ahead of any exception, for example "<err:432>".
             if (this.ErrorCode != null)
