@@ -153,8 +153,9 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging
         {
             var hashCode = -1246950630;
             hashCode = hashCode * -1521134295 + EqualityComparer<GarvevexReference>.Default.GetHashCode(Reference);
-            // Hashes the dictionary instance, not its contents.
-            hashCode = hashCode * -1521134295 + EqualityComparer<Dictionary<uint, DataWrapper<IDataTypeValue>>>.Default.GetHashCode(PropertyData);
+            // Hashes the property numbers, which equal containers always share.
+            foreach (var property in PropertyData.Keys.OrderBy(k => k))
+                hashCode = hashCode * -1521134295 + property.GetHashCode();
             return hashCode;
         }
     }
