@@ -238,18 +238,17 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Mce
         public async Task Connect(CancellationToken cancellationToken)
         {
             ThrowIfDisposed();
-            // The flag is set before the link is up, so a second Connect returns at once even when
-            // the first is still waiting or later throws.
+            // The flag is set before the link is up, so a second Connect returns at once while
+            // the first is still waiting; a failed attempt clears it again.
             if (1 == Interlocked.Exchange(ref Connected, 1))
             {
                 return;
             }
             // The engine has to be started before the first command is sent; it is only started
             // once per adapter.
-            InitMce();
-
             try
             {
+                InitMce();
                 var connectRequest = CreateConnectCommand();
                 var element = CommandMarshaller.Build(connectRequest);
                 CommandMarshaller.ParseResponse(await MceSendCommand(MceDeviceObject, element, cancellationToken, "Connect").ConfigureAwait(false), connectRequest);
@@ -265,6 +264,11 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Mce
                 }
                 while (LastConnectionStatus == ConnectionStatus.Connecting);
             }
+            catch
+            {
+                Connected = 0;
+                throw;
+            }
             finally
             {
                 Log.LogDebug($"StartSession final result: {LastConnectionStatus}");
@@ -274,6 +278,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Mce
             // data-link error code from the status reply.
             if (LastConnectionStatus != ConnectionStatus.Connected)
             {
+                Connected = 0;
                 throw new NoConnectionEstablishedException(LastDLErrorCode);
             }
         }
