@@ -41,11 +41,11 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Soap.Handlers
             try
             {
                 var deviceNodes = GetDevicesFromResponse(response);
+                bool topLevelTrunksRead = false;
                 foreach (var deviceNode in deviceNodes)
                 {
-                    // Checks the top-level response for trunks on every device; when it already
-                    // holds some, the same trunks are processed again for each device and can be
-                    // added more than once.
+                    // Checks the top-level response for trunks; when it already holds some,
+                    // they are processed once only.
                     var trunkNodes = GetTrunksFromResponse(response);
                     if (trunkNodes.Count()==0)
                     {
@@ -54,6 +54,14 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Soap.Handlers
                         var reference = deviceNode.Attribute("reference").Value;
                         var trunksResponse = await GetSupervisorList(reference, cancellationToken);
                         trunkNodes = GetTrunksFromResponse(trunksResponse);
+                    }
+                    else if (topLevelTrunksRead)
+                    {
+                        break;
+                    }
+                    else
+                    {
+                        topLevelTrunksRead = true;
                     }
                     foreach (var trunk in trunkNodes)
                     {
