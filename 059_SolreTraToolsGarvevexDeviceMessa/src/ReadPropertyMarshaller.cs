@@ -160,9 +160,10 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Xml
                 }
 
                 // An item with no object elements is read as holding properties directly,
-                // attributed to the first reference in the original request. Without a request
-                // such an item is skipped.
-                if (objectList.Count() == 0 && originalRequest != null)
+                // attributed to the first reference in the original request. Without a request,
+                // or when it is an error item with no property elements, such an item is skipped.
+                if (objectList.Count() == 0 && originalRequest != null
+                    && (element.Name.LocalName != "error" || item.Elements().Any(x => x.Name.LocalName == "property")))
                 {
                     foundProperties = true;
                     try
