@@ -57,7 +57,7 @@ namespace SolreTra.Tools.SmartEquipment.SEPack
         throw new ArgumentException("The device parameter had invalid characters", nameof(device));
       if (version == null)
         throw new ArgumentNullException(nameof(version));
-      if (!Version.TryParse(version, out _))
+      if (!Version.TryParse(version, out _) && !Version.TryParse(version + ".0", out _))
         throw new ArgumentException("The version was not parsable", nameof(version));
       PackageHeader = string.Format("{0}/{1}/{2}/TOC/pkg", device, number, version);
       if (PackageHeader.Length > MaxLabelLength)
@@ -120,7 +120,7 @@ namespace SolreTra.Tools.SmartEquipment.SEPack
       }
       validate(device, nameof(device));
       validate(version, nameof(version));
-      if (!Version.TryParse(version, out _)) throw new ArgumentException("The version was not parsable", nameof(version));
+      if (!Version.TryParse(version, out _) && !Version.TryParse(version + ".0", out _)) throw new ArgumentException("The version was not parsable", nameof(version));
       validate(name, nameof(name));
       validate(type, nameof(type));
       var label = string.Format("{0}/{1}/{2}/{3}/{4}", device, address, version, name, type);
