@@ -308,15 +308,23 @@ public sealed class Bus : IDisposable
                 // Index 2 is TResponse in IRequestHandler<TAdapter, TRequest, TResponse>.
                 var responseType = handlerInterface.GetGenericArguments()[2];
 
-                if (responseType.IsGenericParameter && responseType.Equals(type.GetGenericArguments()[0]))
+                try
                 {
-                    concreteType = type.MakeGenericType(typeof(T));
-                    handlerInterface = GetHandlerInterface(concreteType);
+                    if (responseType.IsGenericParameter && responseType.Equals(type.GetGenericArguments()[0]))
+                    {
+                        concreteType = type.MakeGenericType(typeof(T));
+                        handlerInterface = GetHandlerInterface(concreteType);
+                    }
+                    else
+                    {
+                        concreteType = type.MakeGenericType(requestType.GetGenericArguments()[0]);
+                        handlerInterface = GetHandlerInterface(concreteType);
+                    }
                 }
-                else
+                catch (ArgumentException)
                 {
-                    concreteType = type.MakeGenericType(requestType.GetGenericArguments()[0]);
-                    handlerInterface = GetHandlerInterface(concreteType);
+                    // The argument does not satisfy this handler's constraints, so it cannot match.
+                    continue;
                 }
             }
             else
