@@ -70,8 +70,8 @@ namespace Garvevex.Components.Soap.Components.Login
 
     public XElement ToXml()
     {
-      // A null NamespaceUri converts to a null XNamespace here.
-      XNamespace ns = NamespaceUri;
+      // A null NamespaceUri falls back to the empty namespace here.
+      XNamespace ns = NamespaceUri ?? XNamespace.None;
 
       // HostName and FipsEnabled are written only when present; null children passed to XElement
       // are skipped.
