@@ -41,10 +41,10 @@ namespace Garvevex.Components.Soap.Components.Login
     /// </summary>
     public XElement ToXml() =>
       new(
-        NamespaceUri+GarvevexSoap.LoginResultElementName,
-        new XElement(NamespaceUri+GarvevexSoap.LoginUserNameElementName, User.Name),
-        new XElement(NamespaceUri+GarvevexSoap.LoginUserIdElementName, User.Id),
-        new XElement(NamespaceUri+GarvevexSoap.LoginResultSecurityTokenElementName, XElement.Parse(SecurityToken))
+        (NamespaceUri ?? XNamespace.None)+GarvevexSoap.LoginResultElementName,
+        new XElement((NamespaceUri ?? XNamespace.None)+GarvevexSoap.LoginUserNameElementName, User.Name),
+        new XElement((NamespaceUri ?? XNamespace.None)+GarvevexSoap.LoginUserIdElementName, User.Id),
+        new XElement((NamespaceUri ?? XNamespace.None)+GarvevexSoap.LoginResultSecurityTokenElementName, XElement.Parse(SecurityToken))
       );
   }
 }
