@@ -144,7 +144,7 @@ namespace Garvevex.Components.Soap.Containers.Faults
         return false;
       }
 
-      var namespaces = from attribute in faultElement.Attributes() where attribute.IsNamespaceDeclaration select new Components.SoapNamespace(attribute.Name.LocalName, attribute.Name.Namespace.NamespaceName);
+      var namespaces = from attribute in faultElement.Attributes() where attribute.IsNamespaceDeclaration select new Components.SoapNamespace(attribute.Name.LocalName, attribute.Value);
       var attributes = from attribute in faultElement.Attributes() where !attribute.IsNamespaceDeclaration select attribute;
 
       // Child values are matched by local name only, at any depth, taking the first match, so
