@@ -55,8 +55,8 @@ namespace Garvevex.Components.Soap.Containers.Faults
     }
 
     /// <summary>
-    /// Reason, Detail, Node and Role are emitted first when non-blank. The Code wrapper is appended
-    /// last, so it follows them in the output.
+    /// Reason, Detail, Node and Role are emitted when non-blank. The Code wrapper is inserted
+    /// first, so it precedes them in the output.
     /// </summary>
     public XElement ToXml(XNamespace ns)
     {
@@ -97,7 +97,7 @@ namespace Garvevex.Components.Soap.Containers.Faults
       if(!String.IsNullOrWhiteSpace(Subcode))
         faultCode.Add(new XElement(ns + SoapNames.Version12FaultCodeSubcodeElement, Subcode));
 
-      fault.Add(faultCode);
+      fault.AddFirst(faultCode);
 
       return fault;
     }
