@@ -212,10 +212,11 @@ namespace Garvevex.Components.Soap
             }
 
             var response = await client.SendAsync(requestMessage, cancellationToken ?? CancellationToken.None);
-            // Escapes any ampersand that does not start one of the listed entity references, so a
+            // Escapes any ampersand that does not start one of the listed entity references or a
+            // numeric character reference, so a
             // response with bare ampersands can still be parsed. For example "a & b" becomes "a
             // &amp; b" while "&lt;" is kept.
-            var commentedTextResponse = Regex.Replace(await response.GetContentAsync(), "&(?!(amp|apos|quot|lt|gt|#60|#62|#38|#39|#34);)", "&amp;");
+            var commentedTextResponse = Regex.Replace(await response.GetContentAsync(), "&(?!(amp|apos|quot|lt|gt|#[0-9]+|#x[0-9a-fA-F]+);)", "&amp;");
 
             // A response that is not well-formed XML yields null rather than an exception, so the
             // fault and status checks below still run.
