@@ -36,6 +36,7 @@ namespace SolreTra.Garvevex.GenericArchiving
         private IDatabaseScriptHelper databaseScriptHelper;
 
         private List<IArchiveCommand> registeredCommands;
+        private ArchiveCommandScope registeredCommandsScope;
         private string hostStageDirectory;
         private string xmsOrArchiveConnectionString;
         private T genericItem;
@@ -342,9 +343,13 @@ namespace SolreTra.Garvevex.GenericArchiving
         /// <returns>List of commands.</returns>
         public List<IArchiveCommand> GetRegisteredCommands(ArchiveCommandScope executionScope)
         {
-            // The list is cached on the first call: a later call with a different scope returns
-            // the commands built for the first scope.
-            registeredCommands = null == registeredCommands ? GetRegisteredCommandsForScope(executionScope) : registeredCommands;
+            // The list is cached per scope: a later call with a different scope rebuilds it for
+            // that scope.
+            if (null == registeredCommands || registeredCommandsScope != executionScope)
+            {
+                registeredCommands = GetRegisteredCommandsForScope(executionScope);
+                registeredCommandsScope = executionScope;
+            }
             return this.registeredCommands;
         }
 
