@@ -13,7 +13,7 @@ namespace SolreTra.Garvevex.GenericArchiving.SpecialCommands
     /// <summary>
     /// Moves each working directory's files into the database as Base64 items under a pseudo-folder
     /// named after the directory, then writes a per-folder index listing them. Files are deleted
-    /// from disk as they are stored.
+    /// from disk once the folder's index is stored.
     /// </summary>
     internal class AddFileToGarvevexDatabaseCommand<T> : IArchiveCommand
         where T : class, ICreationEx, IMonitoringAndCommandingCore, IFileRepositoryEx
@@ -137,10 +137,11 @@ namespace SolreTra.Garvevex.GenericArchiving.SpecialCommands
 
                 var files = fileSystemWrapper.GetFiles(directory);
                 var fileReferences = new List<string>();
+                var storedFiles = new List<string>();
                 CreateItemStatus returnCode;
                 string indexFileContents;
                 // On the first failing file the loop stops with ExecuteFailed. Files already
-                // stored have been deleted from disk, and no index is written for this folder.
+                // stored remain on disk, and no index is written for this folder.
                 foreach (var file in files)
                 {
                     byte[] fileBytes = fileSystemWrapper.ReadAllBytes(file);
@@ -173,11 +174,10 @@ namespace SolreTra.Garvevex.GenericArchiving.SpecialCommands
 
                     logger.Verbose($"File added to database: '{fileReference}'.");
 
-                    // Finally, remove the file:
-                    logger.Verbose($"Removing file from working directory: '{file}'.");
-                    // Each file is deleted only after its database write succeeded, so a failure
-                    // leaves the unstored files in place.
-                    fileSystemWrapper.DeleteFile(file);
+                    // Finally, mark the file for removal:
+                    // Files are deleted only after the folder's index is stored, so a failure
+                    // leaves every file in place.
+                    storedFiles.Add(file);
                 }
 
                 // The index is written after all files, so an index item exists only when every
@@ -192,6 +192,12 @@ namespace SolreTra.Garvevex.GenericArchiving.SpecialCommands
                     AddAdditionalVerboseLoggingForCreateItemFailures(returnCode, pseudoFolderReference, directoryReference + "-$Index");
                     status = ArchiveCommandStatus.ExecuteFailed;
                     return;
+                }
+
+                foreach (var storedFile in storedFiles)
+                {
+                    logger.Verbose($"Removing file from working directory: '{storedFile}'.");
+                    fileSystemWrapper.DeleteFile(storedFile);
                 }
             }
 
