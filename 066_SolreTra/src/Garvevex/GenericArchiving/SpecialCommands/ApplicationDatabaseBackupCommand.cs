@@ -32,6 +32,7 @@ namespace SolreTra.Garvevex.GenericArchiving.SpecialCommands
         private readonly string xmsOrArchiveConnectionString;
 
         private ArchiveCommandStatus status;
+        private bool databaseCheckFailed;
         private const string commandWorkingDirectoryName = "ApplicationDatabases";
         private const string configWorkingDirectoryName = "Config";
 
@@ -87,11 +88,11 @@ namespace SolreTra.Garvevex.GenericArchiving.SpecialCommands
                 var allDbNameLines = fileSystemWrapper.ReadAllLines(textFile);
                 foreach (var dbName in allDbNameLines)
                 {
-                    // A missing database does not fail the command. Only a failed backup of an
-                    // existing database does.
-                    if(DatabaseExists(dbName))
+                    // A missing database does not fail the command. A failed backup of an
+                    // existing database, or a database that could not be checked, does.
+                    if(DatabaseExists(dbName) || databaseCheckFailed)
                     {
-                        var backupSuccess = BackupDatabase(dbName);
+                        var backupSuccess = !databaseCheckFailed && BackupDatabase(dbName);
                         if (!backupSuccess)
                         {
                             // Remove any files that have been written with each failure and exit with fail status
@@ -158,6 +159,7 @@ namespace SolreTra.Garvevex.GenericArchiving.SpecialCommands
         public bool DatabaseExists(string dbName)
         {
             bool result;
+            databaseCheckFailed = false;
             try
             {
                 using (var cmd = new SqlCommand())
@@ -194,7 +196,8 @@ namespace SolreTra.Garvevex.GenericArchiving.SpecialCommands
             catch (Exception ex)
             {
                 result = false;
-                logger.Warning($"The database '{dbName}' was not found to backup due to exception.", ex);
+                databaseCheckFailed = true;
+                logger.Error($"The database '{dbName}' could not be checked due to exception. Aborting database backup process.", ex);
             }
             return result;
         }
