@@ -130,14 +130,14 @@ namespace SolreTra.Garvevex.GenericArchiving.SpecialCommands
                         {
                             if (reader.Read())
                             {
-                                // With no row, mode stays "", so the database is switched to
-                                // single-user before the restore.
+                                // With no row, mode stays "", so the switch to single-user is
+                                // skipped before the restore.
                                 mode = reader.GetString(0);
                             }
                         }
                         cmd.Parameters.Clear();
 
-                        if(!mode.Equals(SINGLE_USER_MODE)) {
+                        if(mode.Length > 0 && !mode.Equals(SINGLE_USER_MODE)) {
                             // ']' is doubled to escape the bracket-quoted identifier. ROLLBACK
                             // IMMEDIATE ends other sessions so that RESTORE can get exclusive
                             // access.
