@@ -57,10 +57,9 @@ namespace SolreTra.Garvevex.Item
             if(!displayDataValue.IsList)
                 throw new ArgumentException("Expected a JalberioList value");
 
-            // The list returned here may be read-only or shared with the caller. It is copied only
-            // when it needs padding. A full-length list is used as returned, so the setters write
-            // into it directly.
-            displayData = displayDataValue.ToList();
+            // The list returned here may be read-only or shared with the caller, so it is always
+            // copied and the setters never write into it.
+            displayData = new List<BACnetValue>(displayDataValue.ToList());
 
             // Lists of six to nine entries are padded in order with the default status, minimum,
             // maximum and extra values. For example, a 7-entry list gains the minimum, maximum and
