@@ -33,8 +33,8 @@ namespace SolreTra.Garvevex.Item
             var union = new DisplayDataUnion();
             ToBACnetValue(union);
             // Throws ArgumentException unless the bit string has exactly 8 bits. A null bit string
-            // will fail inside the union setter.
-            union.TimeProperties = timeDisplayData;
+            // falls back to DefaultTimeProperties.
+            union.TimeProperties = timeDisplayData ?? DefaultTimeProperties;
             return union.ToBACnetValue();
         }
 
