@@ -12,9 +12,9 @@ namespace SolreTra.Garvevex.Logging
         public override void Write(Level level, string message)
         {
             Level tracelevel = LogFactory.ConvertTrace(traceSwitch.Level);
-            // Writes only when the message level is at or below the switch level, so Off on the
-            // switch writes nothing.
-            if(level <= tracelevel)
+            // Writes only when the switch is not Off and the message level is at or above the
+            // switch level, so Off on the switch writes nothing.
+            if(tracelevel != Level.Off && level >= tracelevel)
             {
                 System.Diagnostics.Trace.WriteLine(message, level.ToString());
             }
