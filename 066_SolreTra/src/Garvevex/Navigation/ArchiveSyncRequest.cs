@@ -94,9 +94,14 @@ namespace SolreTra.Garvevex.Navigation
         /// <inheritdoc cref="object.GetHashCode"/>
         public override int GetHashCode()
         {
-            // Hashes the list reference, so two requests with equal references can have different
-            // hash codes; equal instances are not guaranteed to hash alike.
-            return references.GetHashCode();
+            // Combines the hash codes of the strings without regard to order, so equal instances
+            // hash alike.
+            int hash = 0;
+            foreach (string reference in references)
+            {
+                hash = unchecked(hash + (reference == null ? 0 : reference.GetHashCode()));
+            }
+            return hash;
         }
 
         /// <inheritdoc cref="IBACnetEncodable{T}.GetEncoder"/>
