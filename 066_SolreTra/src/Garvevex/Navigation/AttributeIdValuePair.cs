@@ -113,6 +113,15 @@ namespace SolreTra.Garvevex.Navigation
             return Equals((AttributeIdValuePair)obj);
         }
 
+        /// <inheritdoc cref="object.GetHashCode"/>
+        public override int GetHashCode()
+        {
+            unchecked
+            {
+                return (attributeId.GetHashCode() * 397) ^ (value != null ? value.GetHashCode() : 0);
+            }
+        }
+
         /// <inheritdoc cref="IBACnetEncodable{T}.Encode(BACnetWriter)"/>
         public void Encode(BACnetWriter writer)
         {
