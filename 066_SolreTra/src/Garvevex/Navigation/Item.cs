@@ -393,7 +393,7 @@ namespace SolreTra.Garvevex.Navigation
                 this.classCategory, this.objectCategory,
                 this.majorVersion, this.minorVersion,
                 this.isInternal, this.isExtension,
-                this.sequenceNumber, this.attributeValues);
+                this.sequenceNumber, this.parentInfo, this.attributeValues);
         }
 
         #region IBACnetEncodable<Item> Members
