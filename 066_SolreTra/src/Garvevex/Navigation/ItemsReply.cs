@@ -68,9 +68,14 @@ namespace SolreTra.Garvevex.Navigation
       /// <returns></returns>
       public override int GetHashCode()
       {
-         // This hashes the wrapper collection rather than its contents, so two replies that are
-         // Equal can still hash differently.
-         return Items.GetHashCode();
+         // This hashes the entries in order, matching the ordered comparison in Equals.
+         var comparer = EqualityComparer<DataOrError<Item, ReferenceError>>.Default;
+         int hash = 17;
+         foreach (DataOrError<Item, ReferenceError> item in Items)
+         {
+            hash = unchecked(hash * 31 + comparer.GetHashCode(item));
+         }
+         return hash;
       }
 
       #endregion
