@@ -205,9 +205,17 @@ namespace SolreTra.Garvevex.Navigation
       /// <returns></returns>
       public override int GetHashCode()
       {
-         // The wrapper collections are hashed, not their contents, so requests that are Equal can
-         // still hash differently.
-         return ((references.GetHashCode() * 397) ^ filters.GetHashCode()) * 397 ^ depth.GetHashCode();
+         // The reference strings are hashed in order along with the filter count and the depth,
+         // so requests that are Equal hash the same.
+         unchecked
+         {
+            int hash = filters.Count;
+            foreach (string str in references)
+            {
+               hash = hash * 397 ^ (str == null ? 0 : str.GetHashCode());
+            }
+            return hash * 397 ^ depth.GetHashCode();
+         }
       }
 
       #endregion
