@@ -127,10 +127,10 @@ namespace SolreTra.Garvevex.Navigation
       /// <returns></returns>
       public override int GetHashCode()
       {
-         // The items collection object is hashed rather than its contents, so trees that are Equal
-         // can still hash differently.
+         // The item count is hashed rather than the collection object, so trees that are Equal
+         // hash the same.
          return (identifier.GetHashCode() * 397) ^
-                items.GetHashCode();
+                items.Count;
       }
 
       #endregion
