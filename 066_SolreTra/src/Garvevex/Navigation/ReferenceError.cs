@@ -87,6 +87,14 @@ namespace SolreTra.Garvevex.Navigation
          if (!(obj is ReferenceError)) return false;
          return (Equals((ReferenceError)obj));
       }
+
+      /// <summary>
+      /// Gets a hash code consistent with <see cref="Equals(ReferenceError)"/>.
+      /// </summary>
+      public override int GetHashCode()
+      {
+         return Reference.GetHashCode() ^ Status.GetHashCode();
+      }
       #endregion
 
       #region IBACnetEncodable<ReferenceError> Members
