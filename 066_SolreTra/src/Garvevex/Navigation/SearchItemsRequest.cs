@@ -559,8 +559,8 @@ namespace SolreTra.Garvevex.Navigation
                 return true;
             }
 
-            // Fields are compared with the properties of this instance. Object categories take
-            // part in the comparison only when this instance has a list.
+            // Fields are compared with the properties of this instance. A null and an empty
+            // object categories list compare as equal, since they encode the same way.
             return Equals(other.searchRegExp, SearchRegExp) &&
                    other.includeChildObjects.Equals(IncludeChildObjects) &&
                    other.includeSearchLocationObjects.Equals(IncludeSearchLocationObjects) &&
@@ -572,7 +572,9 @@ namespace SolreTra.Garvevex.Navigation
                    Equals(other.excludeListB, ExcludeListB) &&
                    Equals(other.searchLocations, SearchLocations) &&
                    other.maximumResults == MaximumResults &&
-                (objectCategoriesList == null || Equals(other.objectCategoriesList, objectCategoriesList));
+                ((objectCategoriesList == null || objectCategoriesList.Count == 0)
+                    ? (other.objectCategoriesList == null || other.objectCategoriesList.Count == 0)
+                    : Equals(other.objectCategoriesList, objectCategoriesList));
         }
 
         /// <inheritdoc />
@@ -608,7 +610,7 @@ namespace SolreTra.Garvevex.Navigation
                 hashCode = (hashCode * 397) ^ includeListB.GetHashCode();
                 hashCode = (hashCode * 397) ^ excludeListB.GetHashCode();
                 hashCode = (hashCode * 397) ^ searchLocations.GetHashCode();
-                if(objectCategoriesList != null)
+                if(objectCategoriesList != null && objectCategoriesList.Count > 0)
                     hashCode = (hashCode * 397) ^ objectCategoriesList.GetHashCode();
                 hashCode = (hashCode * 397) ^ maximumResults.GetHashCode();
                 return hashCode;
