@@ -88,9 +88,11 @@ namespace SolreTra.Garvevex.Navigation
         {
             unchecked
             {
-                // The tree name is combined with the collection's own hash, which is not computed
-                // from its elements.
-                return (treeName.GetHashCode() * 397) ^ bacOids.GetHashCode();
+                // The tree name is combined with the hashes of the identifiers, in list order.
+                int hash = treeName.GetHashCode();
+                foreach (ObjectIdentifier oid in bacOids)
+                    hash = (hash * 397) ^ oid.GetHashCode();
+                return hash;
             }
         }
 
