@@ -138,7 +138,8 @@ namespace SolreTra.Garvevex.NotificationAndCollection.AuditTrails.RepositoryView
             int retVal = 0;
 
             // Compare Creation Timestamp in descending order so that most current is at the first
-            retVal = this.Audit.CreationTimestamp.UtcDateTime.CompareTo(otherItem.Audit.CreationTimestamp.UtcDateTime);
+            if (this.Audit != null && otherItem.Audit != null)
+                retVal = this.Audit.CreationTimestamp.UtcDateTime.CompareTo(otherItem.Audit.CreationTimestamp.UtcDateTime);
             if (retVal != 0)
                 return -retVal;
 
