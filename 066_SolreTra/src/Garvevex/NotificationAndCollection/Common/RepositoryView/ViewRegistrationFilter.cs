@@ -2,6 +2,7 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Diagnostics.CodeAnalysis;
+using System.Security;
 using System.Text;
 using System.Xml.Serialization;
 using SolreTra.Garvevex.BACnet;
@@ -94,7 +95,7 @@ namespace SolreTra.Garvevex.NotificationAndCollection.Common.RepositoryView
                 for (int i = 0; i < list.Count; i++)
                 {
                     // A null element throws here.
-                    sb.Append(list[i].ToString() + ",");
+                    sb.Append(SecurityElement.Escape(list[i].ToString()) + ",");
                 }
                 str = string.Format("Type=\"{0}\" Value=", type.ToString());
                 // An empty list leaves Value= with no quoted text after it.
@@ -104,7 +105,7 @@ namespace SolreTra.Garvevex.NotificationAndCollection.Common.RepositoryView
             else
             {
                 // A null value throws here.
-                str = string.Format("Type=\"{0}\" Value=\"{1}\"", type.ToString(), val.ToString());
+                str = string.Format("Type=\"{0}\" Value=\"{1}\"", type.ToString(), SecurityElement.Escape(val.ToString()));
             }
             return str;       
         }
@@ -254,6 +255,10 @@ namespace SolreTra.Garvevex.NotificationAndCollection.Common.RepositoryView
                             {
                                 max += 5; // 5 = type(1) + value (max 4)
                             }
+                        }
+                        else
+                        {
+                            max += 100; // Guess if not certain type.
                         }
                     }
                 }
