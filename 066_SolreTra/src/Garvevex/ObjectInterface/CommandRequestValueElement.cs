@@ -97,5 +97,13 @@ namespace SolreTra.Garvevex.ObjectInterface
             }
             return Equals((CommandRequestValueElement)obj);
         }
+
+        public override int GetHashCode()
+        {
+            unchecked
+            {
+                return (classAttr.GetHashCode() * 397) ^ value.GetHashCode();
+            }
+        }
     }
 }
