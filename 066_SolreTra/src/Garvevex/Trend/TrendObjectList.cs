@@ -211,9 +211,12 @@ namespace SolreTra.Garvevex.Trend
             {
                 int hashCode = samplesLost.GetHashCode();
                 hashCode = (hashCode * 397) ^ bufferPercentFull.GetHashCode();
-                // This uses the collection's reference hash, not a hash of its contents. Two lists
-                // that compare equal by Equals can therefore hash differently.
-                hashCode = (hashCode * 397) ^ (trendObjects != null ? trendObjects.GetHashCode() : 0);
+                // This hashes the collection's contents, so lists that compare equal by Equals
+                // hash the same.
+                foreach (var trendObject in trendObjects)
+                {
+                    hashCode = (hashCode * 397) ^ (trendObject != null ? trendObject.GetHashCode() : 0);
+                }
                 return hashCode;
             }
         }
