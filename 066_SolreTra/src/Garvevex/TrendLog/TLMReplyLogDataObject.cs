@@ -235,8 +235,8 @@ namespace SolreTra.Garvevex.TrendLog
             /// <inheritdoc />
             public override TLMReplyLogDataObject Decode(BACnetReader reader)
             {
-                // This starts as None and not null, so a decoded failure record holds
-                // BACnetValue.None.
+                // This starts as None and not null; a decoded failure record sets it to
+                // null.
                 BACnetValue value = BACnetValue.None;
                 uint? failure = null;
                 bool? reliable = null;
@@ -264,6 +264,7 @@ namespace SolreTra.Garvevex.TrendLog
                 {
                     // Anything not starting with the open tag is read as a failure code.
                     failure = reader.ReadUnsignedCS(TAG_FAILURE);
+                    value = null;
                 }
 
                 return new TLMReplyLogDataObject(value, reliable, failure);
