@@ -96,9 +96,9 @@ namespace JALBERIO.Setup.Stick.LaunchConditions
                 installDirectory = new DirectoryInfo(engine.StringVariables["PDIR"]);
             }
 
-            // The drive is matched on the root name, for example "C:\". A UNC or otherwise
-            // unmatched root makes Single throw.
-            var drive = DriveInfo.GetDrives().Single(x => x.Name == installDirectory.Root.Name);
+            // The drive is matched on the root name, case-insensitively, for example "C:\". A UNC
+            // or otherwise unmatched root makes Single throw.
+            var drive = DriveInfo.GetDrives().Single(x => string.Equals(x.Name, installDirectory.Root.Name, StringComparison.OrdinalIgnoreCase));
             // The requirement is given in GB and the free space is measured in MB. For example,
             // 2.5 GB becomes 2,560 MB.
             var minimumMb = minimumGbRequired * 1024;
