@@ -354,6 +354,7 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Standard.Full
 
                 else
                 {
+                    engine.EnablePackage("SqlExpress");
                     engine.NumericVariables["HAS_NO_SQL_CONNECTION"] = 1;
                 }
 

@@ -320,6 +320,10 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Upgrade.Full
                     }
                     engine.StringVariables["SQLSERVER"] = dbView.Model.ServerName;
                 }
+                else
+                {
+                    engine.EnablePackage("SqlExpress");
+                }
                 engine.NumericVariables["INSTALLSQLCONFIGHELPER"] = dbView.Model.InstanceIsLocalAndDefaultOrNoSQLInstalled != 0 ? 1 : 0;
             }
             else if (view.GetType() == typeof(NetworkSelectorView))
