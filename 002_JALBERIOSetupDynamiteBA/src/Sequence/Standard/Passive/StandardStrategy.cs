@@ -60,6 +60,8 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Standard.Passive
                 {new GenericBooleanParameter("ALLOWREBOOT", SetAllowReboot)};
                 // customizationBaseSet and parameterSet are the same collection.
                 var customizationBaseSet = parameterSet;
+                bool hasSqlView = false;
+                bool skipSqlExpress = false;
 
                 foreach (var tab in customizations.UIData.Tabs)
                 {
@@ -75,9 +77,10 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Standard.Passive
                             customizationBaseSet.Add(new StringParameter("SQLTIMEOUT"));
 
                             //Skip SQL Express if it is not wanted or a SQL instance already exists
-                            if (!sqlViewData.InstallSqlExpress || environment.LocalSqlInstances.Any() || engine.StringVariables.Contains("SQLSERVER"))
+                            hasSqlView = true;
+                            if (!sqlViewData.InstallSqlExpress || environment.LocalSqlInstances.Any())
                             {
-                                engine.DisablePackage("SqlExpress");
+                                skipSqlExpress = true;
                             }
                         }
                         else if (uiElement.GetType() == typeof(CustomPath))
@@ -95,6 +98,10 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Standard.Passive
                 {
                     // A parameter error is logged and the passive view is never shown.
                     customizationBaseSet.Map(args);
+                    if (skipSqlExpress || (hasSqlView && engine.StringVariables.Contains("SQLSERVER")))
+                    {
+                        engine.DisablePackage("SqlExpress");
+                    }
                     ViewContainer.SetView(new PassiveViewInit(this.BundleLog, this, commandAction));
                     ViewContainer.Load();
                 }
