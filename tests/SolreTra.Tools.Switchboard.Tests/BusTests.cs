@@ -27,6 +27,20 @@ namespace SolreTra.Tools.Switchboard.Tests
         protected override Task<string> Work(CancellationToken cancellationToken) => Task.FromResult("secure:" + Request.Text);
     }
 
+    public class LookupAdapter : Adapter { }
+
+    public class Lookup<T> : Request<T> { }
+
+    public class LookupValue<T> : RequestHandler<LookupAdapter, Lookup<T>, T> where T : struct
+    {
+        protected override Task<T> Work(CancellationToken cancellationToken) => Task.FromResult(default(T));
+    }
+
+    public class LookupText : RequestHandler<LookupAdapter, Lookup<string>, string>
+    {
+        protected override Task<string> Work(CancellationToken cancellationToken) => Task.FromResult("text");
+    }
+
     public class BusTests
     {
         [Fact]
@@ -52,6 +66,15 @@ namespace SolreTra.Tools.Switchboard.Tests
                 Assert.True(ping.Completed);
                 await Assert.ThrowsAsync<InvalidOperationException>(() => bus.Submit(ping));
                 await Assert.ThrowsAsync<NotImplementedException>(() => bus.Submit(new Unhandled()));
+            }
+        }
+
+        [Fact]
+        public async Task AGenericHandlerWhoseConstraintTheRequestMissesIsPassedOver()
+        {
+            using (var bus = new Bus(new LookupAdapter()))
+            {
+                Assert.Equal("text", await bus.Submit(new Lookup<string>()));
             }
         }
     }
