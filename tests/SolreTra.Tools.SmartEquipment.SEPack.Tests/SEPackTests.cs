@@ -41,6 +41,17 @@ public class SEPackTests
     }
 
     [Fact]
+    public void AVersionOfOneNumberIsPacked()
+    {
+        using (var writer = new SEPackWriter("SE-100", 7, "1"))
+        {
+            writer.AddFile("SE-100", 1, "1", "main", "bin", new MemoryStream(Encoding.ASCII.GetBytes("main code")), null);
+            Assert.Equal("SE-100/7/1/TOC/pkg", writer.PackageHeader);
+            Assert.Equal(new[] { "SE-100/1/1/main/bin" }, writer.PartitionNames);
+        }
+    }
+
+    [Fact]
     public void ACorruptedPartitionFailsItsCrcCheck()
     {
         var bytes = Pack();
