@@ -78,6 +78,13 @@ public class PackageManagerTests : IDisposable
     }
 
     [Fact]
+    public void IdentifiersWhoseKeyHasItsValuesInAnotherOrderAreOneKey()
+    {
+        var identifiers = new HashSet<UniqueIdentifier>(new UniqueIdentifierEqualityComparer()) { UniqueIdentifier.Parse("*product=good\n*os=win\n*os=linux") };
+        Assert.Contains(UniqueIdentifier.Parse("*product=good\n*os=linux\n*os=win"), identifiers);
+    }
+
+    [Fact]
     public void PackagesWithoutTheirCertificateStayUnusable()
     {
         System.IO.File.WriteAllBytes(Path.Combine(Packages, "good.bundle"), Package("good", RsaCertificate.Generate("Controller Tools")));
