@@ -72,6 +72,22 @@ public class CafTests
     }
 
     [Fact]
+    public void ADevicePackageWithoutAPortTypeLeavesTheOtherDeviceModelsLoadable()
+    {
+        using (var packages = new Packages())
+        {
+            packages.Add("FX-DIS1710-0", BundleWriter.Directory("",
+                BundleWriter.File(".identifier", $"*domain=control\n*type=device\n*device-type=FEC\n*model=FX-DIS1710-0\n*device-family={Packages.Family}\n*device-version={Packages.Version}"),
+                BundleWriter.File(".timestamp", "637000000000000000"), BundleWriter.File(".version", "3.0"),
+                BundleWriter.Directory("info", BundleWriter.File(".feature", "device-info"),
+                    BundleWriter.File("info.xml", "<DeviceInfo><Device><ModelName>FX-DIS1710-0</ModelName><CanBeDisplayDevice>true</CanBeDisplayDevice></Device></DeviceInfo>"))));
+            var caf = new Caf(Text(Packages.CafXml), packages.Load());
+
+            Assert.Equal(new[] { "FEC2611", "NS8000" }, caf.DeviceModels.Select(m => m.ModelName).OrderBy(n => n));
+        }
+    }
+
+    [Fact]
     public void UpgradesAFamily65CafFromVersion64To68ThroughEachDefaultCaf()
     {
         using (var packages = new Packages())

@@ -33,6 +33,18 @@ namespace SolreTra.Tools.Garvevex.Classes.Tests
         }
 
         [Fact]
+        public void ABitsDefaultValueGivesItsSetBackAndWritesItAsANumber()
+        {
+            var xml = ClassXml.Replace("</bitsProp></uniqueProp>", "</bitsProp></uniqueProp><bits set='5'>01</bits>");
+            var property = new Classes(new MemoryStream(Encoding.UTF8.GetBytes(xml))).GetProperty((ClassSet)100, (AttributeSet)90);
+
+            var bits = Assert.IsType<Bits>(property.DefaultValue);
+            Assert.Equal((EnumSet)5, bits.Set);
+            bits.Set = (EnumSet)6;
+            Assert.Equal("6", bits.ToNode().Attributes["set"]);
+        }
+
+        [Fact]
         public void SiblingClassesMeetAtTheirCommonAncestor()
         {
             var classes = Load();

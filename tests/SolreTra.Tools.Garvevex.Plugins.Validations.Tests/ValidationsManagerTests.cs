@@ -37,6 +37,16 @@ namespace SolreTra.Tools.Garvevex.Plugins.Validations.Tests
         public List<Failure> Untagged(IValidatableObject obj) => ValidationsManagerTests.Fail("untagged", obj);
     }
 
+    [GarvevexClass((ClassSet)100)]
+    public class HelperChecks : IValidationPlugin
+    {
+        public List<Failure> Helped(IValidatableObject obj) => ValidationsManagerTests.Fail("helped", obj);
+
+        public List<Failure> NoFailures() => new List<Failure>();
+
+        public List<Failure> Merge(IValidatableObject obj, PropertyHandler handler, List<Failure> more) => more;
+    }
+
     public class ValidationsManagerTests
     {
         private const string ClassXml =
@@ -76,6 +86,17 @@ namespace SolreTra.Tools.Garvevex.Plugins.Validations.Tests
             Assert.Same(obj, count[0].SourceObject);
             Assert.Empty(manager.GetValidations((ClassSet)101, (AttributeSet)86));
             Assert.Equal(new[] { "base" }, manager.GetValidations((ClassSet)100).SelectMany(check => check(obj)).Select(f => f.Reason));
+        }
+
+        [Fact]
+        public void MethodsWithoutParametersOrWithThreeAreNoChecks()
+        {
+            var manager = new ValidationsManager(new Classes.Classes(new MemoryStream(Encoding.UTF8.GetBytes(ClassXml))));
+            manager.AddValidation(typeof(HelperChecks));
+
+            var reasons = manager.GetValidations((ClassSet)100).SelectMany(check => check(new CheckedObject())).Select(f => f.Reason);
+
+            Assert.Equal(new[] { "helped" }, reasons);
         }
 
         internal static List<Failure> Fail(string reason, IValidatableObject obj) =>
