@@ -112,7 +112,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
       /// <returns></returns>
       protected T Get()
       {
-         if ( ValueContainer.Contains( Indexer ) )
+         if ( ValueContainer.Contains( Indexer ) && ValueContainer[ Indexer ] != null )
          {
             // This cast throws if the stored element is not an ObjectElementWithContent. The name
             // check that follows only rejects element kinds the factory does not register for
