@@ -60,9 +60,8 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                     fLowFailure.AddSuggestions(new SolreTra.Tools.Validations.Suggestion[] { new SolreTra.Tools.Validations.Suggestion("suggestion.numeric.range.set.value.to.low.limit", State.Strings, new System.Action(() => this.Value = (T)System.Convert.ChangeType(fLLimit, this.Value.GetType())), fLLimit) });
                     fResult.Add(fLowFailure);
                 }
-                // Convert.ToInt64 returns 0 for a null value, so an empty value is also reported
-                // when zero is forbidden.
-                if (fZeroAllowed.HasValue && !fZeroAllowed.Value && System.Convert.ToInt64(this.Value) == 0)
+                // A null value is empty, not zero, so it is not reported when zero is forbidden.
+                if (fZeroAllowed.HasValue && !fZeroAllowed.Value && this.Value != null && System.Convert.ToInt64(this.Value) == 0)
                 {
                     var fFailure = new SolreTra.Tools.Validations.Failure("failure.numeric.range.zero.not.allowed", SolreTra.Tools.Validations.Severity.Error, State.Strings, this);
                     // The correction for a forbidden zero is offered only when a low limit is
