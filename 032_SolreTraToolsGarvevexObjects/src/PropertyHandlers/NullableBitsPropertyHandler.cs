@@ -285,9 +285,9 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                     set = State.Translation.GetSet(enumSet);
                 }
 
-                // The array is sized by Size, so a dictionary with more entries than Size would
-                // overrun it.
-                var values = new string[prop.Size.Value];
+                // The array is sized by the larger of Size and the dictionary entry count, and one
+                // slot is filled per dictionary entry.
+                var values = new string[Math.Max(prop.Size ?? 0, prop.Dictionary.Entries.Count)];
                 int i = 0;
                 prop.Dictionary.Entries.ForEach(t =>
                 {
