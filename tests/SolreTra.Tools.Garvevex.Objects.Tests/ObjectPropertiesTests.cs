@@ -19,6 +19,7 @@ namespace SolreTra.Tools.Garvevex.Objects.Tests
             "<objectClass id='100'><propertyDefns>" +
             "<propertyDefn id='77' type='string' c='1'><string>none</string></propertyDefn>" +
             "<propertyDefn id='78' type='float' c='1' n='1'><float>1.5</float></propertyDefn>" +
+            "<propertyDefn id='79' type='float' c='1' n='1'><uniqueProp><numericProp><range zeroAllowed='0'/></numericProp></uniqueProp><float>2.5</float></propertyDefn>" +
             "</propertyDefns></objectClass>" +
             "<objectClass id='101' superClassid='100'><propertyDefns>" +
             "<propertyDefn id='85' type='numeric' c='1'><unsignedShort>5</unsignedShort></propertyDefn>" +
@@ -27,10 +28,15 @@ namespace SolreTra.Tools.Garvevex.Objects.Tests
 
         private static (GarvevexObject obj, State state) Load(string valueElement)
         {
+            return LoadProperties("<property id='85'><data>" + valueElement + "</data></property>");
+        }
+
+        private static (GarvevexObject obj, State state) LoadProperties(string properties)
+        {
             var classes = new ClassData(new System.IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(ClassXml)));
             var state = new State(classes);
             var node = XmlProcessor.Read(
-                "<object xmlns='" + Core + "' classid='101'><property id='85'><data>" + valueElement + "</data></property></object>");
+                "<object xmlns='" + Core + "' classid='101'>" + properties + "</object>");
             var element = state.ObjectFactory.Create<ObjectElement>(null, node, state);
             return (new GarvevexObject(classes[(ClassSet)101], element, state), state);
         }
@@ -78,6 +84,39 @@ namespace SolreTra.Tools.Garvevex.Objects.Tests
             Assert.Null(level.Value);
             state.UndoRedo.Undo();
             Assert.Equal(1.5f, level.Value);
+        }
+
+        [Fact]
+        public void AStoredPropertyWithEmptyDataReadsItsDefault()
+        {
+            var (obj, _) = LoadProperties("<property id='78'><data/></property><property id='77'><data/></property>");
+
+            Assert.Equal(1.5f, obj.Properties[(AttributeSet)78].AsNullableFloat().Value);
+            Assert.Equal("none", obj.Properties[(AttributeSet)77].AsString().Value);
+        }
+
+        [Fact]
+        public void AStringPropertyCanBeClearedToNull()
+        {
+            var (obj, state) = Load("<unsignedShort>7</unsignedShort>");
+            var name = obj.Properties[(AttributeSet)77].AsString();
+
+            name.Value = null;
+            Assert.Equal("", name.Value);
+            state.UndoRedo.Undo();
+            Assert.Equal("none", name.Value);
+        }
+
+        [Fact]
+        public void AnEmptyNullableValueIsNotAForbiddenZero()
+        {
+            var (obj, _) = Load("<unsignedShort>7</unsignedShort>");
+            var level = obj.Properties[(AttributeSet)79].AsNullableFloat();
+
+            level.Value = null;
+            Assert.Empty(level.Validate());
+            level.Value = 0;
+            Assert.Single(level.Validate());
         }
 
         [Fact]
