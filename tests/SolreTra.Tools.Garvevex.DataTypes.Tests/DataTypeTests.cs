@@ -34,6 +34,20 @@ namespace SolreTra.Tools.Garvevex.DataTypes.Tests
         }
 
         [Fact]
+        public void ANullFirstValueIsStoredAsNull()
+        {
+            Assert.Equal(new Array(new IDataTypeValue[] { Null.Instance, Null.Instance }), new Array(new IDataTypeValue[] { null, Null.Instance }));
+            Assert.Equal(new ListOf(new IDataTypeValue[] { Null.Instance, Null.Instance }), new ListOf(new IDataTypeValue[] { null, Null.Instance }));
+        }
+
+        [Fact]
+        public void ANullValueChangesIntoANullNullable()
+        {
+            Assert.Null(Convert.ChangeType<uint?>(null));
+            Assert.Throws<InvalidCastException>(() => Convert.ChangeType(null, typeof(uint)));
+        }
+
+        [Fact]
         public void CollectionsChangeIntoNewCollections()
         {
             var list = new List(new[] { new UnsignedLong(1) });
