@@ -119,7 +119,11 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
         private TransactionContainer EditMultiple(TransactionContainer container)
         {
             TransactionNode transactionNodeInput = container;
-            EditMultiple(ref transactionNodeInput);
+            StatusResult editStatus = EditMultiple(ref transactionNodeInput);
+            if (editStatus.Code != Status.Ok)
+            {
+                container.StatusRollup = new StatusResult(editStatus);
+            }
             return (TransactionContainer)transactionNodeInput;
         }
 
