@@ -160,6 +160,8 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
             SqlDataReader reader = this.m_sqlCommand.ExecuteReader();
 
             GarvevexList list = new GarvevexList();
+            try
+            {
             while (reader.Read())
             {
                 GarvevexList node = new GarvevexList();
@@ -181,9 +183,12 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
 
                 list.Add(node);
             }
-            // The reader is not in a try block, so an exception while reading leaves it open on
-            // the shared command.
-            reader.Close();
+            }
+            finally
+            {
+                // Closed even when a read throws, so the shared command is free again.
+                reader.Close();
+            }
 
             parameters[3].Value = list;
 
