@@ -746,6 +746,8 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                 case "listof":
                 case "array":
                     level++;
+                    try
+                    {
                     simple = false;
                     // The container's <v> takes the current index, and every child starts from
                     // newIndex. Each child's result overwrites index, so the last child's result
@@ -764,10 +766,16 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                         index = FdbCreateValue(child, itemid, classid, attr, simple, attrIds, xmlWriter, newIndex);
                         child = child.NextSibling;
                     }
-                    level--;
+                    }
+                    finally
+                    {
+                        level--;
+                    }
                     break;
                 case "struct":
                     level++;
+                    try
+                    {
                     simple = false;
                     index = writeValueMisc(index, simple, xmlWriter);
                     xmlWriter.WriteEndElement();
@@ -779,7 +787,11 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                         index = FdbCreateValue(structFirstChild, itemid, classid, attr, simple, attrIds, xmlWriter, index);
                         structFirstChild = structFirstChild.NextSibling;
                     }
-                    level--;
+                    }
+                    finally
+                    {
+                        level--;
+                    }
                     break;
                 case "structElement":
                     index = FdbCreateValue(xmlNode.FirstChild, itemid, classid, attr, simple, attrIds, xmlWriter, index);
