@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Collections.Specialized;
 using System.Data.SqlClient;
 using System.IO;
+using System.Linq;
 using System.Text.RegularExpressions;
 using System.Xml;
 using SolreTra.Garvevex.DataAccess.Fdb.LocalRequests;
@@ -491,7 +492,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
             // Removes userModified customized standard names from PRs.
             XmlNodeList userModifiedNodes = doc.SelectNodes("/jalberio:objects/jalberio:object[@classid = '575']/jalberio:property[@id = '3894' or @id = '3926' or @id = '3927']",
                                                             nsMgr);
-            foreach(XmlNode node in userModifiedNodes)
+            foreach(XmlNode node in userModifiedNodes.Cast<XmlNode>().ToList())
             {
                 node.ParentNode.RemoveChild(node);
             }
