@@ -165,13 +165,17 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
             catch ( Exception e )
             {
                 // Connection failures keep their specific status code. Any other failure is stored
-                // as the only parameter of the input.
+                // as the only parameter of a function instance; a container gets it on its
+                // StatusRollup from the caller.
                 result = HandleExceptionFromServiceAdaptor( e );
                 if ( result == null )
                 {
                     result = new StatusResult( Status.GarvevexException, e.ToString() );
-                    ( (FunctionInstance)input ).Parameters = new object[ 1 ];
-                    ( (object[])( (FunctionInstance)input ).Parameters )[ 0 ] = new StatusResult( result );
+                    if ( input is FunctionInstance )
+                    {
+                        ( (FunctionInstance)input ).Parameters = new object[ 1 ];
+                        ( (object[])( (FunctionInstance)input ).Parameters )[ 0 ] = new StatusResult( result );
+                    }
                 }
             }
             return result;
