@@ -264,8 +264,12 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
 
             this.m_sqlCommand.ExecuteScalar();
 
-            // Returns NoError whenever the procedure call does not throw; exceptions reach the
-            // caller.
+            // A message from the procedure is a failure; exceptions reach the caller.
+            if (this.m_sqlCommand.Parameters["@ErrorMessage"].Value is string errorMessage && errorMessage != "")
+            {
+                Trace.WriteLine(TraceLevel.Error, "spu_RemoveSystem error: " + errorMessage, className, "RemoveSystem");
+                return Status.GeneralError;
+            }
             return Status.NoError;
         }
 
