@@ -351,6 +351,8 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
 		/// <exception cref="System.ApplicationException">MCE hasn't been started.</exception>
 		public UnprocessedXml ReadAttributes(GarvevexItems items)
 		{
+			lock (this)
+			{
 			if (!isStarted ) throw new ApplicationException(className + " Not Started");
 			string sInXml = items.Serialize();
 
@@ -383,7 +385,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
 			string result1 = InvalidClassFixer.CheckForInvalidElements(result, ins);
 			CCTConfiguration.printDebugMessage(result1, "ZZZ", "read attributes");
 			return new UnprocessedXml(result1);
-
+			}
 		}
 
 		/// <summary>
@@ -458,6 +460,8 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
 		/// </exception>
 		public string WriteAttributes(params ObjectInstance[] objsToWrite)
 		{
+			lock (this)
+			{
 			if (!isStarted) throw new ApplicationException(className + " Not Started");
 			// Only an adapter whose className is the simulation class limits writes to one object.
 			if (className == simClassName && objsToWrite.Length > 1)
@@ -502,6 +506,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
 			// As in ReadAttributes, the output buffer is freed before a failure HRESULT is raised.
 			Marshal.ThrowExceptionForHR(intResult);
 			return result;
+			}
 		}
 	}
 }
