@@ -4,6 +4,8 @@ using System.Collections.Specialized;
 using System.Data.SqlClient;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
+using System.Text.RegularExpressions;
 using System.Xml;
 using SolreTra.Garvevex.DataAccess.DataTypes;
 using SolreTra.Garvevex.DataAccess.Fdb.LocalRequests;
@@ -273,9 +275,9 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
         }
 
         /// <summary>
-        /// Removes every occurrence of "&lt;lead&gt;." from the whole serialized XML, not only in
-        /// ref attributes, then reloads it. When no lead element is found the document is left
-        /// unchanged.
+        /// Removes every occurrence of "&lt;lead&gt;." that is not the tail of a longer name from
+        /// the whole serialized XML, not only in ref attributes, then reloads it. When no lead
+        /// element is found the document is left unchanged.
         /// </summary>
         private void ModifyModuleXML(XmlDocument doc)
         {
@@ -286,7 +288,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                 return;
             }
 
-            var restOfXML = doc.OuterXml.Replace(leadelem + ".", "");
+            var restOfXML = Regex.Replace(doc.OuterXml, "(?<![\\w./-])" + Regex.Escape(leadelem + "."), "");
             doc.RemoveAll();
             doc.LoadXml(restOfXML);
         }
@@ -491,7 +493,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
             // properties nested deeper are kept.
             if (propertiesToBeRemoved != null && propertiesToBeRemoved.Count > 0)
             {
-                foreach (XmlNode node in propertiesToBeRemoved)
+                foreach (XmlNode node in propertiesToBeRemoved.Cast<XmlNode>().ToList())
                 {
                     var propertiesParentNode = node.ParentNode;
                     propertiesParentNode?.RemoveChild(node);
@@ -535,7 +537,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
             // When imported to a new controller, the Device Identifier and Physical Address should not be referenced
             var attributesToDelete = "/jalberio:objects/jalberio:object[@classid = '575']/jalberio:property[@id = '3894' or @id = '3926' or @id = '3927']";
             var deviceIdentifierNode = doc.SelectNodes(attributesToDelete, nsMgr);
-            foreach (XmlNode node in deviceIdentifierNode)
+            foreach (XmlNode node in deviceIdentifierNode.Cast<XmlNode>().ToList())
             {
                 node.ParentNode.RemoveChild(node);
             }
@@ -679,10 +681,11 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
 
                 Trace.WriteLine(TraceLevel.Info, $"Conversion to moi status: {status}", "ModuleExport", "WriteMOIFile");
 
-                // A failed conversion is only traced. Only an exception stops the export.
+                // A failed conversion is traced and thrown, so the export stops.
                 if (status != Status.Success)
                 {
                     Trace.WriteLine(TraceLevel.Error, $"Conversion to moi failed - errorAttr: {errAttr} | errorObj: {errObj}", "ModuleExport", "WriteMOIFile");
+                    throw new ApplicationException($"Conversion to moi failed: {status}");
                 }
             }
             catch (Exception ex)
