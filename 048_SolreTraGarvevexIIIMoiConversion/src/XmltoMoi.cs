@@ -29,7 +29,7 @@ namespace SolreTra.GarvevexIII.MoiConversions
         internal Status ConvertFile(Stream moiStream, MoiConversionType type, out string errorObj, out ushort errorAttr)
         {
             Status ret = Status.None;
-            deviceNode = doc.FirstChild.FirstChild;
+            deviceNode = doc.DocumentElement.FirstChild;
             // Retrieve device class type if the ID attribute exists.
             if (deviceNode != null )
             {
@@ -50,7 +50,7 @@ namespace SolreTra.GarvevexIII.MoiConversions
 
                 // Each child is taken as an object, so the first child is also the one whose class
                 // and version were read for the header.
-                foreach (XmlNode node in doc.FirstChild.ChildNodes)
+                foreach (XmlNode node in doc.DocumentElement.ChildNodes)
                 {
                     try
                     {
@@ -94,10 +94,10 @@ namespace SolreTra.GarvevexIII.MoiConversions
             buffer[8] = majorVersion;      // Major Version
             buffer[9] = minorVersion;      // Minor Version
             // The object count is 16-bit little-endian; above 65535 zero is written instead.
-            if (doc.FirstChild.ChildNodes.Count <= ushort.MaxValue)
+            if (doc.DocumentElement.ChildNodes.Count <= ushort.MaxValue)
             {
-                buffer[10] = (byte)(doc.FirstChild.ChildNodes.Count);
-                buffer[11] = (byte)(doc.FirstChild.ChildNodes.Count / 256);
+                buffer[10] = (byte)(doc.DocumentElement.ChildNodes.Count);
+                buffer[11] = (byte)(doc.DocumentElement.ChildNodes.Count / 256);
             }
             else
             {
