@@ -85,4 +85,58 @@ public class MoiConversionTests
 			new MemoryStream(Encoding.UTF8.GetBytes(ClassFile)), out _, out _, new XmlDocument());
 		Assert.Equal(Status.BadResponse, status);
 	}
+
+	[Fact]
+	public void PriorityIsAnAttributeOfThePropertyBeforeItsData()
+	{
+		var xml = Load(
+			"<objects xmlns='" + Ns + "'><object classid='2' classVersion='3.1' objectid='5' priority='8'>" +
+			"<property id='85'><data><float>21.5</float></data></property></object></objects>");
+		var moi = new MemoryStream();
+		MoiConversion.XmlToMoi(xml, moi, MoiConversionType.Create, out _, out _);
+
+		var outDoc = new XmlDocument();
+		var status = MoiConversion.MoiToXml(new MemoryStream(moi.ToArray()), new MemoryStream(),
+			new MemoryStream(Encoding.UTF8.GetBytes(ClassFile)), out _, out _, outDoc);
+
+		Assert.Equal(Status.Success, status);
+		var ns = new XmlNamespaceManager(outDoc.NameTable);
+		ns.AddNamespace("c", Ns);
+		var property = (XmlElement)outDoc.SelectSingleNode("/c:objects/c:object/c:property[@id='85']", ns);
+		Assert.Equal("8", property.GetAttribute("priority"));
+		Assert.Equal("21.5", property.SelectSingleNode("c:data/c:float", ns).InnerText);
+		Assert.False(((XmlElement)property.FirstChild).HasAttribute("xmlns"));
+	}
+
+	[Fact]
+	public void DocumentsThatStartWithAnXmlDeclarationConvert()
+	{
+		const string Declaration = "<?xml version='1.0' encoding='utf-8'?>";
+		var xml = Load(Declaration + "<objects xmlns='" + Ns + "'><object classid='2' classVersion='3.1' objectid='5'>" +
+			"<property id='28'><data><string>Zone temp</string></data></property></object></objects>");
+		var moi = new MemoryStream();
+		MoiConversion.XmlToMoi(xml, moi, MoiConversionType.Create, out _, out _);
+
+		var outDoc = new XmlDocument();
+		MoiConversion.MoiToXml(new MemoryStream(moi.ToArray()), new MemoryStream(),
+			new MemoryStream(Encoding.UTF8.GetBytes(Declaration + ClassFile)), out _, out _, outDoc);
+
+		Assert.Equal("Zone temp", outDoc.GetElementsByTagName("string")[0]?.InnerText);
+	}
+
+	[Fact]
+	public void BooleanTextTrueInAnyLetterCaseStaysTrue()
+	{
+		var xml = Load("<objects xmlns='" + Ns + "'><object classid='2' classVersion='3.1' objectid='5'>" +
+			"<property id='41'><data><boolean>True</boolean></data></property></object></objects>");
+		var moi = new MemoryStream();
+		MoiConversion.XmlToMoi(xml, moi, MoiConversionType.Create, out _, out _);
+
+		var outDoc = new XmlDocument();
+		MoiConversion.MoiToXml(new MemoryStream(moi.ToArray()), new MemoryStream(),
+			new MemoryStream(Encoding.UTF8.GetBytes(ClassFile.Replace("<prop id='28' type='string'/>",
+				"<prop id='28' type='string'/><prop id='41' type='boolean'/>"))), out _, out _, outDoc);
+
+		Assert.Equal("1", outDoc.GetElementsByTagName("boolean")[0].InnerText);
+	}
 }
