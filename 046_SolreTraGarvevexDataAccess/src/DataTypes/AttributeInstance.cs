@@ -223,8 +223,16 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes
             // it, and Value is left null.
             if (!rdr.IsEmptyElement)
             {
+                int propDepth = rdr.Depth;
                 while (rdr.Read())
                 {
+                    // The property's own end tag, reached without a value, ends an element such
+                    // as <property id="1"></property>; Value is left null.
+                    if (rdr.MoveToContent() == XmlNodeType.EndElement && rdr.Depth == propDepth)
+                    {
+                        rdr.ReadEndElement();
+                        break;
+                    }
                     if (rdr.IsStartElement())
                     {
                         if (rdr.LocalName == "uniqueProp")

@@ -166,8 +166,16 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes
             // For an empty parameter element the reader is not advanced and Value stays null.
             if (!rdr.IsEmptyElement)
             {
+                int parameterDepth = rdr.Depth;
                 while (rdr.Read())
                 {
+                    // The parameter's own end tag, reached without a value, ends an element such
+                    // as <parameter id="1"></parameter>; Value stays null.
+                    if (rdr.MoveToContent() == XmlNodeType.EndElement && rdr.Depth == parameterDepth)
+                    {
+                        rdr.ReadEndElement();
+                        break;
+                    }
                     if (rdr.IsStartElement())
                     {
                         // The data wrapper is skipped. The first other start element is taken as
