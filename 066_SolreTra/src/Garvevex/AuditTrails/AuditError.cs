@@ -66,6 +66,11 @@ namespace SolreTra.Garvevex.AuditTrails
             return Equals((AuditError) obj);
         }
 
+        public override int GetHashCode()
+        {
+            return status.GetHashCode();
+        }
+
         #endregion
 
         #region Object

@@ -106,5 +106,10 @@ namespace SolreTra.Garvevex.AuditTrails
 
             return Equals((AuditReply) obj);
         }
+
+        public override int GetHashCode()
+        {
+            return status.GetHashCode();
+        }
     }
 }

@@ -59,6 +59,11 @@ namespace SolreTra.Garvevex.Event
             return Equals((EventError)obj);
         }
 
+        public override int GetHashCode()
+        {
+            return status.GetHashCode();
+        }
+
         public override string ToString()
         {
             return string.Format("Status: {0}", status);

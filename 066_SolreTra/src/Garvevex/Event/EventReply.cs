@@ -91,6 +91,11 @@ namespace SolreTra.Garvevex.Event
             return Equals((EventReply)obj);
         }
 
+        public override int GetHashCode()
+        {
+            return status.GetHashCode();
+        }
+
         private sealed class Encoder : BACnetEncoder<EventReply>
         {
             public static readonly Encoder Instance = new Encoder();

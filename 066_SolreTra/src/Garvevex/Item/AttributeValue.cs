@@ -219,6 +219,11 @@ namespace SolreTra.Garvevex.Item
             return (this == obj) || Equals(obj as AttributeValue);
         }
 
+        public override int GetHashCode()
+        {
+            return (id.GetHashCode() * 397) ^ (value == null ? 0 : value.GetHashCode());
+        }
+
         public IBACnetEncoder<AttributeValue> GetEncoder()
         {
             return new Encoder();

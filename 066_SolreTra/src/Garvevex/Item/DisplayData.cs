@@ -336,6 +336,12 @@ namespace SolreTra.Garvevex.Item
             return (this == obj) || Equals(obj as DisplayData);
         }
 
+        public override int GetHashCode()
+        {
+            // Subclasses add their own fields to this hash of the fields that Equals compares.
+            return (dataType.GetHashCode() * 397) ^ (label == null ? 0 : label.GetHashCode());
+        }
+
         /// <summary>
         /// These To* methods throw unless a subclass overrides them. Check the matching Is*
         /// property before calling.

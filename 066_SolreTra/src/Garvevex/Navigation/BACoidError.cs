@@ -118,6 +118,12 @@ namespace SolreTra.Garvevex.Navigation
             return Equals((BACoidError)obj);
         }
 
+        /// <inheritdoc />
+        public override int GetHashCode()
+        {
+            return (bacOid.GetHashCode() * 397) ^ status.GetHashCode();
+        }
+
         /// <summary>
         /// Encode the value into a byte array
         /// </summary>

@@ -378,6 +378,15 @@ namespace SolreTra.Garvevex.Navigation
         }
 
         /// <summary>
+        /// Hashes the reference and the BACnet object identifier, which Equals also compares.
+        /// </summary>
+        /// <returns></returns>
+        public override int GetHashCode()
+        {
+            return ((this.reference == null ? 0 : this.reference.GetHashCode()) * 397) ^ this.bacnetObjectIdentifier.GetHashCode();
+        }
+
+        /// <summary>
         /// Convert this item into a Functional Name item if the reference path is fully qualified.
         /// </summary>
         /// <returns>The functional named item.</returns>

@@ -102,6 +102,14 @@ namespace SolreTra.Garvevex.ObjectInterface
             return Equals((AttributeValuePriorityTriple)obj);
         }
 
+        public override int GetHashCode()
+        {
+            unchecked
+            {
+                return (((attribute.GetHashCode() * 397) ^ (value == null ? 0 : value.GetHashCode())) * 397) ^ priority.GetHashCode();
+            }
+        }
+
         public sealed class Encoder : BACnetEncoder<AttributeValuePriorityTriple>
         {
             public static readonly AttributeValuePriorityTriple.Encoder Instance = new AttributeValuePriorityTriple.Encoder();

@@ -90,6 +90,14 @@ namespace SolreTra.Garvevex.ObjectInterface
             return Equals((FailedWriteAttributesObject)obj);
         }
 
+        public override int GetHashCode()
+        {
+            unchecked
+            {
+                return (((objFQR == null ? 0 : objFQR.GetHashCode()) * 397) ^ bacoid.GetHashCode()) * 397 ^ failedAttr.GetHashCode();
+            }
+        }
+
         public sealed class Encoder : BACnetEncoder<FailedWriteAttributesObject>
         {
             public static readonly FailedWriteAttributesObject.Encoder Instance = new FailedWriteAttributesObject.Encoder();

@@ -72,6 +72,11 @@ namespace SolreTra.Garvevex.ObjectInterface
         return obj.GetType() == typeof(WriteAttributesReply) && Equals((WriteAttributesReply)obj);
       }
 
+      public override int GetHashCode()
+      {
+        return (status.GetHashCode() * 397) ^ failedWriteAttributesObjects.GetHashCode();
+      }
+
       public Status Status
       {
         get { return status; }

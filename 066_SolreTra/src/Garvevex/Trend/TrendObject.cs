@@ -462,5 +462,13 @@ namespace SolreTra.Garvevex.Trend
             return Equals((TrendObject) obj);
         }
 
+        /// <summary>
+        /// Hashes the fqr and the attribute, which Equals also compares.
+        /// </summary>
+        public override int GetHashCode()
+        {
+            return ((fqr == null ? 0 : fqr.GetHashCode()) * 397) ^ classAttr.GetHashCode();
+        }
+
     }
 }

@@ -100,9 +100,7 @@ namespace SolreTra.Garvevex.TrendLog
             int hash = 1;
             hash = (31 * hash) + (Failure == null ? 0 : Failure.GetHashCode());
             hash = (31 * hash) + (Reliable == null ? 0 : Reliable.GetHashCode());
-            // This hashes the inner Value of the BACnetValue, while Compare calls
-            // BACnetValue.Equals on the whole value.
-            hash = (31 * hash) + (Value == null ? 0 : Value.Value.GetHashCode());
+            hash = (31 * hash) + (Value == null ? 0 : Value.GetHashCode());
             return hash;
         }
 
