@@ -99,9 +99,8 @@ namespace SolreTra.Garvevex.Item
         {
             DisplayDataUnion displayDataUnion = new DisplayDataUnion();
             ToBACnetValue(displayDataUnion);
-            // A null dateProperties is written as null, not as the defaults. The getters' defaults
-            // apply only when reading.
-            displayDataUnion.DateProperties = dateProperties;
+            // A null dateProperties falls back to DefaultDateProperties.
+            displayDataUnion.DateProperties = dateProperties ?? DefaultDateProperties;
             return displayDataUnion.ToBACnetValue();
         }
 
