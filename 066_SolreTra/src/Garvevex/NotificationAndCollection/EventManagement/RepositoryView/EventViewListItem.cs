@@ -111,7 +111,8 @@ namespace SolreTra.Garvevex.NotificationAndCollection.EventManagement.Repository
             int retVal = 0;
             // Acknowledge required events should always come before and be sorted above other ones. That's because acknowledging those events is something user action is required.
 
-            retVal = Event.AcknowledgeRequired.CompareTo(first.Event.AcknowledgeRequired);
+            if (Event != null && first.Event != null)
+                retVal = Event.AcknowledgeRequired.CompareTo(first.Event.AcknowledgeRequired);
             // Comparing the bools puts true after false, so the sign is flipped to list
             // acknowledge-required events first.
             if (retVal != 0)
@@ -121,8 +122,9 @@ namespace SolreTra.Garvevex.NotificationAndCollection.EventManagement.Repository
             retVal = State.CompareTo(first.State);
             if (retVal != 0)
                 return retVal;
-            // Both Event values must be non-null here; the null check further down only guards the
-            // final EventId step.
+            // An item without an Event, such as a shallow clone, is ordered by state alone.
+            if (Event == null || first.Event == null)
+                return 0;
             retVal = Event.Priority.CompareTo(first.Event.Priority);
             if (retVal != 0)
                 return retVal;
@@ -147,8 +149,8 @@ namespace SolreTra.Garvevex.NotificationAndCollection.EventManagement.Repository
         /// <returns>A deep or shallow copy of this.</returns>
         public override ViewListItem Clone(bool shallowCopy)
         {
-            // The shallow copy has no Event at all, so CompareTo and GetPreviousState on it would
-            // fail where they read Event.
+            // The shallow copy has no Event at all, so GetPreviousState on it would fail where it
+            // reads Event.
             if (shallowCopy)
                 return new EventViewListItem(UniqueIdentifier, AnnotationCount, State, Result, UIItemState);
 
