@@ -4,6 +4,7 @@ using System;
 using System.Collections;
 using System.Text;
 using System.IO;
+using System.Security;
 using SolreTra.Garvevex.BACnet;
 using log4net;
 
@@ -313,9 +314,9 @@ namespace SolreTra.Garvevex.NotificationAndCollection.Common.RepositoryView
         {
             StringBuilder xmlString = new StringBuilder();
             xmlString.Append(' ', rootIndent);
-            // Values are inserted without XML escaping, so a uri or id that contains quotes or
-            // angle brackets produces markup that is not well formed.
-            xmlString.Append(String.Format("<ViewRegistration uri=\"{0}\" id=\"{1}\" page=\"{2}\">\r\n", uri, id, page));
+            // The uri and id are XML-escaped, so quotes or angle brackets in them keep the markup
+            // well formed.
+            xmlString.Append(String.Format("<ViewRegistration uri=\"{0}\" id=\"{1}\" page=\"{2}\">\r\n", SecurityElement.Escape(uri), SecurityElement.Escape(id), page));
 
             IDictionaryEnumerator enumerator = filters.GetEnumerator();
             while (enumerator.MoveNext())
