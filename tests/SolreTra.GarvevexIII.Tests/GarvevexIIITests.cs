@@ -1,9 +1,15 @@
+using System;
 using System.Collections.Generic;
 using SolreTra.Garvevex;
 using SolreTra.Garvevex.BACnet;
 using SolreTra.Garvevex.Item;
 using SolreTra.Garvevex.Navigation;
+using SolreTra.Garvevex.NotificationAndCollection.AuditTrails.RepositoryView;
+using SolreTra.Garvevex.NotificationAndCollection.Common.RepositoryView;
 using SolreTra.Garvevex.ObjectInterface;
+using SolreTra.Garvevex.TrendLog;
+using SolreTra.GarvevexIII;
+using SolreTra.GarvevexIII.AuditTrails;
 using SolreTra.GarvevexIII.Constants;
 using SolreTra.GarvevexIII.CoreXmlDatatypes;
 using Xunit;
@@ -68,5 +74,66 @@ public class GarvevexIIITests
 		Assert.Equal("DownloadManager", fqr.LastItemFragment);
 		Assert.Equal("ZB:ZB/Zigbee DL.DownloadManager", fqr.ToString());
 		Assert.False(SolreTra.Garvevex.FullyQualifiedReference.TryParse("Zigbee DL.DownloadManager", out fqr));
+	}
+
+	[Fact]
+	public void TrendLogFailureRecordRoundTrips()
+	{
+		var record = new TLMReplyLogDataObject(null, null, 5u);
+
+		var back = TLMReplyLogDataObject.Decode(record.Encode());
+
+		Assert.Null(back.Value);
+		Assert.Equal(record, back);
+		Assert.Equal(record.Encode(), back.Encode());
+	}
+
+	[Fact]
+	public void DisplayDataWithoutFlagsEncodesTheDefaults()
+	{
+		var props = new BitString(true, false, false, false, false);
+		var time = new TimeDisplayData(props, "Start", AttributeCategory.Default, null);
+		var date = new DateDisplayData(props, "Day", AttributeCategory.Default, (BitString)null);
+
+		var timeBack = DisplayData.FromBACnetValue(time.ToBACnetValue()).ToTimeDisplayData();
+		var dateBack = DisplayData.FromBACnetValue(date.ToBACnetValue()).ToDateDisplayData();
+
+		Assert.True(timeBack.DisplaySecond);
+		Assert.False(timeBack.DisplayHundredths);
+		Assert.True(dateBack.DisplayYear);
+		Assert.False(dateBack.AllowNoYear);
+	}
+
+	[Fact]
+	public void AuditItemComparesWithItsShallowClone()
+	{
+		var audit = new AuditMsg { AuditId = 7, CreationTimestamp = new TimeStamp(new DateTime(2024, 5, 1, 10, 0, 0, DateTimeKind.Utc)) };
+		var item = new AuditViewListItem("A7", AnnotationCountEnum.NoAnnotations, StateEnum.Unknown, ResultEnum.Ok, UIItemStateEnum.Add, audit);
+		var clone = (AuditViewListItem)item.Clone(true);
+
+		var items = new List<ViewListItem> { item, clone };
+		items.Sort();
+
+		Assert.Equal(0, item.CompareTo(clone));
+		Assert.Equal(2, items.Count);
+	}
+
+	[Fact]
+	public void DecodedItemsReplyIsFoundInAHashSet()
+	{
+		var item = new SolreTra.Garvevex.Navigation.Item(new ItemIdentifier("Site:NAE1/AHU1"), "AHU1",
+			ClassId.BacnetDevice, ClassId.BacnetDevice, new ObjectIdentifier(8, 42), new ObjectIdentifier(8, 1),
+			ClassCategory.CC_STANDARD_OBJECT, ObjectCategory.Hvac, 1, 0, false, false, 3,
+			new[] { new AttributeIdValuePair(ClassAttr.Name, BACnetValue.FromString("Supply fan")) });
+		var reply = new ItemsReply(new[]
+		{
+			new DataOrError<SolreTra.Garvevex.Navigation.Item, ReferenceError>(item),
+			new DataOrError<SolreTra.Garvevex.Navigation.Item, ReferenceError>(new ReferenceError("Site:NAE1/AHU2", Status.ErrorConnectingToDevice)),
+		});
+
+		var back = ItemsReply.Decode(reply.Encode());
+
+		Assert.Equal(reply, back);
+		Assert.Contains(back, new HashSet<ItemsReply> { reply });
 	}
 }
