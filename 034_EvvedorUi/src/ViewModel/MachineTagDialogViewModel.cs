@@ -298,8 +298,15 @@ namespace Evvedor.Ui.ViewModel
             }
             catch (Exception)
             {
-                // Any failure puts an empty string on the clipboard, replacing whatever was there.
-                Clipboard.SetText(string.Empty);
+                // Any failure puts an empty string on the clipboard, replacing whatever was there;
+                // if that call fails too, the failure is ignored.
+                try
+                {
+                    Clipboard.SetText(string.Empty);
+                }
+                catch (Exception)
+                {
+                }
             }
         }
 
