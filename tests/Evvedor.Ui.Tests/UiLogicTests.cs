@@ -206,6 +206,22 @@ namespace Evvedor.Ui.Tests
             Assert.Equal(string.Empty, CredentialUtility.GetCredential("SMProxyCredentials").Username);
         }
 
+        // Settings, proxy: the typed proxy password is kept as its UTF-8 bytes.
+        [Fact]
+        public void ProxyPasswordBytesAreTheTypedText()
+        {
+            var password = new System.Security.SecureString();
+            foreach (var c in "s3creté")
+            {
+                password.AppendChar(c);
+            }
+
+            using (var wrapper = new SecureStringWrapper(password))
+            {
+                Assert.Equal(Encoding.UTF8.GetBytes("s3creté"), wrapper.ToByteArray());
+            }
+        }
+
         private static string SettingsFile => Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "CultureSettings.xml");
 
         private static void Write(Stream stream, byte[] data)
