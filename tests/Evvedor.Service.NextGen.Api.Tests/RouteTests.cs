@@ -73,6 +73,16 @@ public class RouteTests : IAsyncLifetime
     }
 
     [Fact]
+    public async Task Proxy_settings_of_an_empty_store_are_the_defaults()
+    {
+        File.WriteAllBytes(Path.Combine(_server.DataPath, "Svc", "ProxySetting.xml"), Array.Empty<byte>());
+        var (status, body) = await _server.SendAsync(HttpMethod.Get, "proxies");
+        Assert.Equal(HttpStatusCode.OK, status);
+        Assert.Contains("\"isManual\":false", body);
+        Assert.Contains("\"proxyPortNo\":\"80\"", body);
+    }
+
+    [Fact]
     public async Task Request_without_client_headers_is_refused()
     {
         var (status, body) = await _server.SendAsync(HttpMethod.Post, "RegisterFeature", Register, headers: false);
