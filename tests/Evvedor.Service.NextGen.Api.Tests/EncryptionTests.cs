@@ -24,4 +24,16 @@ public class EncryptionTests
         Assert.Equal(0, body.Length % 16);
         Assert.DoesNotContain("licenseStatus", System.Text.Encoding.UTF8.GetString(body));
     }
+
+    [Fact]
+    public async Task Licenses_reply_without_a_caller_key_is_sent_plain()
+    {
+        await using var server = new ApiServer(enableEncryption: true);
+
+        using var response = await server.Client.SendAsync(server.Request(HttpMethod.Get, "licenses"));
+
+        Assert.Equal(HttpStatusCode.OK, response.StatusCode);
+        Assert.Equal("[]", await response.Content.ReadAsStringAsync());
+        Assert.False(response.Headers.Contains("NextGenPublicKey"));
+    }
 }
