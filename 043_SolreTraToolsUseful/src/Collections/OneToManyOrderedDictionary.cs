@@ -70,8 +70,8 @@ namespace SolreTra.Tools.Useful.Collections
 
             foreach (KeyMultiValuePair<TKey, TValue> pair in source)
             {
-                // addEmptyKey is false, so keys with empty lists in the source are not copied.
-                AddRange(pair.Key, pair.Values, false);
+                // addEmptyKey is true, so keys with empty lists in the source are copied too.
+                AddRange(pair.Key, pair.Values, true);
             }
         }
         /// <summary>
