@@ -59,4 +59,21 @@ public sealed class DownloadManagerTransfersTests : IDisposable
         await bus.Submit(read, CancellationToken.None);
         Assert.Equal(moi, readBack[FileOid.Moi]);
     }
+
+    [Fact]
+    public async Task JobsOfALowerPriorityStillRunAfterAWholePriorityLevelFailsToStart()
+    {
+        var bus = await Connect();
+        var read = new ScheduleDownloadManagerReadJobs { PollInterval = 10 };
+        read.AddJob(new DownloadManagerReadJob("MS-FEC1610-0", Ahu, FileOid.Moi) { Priority = 3 });
+        // No device answers at MAC 99, so this level's only session is refused at its start.
+        read.AddJob(new DownloadManagerReadJob("MS-FEC1610-0", new MstpDevice(Supervisor, 1, 99), FileOid.Moi) { Priority = 2 });
+        var last = new DownloadManagerReadJob("MS-FEC1610-0", new MstpDevice(Supervisor, 1, 7), FileOid.Moi) { Priority = 1 };
+        read.AddJob(last);
+
+        var results = (await bus.Submit(read, CancellationToken.None)).ToList();
+
+        Assert.Equal(3, results.Count);
+        Assert.Equal(DownloadManagerJobResult.JobSummary.Complete, results.Single(r => r.Job == last).Summary);
+    }
 }
