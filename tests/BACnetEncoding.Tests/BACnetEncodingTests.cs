@@ -49,4 +49,13 @@ public class BACnetEncodingTests
 		writer.WriteUnsignedCS(5u, 1);
 		Assert.ThrowsAny<System.Exception>(() => new BACnetReader(writer.ToArray()).ReadUnsignedCS(2));
 	}
+
+	[Fact]
+	public void EnumeratedAboveTwoOctetsRoundTrips()
+	{
+		var writer = new BACnetWriter();
+		writer.WriteEnumAP(70000u);
+
+		Assert.Equal(70000u, new BACnetReader(writer.ToArray()).ReadEnumAP());
+	}
 }
