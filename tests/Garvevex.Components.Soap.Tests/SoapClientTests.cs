@@ -72,4 +72,22 @@ public class SoapClientTests
         var xml = new LoginResult(Ns.NamespaceName, "<token>t</token>", new LoginUser(1, "u")).ToXml();
         Assert.Equal("t", xml.Descendants("token").Single().Value);
     }
+
+    [Fact]
+    public async Task NumericCharacterReferencesInTheReplyAreKept()
+    {
+        var client = new SoapClient(new HttpClient(new ReplyHandler(HttpStatusCode.OK, "<r>caf&#233; &#x263A;</r>")));
+
+        var reply = await client.Send("x.asmx", Envelope(), new RequestHeader[0]);
+
+        Assert.Equal("caf\u00e9 \u263a", reply.Root.Value);
+    }
+
+    [Fact]
+    public void LoginResultWithoutANamespaceIsWrittenUnqualified()
+    {
+        var xml = new LoginResult(null, "<token>t</token>", new LoginUser(1, "u")).ToXml();
+        Assert.Equal(XNamespace.None, xml.Name.Namespace);
+        Assert.Equal("t", xml.Descendants("token").Single().Value);
+    }
 }
