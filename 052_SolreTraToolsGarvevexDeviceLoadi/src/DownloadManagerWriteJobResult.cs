@@ -69,7 +69,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.DownloadManagerTransfers
         {
             int hashCode = 1612118274;
             hashCode = hashCode * -1521134295 + EqualityComparer<DownloadManagerWriteJob>.Default.GetHashCode(Job);
-            hashCode = hashCode * -1521134295 + EqualityComparer<IEnumerable<FileProgressUpdate>>.Default.GetHashCode(Results);
+            hashCode = hashCode * -1521134295 + Results.Aggregate(17, (h, r) => h * 31 + EqualityComparer<FileProgressUpdate>.Default.GetHashCode(r));
             hashCode = hashCode * -1521134295 + Summary.GetHashCode();
             hashCode = hashCode * -1521134295 + EqualityComparer<Exception>.Default.GetHashCode(Exception);
             return hashCode;
