@@ -213,9 +213,10 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging
         public override int GetHashCode()
         {
             var hashCode = -162580667;
-            // Hashes use the default comparer of the collection instances, not their contents.
-            hashCode = hashCode * -1521134295 + EqualityComparer<Dictionary<GarvevexReference, DataWrapper<PropertyValueContainer>>>.Default.GetHashCode(ObjectData);
-            hashCode = hashCode * -1521134295 + EqualityComparer<List<DataWrapper<PropertyValueContainer>>>.Default.GetHashCode(_OtherErrors);
+            // Hashes the references and the count of other errors, which equal containers always share.
+            foreach (var reference in ObjectData.Keys.OrderBy(k => k))
+                hashCode = hashCode * -1521134295 + EqualityComparer<GarvevexReference>.Default.GetHashCode(reference);
+            hashCode = hashCode * -1521134295 + _OtherErrors.Count;
             return hashCode;
         }
     }
