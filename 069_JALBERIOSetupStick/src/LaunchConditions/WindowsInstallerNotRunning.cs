@@ -28,7 +28,7 @@ namespace JALBERIO.Setup.Stick.LaunchConditions
             try
             {
                 // Try to open the mutex the Windows Installer holds while it is busy.
-                Mutex mutex = Mutex.OpenExisting("Global\\_MSIExecute", MutexRights.Synchronize);
+                Mutex mutex = Mutex.OpenExisting("Global\\_MSIExecute", MutexRights.Synchronize | MutexRights.Modify);
 
                 // If the Windows Installer is currently busy, the wait times out
                 // after 500 ms and the call returns 'false'.

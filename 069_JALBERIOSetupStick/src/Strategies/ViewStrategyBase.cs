@@ -79,7 +79,8 @@ namespace JALBERIO.Setup.Stick.Strategies
         }
         private void Engine_Progress(object sender, ProgressUpdateEventArgs e)
         {
-            ProgressView.UpdateProgress(engine.Status.NumberOfSteps, engine.Status.StepNumber,engine.Status.PercentComplete, e.Message, e.IsRollback);
+            if (ProgressView != null)
+                ProgressView.UpdateProgress(engine.Status.NumberOfSteps, engine.Status.StepNumber,engine.Status.PercentComplete, e.Message, e.IsRollback);
         }
         /// <summary>
         /// A failed run goes through DisplayException, which also unlocks the container. Only a
@@ -94,7 +95,8 @@ namespace JALBERIO.Setup.Stick.Strategies
             else
             {
                 ViewContainer.IsLocked = false;
-                ProgressView.Finished(e.RestartRequired, e.Message);
+                if (ProgressView != null)
+                    ProgressView.Finished(e.RestartRequired, e.Message);
             }
         }
         private void ProgressView_Cancel(object sender, EventArgs e)

@@ -71,7 +71,7 @@ namespace JALBERIO.Setup.Stick.UI.Views
 				}
 				
 				// gets the drive info for the provided path
-				var driveInfo = DriveInfo.GetDrives().Single(x => x.Name[0] == path[0]);
+				var driveInfo = DriveInfo.GetDrives().Single(x => char.ToUpperInvariant(x.Name[0]) == char.ToUpperInvariant(path[0]));
 
 				// check if the drive is ready
 				if (driveInfo.IsReady)
