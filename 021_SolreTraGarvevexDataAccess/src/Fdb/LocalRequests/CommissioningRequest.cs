@@ -119,11 +119,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
         private TransactionContainer EditMultiple(TransactionContainer container)
         {
             TransactionNode transactionNodeInput = container;
-            StatusResult editStatus = EditMultiple(ref transactionNodeInput);
-            if (editStatus.Code != Status.Ok)
-            {
-                container.StatusRollup = new StatusResult(editStatus);
-            }
+            EditMultiple(ref transactionNodeInput);
             return (TransactionContainer)transactionNodeInput;
         }
 
@@ -161,21 +157,22 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
             }
             catch (Exception exc)
             {
-                // A pass-through status is returned as it is. Any other exception is stored on a
-                // container's StatusRollup, or replaces a function instance's parameters with a
-                // single status.
+                // A pass-through status is returned as it is. Any other exception replaces a
+                // function instance's parameters with a single status. A container keeps either
+                // failure on its StatusRollup.
                 if ((combinedResult = HandleExceptionFromServiceAdaptor(exc)) == null)
                 {
                     combinedResult = new StatusResult(Status.ExceptionDuringRequest, exc.ToString());
-                    if (input is TransactionContainer failedContainer)
-                    {
-                        failedContainer.StatusRollup = new StatusResult(combinedResult);
-                    }
-                    else
+                    if (!(input is TransactionContainer))
                     {
                         ((FunctionInstance)input).Parameters = new object[1];
                         ((object[])((FunctionInstance)input).Parameters)[0] = new StatusResult(combinedResult);
                     }
+                }
+
+                if (input is TransactionContainer failedContainer)
+                {
+                    failedContainer.StatusRollup = new StatusResult(combinedResult);
                 }
             }
 
