@@ -94,14 +94,9 @@ namespace SolreTra.Garvevex.Navigation
         /// <inheritdoc cref="object.GetHashCode"/>
         public override int GetHashCode()
         {
-            // Combines the hash codes of the strings without regard to order, so equal instances
-            // hash alike.
-            int hash = 0;
-            foreach (string reference in references)
-            {
-                hash = unchecked(hash + (reference == null ? 0 : reference.GetHashCode()));
-            }
-            return hash;
+            // Hashes the strings in order, matching the ordered comparison in Equals, so equal
+            // instances hash alike.
+            return EnumerableHelper.GetHashCode(references);
         }
 
         /// <inheritdoc cref="IBACnetEncodable{T}.GetEncoder"/>

@@ -69,13 +69,7 @@ namespace SolreTra.Garvevex.Navigation
       public override int GetHashCode()
       {
          // This hashes the entries in order, matching the ordered comparison in Equals.
-         var comparer = EqualityComparer<DataOrError<Item, ReferenceError>>.Default;
-         int hash = 17;
-         foreach (DataOrError<Item, ReferenceError> item in Items)
-         {
-            hash = unchecked(hash * 31 + comparer.GetHashCode(item));
-         }
-         return hash;
+         return EnumerableHelper.GetHashCode(Items);
       }
 
       #endregion

@@ -209,12 +209,7 @@ namespace SolreTra.Garvevex.Navigation
          // so requests that are Equal hash the same.
          unchecked
          {
-            int hash = filters.Count;
-            foreach (string str in references)
-            {
-               hash = hash * 397 ^ (str == null ? 0 : str.GetHashCode());
-            }
-            return hash * 397 ^ depth.GetHashCode();
+            return ((EnumerableHelper.GetHashCode(references) * 397) ^ filters.Count) * 397 ^ depth.GetHashCode();
          }
       }
 

@@ -89,10 +89,7 @@ namespace SolreTra.Garvevex.Navigation
             unchecked
             {
                 // The tree name is combined with the hashes of the identifiers, in list order.
-                int hash = treeName.GetHashCode();
-                foreach (ObjectIdentifier oid in bacOids)
-                    hash = (hash * 397) ^ oid.GetHashCode();
-                return hash;
+                return (treeName.GetHashCode() * 397) ^ EnumerableHelper.GetHashCode(bacOids);
             }
         }
 

@@ -213,10 +213,7 @@ namespace SolreTra.Garvevex.Trend
                 hashCode = (hashCode * 397) ^ bufferPercentFull.GetHashCode();
                 // This hashes the collection's contents, so lists that compare equal by Equals
                 // hash the same.
-                foreach (var trendObject in trendObjects)
-                {
-                    hashCode = (hashCode * 397) ^ (trendObject != null ? trendObject.GetHashCode() : 0);
-                }
+                hashCode = (hashCode * 397) ^ EnumerableHelper.GetHashCode(trendObjects);
                 return hashCode;
             }
         }
