@@ -24,6 +24,14 @@ public class MoiConversionTests
 		return doc;
 	}
 
+	private static Status RoundTrip(XmlDocument xml, string classFile, XmlDocument outDoc)
+	{
+		var moi = new MemoryStream();
+		MoiConversion.XmlToMoi(xml, moi, MoiConversionType.Create, out _, out _);
+		return MoiConversion.MoiToXml(new MemoryStream(moi.ToArray()), new MemoryStream(),
+			new MemoryStream(Encoding.UTF8.GetBytes(classFile)), out _, out _, outDoc);
+	}
+
 	[Fact]
 	public void ObjectGoesToMoiAndBackToXml()
 	{
@@ -59,12 +67,8 @@ public class MoiConversionTests
 			"<objects xmlns='" + Ns + "'><object classid='2' classVersion='3.1' objectid='1'>" +
 			"<property id='117'><data><enum set='507'>64</enum></data></property>" +
 			"</object></objects>");
-		var moi = new MemoryStream();
-		MoiConversion.XmlToMoi(xml, moi, MoiConversionType.Create, out _, out _);
-
 		var outDoc = new XmlDocument();
-		MoiConversion.MoiToXml(new MemoryStream(moi.ToArray()), new MemoryStream(),
-			new MemoryStream(Encoding.UTF8.GetBytes(ClassFile)), out _, out _, outDoc);
+		RoundTrip(xml, ClassFile, outDoc);
 
 		var e = (XmlElement)outDoc.GetElementsByTagName("enum")[0];
 		Assert.Equal("507", e.GetAttribute("set"));
@@ -92,12 +96,8 @@ public class MoiConversionTests
 		var xml = Load(
 			"<objects xmlns='" + Ns + "'><object classid='2' classVersion='3.1' objectid='5' priority='8'>" +
 			"<property id='85'><data><float>21.5</float></data></property></object></objects>");
-		var moi = new MemoryStream();
-		MoiConversion.XmlToMoi(xml, moi, MoiConversionType.Create, out _, out _);
-
 		var outDoc = new XmlDocument();
-		var status = MoiConversion.MoiToXml(new MemoryStream(moi.ToArray()), new MemoryStream(),
-			new MemoryStream(Encoding.UTF8.GetBytes(ClassFile)), out _, out _, outDoc);
+		var status = RoundTrip(xml, ClassFile, outDoc);
 
 		Assert.Equal(Status.Success, status);
 		var ns = new XmlNamespaceManager(outDoc.NameTable);
@@ -114,12 +114,8 @@ public class MoiConversionTests
 		const string Declaration = "<?xml version='1.0' encoding='utf-8'?>";
 		var xml = Load(Declaration + "<objects xmlns='" + Ns + "'><object classid='2' classVersion='3.1' objectid='5'>" +
 			"<property id='28'><data><string>Zone temp</string></data></property></object></objects>");
-		var moi = new MemoryStream();
-		MoiConversion.XmlToMoi(xml, moi, MoiConversionType.Create, out _, out _);
-
 		var outDoc = new XmlDocument();
-		MoiConversion.MoiToXml(new MemoryStream(moi.ToArray()), new MemoryStream(),
-			new MemoryStream(Encoding.UTF8.GetBytes(Declaration + ClassFile)), out _, out _, outDoc);
+		RoundTrip(xml, Declaration + ClassFile, outDoc);
 
 		Assert.Equal("Zone temp", outDoc.GetElementsByTagName("string")[0]?.InnerText);
 	}
@@ -129,13 +125,9 @@ public class MoiConversionTests
 	{
 		var xml = Load("<objects xmlns='" + Ns + "'><object classid='2' classVersion='3.1' objectid='5'>" +
 			"<property id='41'><data><boolean>True</boolean></data></property></object></objects>");
-		var moi = new MemoryStream();
-		MoiConversion.XmlToMoi(xml, moi, MoiConversionType.Create, out _, out _);
-
 		var outDoc = new XmlDocument();
-		MoiConversion.MoiToXml(new MemoryStream(moi.ToArray()), new MemoryStream(),
-			new MemoryStream(Encoding.UTF8.GetBytes(ClassFile.Replace("<prop id='28' type='string'/>",
-				"<prop id='28' type='string'/><prop id='41' type='boolean'/>"))), out _, out _, outDoc);
+		RoundTrip(xml, ClassFile.Replace("<prop id='28' type='string'/>",
+				"<prop id='28' type='string'/><prop id='41' type='boolean'/>"), outDoc);
 
 		Assert.Equal("1", outDoc.GetElementsByTagName("boolean")[0].InnerText);
 	}
