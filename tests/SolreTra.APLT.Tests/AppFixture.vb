@@ -51,7 +51,7 @@ Public Class AppFixture
     Public Shared Function StartXvfb(ByRef display As String) As Process
         Dim number As Integer = 90 + New Random().Next(800)
         While File.Exists("/tmp/.X" & number & "-lock") OrElse File.Exists("/tmp/.X11-unix/X" & number) : number += 1 : End While
-        Dim server As Process = Process.Start(New ProcessStartInfo("Xvfb", ":" & number & " -screen 0 1400x900x24 -nolisten tcp") With {.UseShellExecute = False})
+        Dim server As Process = Process.Start(New ProcessStartInfo("Xvfb", ":" & number & " -screen 0 1400x900x24 -nolisten tcp -noreset") With {.UseShellExecute = False})
         display = ":" & number
         Dim waited As Integer = 0
         While Not File.Exists("/tmp/.X11-unix/X" & number) AndAlso waited < 300 : Thread.Sleep(100) : waited += 1 : End While
