@@ -161,14 +161,15 @@ namespace Evvedor.Common.Service
 
         /// <summary>
         ///     The same binding over TCP, for a net.tcp address set in LicenseServiceEndPointAddress
-        ///     (Mono serves no named pipes).
+        ///     (Mono serves no named pipes). Streamed, so Mono serves it without sessions: its listener loses a
+        ///     session's connection that comes in while an earlier session closes, and that caller waits forever.
         /// </summary>
         private static NetTcpBinding GetTcpBindingDetails()
         {
             var binding = new NetTcpBinding(SecurityMode.Transport)
             {
                 TransactionFlow = false,
-                TransferMode = TransferMode.Buffered,
+                TransferMode = TransferMode.Streamed,
                 HostNameComparisonMode = HostNameComparisonMode.StrongWildcard,
                 OpenTimeout = AppSettings.GetTimeSpanValue("ServiceOpenTimeout", DefaultServiceOpenTimeout),
                 CloseTimeout = AppSettings.GetTimeSpanValue("ServiceCloseTimeout", DefaultServiceCloseTimeout),
