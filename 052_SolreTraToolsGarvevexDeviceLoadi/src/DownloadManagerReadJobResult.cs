@@ -3,6 +3,7 @@ using SolreTra.Tools.Garvevex.DeviceLoading.DownloadManagerTransfers.Requests;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using SolreTra.Tools.Useful.Extensions;
 
 namespace SolreTra.Tools.Garvevex.DeviceLoading.DownloadManagerTransfers
 {
@@ -69,7 +70,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.DownloadManagerTransfers
         {
             int hashCode = 1612118274;
             hashCode = hashCode * -1521134295 + EqualityComparer<DownloadManagerReadJob>.Default.GetHashCode(Job);
-            hashCode = hashCode * -1521134295 + Results.Aggregate(17, (h, r) => h * 31 + EqualityComparer<FileProgressUpdate>.Default.GetHashCode(r));
+            hashCode = hashCode * -1521134295 + Results.GetEnumerableHashCode(EqualityComparer<FileProgressUpdate>.Default);
             hashCode = hashCode * -1521134295 + Summary.GetHashCode();
             hashCode = hashCode * -1521134295 + EqualityComparer<Exception>.Default.GetHashCode(Exception);
             return hashCode;

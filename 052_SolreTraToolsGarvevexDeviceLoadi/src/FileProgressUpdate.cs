@@ -2,6 +2,7 @@ using SolreTra.Tools.Garvevex.DeviceMessaging;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using SolreTra.Tools.Useful.Extensions;
 
 namespace SolreTra.Tools.Garvevex.DeviceLoading.DownloadManagerTransfers
 {
@@ -159,7 +160,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.DownloadManagerTransfers
             int hashCode = 2133465902;
             hashCode = hashCode * -1521134295 + Status.GetHashCode();
             hashCode = hashCode * -1521134295 + EqualityComparer<RemoteFieldDevice>.Default.GetHashCode(Device);
-            hashCode = hashCode * -1521134295 + Files.Aggregate(17, (h, f) => h * 31 + EqualityComparer<FileOid>.Default.GetHashCode(f));
+            hashCode = hashCode * -1521134295 + Files.GetEnumerableHashCode(EqualityComparer<FileOid>.Default);
             hashCode = hashCode * -1521134295 + ProgressPercentage.GetHashCode();
             // A missing error hashes to 0.
             hashCode = hashCode * -1521134295 + DownloadManagerError.GetHashCode();

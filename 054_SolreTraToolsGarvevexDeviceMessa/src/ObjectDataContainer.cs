@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Text;
 using SolreTra.Tools.Garvevex.DataTypes;
+using SolreTra.Tools.Useful.Extensions;
 
 namespace SolreTra.Tools.Garvevex.DeviceMessaging
 {
@@ -214,8 +215,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging
         {
             var hashCode = -162580667;
             // Hashes the references and the count of other errors, which equal containers always share.
-            foreach (var reference in ObjectData.Keys.OrderBy(k => k))
-                hashCode = hashCode * -1521134295 + EqualityComparer<GarvevexReference>.Default.GetHashCode(reference);
+            hashCode = hashCode * -1521134295 + ObjectData.Keys.GetEnumerableHashCode(EqualityComparer<GarvevexReference>.Default, orderIndependent: true);
             hashCode = hashCode * -1521134295 + _OtherErrors.Count;
             return hashCode;
         }

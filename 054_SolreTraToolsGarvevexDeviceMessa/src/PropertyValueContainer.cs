@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Text;
 using SolreTra.Tools.Garvevex.DataTypes;
+using SolreTra.Tools.Useful.Extensions;
 
 namespace SolreTra.Tools.Garvevex.DeviceMessaging
 {
@@ -154,8 +155,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging
             var hashCode = -1246950630;
             hashCode = hashCode * -1521134295 + EqualityComparer<GarvevexReference>.Default.GetHashCode(Reference);
             // Hashes the property numbers, which equal containers always share.
-            foreach (var property in PropertyData.Keys.OrderBy(k => k))
-                hashCode = hashCode * -1521134295 + property.GetHashCode();
+            hashCode = hashCode * -1521134295 + PropertyData.Keys.GetEnumerableHashCode(EqualityComparer<uint>.Default, orderIndependent: true);
             return hashCode;
         }
     }

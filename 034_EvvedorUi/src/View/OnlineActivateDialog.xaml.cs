@@ -141,13 +141,12 @@ namespace Evvedor.Ui.View
             var viewModel = (OnlineActivateDialogViewModel)DataContext;
             var osExist = ProductKeyExist(ProductKeyTextBox.Text);
             bool validate = viewModel.ValidateProductKey(ProductKeyTextBox.Text,osExist);
+            // proceedEnabled is set on each click, so only a typed key that validates on
+            // this click takes the path that includes the typed text.
             proceedEnabled = validate;
             if (validate)
             {
                 enteredText = ProductKeyTextBox.Text;
-                // proceedEnabled is set on each click, so only a typed key that validates on
-                // this click takes the path that includes the typed text.
-                proceedEnabled = true;
             }
             // With an empty entry box and at least one added key, only the added keys are sent.
             // With nothing added and nothing valid typed, nothing is sent.

@@ -652,16 +652,9 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
                 {
                     interleavedSeededDevice = countPerPanId[panIndex] / 2;
                 }
+                // Every non-seed command is added to the leftovers, however many seeds are picked.
                 List<Command> leftovers = new List<Command>();
 
-                // The leftover list starts with room for the expected count minus the seed value.
-                // Every non-seed command is added to it, so it grows when fewer seeds are picked.
-                if (countPerPanId[panIndex] > seedValue)
-                {
-                    leftovers = new List<Command>(countPerPanId[panIndex] - seedValue);
-                }
-
-                int leftoverIndex = 0;
                 int commandIndex = 0;
                 foreach (Command cmd in commands)
                 {
@@ -687,7 +680,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
                             {
                                 cmd.DownloadType = 2;
                             }
-                            leftovers.Insert(leftoverIndex++, cmd);
+                            leftovers.Add(cmd);
                         }
                         commandIndex++;
                     }
