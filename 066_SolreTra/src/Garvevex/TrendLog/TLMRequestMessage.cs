@@ -89,8 +89,7 @@ namespace SolreTra.Garvevex.TrendLog
         private const byte TAG_USER_ID = 0;
 
         /// <summary>
-        /// The defaults are written on every request: Encode always sends USER_ID, ROLE and AUDIT,
-        /// whatever values the instance holds.
+        /// The defaults used by the short constructor for the user id, role and audit.
         /// </summary>
         private const bool AUDIT = true;
         private const ushort ROLE = 0;
@@ -123,8 +122,8 @@ namespace SolreTra.Garvevex.TrendLog
         }
 
         /// <summary>
-        /// The userId, role and audit given here are kept in the properties and compared by Equals,
-        /// but Encode still writes the constants instead.
+        /// The userId, role and audit given here are kept in the properties, compared by Equals
+        /// and written by Encode.
         /// </summary>
         public TLMRequestMessage(string userId,
                                  long role,
@@ -240,11 +239,11 @@ namespace SolreTra.Garvevex.TrendLog
             public override void Encode(TLMRequestMessage data, BACnet.BACnetWriter writer)
             {
                 // Write user id first
-                writer.WriteStringCS(USER_ID, TAG_USER_ID);
+                writer.WriteStringCS(data.UserId, TAG_USER_ID);
                 // Write role
-                writer.WriteEnumCS(ROLE, TAG_ROLE);
+                writer.WriteEnumCS((ushort)data.Role, TAG_ROLE);
                 // Write audit boolean
-                writer.WriteBooleanCS(AUDIT, TAG_AUDIT);
+                writer.WriteBooleanCS(data.Audit, TAG_AUDIT);
 
                 // Write the correct object type
                 if (data.ObjectId != null)
@@ -282,8 +281,7 @@ namespace SolreTra.Garvevex.TrendLog
             {
                 string userId;
                 long role;
-                // Audit defaults to true when the tag is absent, matching the value that Encode
-                // always sends.
+                // Audit defaults to true when the tag is absent, matching the default AUDIT value.
                 var audit = AUDIT;
                 userId = reader.ReadStringCS(TAG_USER_ID);
                 role = reader.ReadEnumCS(TAG_ROLE);
