@@ -164,6 +164,7 @@ namespace SolreTra.GarvevexIII.AuditTrails
             }
             catch (Exception)
             {
+                throw;
             }
         }
         // Need to provide a tag to write as an open element with an attribute...
@@ -987,7 +988,7 @@ namespace SolreTra.GarvevexIII.AuditTrails
                                 if (tagNum == 1)
                                 {
                                     uniquePropNumericPropUnit unit = new uniquePropNumericPropUnit();
-                                    unit.Value = rdr.ReadEnumCS(1).ToString();
+                                    unit.value = rdr.ReadEnumCS(1).ToString();
                                     np.unit = unit;
 
                                     if (!rdr.PeekForClose())
