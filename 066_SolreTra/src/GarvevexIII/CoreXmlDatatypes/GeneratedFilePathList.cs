@@ -150,9 +150,9 @@ namespace SolreTra.GarvevexIII.CoreXmlDatatypes
 
             if (prop1.Item == null || prop2.Item == null)
             {
-                // Reached when at least one Item is null, so this is true only when both are null;
-                // the category check below is then skipped.
-                return prop1.Item == prop2.Item;
+                // Reached when at least one Item is null, so this is true only when both are null
+                // and the categories match.
+                return (prop1.Item == prop2.Item) && (prop1.category == prop2.category);
             }
 
             if (prop1.Item.GetType() != prop2.Item.GetType())
