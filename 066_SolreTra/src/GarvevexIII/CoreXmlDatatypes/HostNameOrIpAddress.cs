@@ -59,9 +59,9 @@ namespace SolreTra.GarvevexIII.CoreXmlDatatypes
             get
             {
                 @struct obj = new @struct(2);
-                // Any text with four dot-separated parts is sent as an address with an empty host
-                // name, so a host name like "a.b.c.d" is sent as an address too.
-                if (Value.Split('.').Length == 4)
+                // Text with four dot-separated numeric parts is sent as an address with an empty host
+                // name; any other text is sent as a host name.
+                if (Value.Split('.').Length == 4 && Array.TrueForAll(Value.Split('.'), p => { byte b; return byte.TryParse(p, out b); }))
                 {
                     obj.structElement[0] = new structStructElement(string.Empty, ParmDataType.@string);
 
