@@ -238,7 +238,7 @@ namespace SolreTra.GarvevexIII.CoreXmlDatatypes {
         /// </summary>
         public IEnumerator<ICoreXmlValue> GetEnumerator() {
             // Yields nothing for an array read from an empty element instead of throwing.
-            if (this.Values == null || this.ValuesElementName == null)
+            if (this.Values == null || this.ValuesElementName == null || this.ValuesElementName.Length == 0)
                 yield break;
             // Every value is wrapped using the first element's type, so mixed-type arrays are
             // reported under one type.
