@@ -103,15 +103,15 @@ namespace SolreTra.GarvevexIII.CoreXmlDatatypes
                 case ParmDataType.unsignedByte:
                     // Unsigned types are held as strings, because the XML mapping declares them as
                     // xs:integer strings.
-                    CoreXmlDataTypeUtility.SaveString((String)this.Value, writer); break;
+                    CoreXmlDataTypeUtility.SaveString(this.Value == null ? null : Convert.ToString(this.Value), writer); break;
                 case ParmDataType.@short:
                     writer.Write((Int16)this.Value); break;
                 case ParmDataType.unsignedShort:
-                    CoreXmlDataTypeUtility.SaveString((String)this.Value, writer); break;
+                    CoreXmlDataTypeUtility.SaveString(this.Value == null ? null : Convert.ToString(this.Value), writer); break;
                 case ParmDataType.@long:
                     writer.Write((Int32)this.Value); break;
                 case ParmDataType.unsignedLong:
-                    CoreXmlDataTypeUtility.SaveString((String)this.Value, writer); break;
+                    CoreXmlDataTypeUtility.SaveString(this.Value == null ? null : Convert.ToString(this.Value), writer); break;
                 case ParmDataType.@float:
                     writer.Write((Single)this.Value); break;
                 case ParmDataType.@double:
@@ -386,7 +386,7 @@ namespace SolreTra.GarvevexIII.CoreXmlDatatypes
             else
             {
                 // No value element means type none with a null Value.
-                d = new data() { ValueElementName = ParmDataType.none };
+                d = new data(null, ParmDataType.none, uniqueProp);
             }
 
             return d;
