@@ -1,5 +1,6 @@
 using System;
 using System.Collections;
+using System.Globalization;
 using System.IO;
 
 using log4net;
@@ -133,7 +134,7 @@ namespace SolreTra.GarvevexIII.EventManagement.Collections
 
 			writer.Write(UniqueIdentifier);
 			writer.Write(Priority);
-			writer.Write(DetectionDateTime.ToString());
+			writer.Write(DetectionDateTime.ToString("o", CultureInfo.InvariantCulture));
 			writer.Write(AcknowledgeRequired);
 			writer.Write(EventThresholdNotification);
 			EnumWrapper.Save(ItemCategory, writer);
@@ -141,7 +142,7 @@ namespace SolreTra.GarvevexIII.EventManagement.Collections
 			writer.Write((int)State);
 			writer.Write((int)AnnotationCount);
 			// A missing timestamp is saved as a null string, and Restore turns it back into null.
-			StringUtility.SaveString(AnnotationTimestamp == null ? null : AnnotationTimestamp.UtcDateTime.ToString(), writer);
+			StringUtility.SaveString(AnnotationTimestamp == null ? null : AnnotationTimestamp.UtcDateTime.ToString("o", CultureInfo.InvariantCulture), writer);
 			StringUtility.SaveString(AnnotationUser, writer);
 			writer.Write(_forwarded);
 
@@ -154,7 +155,7 @@ namespace SolreTra.GarvevexIII.EventManagement.Collections
 					string user = (string)de.Key;
 					DateTime time = (DateTime)de.Value;
 					writer.Write(user);
-					writer.Write(time.ToString());
+					writer.Write(time.ToString("o", CultureInfo.InvariantCulture));
 					++i;
 				}
 			}
@@ -170,7 +171,7 @@ namespace SolreTra.GarvevexIII.EventManagement.Collections
 
 			_uniqueIdentifier = reader.ReadString();
 			_priority = reader.ReadInt32();
-			_detectionDateTime = DateTime.Parse(reader.ReadString());
+			_detectionDateTime = ParseSavedDateTime(reader.ReadString());
 			_acknowledgeRequired = reader.ReadBoolean();
 			_eventThresholdNotification = reader.ReadBoolean();
 			_itemCategory = EnumWrapper.Restore(reader);
@@ -183,7 +184,7 @@ namespace SolreTra.GarvevexIII.EventManagement.Collections
 			if (annotationTimeStamp == null)
 				_annotationTimestamp = null;
 			else
-				_annotationTimestamp = new TimeStamp(DateTime.Parse(annotationTimeStamp));
+				_annotationTimestamp = new TimeStamp(ParseSavedDateTime(annotationTimeStamp));
 
 			_annotationUser = StringUtility.RestoreString(reader);
 			_forwarded = reader.ReadBoolean();
@@ -201,10 +202,18 @@ namespace SolreTra.GarvevexIII.EventManagement.Collections
 			for (int i = 0; i < snoozecount; i++)
 			{
 				string user = reader.ReadString();
-				DateTime time = DateTime.Parse(reader.ReadString());
+				DateTime time = ParseSavedDateTime(reader.ReadString());
 				DictionaryEntry de = new DictionaryEntry(user, time);
 				_snooze.Add(de);
 			}
+		}
+
+		private static DateTime ParseSavedDateTime(string text)
+		{
+			DateTime result;
+			if (DateTime.TryParseExact(text, "o", CultureInfo.InvariantCulture, DateTimeStyles.RoundtripKind, out result))
+				return result;
+			return DateTime.Parse(text);
 		}
 
 		public bool Forwarded
