@@ -73,9 +73,9 @@ namespace SolreTra.GarvevexIII
         /// <returns></returns>
         public static TimeStamp FromString(string Value, ushort TimeZoneEnumID)
         {
-            // DateTime.Parse uses the current culture and keeps any local Kind, so the stored
-            // value is not converted to UTC.
-            DateTime Val = DateTime.Parse(Value);
+            // DateTime.Parse uses the current culture; a value with an offset is converted to UTC,
+            // and one without an offset is kept as a UTC value.
+            DateTime Val = DateTime.Parse(Value, null, DateTimeStyles.AdjustToUniversal);
             TimeStamp ts = new TimeStamp(Val, TimeZoneEnumID);
             return ts;
         }
@@ -156,9 +156,8 @@ namespace SolreTra.GarvevexIII
 
             writer.Write(true);
 
-            // ToString uses the current culture, so the reader must parse this text under a
-            // compatible culture.
-            writer.Write(ts.UtcDateTime.ToString());
+            // The round-trip format is culture independent and keeps sub-second precision.
+            writer.Write(ts.UtcDateTime.ToString("o", CultureInfo.InvariantCulture));
 
             if (null == ts.TimeZoneEnum)
             {
@@ -184,7 +183,10 @@ namespace SolreTra.GarvevexIII
             }
 
             var ts = new TimeStamp();
-            ts.UtcDateTime = DateTime.Parse(reader.ReadString());
+            string text = reader.ReadString();
+            ts.UtcDateTime = DateTime.TryParseExact(text, "o", CultureInfo.InvariantCulture, DateTimeStyles.RoundtripKind, out DateTime parsed)
+                ? parsed
+                : DateTime.Parse(text);
 
             hadValue = reader.ReadBoolean();
             if (hadValue)
