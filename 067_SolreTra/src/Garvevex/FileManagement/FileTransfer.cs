@@ -193,19 +193,19 @@ namespace SolreTra.Garvevex.FileManagement
                         
                         //Find length of line one
                         szBuffer = prepFileContents.ReadLine();
-                        prefixSize += szBuffer.Length + 2;
+                        prefixSize += szBuffer.Length + Environment.NewLine.Length;
 
                         //Find length of line two
                         szBuffer = prepFileContents.ReadLine();
-                        prefixSize += szBuffer.Length + 2;
+                        prefixSize += szBuffer.Length + Environment.NewLine.Length;
 
                         //Find length of line three
                         szBuffer = prepFileContents.ReadLine();
-                        prefixSize += szBuffer.Length + 2;
+                        prefixSize += szBuffer.Length + Environment.NewLine.Length;
 
                         //Find length of line four
                         szBuffer = prepFileContents.ReadLine();
-                        prefixSize += szBuffer.Length + 2;
+                        prefixSize += szBuffer.Length + Environment.NewLine.Length;
 
                         prepFileContents.DiscardBufferedData();
                         prepFileContents.Close();
@@ -213,7 +213,7 @@ namespace SolreTra.Garvevex.FileManagement
 
                         jcifiReturn.iPieces = (temporaryFileInfo.Length - prefixSize) / iPieceSizeInChars;
 
-                        if (jcifiReturn.iPieces * iPieceSizeInChars < temporaryFileInfo.Length)
+                        if (jcifiReturn.iPieces * iPieceSizeInChars < (temporaryFileInfo.Length - prefixSize))
                         {
                             jcifiReturn.iPieces++;
                         }
@@ -395,17 +395,6 @@ namespace SolreTra.Garvevex.FileManagement
                 //Are our piece numbers in order
                 if (iLastPieceWritten == iPieceNum)
                 {
-                    tempFile = new FileStream(sTempPath, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite);
-
-                    //No autoflush so it works better over the network so go to the top and write out the new piece
-                    tempFile.Seek(0, SeekOrigin.Begin);
-                    StreamWriter preambleWriter = new StreamWriter(tempFile);
-
-                    preambleWriter.Write(iPieceNum.ToString().PadRight(iLineOneLength));
-                    preambleWriter.Close();
-                    tempFile.Close();
-
-
                     //OK, the right piece.  Now that we know where it belongs, we need to add the piece to the temp.bin file
                     // Binary files don't do CR/LF thing, so once the temporary base64 string has been decoded
                     // it can just be appended to the end of the file
@@ -421,6 +410,16 @@ namespace SolreTra.Garvevex.FileManagement
                     pieceData.Write(sData);
                     pieceData.Flush();
                     pieceData.Close();
+
+                    tempFile = new FileStream(sTempPath, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite);
+
+                    //No autoflush so it works better over the network so go to the top and write out the new piece
+                    tempFile.Seek(0, SeekOrigin.Begin);
+                    StreamWriter preambleWriter = new StreamWriter(tempFile);
+
+                    preambleWriter.Write(iPieceNum.ToString().PadRight(iLineOneLength));
+                    preambleWriter.Close();
+                    tempFile.Close();
                 }
                 else if (iPieceNum > iLastPieceWritten)
                 {
@@ -759,11 +758,12 @@ namespace SolreTra.Garvevex.FileManagement
                 //By tagging the session ID onto the end of the sTemPath (i.e. c:\temp becomes c:\temp\1xB342, etc)
                 //we can dish out different space on the temp drive to 1 or more users simultaneously without having
                 //to change logic at lower levels of code
-                string sTemporarySessionPath = sTempPath;
+                string sTemporarySessionPath = this.sTempPath;
                 if (!sTemporarySessionPath.EndsWith(Path.DirectorySeparatorChar + sSessionID))
                 {
-                    this.sTempPath = sTempPath + Path.DirectorySeparatorChar + sSessionID;
+                    sTemporarySessionPath = this.sTempPath + Path.DirectorySeparatorChar + sSessionID;
                 }
+                string sTempPath = sTemporarySessionPath;
 
                 sFilePath = ReplaceAliases(sFilePath);
             
@@ -866,7 +866,7 @@ namespace SolreTra.Garvevex.FileManagement
                             }
                             else
                             {
-                                fileContentsStream = new FileStream(sFilePath, FileMode.Open);
+                                fileContentsStream = new FileStream(sFilePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite);
                                 CStream = new CryptoStream(fileContentsStream, new ToBase64Transform(), CryptoStreamMode.Read);
                                 prepStream = new FileStream(sTempFilePath, FileMode.CreateNew, FileAccess.ReadWrite, FileShare.ReadWrite);
                                 prepFileWriter = new StreamWriter(prepStream);
