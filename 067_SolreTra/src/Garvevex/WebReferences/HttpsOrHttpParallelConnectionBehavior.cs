@@ -45,6 +45,7 @@ namespace SolreTra.Garvevex.WebReferences
             request.ReadWriteTimeout = 10000;
             state.SetRequestForScheme(uri.Scheme, request);
             var asyncResult = request.BeginGetResponse(callback, state);
+            ThreadPool.RegisterWaitForSingleObject(asyncResult.AsyncWaitHandle, (s, timedOut) => { if (timedOut) request.Abort(); }, null, request.Timeout, true);
             state.SetAsyncHandlerForScheme(uri.Scheme, asyncResult);
         }
 
