@@ -175,7 +175,7 @@ namespace SolreTra.GarvevexIII.Security
         public XmlNode RetrieveExportNames()
         {
             AddSoapHeader();
-            return arch.RetrieveArchiveNames();
+            return arch.RetrieveExportNames();
         }
 
         /// <summary>

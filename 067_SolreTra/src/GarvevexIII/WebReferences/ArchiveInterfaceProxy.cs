@@ -197,5 +197,15 @@ namespace SolreTra.GarvevexIII.WebReferences
             object[] results = this.Invoke("RetrieveBackupNames", new object[] {  });
             return (XmlNode)results[0];
         }
+
+        [SolreTra.GarvevexIII.Security.FFIHeaderExtensionAttribute()]
+        [System.Web.Services.Protocols.SoapHeaderAttribute("LoginResult")]
+        [System.Web.Services.Protocols.SoapHeaderAttribute("ArchiveValue")]
+        [System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://solretra.com/GarvevexIII/WebServices/Archive/Archive/RetrieveExportNames", RequestNamespace = "http://solretra.com/GarvevexIII/WebServices/Archive/Archive", ResponseNamespace = "http://solretra.com/GarvevexIII/WebServices/Archive/Archive", Use = System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle = System.Web.Services.Protocols.SoapParameterStyle.Wrapped)]
+        public XmlNode RetrieveExportNames()
+        {
+            object[] results = this.Invoke("RetrieveExportNames", new object[] {  });
+            return (XmlNode)results[0];
+        }
     }
 }
