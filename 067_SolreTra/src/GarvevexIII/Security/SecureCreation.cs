@@ -197,8 +197,9 @@ namespace SolreTra.GarvevexIII.Security
         /// <returns></returns>
         public IAsyncResult BeginGetPotentialParents(string reference, ClassId classId, int subClassId, string classVersion, AsyncCallback userCallback, Object userState)
         {
-            // This overload calls the proxy directly, so it does not run AddSoapHeader; the int
+            // This overload calls the proxy directly, so it runs AddSoapHeader itself, as the int
             // overload below does.
+            AddSoapHeader();
             return Creation.BeginGetPotentialParents(reference, (int)classId, subClassId, classVersion, userCallback, userState);
         }
 
@@ -279,8 +280,9 @@ namespace SolreTra.GarvevexIII.Security
         public IAsyncResult BeginGetPotentialParentsWithLevel(string reference, ClassId classId, int subClassId, string classVersion, int level,
             AsyncCallback userCallback, Object userState)
         {
-            // Calls the proxy directly, so AddSoapHeader is not run. The int overload below does
-            // run it.
+            // Calls the proxy directly, so AddSoapHeader is run here. The int overload below also
+            // runs it.
+            AddSoapHeader();
             return Creation.BeginGetPotentialParentsWithLevel(reference, (int)classId, subClassId, classVersion, level, userCallback, userState);
         }
 
