@@ -82,7 +82,7 @@ namespace SolreTra.GarvevexIII.Security
         {
             // Several calls are forwarded without AddSoapHeader: this one, the Login overloads,
             // the password reset calls, the parenting calls and the validation-rule query. Only
-            // logout, the blocked-password queries and the synchronous Linux password update
+            // logout, the blocked-password queries and the Linux password update calls
             // attach the header.
             return loginService.BeginGetPublicKey(callback, asyncState);
         }
@@ -453,6 +453,7 @@ namespace SolreTra.GarvevexIII.Security
         /// </summary>
         public IAsyncResult BeginUpdateLinuxOSAccountPassword(string password, AsyncCallback callback, Object asyncState)
         {
+            AddSoapHeader();
             return loginService.BeginUpdateLinuxOSAccountPassword(password, callback, asyncState);
         }
 
