@@ -75,7 +75,7 @@ namespace SolreTra.GarvevexIII.Security
 
         public XmlNode EndGetUserPreferences(IAsyncResult userContext)
         {
-            return preferences.EndGetPreferences(userContext);
+            return preferences.EndGetUserPreferences(userContext);
         }
 
         public IAsyncResult BeginSetPreferences(XmlNode preferencesListRequest, AsyncCallback userCallback, object userState)
@@ -91,6 +91,7 @@ namespace SolreTra.GarvevexIII.Security
 
         public XmlNode SetPreferences(XmlNode preferencesListRequest)
         {
+            AddSoapHeader();
             return preferences.SetPreferences(preferencesListRequest);
         }
         #endregion
