@@ -146,7 +146,7 @@ namespace SolreTra.GarvevexIII.Security
                
                 HttpsOrHttpDefaultConnectionBehavior.ConnectionEntry connection = connectionMonitor.DetectConnectionScheme(host);
 
-                if (connection.Scheme == "https") // https
+                if (connection == null || connection.Scheme == "https") // https
                 {
                     IAsyncResult async = secureLoginService.BeginLoginResetPasswordOverSecureConnection(
                                                          username, password, newPassword, null, null);
@@ -183,6 +183,7 @@ namespace SolreTra.GarvevexIII.Security
             catch (Exception e)
             {
                 log.Write(Level.ERROR, e.Message); // Not localized, Event Viewer only
+                throw;
             }
 
         }
