@@ -53,8 +53,11 @@ namespace SolreTra.GarvevexIII.Security
             wrtr.WriteUnsignedAP(OwnerId);
             wrtr.WriteStringAP(OwnerType);
             wrtr.WriteStringAP(OwnerName);
-            wrtr.WriteUnsignedAP(UserSecurityRecord.CategoryPermission.Length);
-            foreach (var perm in UserSecurityRecord.CategoryPermission)
+            var perms = UserSecurityRecord != null && UserSecurityRecord.CategoryPermission != null
+                ? UserSecurityRecord.CategoryPermission
+                : new PermissionSet[0];
+            wrtr.WriteUnsignedAP(perms.Length);
+            foreach (var perm in perms)
             {
                 wrtr.WriteOpenCS(permissionTag);
                 perm.Encode(wrtr);
