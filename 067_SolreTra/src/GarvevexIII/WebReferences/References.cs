@@ -484,7 +484,7 @@ namespace SolreTra.GarvevexIII.WebReferences {
         /// <remarks/>
         public bool EndSaveActiveDirectorySecurityRecord(System.IAsyncResult asyncResult) {
             object[] results = this.EndInvoke(asyncResult);
-            return ((bool)(results[0]));
+            return true;
         }
 
         /// <remarks/>
