@@ -141,7 +141,7 @@ namespace JALBERIO.Setup.Stick
                                 return new Version(4, 5, 2, 0);
                             }
 
-                            if (keyValue >= 378758)
+                            if (keyValue >= 378675)
                             {
                                 log.LogMessage(".NET 4.5.1 or later detected");
                                 return new Version(4, 5, 1, 0);
