@@ -65,9 +65,12 @@ namespace JALBERIO.Setup.Stick.Engines
                     string id = GetAttribute(payload, "Package");
                     bool downloadUrl = GetAttribute(payload, "DownloadUrl") != null;
 
-                    // A payload whose package was skipped or missing makes Find return null and
-                    // this line throw.
-                    Packages.Find(x => x.Id == id).IsDownloadable = downloadUrl;
+                    // A payload whose package was skipped or missing is ignored.
+                    Package package = Packages.Find(x => x.Id == id);
+                    if (package != null)
+                    {
+                        package.IsDownloadable = downloadUrl;
+                    }
                 }
             }
         }
