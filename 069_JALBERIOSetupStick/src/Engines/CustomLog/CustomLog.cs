@@ -147,6 +147,7 @@ namespace JALBERIO.Setup.Stick.Engines.CustomLog
                     try
                     {
                         string packageName = string.Empty;
+                        failureCounter = 0;
 
                         // PACKAGEMATCH is tried first, so a bundle log named like "x_Name.log" is
                         // labelled "Name" rather than "Bundle". A file matching neither rule gets
@@ -210,6 +211,7 @@ namespace JALBERIO.Setup.Stick.Engines.CustomLog
                                         // Error entries use the overload that adds the id
                                         // attribute.
                                         elements.Add(CreateLogEntry(++lineNumCounter, line, packageName, "error", "error" + (++errorCounter)));
+                                        failureCounter++;
                                         break;
                                     case Category.Warning:
                                         elements.Add(CreateLogEntry(++lineNumCounter, line, packageName, "warning"));
