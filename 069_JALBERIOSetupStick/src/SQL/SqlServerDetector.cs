@@ -213,15 +213,15 @@ namespace JALBERIO.Setup.Stick.SQL
 
         /// <summary>
         /// Returns the IPv4 addresses of only the first up, non-loopback interface. With no such
-        /// interface, FirstOrDefault returns null and the next call throws NullReferenceException.
+        /// interface, an empty array is returned.
         /// </summary>
         public static string[] GetIpAddresses()
         {
             return System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
                                     .Where(x=>x.OperationalStatus == System.Net.NetworkInformation.OperationalStatus.Up)
                                     .Where(x=>x.NetworkInterfaceType != System.Net.NetworkInformation.NetworkInterfaceType.Loopback)
-                                    .FirstOrDefault()
-                                    .GetIPProperties().UnicastAddresses
+                                    .Take(1)
+                                    .SelectMany(x=>x.GetIPProperties().UnicastAddresses)
                                     .Where(x=>x.Address.AddressFamily == System.Net.Sockets.AddressFamily.InterNetwork)
                                     .Select(x=>x.Address.ToString())
                                     .ToArray();
