@@ -32,11 +32,13 @@ namespace JALBERIO.Setup.Stick.SQL
 
                                         if (InstanceNameInRegistry32 != null)
                                         {
-                                            VersionNumber = new Version(LookupKey("Software\\Microsoft\\Microsoft SQL Server\\" + InstanceNameInRegistry32 + "\\Setup", "Version", RegistryView.Registry32).ToString());
+                                            object Version32 = LookupKey("Software\\Microsoft\\Microsoft SQL Server\\" + InstanceNameInRegistry32 + "\\Setup", "Version", RegistryView.Registry32);
+                                            if (Version32 != null)
+                                                VersionNumber = new Version(Version32.ToString());
                                             // Configured only when RSConfiguration under Setup is
                                             // exactly "Configured". Any other value counts as not
                                             // configured.
-                                            isConfigured = (LookupKey("Software\\Microsoft\\Microsoft SQL Server\\" + InstanceNameInRegistry32 + "\\Setup", "RSConfiguration", RegistryView.Registry32).ToString() == "Configured");
+                                            isConfigured = (Convert.ToString(LookupKey("Software\\Microsoft\\Microsoft SQL Server\\" + InstanceNameInRegistry32 + "\\Setup", "RSConfiguration", RegistryView.Registry32)) == "Configured");
                                         }
 
                                         object InstanceNameInRegistry64 = null;
@@ -44,8 +46,13 @@ namespace JALBERIO.Setup.Stick.SQL
                                         if (Environment.Is64BitOperatingSystem && InstanceNameInRegistry32 == null)
                                         {
                                             InstanceNameInRegistry64 = LookupKey("Software\\Microsoft\\Microsoft SQL Server\\Instance Names\\RS", x, RegistryView.Registry64);
-                                            VersionNumber = new Version(LookupKey("Software\\Microsoft\\Microsoft SQL Server\\" + InstanceNameInRegistry64 + "\\Setup", "Version", RegistryView.Registry64).ToString());
-                                            isConfigured = (LookupKey("Software\\Microsoft\\Microsoft SQL Server\\" + InstanceNameInRegistry64 + "\\Setup", "RSConfiguration", RegistryView.Registry64).ToString() == "Configured");
+                                            if (InstanceNameInRegistry64 != null)
+                                            {
+                                                object Version64 = LookupKey("Software\\Microsoft\\Microsoft SQL Server\\" + InstanceNameInRegistry64 + "\\Setup", "Version", RegistryView.Registry64);
+                                                if (Version64 != null)
+                                                    VersionNumber = new Version(Version64.ToString());
+                                                isConfigured = (Convert.ToString(LookupKey("Software\\Microsoft\\Microsoft SQL Server\\" + InstanceNameInRegistry64 + "\\Setup", "RSConfiguration", RegistryView.Registry64)) == "Configured");
+                                            }
                                         }
 
                                         return new SqlServerInstance(x,
