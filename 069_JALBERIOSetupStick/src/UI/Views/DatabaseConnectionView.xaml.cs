@@ -317,12 +317,23 @@ namespace JALBERIO.Setup.Stick.UI.Views
 				// SQL Server keys.
 				var reg = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64);
 				var namedRegistryKey = reg.OpenSubKey(@"SOFTWARE\Microsoft\Microsoft SQL Server\Instance Names\SQL", false);
-				var namedValue = (string)namedRegistryKey.GetValue(instanceName);
+				var namedValue = (string)namedRegistryKey?.GetValue(instanceName);
+				if (namedValue == null)
+				{
+					// 32-bit instances keep their keys in the 32-bit view.
+					reg = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32);
+					namedRegistryKey = reg.OpenSubKey(@"SOFTWARE\Microsoft\Microsoft SQL Server\Instance Names\SQL", false);
+					namedValue = (string)namedRegistryKey?.GetValue(instanceName);
+				}
+				if (namedValue == null)
+				{
+					return false;
+				}
 
 				// namedValue is the instance's internal registry folder name, and the TCP settings
 				// sit under that folder.
 				var registryKey = reg.OpenSubKey($@"SOFTWARE\Microsoft\Microsoft SQL Server\{namedValue}\MSSQLServer\SuperSocketNetLib\Tcp", false);
-				return (int)registryKey.GetValue("Enabled") == 1;
+				return registryKey != null && (int)registryKey.GetValue("Enabled") == 1;
 			}
 			// Remote instances are not checked and are assumed to have TCP enabled.
 			return true;
