@@ -7,10 +7,10 @@ namespace JALBERIO.Setup.Stick.Validation.Attributes
     public class SqlServerDatabaseAttribute : RegularExpressionAttribute
     {
         /// <summary>
-        /// Built from SqlServerInstanceExpression, so the database name is checked against the
-        /// instance-name pattern, not SqlServerDatabaseExpression.
+        /// Built from SqlServerDatabaseExpression, so the database name is checked against the
+        /// database-name pattern.
         /// </summary>
-        private static string expression = new SqlServerInstanceExpression().Expression;
+        private static string expression = new SqlServerDatabaseExpression().Expression;
         public string requiredMessage = Resources.EnterDatabaseName;
 
         /// <summary>
