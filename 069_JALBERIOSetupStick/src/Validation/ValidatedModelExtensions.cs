@@ -72,7 +72,7 @@ namespace JALBERIO.Setup.Stick.Validation
                 // include the collection name and equal keys from different items merge.
                 if (modelToValidate.GetType().IsCollection())
                 {
-                    foreach (var item in (ICollection)modelToValidate)
+                    foreach (var item in (IEnumerable)modelToValidate)
                     {
                         response.Results.UnionWith(item.TryValidateNested(complexList).Results);
                     }
