@@ -457,7 +457,7 @@ namespace SolreTra.ToolInterface
         {
             try
             {
-                WriteCerificate(certificate, reference, archive, privateKey);
+                return WriteCerificate(certificate, reference, archive, privateKey);
             }
             catch (System.Exception e)
             {
