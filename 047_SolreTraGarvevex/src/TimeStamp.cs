@@ -72,11 +72,12 @@ namespace SolreTra.Garvevex
 		}
 
 		/// <summary>
-		/// Parses with the current culture and stores the result unchanged as the UTC value.
+		/// Parses with the current culture; text with an offset is converted to UTC, other text
+		/// is stored unchanged as the UTC value.
 		/// </summary>
 		public static TimeStamp FromString (string Value, ushort TimeZoneEnumID)
 		{
-			return new TimeStamp (DateTime.Parse (Value),TimeZoneEnumID);
+			return new TimeStamp (DateTime.Parse (Value, null, DateTimeStyles.AdjustToUniversal),TimeZoneEnumID);
 		}
 		
 		[XmlIgnore]
