@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
 using SolreTra.Garvevex;
 using SolreTra.Garvevex.BACnet;
 using SolreTra.Garvevex.Item;
@@ -12,6 +13,7 @@ using SolreTra.GarvevexIII;
 using SolreTra.GarvevexIII.AuditTrails;
 using SolreTra.GarvevexIII.Constants;
 using SolreTra.GarvevexIII.CoreXmlDatatypes;
+using SolreTra.GarvevexIII.EventManagement.Collections;
 using Xunit;
 
 public class GarvevexIIITests
@@ -135,5 +137,85 @@ public class GarvevexIIITests
 
 		Assert.Equal(reply, back);
 		Assert.Contains(back, new HashSet<ItemsReply> { reply });
+	}
+
+	[Fact]
+	public void TrendLogRequestSendsItsOwnUserRoleAndAudit()
+	{
+		var request = new TLMRequestMessage("operator", 2, false, null, "Site:NAE1/Trend1",
+			new BACnetDate(new DateTime(2024, 5, 1)), new BACnetTime(10, 0, 0, 0), null, null);
+
+		var back = TLMRequestMessage.Decode(request.Encode());
+
+		Assert.Equal("operator", back.UserId);
+		Assert.Equal(2, back.Role);
+		Assert.False(back.Audit);
+		Assert.Equal(request, back);
+	}
+
+	[Fact]
+	public void DecodedDataSavesItsNumberAndKeepsAUniquePropWithoutValue()
+	{
+		var writer = new BACnetWriter();
+		new data("7", ParmDataType.unsignedLong).Encode(writer);
+		var number = data.Decode(new BACnetReader(writer.ToArray()));
+		var stream = new MemoryStream();
+		number.Save(new BinaryWriter(stream));
+		stream.Position = 0;
+		var restored = new data();
+		restored.Restore(new BinaryReader(stream));
+		Assert.Equal("7", restored.Value);
+
+		writer = new BACnetWriter();
+		new data(null, ParmDataType.none, new uniqueProp { category = "5" }).Encode(writer);
+		var categoryOnly = data.Decode(new BACnetReader(writer.ToArray()));
+		Assert.Equal(ParmDataType.none, categoryOnly.ValueElementName);
+		Assert.Equal("5", categoryOnly.uniqueProp.category);
+	}
+
+	[Fact]
+	public void EmptyArrayEnumeratesNothing()
+	{
+		var count = 0;
+		foreach (var value in new array(new object[0], ParmDataType.@string))
+			count++;
+
+		Assert.Equal(0, count);
+	}
+
+	[Fact]
+	public void AuditDataKeepsTheUnitItDecodes()
+	{
+		var writer = new BACnetWriter();
+		writer.WriteOpenCS(0);
+		writer.WriteOpenCS(0);
+		writer.WriteEnumCS((ushort)62, 1);
+		writer.WriteCloseCS(0);
+		writer.WriteCloseCS(0);
+		writer.WriteOpenCS(1);
+		writer.WriteRealCS(21.5f, 4);
+		writer.WriteCloseCS(1);
+
+		var decoded = new AuditMsg().DecodeData(new BACnetReader(writer.ToArray()));
+
+		var numeric = (uniquePropNumericProp)decoded.d.uniqueProp.Item;
+		Assert.Equal("62", numeric.unit.value);
+		Assert.Equal(21.5f, decoded.d.Value);
+	}
+
+	[Fact]
+	public void SavedTimesKeepTheirFractionOfASecond()
+	{
+		var time = new DateTime(2024, 5, 1, 10, 0, 0, 250, DateTimeKind.Utc);
+		var stream = new MemoryStream();
+		TimeStamp.Save(new TimeStamp(time), new BinaryWriter(stream));
+		new EventRepositoryIndexItem("E1", 3, time, false, new EnumWrapper(576, 0), "Site:NAE1/AHU1", false).Save(new BinaryWriter(stream));
+		stream.Position = 0;
+		var reader = new BinaryReader(stream);
+
+		Assert.Equal(time, TimeStamp.Restore(reader).UtcDateTime);
+		var item = new EventRepositoryIndexItem();
+		item.Restore(reader);
+		Assert.Equal(time, item.DetectionDateTime);
 	}
 }
