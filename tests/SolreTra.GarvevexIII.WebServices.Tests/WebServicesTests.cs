@@ -3,6 +3,7 @@ using System.IO;
 using System.Security.Cryptography;
 using System.Text;
 using System.Xml;
+using SolreTra.Garvevex.BACnet;
 using SolreTra.Garvevex.WebReferences;
 using SolreTra.GarvevexIII.Security;
 using Xunit;
@@ -48,5 +49,18 @@ public class WebServicesTests
 		Assert.True(result.IsCompleted);
 		Assert.Same(failure, Assert.Throws<IOException>(() => result.EndInvoke()));
 		Assert.Throws<InvalidOperationException>(() => result.SetAsCompleted(new object[0], false));
+	}
+
+	[Fact]
+	public void SecurityRecordWithoutPermissionsIsEncodedAndDecodedBack()
+	{
+		var writer = new BACnetWriter();
+		new SecurityRecord { OwnerId = 7, OwnerType = "user", OwnerName = "operator" }.Encode(writer, 3);
+
+		var back = new SecurityRecord();
+		back.Decode(new BACnetReader(writer.ToArray()), 3);
+		Assert.Equal(7, back.OwnerId);
+		Assert.Equal("operator", back.OwnerName);
+		Assert.Null(back.UserSecurityRecord);
 	}
 }
