@@ -54,7 +54,10 @@ namespace JALBERIO.Setup.Stick.SQL
                                         if (Environment.Is64BitOperatingSystem && InstanceNameInRegistry32 == null)
                                         {
                                             InstanceNameInRegistry64 = LookupKey("Software\\Microsoft\\Microsoft SQL Server\\Instance Names\\SQL", x, RegistryView.Registry64);
-                                            VersionNumber = new Version(LookupKey("Software\\Microsoft\\Microsoft SQL Server\\" + InstanceNameInRegistry64 + "\\MSSQLServer\\CurrentVersion", "CurrentVersion", RegistryView.Registry64).ToString());
+                                            if (InstanceNameInRegistry64 != null)
+                                            {
+                                                VersionNumber = new Version(LookupKey("Software\\Microsoft\\Microsoft SQL Server\\" + InstanceNameInRegistry64 + "\\MSSQLServer\\CurrentVersion", "CurrentVersion", RegistryView.Registry64).ToString());
+                                            }
                                         }
 
                                         // The default instance is addressed as "localhost", and a
