@@ -362,7 +362,7 @@ namespace JALBERIO.Setup.Stick.UI.Views
 
         /// <summary>
         /// Remote instances always pass. Local ones are read from the 64-bit registry view, so a
-        /// 32-bit process still sees the SQL Server keys.
+        /// 32-bit process still sees the SQL Server keys, and else from the 32-bit view.
         /// </summary>
         private bool IsTcpEnabled(SqlServerInstance instance)
         {
@@ -380,8 +380,18 @@ namespace JALBERIO.Setup.Stick.UI.Views
                 RegistryKey key = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64);
                 // Maps the instance name to its instance id, which names the key holding the
                 // protocol settings.
-                string instanceId = (string)key.OpenSubKey(@"SOFTWARE\Microsoft\Microsoft SQL Server\Instance Names\SQL").GetValue(instanceName);
-                int tcpEnabled = (int)key.OpenSubKey(@"SOFTWARE\Microsoft\Microsoft SQL Server\" + instanceId + @"\MSSQLServer\SuperSocketNetLib\Tcp").GetValue("Enabled");
+                string instanceId = (string)key.OpenSubKey(@"SOFTWARE\Microsoft\Microsoft SQL Server\Instance Names\SQL")?.GetValue(instanceName);
+                if (instanceId == null)
+                {
+                    // 32-bit instances keep their keys in the 32-bit view.
+                    key = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32);
+                    instanceId = (string)key.OpenSubKey(@"SOFTWARE\Microsoft\Microsoft SQL Server\Instance Names\SQL")?.GetValue(instanceName);
+                }
+                if (instanceId == null)
+                {
+                    return false;
+                }
+                int tcpEnabled = (int?)key.OpenSubKey(@"SOFTWARE\Microsoft\Microsoft SQL Server\" + instanceId + @"\MSSQLServer\SuperSocketNetLib\Tcp")?.GetValue("Enabled") ?? 0;
 
                 if (tcpEnabled != 1)
                 {
