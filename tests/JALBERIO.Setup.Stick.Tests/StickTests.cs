@@ -1,6 +1,8 @@
 using System;
+using System.IO;
 using System.Linq;
 using JALBERIO.Setup.Stick.CommandLine;
+using JALBERIO.Setup.Stick.Engines;
 using JALBERIO.Setup.Stick.Helpers;
 using JALBERIO.Setup.Stick.LaunchConditions;
 using JALBERIO.Setup.Stick.SQL;
@@ -34,6 +36,30 @@ namespace JALBERIO.Setup.Stick.Tests
             Assert.False(result.IsSuccess);
             Assert.Contains(result.Results, x => x.Key == "ServerName");
             Assert.True(new SqlCredential(@"db1\SQLEXPRESS").TryValidate().IsSuccess);
+        }
+
+        [Fact]
+        public void PayloadOfASkippedPackageTypeDoesNotStopTheBundleLoad()
+        {
+            // LoadBundle reads the file beside the Stick assembly; the Msu package is skipped, its payload comes first.
+            var file = Path.Combine(Path.GetDirectoryName(typeof(BootstrapperApplicationData).Assembly.Location), "BootstrapperApplicationData.xml");
+            File.WriteAllText(file, "<BootstrapperApplicationData xmlns=\"http://schemas.microsoft.com/wix/2010/BootstrapperApplicationData\">"
+                + "<WixPackageProperties Package=\"Server\" PackageType=\"Msi\" DisplayName=\"Server\" />"
+                + "<WixPackageProperties Package=\"KB1\" PackageType=\"Msu\" DisplayName=\"Update\" />"
+                + "<WixPayloadProperties Payload=\"kb1.msu\" Package=\"KB1\" DownloadUrl=\"http://127.0.0.1/kb1.msu\" />"
+                + "<WixPayloadProperties Payload=\"server.msi\" Package=\"Server\" DownloadUrl=\"http://127.0.0.1/server.msi\" />"
+                + "</BootstrapperApplicationData>");
+            var data = new BootstrapperApplicationData();
+            try
+            {
+                data.LoadBundle();
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+            Assert.Equal("Server", Assert.Single(data.Packages).Id);
+            Assert.True(data.Packages[0].IsDownloadable);
         }
 
         [Fact]
