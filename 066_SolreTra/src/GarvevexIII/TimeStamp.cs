@@ -183,10 +183,7 @@ namespace SolreTra.GarvevexIII
             }
 
             var ts = new TimeStamp();
-            string text = reader.ReadString();
-            ts.UtcDateTime = DateTime.TryParseExact(text, "o", CultureInfo.InvariantCulture, DateTimeStyles.RoundtripKind, out DateTime parsed)
-                ? parsed
-                : DateTime.Parse(text);
+            ts.UtcDateTime = ParseSaved(reader.ReadString());
 
             hadValue = reader.ReadBoolean();
             if (hadValue)
@@ -195,6 +192,16 @@ namespace SolreTra.GarvevexIII
             }
 
             return ts;
+        }
+
+        /// <summary>
+        /// Reads a saved date: the round-trip text that Save writes, or the culture's text of older saves.
+        /// </summary>
+        internal static DateTime ParseSaved(string text)
+        {
+            return DateTime.TryParseExact(text, "o", CultureInfo.InvariantCulture, DateTimeStyles.RoundtripKind, out DateTime parsed)
+                ? parsed
+                : DateTime.Parse(text);
         }
 
         /// <summary>

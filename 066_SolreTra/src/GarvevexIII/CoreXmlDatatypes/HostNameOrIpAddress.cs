@@ -61,12 +61,12 @@ namespace SolreTra.GarvevexIII.CoreXmlDatatypes
                 @struct obj = new @struct(2);
                 // Text with four dot-separated numeric parts is sent as an address with an empty host
                 // name; any other text is sent as a host name.
-                if (Value.Split('.').Length == 4 && Array.TrueForAll(Value.Split('.'), p => { byte b; return byte.TryParse(p, out b); }))
+                string[] parts = Value.Split('.');
+                if (parts.Length == 4 && Array.TrueForAll(parts, p => { byte b; return byte.TryParse(p, out b); }))
                 {
                     obj.structElement[0] = new structStructElement(string.Empty, ParmDataType.@string);
 
-                    object[] ip = Value.Split('.');
-                    array address = new array(ip, ParmDataType.unsignedByte);
+                    array address = new array(parts, ParmDataType.unsignedByte);
                     obj.structElement[1] = new structStructElement(address, ParmDataType.array);
                 }
                 else

@@ -171,7 +171,7 @@ namespace SolreTra.GarvevexIII.EventManagement.Collections
 
 			_uniqueIdentifier = reader.ReadString();
 			_priority = reader.ReadInt32();
-			_detectionDateTime = ParseSavedDateTime(reader.ReadString());
+			_detectionDateTime = TimeStamp.ParseSaved(reader.ReadString());
 			_acknowledgeRequired = reader.ReadBoolean();
 			_eventThresholdNotification = reader.ReadBoolean();
 			_itemCategory = EnumWrapper.Restore(reader);
@@ -184,7 +184,7 @@ namespace SolreTra.GarvevexIII.EventManagement.Collections
 			if (annotationTimeStamp == null)
 				_annotationTimestamp = null;
 			else
-				_annotationTimestamp = new TimeStamp(ParseSavedDateTime(annotationTimeStamp));
+				_annotationTimestamp = new TimeStamp(TimeStamp.ParseSaved(annotationTimeStamp));
 
 			_annotationUser = StringUtility.RestoreString(reader);
 			_forwarded = reader.ReadBoolean();
@@ -202,18 +202,10 @@ namespace SolreTra.GarvevexIII.EventManagement.Collections
 			for (int i = 0; i < snoozecount; i++)
 			{
 				string user = reader.ReadString();
-				DateTime time = ParseSavedDateTime(reader.ReadString());
+				DateTime time = TimeStamp.ParseSaved(reader.ReadString());
 				DictionaryEntry de = new DictionaryEntry(user, time);
 				_snooze.Add(de);
 			}
-		}
-
-		private static DateTime ParseSavedDateTime(string text)
-		{
-			DateTime result;
-			if (DateTime.TryParseExact(text, "o", CultureInfo.InvariantCulture, DateTimeStyles.RoundtripKind, out result))
-				return result;
-			return DateTime.Parse(text);
 		}
 
 		public bool Forwarded
