@@ -176,16 +176,16 @@ namespace JALBERIO.Setup.Stick.SQL
         {
             return sqlServerInstances.FirstOrDefault(x =>
             {
-                var x1 = x.InstanceName.Split(',')[0].ToLower().Replace("(local)", ".").Replace(System.Environment.MachineName.ToLower(), ".").Replace("localhost", ".").Replace("127.0.0.1", ".");
-                var x2 = instanceName.Split(',')[0].ToLower().Replace("(local)", ".").Replace(System.Environment.MachineName.ToLower(), ".").Replace("localhost", ".").Replace("127.0.0.1", ".");
+                var leftInstanceName = x.InstanceName.Split(',')[0].ToLower().Replace("(local)", ".").Replace(System.Environment.MachineName.ToLower(), ".").Replace("localhost", ".").Replace("127.0.0.1", ".");
+                var rightInstanceName = instanceName.Split(',')[0].ToLower().Replace("(local)", ".").Replace(System.Environment.MachineName.ToLower(), ".").Replace("localhost", ".").Replace("127.0.0.1", ".");
                 // Address replacement is plain substring replacement, so it also alters any part
                 // of a name that happens to contain an address.
                 foreach (var ipAddress in (ipAddresses ?? GetIpAddresses()))
                 {
-                    x1 = x1.Replace(ipAddress, ".");
-                    x2 = x2.Replace(ipAddress, ".");
+                    leftInstanceName = leftInstanceName.Replace(ipAddress, ".");
+                    rightInstanceName = rightInstanceName.Replace(ipAddress, ".");
                 }
-                return x1 == x2;
+                return leftInstanceName == rightInstanceName;
             });
         }
 
