@@ -409,11 +409,11 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Standard.Full
                 engine.StringVariables["NETADAPTERNAME"] = ((NetworkSelectorView)view).Model.Name;
                 engine.StringVariables["MACADDRESS"] = ((NetworkSelectorView)view).Model.MacAddress;
                 engine.StringVariables["IPADDRESS"] = ((NetworkSelectorView)view).Model.IpAddress;
-                engine.NumericVariables["ISDHCPENABLED"] = (int)((NetworkSelectorView)view).Model.IsDhcpEnabled;
+                engine.NumericVariables["ISDHCPENABLED"] = ((NetworkSelectorView)view).Model.IsDhcpEnabled;
             }
             else if (view.GetType() == typeof(InstallJavaBasedPackagesView))
             {
-                engine.NumericVariables["InstallJavaBasedPackages"] = (int)((InstallJavaBasedPackagesView)view).Model;
+                engine.NumericVariables["InstallJavaBasedPackages"] = ((InstallJavaBasedPackagesView)view).Model;
             }
             else if (view.GetType().Equals(typeof(AdvancedFeaturesView)))
             {
@@ -428,9 +428,9 @@ namespace JALBERIO.Setup.DynamiteBA.Sequence.Standard.Full
                 }
                 else
                 {
-                    engine.NumericVariables["INSTALLSTANDALONELINUXSERVICES"] = (int)((AdvancedFeaturesView)view).Model.InstallFeaturesStandalone;
+                    engine.NumericVariables["INSTALLSTANDALONELINUXSERVICES"] = ((AdvancedFeaturesView)view).Model.InstallFeaturesStandalone;
                     engine.StringVariables["LINUXPASSWORD"] = ((AdvancedFeaturesView)view).Model.Password;
-                    engine.NumericVariables["DONOTINSTALLNGE"] = (int)((AdvancedFeaturesView)view).Model.InstallWindowsOnly;
+                    engine.NumericVariables["DONOTINSTALLNGE"] = ((AdvancedFeaturesView)view).Model.InstallWindowsOnly;
                 }
             }
         }
