@@ -243,8 +243,7 @@ namespace JALBERIO.Setup.Stick.LaunchConditions
 
             // Only a change in major or minor version passes. For example, 3.2.x to 3.2.y is
             // rejected, while 3.2 to 3.3 or to 4.0 is allowed.
-            var evaluate = nextVersion.Major != installedVersion.Major || nextVersion.Minor != installedVersion.Minor;
-            return evaluate;
+            return nextVersion.Major != installedVersion.Major || nextVersion.Minor != installedVersion.Minor;
         }
     }
 

@@ -29,8 +29,7 @@ namespace JALBERIO.Setup.Stick.UI.Views
 
         private void BtnClose_Click(object sender, RoutedEventArgs e)
         {
-            Window parentWindow = Window.GetWindow(this);
-            parentWindow?.Close();
+            Window.GetWindow(this)?.Close();
         }
 
         /// <summary>

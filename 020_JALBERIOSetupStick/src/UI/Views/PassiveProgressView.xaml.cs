@@ -45,8 +45,7 @@ namespace JALBERIO.Setup.Stick.UI.Views
             Dispatcher.BeginInvoke(new Action(() =>
             {
                 //Close the window
-                Window parentWindow = Window.GetWindow(this);
-                parentWindow.Close();
+                Window.GetWindow(this).Close();
             }));
         }
 

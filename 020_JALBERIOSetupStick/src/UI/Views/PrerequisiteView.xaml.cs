@@ -94,8 +94,7 @@ namespace JALBERIO.Setup.Stick.UI.Views
                 }
 
                 // The running-service notice is always added last, even when the list is empty.
-                var userNotice = GetUserNotice();
-                document.Blocks.Add(userNotice);
+                document.Blocks.Add(GetUserNotice());
 
                 txtDetails.Document = document;
             }));
@@ -217,8 +216,7 @@ namespace JALBERIO.Setup.Stick.UI.Views
         /// </summary>
         private void BtnBack_Click(object sender, RoutedEventArgs e)
         {
-            Window parentWindow = Window.GetWindow(this);
-            parentWindow?.Close();
+            Window.GetWindow(this)?.Close();
         }
     }
 }

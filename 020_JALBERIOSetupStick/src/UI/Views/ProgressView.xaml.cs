@@ -101,8 +101,7 @@ namespace JALBERIO.Setup.Stick.UI.Views
         {
             engineStatus.IsRestartAllowed = needsRestart;
 
-            Window parentWindow = Window.GetWindow(this);
-            parentWindow?.Close();
+            Window.GetWindow(this)?.Close();
         }
 
         public void SetHeader(UserControl element)
