@@ -402,19 +402,19 @@ namespace JALBERIO.Setup.Stick.Engines
             // needs a restart still returns a restart code.
             if (restartRequireState == RestartRequireState.RestartInitiated)
             {
-                this.ExitCode = 1641;
+                this.ExitCode = ExitCodes.RESTART_INITIATED;
             }
             else if (restartRequireState == RestartRequireState.RestartRequired)
             {
-                this.ExitCode = 3010;
+                this.ExitCode = ExitCodes.RESTART_REQUIRED;
             }
             else if (!successful)
             {
-                this.ExitCode = -1;
+                this.ExitCode = ExitCodes.GENERAL_FAILURE;
             }
             else
             {
-                this.ExitCode = 0;
+                this.ExitCode = ExitCodes.SUCCESS;
             }
 
             // Services start only after a fully successful install, repair or modify with no

@@ -109,7 +109,7 @@ namespace JALBERIO.Setup.Stick.Engines
 
             if (failedConditions.Any())
             {
-                this.Status.ExitCode = -2;
+                this.Status.ExitCode = ExitCodes.LAUNCHCONDITION_FAILURE;
 
                 CustomLog.CustomLog.CreateCustomLog(this.bundleLog, this.Bundle.Packages, this.bundleEnv, this.Bundle.Name);
 
