@@ -260,7 +260,7 @@ namespace JALBERIO.Setup.Stick.UI.Views
             var reg = Registry.LocalMachine;
             int startValue = (int)reg.OpenSubKey(@"SYSTEM\CurrentControlSet\Services\" + serviceName, false).GetValue("Start");
 
-            if (startValue == 4)
+            if (startValue == (int)ServiceStartMode.Disabled)
             {
                 return false;
             }
