@@ -1,82 +1,57 @@
-using System.ComponentModel;
-using System.Xml.Serialization;
-using System.Xml;
 using SolreTra.GarvevexIII.CoreXmlDatatypes;
+using System.Xml;
+using System.Xml.Serialization;
 
 namespace SolreTra.GarvevexIII.WebServices.Interfaces
 {
     /// <summary>
-    /// Defines the inptu for the ReadPropertyMultiple web service
+    /// Members take implicit values 0 to 5 in declared order, so reordering or inserting changes
+    /// their numbers.
     /// </summary>
-    [XmlRoot(Namespace = "http://solretra.com/GarvevexIII/WebServices/Item/MonitoringAndCommanding",ElementName = "readRequest")]
-    public class ReadPropertyInput
+    public enum NavigationViewType
     {
-        /// <summary>
-        /// Whether or not to treat the item reference as a dictionary item or a full/aliased item reference
-        /// </summary>
-        [XmlAttribute]
-        [DefaultValue(false)]
-        public bool useDictionary;
-        
-        /// <summary>
-        /// The items to read properties from
-        /// </summary>
-        [XmlArrayItem("item")]
-        public ReadPropertyInfo[] items;
-
-        /// <summary>
-        /// XmlSerializer needs a public parameterless constructor to create this class when
-        /// reading.
-        /// </summary>
-        public ReadPropertyInput()
-        {
-        }
-
-        /// <summary>
-        /// Passes false, which matches DefaultValue(false), so the useDictionary attribute is
-        /// omitted.
-        /// </summary>
-        public ReadPropertyInput(ReadPropertyInfo[] items) : this(items,false)
-        {
-        }
-
-        public ReadPropertyInput(ReadPropertyInfo[] items, bool useDictionary)
-        {
-            // The array reference is stored as is, not copied. Later changes by the caller show up
-            // here.
-            this.items = items;
-            this.useDictionary = useDictionary;
-        }
+        Hardware, 
+        UserDefined,
+        UnlicensedItems,
+        nonMVE,
+        Spaces,
+        Equipment,
+        Hierarchy
     }
 
     /// <summary>
-    /// Structre holding the in info to read for each item being read
+    /// Being a struct, a default instance has throttle HoldSteady, since that member is 0.
     /// </summary>
-    public struct ReadPropertyInfo
+    public struct ReadPropertyMultipleResult
     {
+        public ThrottleStatus throttle;
         /// <summary>
-        /// The item reference for this structure
+        /// Each array element serializes as an item element, so renaming it changes the XML shape.
         /// </summary>
-        [XmlAttribute]
-        public string reference;
+        [XmlArrayItem("item")]
+        public XmlNode[] items;
+    }
 
-        /// <summary>
-        /// The properties to read
-        /// </summary>
-        [XmlAttribute]
-        public ushort[] propertyList;
+    public interface IMonitoringAndCommanding
+    {
+        XmlNode GetNavView(string reference, NavigationViewType viewType, ushort viewId, int recursiveDepth, bool includeExtensions, int classId, string classVersion);
 
-        /// <summary>
-        /// Constructor
-        /// </summary>
-        /// <param name="reference">The full/aliased item reference</param>
-        /// <param name="propertyList">The properties to read</param>
-        public ReadPropertyInfo(string reference, ushort[] propertyList)
-        {
-            // The property list is one XML attribute holding space-separated numbers. Example:
-            // {85, 77} is written as propertyList="85 77".
-            this.reference = reference;
-            this.propertyList = propertyList;
-        }
+        XmlNode GetViewList(string reference, bool activeViewsOnly, bool returnDefaultView, bool editMode, bool useDictionary);
+
+        XmlNode GetView(string reference, int viewId, bool editMode, bool useDictionary);
+
+        XmlNode SendCommand(string reference, XmlNode commandRequest);
+
+        WritePropertyMultipleResult WritePropertyMultiple(string reference, XmlNode writeRequest);
+
+        ReadPropertyMultipleResult ReadPropertyMultiple(string reference, ReadPropertyInput readRequest);
+
+        string ReadFileString(string reference, ushort property);
+
+        ushort WriteFileString(string reference, ushort property, string fileContent);
+
+        XmlNode ReadFileXml(string reference, ushort property);
+
+        ushort WriteFileXml(string reference, ushort property, XmlNode fileContent);
     }
 }
