@@ -65,24 +65,24 @@ namespace Launch
       // without starting anything.
       if( configLines.Length >= 2 )
       {
-        var args2 = "";
+        var processArguments = "";
 
         if( configLines.Length > 2 )
         {
           // Lines from the third on are joined with spaces unquoted, e.g. "-a" and "-b x" give "-a
           // -b x".
-          args2 = string.Join( " ", configLines.Skip( 2 ) );
+          processArguments = string.Join( " ", configLines.Skip( 2 ) );
         }
 
         if( args.Skip( configProvided ? 1 : 0 ).Any() )
         {
           // Each command-line argument is wrapped in quotes, so "my file" stays one argument;
           // quotes inside an argument are not escaped.
-          var args3 = string.Join( " ", args.Skip( configProvided ? 1 : 0 ).Select( arg => $"\"{arg}\"" ) );
+          var quotedCommandLineArguments = string.Join( " ", args.Skip( configProvided ? 1 : 0 ).Select( arg => $"\"{arg}\"" ) );
 
-          if( args3.Length > 0 )
+          if( quotedCommandLineArguments.Length > 0 )
           {
-            args2 += ( args2.Length > 0 ? " " : "" ) + args3;
+            processArguments += ( processArguments.Length > 0 ? " " : "" ) + quotedCommandLineArguments;
           }
         }
 
@@ -90,7 +90,7 @@ namespace Launch
 
         var processInfo = new ProcessStartInfo()
         {
-          Arguments = args2,
+          Arguments = processArguments,
           FileName = file,
           UseShellExecute = false,
           WorkingDirectory = configLines[ 0 ]
