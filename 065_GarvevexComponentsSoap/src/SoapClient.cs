@@ -216,11 +216,11 @@ namespace Garvevex.Components.Soap
             // numeric character reference, so a
             // response with bare ampersands can still be parsed. For example "a & b" becomes "a
             // &amp; b" while "&lt;" is kept.
-            var commentedTextResponse = Regex.Replace(await response.GetContentAsync(), "&(?!(amp|apos|quot|lt|gt|#[0-9]+|#x[0-9a-fA-F]+);)", "&amp;");
+            var escapedTextResponse = Regex.Replace(await response.GetContentAsync(), "&(?!(amp|apos|quot|lt|gt|#[0-9]+|#x[0-9a-fA-F]+);)", "&amp;");
 
             // A response that is not well-formed XML yields null rather than an exception, so the
             // fault and status checks below still run.
-            XDocument? xmlResponse = XmlHelper.TryParseXml(commentedTextResponse, out XDocument? doc) ? doc : null;
+            XDocument? xmlResponse = XmlHelper.TryParseXml(escapedTextResponse, out XDocument? doc) ? doc : null;
 
             var xmlResponseContent = xmlResponse?.ToString(XmlSerializationOptions);
 
