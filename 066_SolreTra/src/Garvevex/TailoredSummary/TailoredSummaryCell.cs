@@ -298,9 +298,9 @@ namespace SolreTra.Garvevex.TailoredSummary
             var classVersion = string.Empty;
             IList<Item> multipleResult = new List<Item>();
 
-            if (reader.PeekForOpenCS((byte)TagCellError))
+            if (reader.PeekForOpenCS(TagCellError))
             {
-                reader.ReadOpenTag((byte)TagCellError);
+                reader.ReadOpenTag(TagCellError);
                 // The reference inside an error block is optional and is only present when context
                 // tag 1 comes before the error data.
                 if (reader.PeekAtTagNumberCS() == TagFqrInError)
@@ -308,32 +308,32 @@ namespace SolreTra.Garvevex.TailoredSummary
                     fqr = reader.ReadStringCS(TagFqrInError);
                 }
                 var err = error.Decode(reader);
-                reader.ReadCloseTag((byte)TagCellError);
+                reader.ReadCloseTag(TagCellError);
                 return new TailoredSummaryCell(fqr, err);
             }
 
             // The multiple-result form carries no attribute on the wire, so the decoded cell
             // always gets ClassAttr.H, whatever attribute the encoded cell held.
-            if (reader.PeekForOpenCS((byte)TagCellMultipleResult))
+            if (reader.PeekForOpenCS(TagCellMultipleResult))
             {
-                reader.ReadOpenTag((byte)TagCellMultipleResult);
+                reader.ReadOpenTag(TagCellMultipleResult);
                 // Items are read until the closing tag 6. An empty block yields a cell with an
                 // empty list, which later re-encodes as a plain attribute cell.
-                while (!reader.PeekForCloseCS((byte)TagCellMultipleResult))
+                while (!reader.PeekForCloseCS(TagCellMultipleResult))
                 {
                     multipleResult.Add(Item.Decode(reader));
                 }
-                reader.ReadCloseTag((byte)TagCellMultipleResult);
+                reader.ReadCloseTag(TagCellMultipleResult);
                 return new TailoredSummaryCell(multipleResult);
             }
 
             // Every non-error, non-multiple cell starts with the attribute under context tag 3,
             // and the details block that follows is optional.
-            var attribute = (ClassAttr)reader.ReadEnumCS((byte)TagAttribute);
+            var attribute = (ClassAttr)reader.ReadEnumCS(TagAttribute);
             var type = nodeType.@object;
-            if (reader.PeekForOpenCS((byte)TagCellDetails))
+            if (reader.PeekForOpenCS(TagCellDetails))
             {
-                reader.ReadOpenTag((byte)TagCellDetails);
+                reader.ReadOpenTag(TagCellDetails);
                 fqr = reader.ReadStringAP();
                 name = reader.ReadStringAP();
                 classId = (ClassId)reader.ReadEnumAP();
@@ -348,7 +348,7 @@ namespace SolreTra.Garvevex.TailoredSummary
                 {
                     classVersion = reader.ReadStringCS(TagCellClassVersion);
                 }
-                reader.ReadCloseTag((byte)TagCellDetails);
+                reader.ReadCloseTag(TagCellDetails);
             }
             return new TailoredSummaryCell(fqr, name, attribute, classId, bacnetClassId, type, classVersion);
         }

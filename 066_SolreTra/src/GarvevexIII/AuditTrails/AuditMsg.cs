@@ -740,10 +740,10 @@ namespace SolreTra.GarvevexIII.AuditTrails
                         wrtr.WriteCloseCS(9);
                         break;
                     case ParmDataType.unsignedByte:
-                        wrtr.WriteUnsignedCS(Convert.ToByte((string)data.d.Value.ToString()), 16);
+                        wrtr.WriteUnsignedCS(Convert.ToByte(data.d.Value.ToString()), 16);
                         break;
                     case ParmDataType.@short:
-                        wrtr.WriteSignedCS(Convert.ToInt16((string)data.d.Value.ToString()), 17);
+                        wrtr.WriteSignedCS(Convert.ToInt16(data.d.Value.ToString()), 17);
                         break;
                     case ParmDataType.unsignedShort:
                         wrtr.WriteUnsignedCS(Convert.ToUInt16(data.d.Value), 18);

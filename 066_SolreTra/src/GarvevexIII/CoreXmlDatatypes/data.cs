@@ -298,11 +298,11 @@ namespace SolreTra.GarvevexIII.CoreXmlDatatypes
                     case ParmDataType.boolean: wrtr.WriteBooleanCS((bool)this.Value, (byte)ParmDataType.boolean); break;
                     // Convert is used because Value may be a numeric string from XML or a boxed
                     // integer from Decode.
-                    case ParmDataType.unsignedLong: wrtr.WriteUnsignedCS((uint)Convert.ToUInt32(Value), (byte)ParmDataType.unsignedLong); break;
-                    case ParmDataType.unsignedByte: wrtr.WriteUnsignedCS((uint)Convert.ToUInt32(Value), (byte)ParmDataType.unsignedByte); break;
-                    case ParmDataType.unsignedShort: wrtr.WriteUnsignedCS((uint)Convert.ToUInt32(Value), (byte)ParmDataType.unsignedShort); break;
-                    case ParmDataType.@long: wrtr.WriteSignedCS((int)Convert.ToInt32(Value), (byte)ParmDataType.@long); break;
-                    case ParmDataType.@short: wrtr.WriteSignedCS((int)Convert.ToInt32(Value), (byte)ParmDataType.@short); break;
+                    case ParmDataType.unsignedLong: wrtr.WriteUnsignedCS(Convert.ToUInt32(Value), (byte)ParmDataType.unsignedLong); break;
+                    case ParmDataType.unsignedByte: wrtr.WriteUnsignedCS(Convert.ToUInt32(Value), (byte)ParmDataType.unsignedByte); break;
+                    case ParmDataType.unsignedShort: wrtr.WriteUnsignedCS(Convert.ToUInt32(Value), (byte)ParmDataType.unsignedShort); break;
+                    case ParmDataType.@long: wrtr.WriteSignedCS(Convert.ToInt32(Value), (byte)ParmDataType.@long); break;
+                    case ParmDataType.@short: wrtr.WriteSignedCS(Convert.ToInt32(Value), (byte)ParmDataType.@short); break;
                     // A direct cast, so Value must already be a boxed float. A string taken from
                     // XML would throw InvalidCastException here.
                     case ParmDataType.@float: wrtr.WriteRealCS((float)this.Value, (byte)ParmDataType.@float); break;
@@ -451,7 +451,7 @@ namespace SolreTra.GarvevexIII.CoreXmlDatatypes
         {
             // Convert accepts both the string form (from XML or Restore) and the numeric form
             // (from Decode).
-            if (this.IsUnsigned) { return (uint)Convert.ToUInt32(Value); }
+            if (this.IsUnsigned) { return Convert.ToUInt32(Value); }
             throw new InvalidCastException();
         }
 

@@ -440,7 +440,7 @@ namespace SolreTra.Garvevex.NotificationAndCollection.Common.RepositoryView
             BACnetReader reader = new BACnetReader(encodedBytes);
 
             // Decode page
-            page = (uint)reader.ReadUnsignedAP();
+            page = reader.ReadUnsignedAP();
 
             // Decode page size
             PageSize = (int)reader.ReadUnsignedAP();
