@@ -104,7 +104,7 @@ namespace SolreTra.Garvevex.Security
 		public void PostPackage(string reference, int packageType, int pieceNum, string fileData, string sessionID)
 		{
 			AddSoapHeader();
-			(FileTransfer as FileTransferWeb).PostPackage(reference, packageType, pieceNum, fileData, sessionID);
+			FileTransfer.PostPackage(reference, packageType, pieceNum, fileData, sessionID);
 		}
 
 		/// <summary>
@@ -197,7 +197,7 @@ namespace SolreTra.Garvevex.Security
 		public void FinalizePackage(string reference, int packageType, string sessionID)
 		{
 			AddSoapHeader();
-			(FileTransfer as FileTransferWeb).FinalizePackage(reference, packageType, sessionID);
+			FileTransfer.FinalizePackage(reference, packageType, sessionID);
 		}
 
 		/// <summary>
@@ -270,7 +270,7 @@ namespace SolreTra.Garvevex.Security
 		public void UnzipPackage(string reference, int packageType)
 		{
 			AddSoapHeader();
-			(FileTransfer as FileTransferWeb).UnzipPackage(reference, packageType);
+			FileTransfer.UnzipPackage(reference, packageType);
 		}
 	}
 }

@@ -348,7 +348,7 @@ namespace SolreTra.GarvevexIII.WebReferences {
             // GetADUsers returns the raw node, but this method deserializes the same response into
             // ADUsers through XmlCereal.Deserialize. A caller switching between the two receives
             // different types.
-            return ((SolreTra.GarvevexIII.Security.ADUsers)(SolreTra.Garvevex.XmlCereal.Deserialize<SolreTra.GarvevexIII.Security.ADUsers>((System.Xml.XmlNode)(results[0]))));
+            return SolreTra.Garvevex.XmlCereal.Deserialize<SolreTra.GarvevexIII.Security.ADUsers>((System.Xml.XmlNode)(results[0]));
         }
         
         /// <remarks/>
