@@ -76,8 +76,7 @@ namespace SolreTra.GarvevexIII
             // DateTime.Parse uses the current culture; a value with an offset is converted to UTC,
             // and one without an offset is kept as a UTC value.
             DateTime Val = DateTime.Parse(Value, null, DateTimeStyles.AdjustToUniversal);
-            TimeStamp ts = new TimeStamp(Val, TimeZoneEnumID);
-            return ts;
+            return new TimeStamp(Val, TimeZoneEnumID);
         }
 
         [XmlIgnore]

@@ -230,8 +230,7 @@ namespace SolreTra.Garvevex.UserDictionary
                 var recordValue = reader.ReadStringAP();
                 // Decoding goes through the checking constructor, so a null or empty string on the
                 // wire throws ArgumentNullException.
-                var temp = new EnumEntry(recordIndex, recordValue);
-                return temp;
+                return new EnumEntry(recordIndex, recordValue);
             }
         }
     }

@@ -41,9 +41,7 @@ namespace SolreTra.Garvevex.NotificationAndCollection.EventManagement.Repository
         /// </summary>
         public static EventViewList CreateFromError(ViewListTypeEnum listType, string id, GarvevexIII.Constants.Status errStatus, string errString)
         {
-            EventViewList viewList = new EventViewList(listType, id, errStatus, errString);
-
-            return viewList;
+            return new EventViewList(listType, id, errStatus, errString);
         }
 
         /// <summary>
@@ -51,9 +49,7 @@ namespace SolreTra.Garvevex.NotificationAndCollection.EventManagement.Repository
         /// </summary>
         public static EventViewList CreateFromList(ViewListTypeEnum listType, string id, int stdFilterCount, int custFilterCount, ArrayList items)
         {
-            EventViewList viewList = new EventViewList(listType, id, stdFilterCount, custFilterCount, items);
-
-            return viewList;
+            return new EventViewList(listType, id, stdFilterCount, custFilterCount, items);
         }
 
         /// <summary>
@@ -63,9 +59,7 @@ namespace SolreTra.Garvevex.NotificationAndCollection.EventManagement.Repository
         {
             // An initialized list starts with zero filter counts and a new empty ArrayList, not
             // null.
-            EventViewList viewList = EventViewList.CreateFromList(ViewListTypeEnum.InitializedList, id, 0, 0, new ArrayList());
-
-            return viewList;
+            return EventViewList.CreateFromList(ViewListTypeEnum.InitializedList, id, 0, 0, new ArrayList());
         }
 
         #endregion
