@@ -124,8 +124,7 @@ namespace SolreTra.GarvevexIII.WebReferences
             // but a call through a base-class reference skips the retry.
             try
             {
-                object[ ] returnedObject = base.Invoke( methodName, parameters);
-                return returnedObject;
+                return base.Invoke( methodName, parameters);
             }
             catch ( SoapException e )
             {
