@@ -120,8 +120,7 @@ namespace PackageImporter
                 string type = typeMatch.Groups[1].Value;
 
                 // Make destination path based on package type
-                var destination = type == "ReleaseMode" ? Path.Combine(rmpPath, name + ".zip") : Path.Combine(fcpPath, name + ".zip");
-                package.Destination = destination;
+                package.Destination = type == "ReleaseMode" ? Path.Combine(rmpPath, name + ".zip") : Path.Combine(fcpPath, name + ".zip");
                 packages.Add(package);
             }
             else
