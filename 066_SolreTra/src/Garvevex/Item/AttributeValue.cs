@@ -244,29 +244,29 @@ namespace SolreTra.Garvevex.Item
         /// </summary>
         public void Encode(BACnetWriter writer)
         {
-            writer.WriteEnumCS(ClassAttr, 2);
+            writer.WriteEnumCS(ClassAttr, AttrIdTag);
             // Any status other than Normal is encoded as an error, and the value is not written at
             // all.
             if (Status == Status.Normal)
             {
-                writer.WriteAnyCS(BACnetValue, 4);
-                writer.WriteUnsignedCS((uint)Priority, 7);
-                writer.WriteEnumCS(Reliability, 9);
-                writer.WriteEnumCS(DataType, 10);
+                writer.WriteAnyCS(BACnetValue, AttrValueTag);
+                writer.WriteUnsignedCS((uint)Priority, AttrPriorityTag);
+                writer.WriteEnumCS(Reliability, AttrReliabilityTag);
+                writer.WriteEnumCS(DataType, AttrDataTypeTag);
                 // Display data is optional on the wire. When it is null the tag 13 element is
                 // omitted, and Decode then leaves DisplayData null.
                 if (displayData != null)
                 {
-                    writer.WriteAnyCS(displayData.ToBACnetValue(), 13);
+                    writer.WriteAnyCS(displayData.ToBACnetValue(), AttrDisplayDataTag);
                 }
             }
             else
             {
-                writer.WriteOpenCS(5);
+                writer.WriteOpenCS(ErrorTag);
                 // The status is narrowed to ushort for the error encoder. Decode casts it back the
                 // same way.
                 ErrorEncoder.Instance.Encode((ushort)Status, writer);
-                writer.WriteCloseCS(5);
+                writer.WriteCloseCS(ErrorTag);
             }
         }
 
@@ -289,37 +289,37 @@ namespace SolreTra.Garvevex.Item
             DataType dataType = DataType.Unknown;
             DisplayData displayData = null;
             Status status = Status.Normal;
-            ushort attributeId = (ushort)reader.ReadEnumCS(2);
-            if (reader.PeekAtTagNumberCS() == 4)
+            ushort attributeId = (ushort)reader.ReadEnumCS(AttrIdTag);
+            if (reader.PeekAtTagNumberCS() == AttrValueTag)
             {
-                value = reader.ReadAnyCS(4);
+                value = reader.ReadAnyCS(AttrValueTag);
                 // Optional elements are probed in ascending tag order. They must appear in that
                 // order, because a later tag that appears early stops the earlier probes from
                 // matching.
-                if (reader.PeekAtTagNumberCS() == 7)
+                if (reader.PeekAtTagNumberCS() == AttrPriorityTag)
                 {
-                    priority = (Priority)(ushort)reader.ReadUnsignedCS(7);
+                    priority = (Priority)(ushort)reader.ReadUnsignedCS(AttrPriorityTag);
                 }
-                if (reader.PeekAtTagNumberCS() == 9)
+                if (reader.PeekAtTagNumberCS() == AttrReliabilityTag)
                 {
-                    reliability = (Reliability)(ushort)reader.ReadEnumCS(9);
+                    reliability = (Reliability)(ushort)reader.ReadEnumCS(AttrReliabilityTag);
                 }
-                if (reader.PeekAtTagNumberCS() == 10)
+                if (reader.PeekAtTagNumberCS() == AttrDataTypeTag)
                 {
-                    dataType = (DataType)(ushort)reader.ReadEnumCS(10);
+                    dataType = (DataType)(ushort)reader.ReadEnumCS(AttrDataTypeTag);
                 }
-                if (reader.PeekAtTagNumberCS() == 13)
+                if (reader.PeekAtTagNumberCS() == AttrDisplayDataTag)
                 {
-                    displayData = DisplayData.FromBACnetValue(reader.ReadAnyCS(13));
+                    displayData = DisplayData.FromBACnetValue(reader.ReadAnyCS(AttrDisplayDataTag));
                 }
             }
             else
             {
                 // With no tag 4, the only accepted form is an error block in tag 5. Any other tag
                 // here is left to ReadOpenTag to reject.
-                reader.ReadOpenTag(5);
+                reader.ReadOpenTag(ErrorTag);
                 status = (Status)ErrorEncoder.Instance.Decode(reader);
-                reader.ReadCloseTag(5);
+                reader.ReadCloseTag(ErrorTag);
             }
             // In the error branch value stays null, so the constructor keeps the decoded status.
             // In the value branch status is Normal either way.

@@ -45,7 +45,7 @@ namespace SolreTra.GarvevexIII.AuditTrails
 		{
 			// Fixed enum set numbers for property and status; changing them alters what these
 			// enums mean when decoded.
-			this.propertyEnum = new EnumWrapper((ushort)509, propId);
+			this.propertyEnum = new EnumWrapper((ushort)EnumSets.AttributeNums, propId);
 			// Casts the Status value straight to ushort, so its numeric value is what gets stored.
 			this.statusEnum = new EnumWrapper((ushort)516, (ushort)status);
 			if (preValue != null)

@@ -775,7 +775,7 @@ namespace SolreTra.GarvevexIII.EventManagement
             // A null Units is replaced by set 507, which is also the units set that Encode always
             // sends.
             if (Units == null)
-                Units = new EnumWrapper((UInt16)507, (UInt16)95);
+                Units = new EnumWrapper((UInt16)EnumSets.GarvevexUnits, (UInt16)95);
         }
 
         private void CheckEnumWrapper(EnumWrapper w)
@@ -1292,7 +1292,7 @@ namespace SolreTra.GarvevexIII.EventManagement
             wrtr.WriteEnumAP(units);
             // The units set is sent as 507 whatever Units.e.set holds, so only the units value
             // survives a round trip and Decode always sees set 507.
-            wrtr.WriteEnumAP(507); //units enumSet, always has to be 507
+            wrtr.WriteEnumAP((int)EnumSets.GarvevexUnits); //units enumSet, always has to be 507
             wrtr.WriteStringAP(this.Message);
             wrtr.WriteStringAP(this.UniqueIdentifier);
             wrtr.WriteStringAP(this.RawEvent);
