@@ -244,7 +244,7 @@ Partial Public Class FrmMain
                     ssStatusLabel.Text = pstrStatusLabel
                     tmrRefreshUI.Enabled = True
                     ShowWaitSignal(True)
-                    ' A multicast transfer to device first writes the instance numbers the user changed (FrmMain.9.vb).
+                    ' A multicast transfer to device first writes the instance numbers the user changed (FrmMain.MulticastHandlers.vb).
                     If pInitSettings.EnableMulticastDownload AndAlso p_ToolMode = EnuToolMode.TransferToDevice Then
                         p_DeviceList = MobjControllerList.Utils_DS.DeviceList.Copy
                         ' A new plan: its planners are downloaded from the first (DownloadMultiDevices advances the index first).
