@@ -1028,7 +1028,7 @@ Partial Public Class CAF_Abstract
             End If
 
             ' The search text must match the attrref content exactly.
-            Dim strGraphicRef As String = CStr(nodeProp.InnerText)
+            Dim strGraphicRef As String = nodeProp.InnerText
             Dim nodeGraphicParam As System.Xml.XmlNode
 
             'For the FC-BUS we want the Enumset alone point or variable
@@ -1036,7 +1036,7 @@ Partial Public Class CAF_Abstract
             If Not nodeGraphicParam Is Nothing Then
                 Dim elemProp As System.Xml.XmlNode = nodeGraphicParam.SelectSingleNode("./caf:property[@id=2330]/caf:data/caf:hexBinary", mxmlNSpcMgr)
                 If Not elemProp Is Nothing Then
-                    Return CStr(elemProp.InnerText)
+                    Return elemProp.InnerText
                 End If
             End If
 
@@ -1045,7 +1045,7 @@ Partial Public Class CAF_Abstract
             If Not nodeGraphicParam Is Nothing Then
                 Dim elemProp As System.Xml.XmlNode = nodeGraphicParam.SelectSingleNode("./caf:property[@id=2330]/caf:data/caf:hexBinary", mxmlNSpcMgr)
                 If Not elemProp Is Nothing Then
-                    Return CStr(elemProp.InnerText)
+                    Return elemProp.InnerText
                 End If
             End If
 

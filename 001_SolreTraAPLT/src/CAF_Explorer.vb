@@ -415,8 +415,8 @@ Public Class CAF_Explorer
                                             strPropertyType = "enum set"
                                             If Object_HasProperty(objects, EnuPropertyID.MULTI_STATE_INPUT_ENUMERATION) = True Then
                                                 Dim kvp As KeyValuePair(Of Integer, Integer) = Object_GetProperty_Enum(objects, EnuPropertyID.MULTI_STATE_INPUT_ENUMERATION)
-                                                nEnumSetId = CType(kvp.Key, Integer)
-                                                nEnumValue = CType(kvp.Value, Integer)
+                                                nEnumSetId = kvp.Key
+                                                nEnumValue = kvp.Value
                                             Else
                                                 ' There was in the past (CCT V3.9 a CAF file '3.9.7.0-63CAF-File.caf'  where this property is missing; but it has to be in the device); for that reason we added this hard coding
                                                 nEnumSetId = INPUT_ENUM_STATETEXT_DEFAULT_SETID

@@ -156,7 +156,7 @@ Public Class ClsDownloadLog
                 "Model Name  " + vbTab +
                 "Inst.#" + vbTab +
                 "CNTLR #" + vbTab +
-                CStr(If(p_ToolMode = EnuToolMode.TransferToDevice, "Downloaded Code", "Uploaded Code")) + vbTab +
+                If(p_ToolMode = EnuToolMode.TransferToDevice, "Downloaded Code", "Uploaded Code") + vbTab +
                 "Started at     " + vbTab +
                 "Finished at    " + vbTab +
                 "Duration" + vbCrLf

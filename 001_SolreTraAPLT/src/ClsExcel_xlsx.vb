@@ -275,7 +275,7 @@ Public Class ClsExcel_xlsx
                                             Else
                                                 ' This trims to the DataColumn's own MaxLength,
                                                 ' which can be shorter than the definition's limit.
-                                                targetRow(SourceColName) = Left(value.ToString, CInt(TargetTable.Columns(SourceColName).MaxLength))
+                                                targetRow(SourceColName) = Left(value.ToString, TargetTable.Columns(SourceColName).MaxLength)
                                             End If
                                         End If
 

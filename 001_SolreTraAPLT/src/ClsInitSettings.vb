@@ -290,7 +290,7 @@ Public Class ClsInitSettings
     Try
       If String.IsNullOrEmpty(filename) Then filename = GetXmlFilename(EnuPathType.CurrentUserAppPath)
 
-      xmlDoc = CType(New XmlDocument, XmlDocument)
+      xmlDoc = New XmlDocument
       If xmlDoc IsNot Nothing Then
         ' With no resolver, the document fetches no external resources while it is built or
         ' saved.
@@ -427,7 +427,7 @@ Public Class ClsInitSettings
       ' the first run, the user's file is found directly and the other copies are not touched
       ' again.
       If Not File.Exists(filename) Then
-        filenameCopy = CStr(GetXmlFilename(EnuPathType.AllUsersAppFolder))
+        filenameCopy = GetXmlFilename(EnuPathType.AllUsersAppFolder)
         If Not File.Exists(filenameCopy) Then
           filenameOrig = GetXmlFilename(EnuPathType.ApplicationPath)
           If File.Exists(filenameOrig) Then FileCopy(filenameOrig, filenameCopy)
@@ -438,7 +438,7 @@ Public Class ClsInitSettings
 
       ' If none of the three files exists, nothing is read and Loaded stays as it was.
       If File.Exists(filename) Then
-        xmlDoc = CType(New XmlDocument, XmlDocument)
+        xmlDoc = New XmlDocument
         If xmlDoc IsNot Nothing Then
           xmlDoc.XmlResolver = Nothing
           xmlDoc.Load(filename)

@@ -72,7 +72,7 @@ Public Class HWDevice
 
     Public Property Details() As Object
         Get
-            Return CType(Me.mobjDetails, Object)
+            Return Me.mobjDetails
         End Get
         Set(value As Object)
             mobjDetails = value
