@@ -232,8 +232,7 @@ Public Class HWDevice
     ''' the master itself.
     ''' </summary>
     Public Function IsMaster() As Boolean
-        Dim retVal As Boolean = mstrItemReference = "8-1"
-        Return retVal
+        Return mstrItemReference = "8-1"
     End Function
 
 

@@ -1218,8 +1218,7 @@ Module ModMulticast
       End With
 
       Dim writePropertyMultiple As New SolreTra.Tools.Garvevex.DeviceMessaging.Requests.WritePropertyMultiple(oldObjectReference, properties)
-      Dim writePropertyMultipleResult As Boolean = Await p_Bus.Submit(writePropertyMultiple, CancellationToken.None)
-      Return writePropertyMultipleResult
+      Return Await p_Bus.Submit(writePropertyMultiple, CancellationToken.None)
 
     Catch ex As Exception
       ErrHnd(Reflection.MethodBase.GetCurrentMethod().ReflectedType.FullName, Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, False)
