@@ -339,7 +339,7 @@ Partial Public Class FrmMain
 
                             ' 3 is the ready state. It is reached only with a Licensed package, in
                             ' every tool mode.
-                            p_drDeviceList.ProcessStatus = 3     'Operazione terminata, pronta a procedere
+                            p_drDeviceList.ProcessStatus = ProcessStatus.InQueue     'Operazione terminata, pronta a procedere
 
                         Case SwMonetarization.EnuPackageLicenseStatus.Expired
                             p_drDeviceList.ProcessStatus = -99
@@ -700,14 +700,14 @@ Partial Public Class FrmMain
                                 ' States 7 to 10 replace the raw message with the text from
                                 ' GetDownloadStatus, so any progress text set above is
                                 ' overwritten.
-                                If rowInfo.CommandState = 7 Or rowInfo.CommandState = 8 Or rowInfo.CommandState = 9 Or rowInfo.CommandState = 10 Then
+                                If rowInfo.CommandState = DataSet_Info.CommandStateEnum.CommandCompleted Or rowInfo.CommandState = DataSet_Info.CommandStateEnum.CommandFailed Or rowInfo.CommandState = DataSet_Info.CommandStateEnum.CommandCancelled Or rowInfo.CommandState = DataSet_Info.CommandStateEnum.CommandTimedOut Then
                                     .DownloadStatus = GetDownloadStatus(rowInfo.CommandState, p_ToolMode, .ActivateAfterTransfer)
-                                    If rowInfo.CommandState = 7 Then
+                                    If rowInfo.CommandState = DataSet_Info.CommandStateEnum.CommandCompleted Then
                                         ' State 7 completes a device only while ProcessStatus is
                                         ' 4. Completion then sets 5, so later polls that still
                                         ' report state 7 do not log or trigger the next download
                                         ' twice.
-                                        If .ProcessStatus = 4 Then
+                                        If .ProcessStatus = ProcessStatus.Downloading Then
                                             ' The current network values become the new originals
                                             ' once the device has taken them, so later edits are
                                             ' compared against what is on the device.
@@ -765,7 +765,7 @@ Partial Public Class FrmMain
                         ' Counting happens even when no device row matched, so unmatched rows in
                         ' states 1 to 5 still take a parallel slot.
                         If pobjControllerInfo.TransferType = 1 Then
-                            If rowInfo.CommandState = 1 Or rowInfo.CommandState = 2 Or rowInfo.CommandState = 3 Or rowInfo.CommandState = 4 Or rowInfo.CommandState = 5 Then
+                            If rowInfo.CommandState = DataSet_Info.CommandStateEnum.CommandQueued Or rowInfo.CommandState = DataSet_Info.CommandStateEnum.CommandExecuting Or rowInfo.CommandState = DataSet_Info.CommandStateEnum.CommandWaiting Or rowInfo.CommandState = DataSet_Info.CommandStateEnum.CommandReRouting Or rowInfo.CommandState = DataSet_Info.CommandStateEnum.CommandPressurizingTrunk Then
 
                                 lintTotDownloading = lintTotDownloading + 1
                             End If

@@ -377,7 +377,7 @@ Partial Public Class FrmMain
             Invoke(New MethodInvoker(Sub()
                                          If Not p_InstanceNumbersAndCafs.ContainsKey(instanceNumber) Then
                                              p_InstanceNumbersAndCafs.Add(CUInt(p_drDeviceList.InstanceNumber), ctrlCaf)
-                                             p_drDeviceList.ProcessStatus = 3
+                                             p_drDeviceList.ProcessStatus = ProcessStatus.InQueue
                                              ' Accepting the row's table before the merge means the grid list takes it in as
                                              ' unchanged data.
                                              p_drDeviceList.Table.AcceptChanges()

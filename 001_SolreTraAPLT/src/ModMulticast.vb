@@ -562,8 +562,8 @@ Module ModMulticast
                 .DownloadStatus = Left("Transfer to device in progress: " & update.ProgressPercentage.ToString() & "%", 255)
 
                 ' update time download status of each device
-                If .ProcessStatus < 4 Then
-                  .ProcessStatus = 4
+                If .ProcessStatus < ProcessStatus.Downloading Then
+                  .ProcessStatus = ProcessStatus.Downloading
                   .DownloadStartTime = Date.Now
                 End If
               Case FileProgressUpdate.FileProgressStatus.Verifying
@@ -792,7 +792,7 @@ Module ModMulticast
           With drDeviceList
 
             ' Only rows that are selected, discovered and at ProcessStatus 3 are planned.
-            If (.Selected And .Discovered And .ProcessStatus = 3) Then
+            If (.Selected And .Discovered And .ProcessStatus = ProcessStatus.InQueue) Then
 
               Dim cafTempFileName As String = .CAFfilename
 
@@ -968,7 +968,7 @@ Module ModMulticast
         With drDeviceList
           ' This must match the filter in CalculateDownloadPlan_Async, so that only rows that were
           ' planned get an Attempt and an ObjectReference.
-          If (.Selected And .Discovered And .ProcessStatus = 3 And .DeviceObject IsNot Nothing) Then
+          If (.Selected And .Discovered And .ProcessStatus = ProcessStatus.InQueue And .DeviceObject IsNot Nothing) Then
 
             .Attempt = p_DownloadAttempt
             Dim onlineDevice As RemoteFieldDevice = DirectCast(.DeviceObject, RemoteFieldDevice)

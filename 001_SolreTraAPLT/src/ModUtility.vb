@@ -3336,8 +3336,8 @@ Module ModUtility
                                     ' The percentage shown comes from the shared
                                     ' ModMulticast.p_Update, not from this report.
                                     .DownloadStatus = Left("Transfer to device in progress: " & ModMulticast.p_Update.ProgressPercentage.ToString & "%", 255)
-                                    If .ProcessStatus < 4 Then
-                                        .ProcessStatus = 4
+                                    If .ProcessStatus < ProcessStatus.Downloading Then
+                                        .ProcessStatus = ProcessStatus.Downloading
                                         .DownloadStartTime = Date.Now()
                                     End If
                                 End If
