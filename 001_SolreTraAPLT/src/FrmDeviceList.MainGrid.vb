@@ -230,7 +230,7 @@ Partial Public Class FrmDeviceList
         End Try
     End Sub
 
-    Private Sub ToolStripButton1_Click(sender As Object, e As EventArgs) Handles TsbRefreshGrid.Click
+    Private Sub TsbRefreshGrid_Click(sender As Object, e As EventArgs) Handles TsbRefreshGrid.Click
 
 
         ' Before step 2 every row is shown. From step 2 on, only rows with Selected = True are
