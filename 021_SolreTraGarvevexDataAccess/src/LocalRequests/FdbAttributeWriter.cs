@@ -50,7 +50,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
             ObjectInstance[] objarr = new ObjectInstance[objsToWrite.Count];
             for( int i = 0; i < objsToWrite.Count; i++ )
             {
-                objarr[i] = (ObjectInstance)objsToWrite[i];
+                objarr[i] = objsToWrite[i];
             }
             return WriteAttributes( objarr );
         }
@@ -178,7 +178,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                     bool BACnetExposedAttrWasFound = false;
                     foreach( AttributeInstance attr in obj.Attributes )
                     {
-                        switch( (ClassAttr)attr.Id )
+                        switch( attr.Id )
                         {
                             case (ClassAttr)117:
                             case (ClassAttr)661:
@@ -433,7 +433,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                 {
                     foreach( AttributeInstance attr in obj.Attributes )
                     {
-                        switch( (ClassAttr)attr.Id )
+                        switch( attr.Id )
                         {
                             case (ClassAttr)28:
                             case (ClassAttr)2390:
@@ -477,7 +477,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                     bool lowpassFilterValue = false;
                     foreach( AttributeInstance attr in obj.Attributes )
                     {
-                        switch( (ClassAttr)attr.Id )
+                        switch( attr.Id )
                         {
                             case (ClassAttr)722:
                                 antiSpikeAttributeWritten = true;
@@ -505,7 +505,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                             procs.FDBReadAttributes( obj.ReferenceString, new ushort[]{
                                 3407
                             }, xmlFetch );
-                            ObjectInstance filterSetupInst = (ObjectInstance)GarvevexObjects.Deserialize( xmlFetch.OuterXml )[0];
+                            ObjectInstance filterSetupInst = GarvevexObjects.Deserialize( xmlFetch.OuterXml )[0];
                             filterSetup = (CustomSerializableGarvevexEnum)filterSetupInst.Attributes[0].Value;
                         }
                         // Only the first broken rule is reported, in this order, and the batch
@@ -541,7 +541,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                         bool tzRegionAttrBeingWritten = false;
                         foreach( AttributeInstance temp in obj.Attributes )
                         {
-                            switch( (ClassAttr)temp.Id )
+                            switch( temp.Id )
                             {
                                 case (ClassAttr)119:
                                     {
@@ -691,7 +691,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
             // ones do not.
             foreach( AttributeInstance attr in objToWrite.Attributes )
             {
-                switch( (ClassAttr)attr.Id )
+                switch( attr.Id )
                 {
                     case (ClassAttr)931:
                         {
@@ -705,7 +705,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                                     931
                                 }, xmlFetch );
                                 // Deserialize
-                                ObjectInstance databaseEnumSetNode = (ObjectInstance)GarvevexObjects.Deserialize( new XmlNodeReader( xmlFetch.DocumentElement ) )[0];
+                                ObjectInstance databaseEnumSetNode = GarvevexObjects.Deserialize( new XmlNodeReader( xmlFetch.DocumentElement ) )[0];
                                 ushort enumSetDatabase = ( (CustomSerializableGarvevexEnum)databaseEnumSetNode.Attributes[0].Value ).ElementId;
                                 ushort enumSetNew = ( (CustomSerializableGarvevexEnum)attr.Value ).ElementId;
                                 if( enumSetDatabase != enumSetNew )

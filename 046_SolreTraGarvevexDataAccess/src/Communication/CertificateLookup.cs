@@ -151,7 +151,7 @@ namespace SolreTra.Garvevex.DataAccess.Communication
             // count: with a maximum of 3, one match and five others yield the match plus two.
             return allCertificates.Find(X509FindType.FindBySubjectKeyIdentifier, operationalCertificate.GetAuthorityKeyId(), false).OfType<X509Certificate2>()
                .Union(allCertificates.OfType<X509Certificate2>())
-               .Take((int)Configuration.MaxBACnetSCIssuerCertificates);
+               .Take(Configuration.MaxBACnetSCIssuerCertificates);
          }
          Trace.WriteLine(System.Diagnostics.TraceLevel.Warning, $"Could not determine method to find an issuer certificate", nameof(CertificateLookup), nameof(FindIssuerCertificatesFromConfiguration));
          return Enumerable.Empty<X509Certificate2>();

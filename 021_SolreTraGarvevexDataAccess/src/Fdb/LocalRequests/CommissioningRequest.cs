@@ -98,7 +98,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                 // is reported as ExceptionDuringRequest with its full text.
                 if (HandleExceptionFromServiceAdaptor(exc) is StatusResult serviceResult)
                 {
-                    result = (StatusResult)serviceResult;
+                    result = serviceResult;
                 }
                 else
                 {
@@ -142,9 +142,9 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                 for (int index = 0; index < transactionContainer.Children.Length; index++)
                 {
                     FunctionInstance transaction = (FunctionInstance)transactionContainer.Children[index];
-                    var objectInstanceToEdit = ExtractWriteAttributesParameters((object[])transaction.Parameters);
+                    var objectInstanceToEdit = ExtractWriteAttributesParameters(transaction.Parameters);
 
-                    transaction.Parameters = UpdateStatusResult((object[])transaction.Parameters, WriteAttributes(objectInstanceToEdit), ref combinedResult);
+                    transaction.Parameters = UpdateStatusResult(transaction.Parameters, WriteAttributes(objectInstanceToEdit), ref combinedResult);
                     if (combinedResult.Code != Status.Ok)
                     {
                         // The failure is stored on the container's StatusRollup and also returned,
@@ -166,7 +166,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                     if (!(input is TransactionContainer))
                     {
                         ((FunctionInstance)input).Parameters = new object[1];
-                        ((object[])((FunctionInstance)input).Parameters)[0] = new StatusResult(combinedResult);
+                        ((FunctionInstance)input).Parameters[0] = new StatusResult(combinedResult);
                     }
                 }
 
@@ -305,7 +305,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
             if (attrOnlineNos.Length != 0)
             {
                 AttributeInstance[] attrs = ReadAttributes(objectRef, attrOnlineNos).Attributes;
-                ((ObjectInstance)objs[0]).AppendAttributes(attrs);
+                objs[0].AppendAttributes(attrs);
             }
 
             return objs;

@@ -274,7 +274,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
 
                     // The first object that fails to be created stops the loop, and its ref is
                     // reported; objects created before it stay in place.
-                    if (result.Code != (Status)SolreTra.GarvevexIII.Constants.Status.NoError)
+                    if (result.Code != SolreTra.GarvevexIII.Constants.Status.NoError)
                     {
                         result.FailedObject = this.currentRef;
                         break;
@@ -299,7 +299,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
             catch (Exception exc)
             {
                 Trace.WriteLine(TraceLevel.Error, exc.ToString(), className, "FDBCreateObject");
-                result.Code = (Status)SolreTra.GarvevexIII.Constants.Status.UnknownError;
+                result.Code = SolreTra.GarvevexIII.Constants.Status.UnknownError;
                 result.FailedProperty = this.currentAttr;
                 result.FailedObject = this.currentRef;
                 result.Note = exc.ToString();

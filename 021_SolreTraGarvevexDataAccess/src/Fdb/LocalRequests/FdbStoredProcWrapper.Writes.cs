@@ -769,7 +769,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests {
             m_sqlParameter = m_sqlCommand.Parameters.Add("@itemId", SqlDbType.UniqueIdentifier);
             m_sqlParameter.Value = new Guid(strReference);
 
-		    myReader = (SqlDataReader) m_sqlCommand.ExecuteReader();
+		    myReader = m_sqlCommand.ExecuteReader();
 
 		    // create the topLevel Node with proper attributes
 		    XmlNode nodeTopLevel = xmlResult.CreateElement("objects",nsJALBERIO);

@@ -53,7 +53,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Common
             // Count of blocks, plus one. For example, 1000 bytes with size 256 gives 3 + 1 = 4
             // blocks, and 1024 bytes gives 4 + 1 = 5, where the last block is empty. A size of
             // zero throws DivideByZeroException.
-            this.totalBlocks = (long)(this.stream.Length / (long)this.blockSize) + 1;
+            this.totalBlocks = (this.stream.Length / (long)this.blockSize) + 1;
         }
 
         #region Finalizer
