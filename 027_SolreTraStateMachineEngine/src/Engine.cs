@@ -246,8 +246,7 @@ namespace SolreTra.StateMachineEngine
 			// The type needs a public parameterless constructor. The StateMachine constructor
 			// registers the new machine with the engine.
 			ConstructorInfo ctor = type.GetConstructor(Type.EmptyTypes);
-			StateMachine s = (StateMachine) ctor.Invoke(null);
-			return s;
+			return (StateMachine) ctor.Invoke(null);
 		}
 
 		/// <summary>

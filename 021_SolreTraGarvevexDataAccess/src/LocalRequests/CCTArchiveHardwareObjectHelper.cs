@@ -125,8 +125,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
         {
             // Reliable value control, Direct/Reverse Acting, Low Limit, High Limit, AutoMode Delay Timer
             // class_uses, category, class_users, init, includes GPD for 4621 but no 4622
-            string cctQuery = string.Format("/{0}:objects/{0}:object[@classid = '575']/{0}:property[@id = '3894' or @id = '3926' or @id = '3927' or @id = '6001' or @id = '3383' or @id = '3384']", nsPrefix);
-            return cctQuery;
+            return string.Format("/{0}:objects/{0}:object[@classid = '575']/{0}:property[@id = '3894' or @id = '3926' or @id = '3927' or @id = '6001' or @id = '3383' or @id = '3384']", nsPrefix);
         }
 
         /// <summary>

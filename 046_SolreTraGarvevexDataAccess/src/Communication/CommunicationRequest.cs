@@ -437,8 +437,7 @@ namespace SolreTra.Garvevex.DataAccess.Communication
 
             // Exponent multiplier values are used by Zigbee only and so set them to 0
             connectParam[6].Value = (ushort)(0);
-            Command connectCommand = new Command { Parameters = connectParam };
-            return connectCommand;
+            return new Command { Parameters = connectParam };
         }
 
         /// <summary>

@@ -831,8 +831,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
 
             // A null result converts to 0; a maximum above 65535 overflows ushort and throws
             // OverflowException.
-            ushort enumMemberCount = Convert.ToUInt16(m_sqlCommand.ExecuteScalar());
-            return enumMemberCount;
+            return Convert.ToUInt16(m_sqlCommand.ExecuteScalar());
         }
     }
 }

@@ -445,8 +445,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
             m_sqlParameter.Direction = ParameterDirection.Output;
 
             m_sqlCommand.ExecuteScalar();
-            string Version = m_sqlCommand.Parameters["@Version"].Value.ToString();
-            return Version;
+            return m_sqlCommand.Parameters["@Version"].Value.ToString();
         }
         private string OpenCIFSystem(string systemName, Int32 systemType, Int32 systemConf, Int32 unit, Int32 locale)
         {

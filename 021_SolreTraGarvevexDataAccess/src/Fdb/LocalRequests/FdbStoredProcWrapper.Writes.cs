@@ -430,8 +430,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests {
             // The node is copied into a new document without whitespace text nodes, so FirstChild
             // and NextSibling in the writers land only on elements. XPath later runs against this
             // copy, not against the caller's node.
-            XmlNode returnXMLNode = myXmlDocument.FirstChild;
-            return returnXMLNode;
+            return myXmlDocument.FirstChild;
         }
 
         /// <summary>

@@ -209,8 +209,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
         {
             get
             {
-                ApplicationParameters appParams = (ApplicationParameters)this[commandTable.ApplicationParamsColumn];
-                return appParams;
+                return (ApplicationParameters)this[commandTable.ApplicationParamsColumn];
             }
             set
             {

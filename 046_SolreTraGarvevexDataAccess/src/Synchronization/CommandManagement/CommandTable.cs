@@ -399,8 +399,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
         /// </summary>
         internal Command[] GetAffectedCommands(DataViewRowState state)
         {
-            Command[] cmdArray = (Command[])Select(null, null, state);
-            return cmdArray;
+            return (Command[])Select(null, null, state);
         }
 
         /// <summary>
@@ -439,8 +438,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
             if (command.Operation == OperationType.TransferMainAndRadioCodeToDevice
                 || command.Operation == OperationType.TransferRadioCodeToDevice)
             {
-                Command[] newCmdArray = new Command[] { cmdArray[0] };
-                return newCmdArray;
+                return new Command[] { cmdArray[0] };
             }
             else if (command.Operation == OperationType.SeededMainAndRadioTransferToDevice
                      || command.Operation == OperationType.SimultaneousMainAndRadioTransferToDevice)
@@ -830,8 +828,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
                             columnProductCode.ColumnName, command.ProductCode,
                             columnOperation.ColumnName, (int)command.Operation);
 
-            Command[] cmdArray = (Command[])Select(selectStmt, null, DataViewRowState.CurrentRows);
-            return cmdArray;
+            return (Command[])Select(selectStmt, null, DataViewRowState.CurrentRows);
         }
 
         internal Command[] GetRunningCommands()
@@ -839,8 +836,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
             string selectStmt = String.Format("{0}={1} OR {0}={2}",
                    columnState.ColumnName, (int)CommandState.Activated, (int)CommandState.Pending);
 
-            Command[] cmdArray = (Command[])Select(selectStmt, null, DataViewRowState.CurrentRows);
-            return cmdArray;
+            return (Command[])Select(selectStmt, null, DataViewRowState.CurrentRows);
         }
 
         /// <summary>
@@ -904,8 +900,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
 
         internal Command[] GetAllCommands()
         {
-            Command[] cmdArray = (Command[])Select(null, null, DataViewRowState.CurrentRows);
-            return cmdArray;
+            return (Command[])Select(null, null, DataViewRowState.CurrentRows);
         }
 
         /// <summary>

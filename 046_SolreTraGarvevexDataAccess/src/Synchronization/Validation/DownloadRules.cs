@@ -149,8 +149,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Validation
                 // comparison as whatever the out value holds.
                 ExtendedVersion.TryParse(currentFcPackage.PackageInfo.BuildNumberString, out ExtendedVersion packageVersion);
 
-                var neccessityType = GetActionNeccessityByFirmwareVersion(packageVersion, deviceExtendedVersion, DeviceRole.FieldController, out details);
-                return neccessityType;
+                return GetActionNeccessityByFirmwareVersion(packageVersion, deviceExtendedVersion, DeviceRole.FieldController, out details);
             }
             catch (Exception ex)
             {
@@ -505,8 +504,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Validation
                 return DataTypes.NeccessityType.Unknown;
             }
 
-            var neccessityType = GetActionNeccessityByFirmwareVersion(packageVersion, deviceVersion, DeviceRole.SensorActuatorBus, out details);
-            return neccessityType;
+            return GetActionNeccessityByFirmwareVersion(packageVersion, deviceVersion, DeviceRole.SensorActuatorBus, out details);
         }
 
         public bool IsN2Feasible(XmlDocument cafXml, XmlNamespaceManager nsmgr)
