@@ -65,7 +65,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
             {
                 return Write( objsToWrite );
             }
-            StatusResult result = new StatusResult( (Status)0 );
+            StatusResult result = new StatusResult( Status.NoError );
             bool transactionError = false;
             // The transaction is set on the wrapper before any read or write. This puts the reads
             // made while validating inside the same transaction as the final write.
@@ -76,7 +76,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                 result = Write( objsToWrite );
                 // A nonzero status from Write counts as a failure, the same as a thrown exception,
                 // so rule violations roll back too.
-                if( result.Code != (Status)0 )
+                if( result.Code != Status.NoError )
                 {
                     transactionError = true;
                     Trace.WriteLine( TraceLevel.Warning, result.Code + "\n" + result.Note, className, "Write" );
@@ -120,7 +120,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
         /// </summary>
         private StatusResult Write( params ObjectInstance[] objsToWrite )
         {
-            StatusResult result = new StatusResult( (Status)0 );
+            StatusResult result = new StatusResult( Status.NoError );
             List<ObjectInstance> objList = new List<ObjectInstance>();
             // Merges writes that share a ReferenceString into the first instance with that
             // reference, so each object is serialized once. This is O(n²) in the number of
@@ -160,7 +160,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                 ushort? nClassId = ClassCacheManager.CurrentCache.GetBACnetClass( obj.Classid );
                 // Objects whose BACnet class maps to class 8 are handled by the time zone branch
                 // below. They never trigger ancestor marking.
-                bool isLMEfdbWrite = nClassId.HasValue && nClassId.Value == ( (ClassId)8 ).AsUShort();
+                bool isLMEfdbWrite = nClassId.HasValue && nClassId.Value == ClassId.Device.AsUShort();
                 if( lmeObjects.Count == 0 && !isLMEfdbWrite )
                 {
                     lmeObjects = DetectLMEUserModification( obj );
@@ -236,7 +236,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                                     // same write, or the whole batch fails with 33320.
                                     if( !statuTextAttributesExist )
                                     {
-                                        throw new GarvevexException( (Status)33320, "States Text and BACnet Exposed must always be written together!" );
+                                        throw new GarvevexException( Status.BACnetEnumValueStatesTextMustBeWritten, "States Text and BACnet Exposed must always be written together!" );
                                     }
                                     // If no state text was supplied, it is generated from the new
                                     // enum set through ControlPort and added to the write.
@@ -365,7 +365,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                                             }
                                             else
                                             {
-                                                throw new GarvevexException( (Status)33320, "States Text and BACnet Exposed must always be written together!" );
+                                                throw new GarvevexException( Status.BACnetEnumValueStatesTextMustBeWritten, "States Text and BACnet Exposed must always be written together!" );
                                             }
                                         }
                                     }

@@ -191,7 +191,7 @@ namespace SolreTra.Garvevex.DataAccess.DataTypes
             }
             // The id given here is replaced by the parsed id below. Value stays null when no value
             // element is found.
-            retVal = new AttributeInstance((ClassAttr) 65535, null);
+            retVal = new AttributeInstance(ClassAttr.AttrNone, null);
             tempString = rdr.GetAttribute("id");
             if (tempString == null)
             {

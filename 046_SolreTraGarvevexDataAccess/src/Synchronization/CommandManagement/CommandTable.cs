@@ -241,7 +241,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
         /// </summary>
         internal void DeleteCommands()
         {
-            Status status = (Status)0;
+            Status status = Status.NoError;
             string errorDetail = string.Empty;
 
             try
@@ -284,7 +284,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
 
             // The exception is thrown outside the catch, so the error is logged once and the
             // caller gets an AgentException carrying status MCSGeneralFailure.
-            if (status != (Status)0)
+            if (status != Status.NoError)
             {
                 throw new AgentException(status, errorDetail);
             }
@@ -296,7 +296,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
         /// </summary>
         internal void ChangeState(CommandAction newState)
         {
-            Status status = (Status)0;
+            Status status = Status.NoError;
             string errorDetail = string.Empty;
 
             try
@@ -317,7 +317,7 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.CommandManagement
                 AgentLog.WriteError("CommandTable", "ChangeState", AgentString.Get("Err0110") + e.ToString());
             }
 
-            if (status != (Status)0)
+            if (status != Status.NoError)
             {
                 throw new AgentException(status, errorDetail);
             }
