@@ -416,7 +416,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests
                             // The hardware reference is looked up using the original reference
                             // saved in ppObjsToWrite, not the communications reference that
                             // already replaced it.
-                            refId = this.Fdb.FDBGetGarvevexHardwareReferenceId(ppObjsToWrite[i], true, out int i1, out int i2, out int i3, out int i4, out int i5, out int signalSourceId);
+                            refId = this.Fdb.FDBGetGarvevexHardwareReferenceId(ppObjsToWrite[i], true, out int classid, out int majorVersion, out int minorVersion, out int bacnetClassid, out int instance, out int signalSourceId);
                             // An empty hardware reference, or a signal source of NASignalId (61),
                             // means there is no separate hardware object to update. In that case
                             // only the edited object is written.
