@@ -50,7 +50,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
             ObjectInstance[] objarr = new ObjectInstance[objsToWrite.Count];
             for( int i = 0; i < objsToWrite.Count; i++ )
             {
-                objarr[i] = (ObjectInstance)objsToWrite[i];
+                objarr[i] = objsToWrite[i];
             }
             return WriteAttributes( objarr );
         }
@@ -65,7 +65,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
             {
                 return Write( objsToWrite );
             }
-            StatusResult result = new StatusResult( (Status)0 );
+            StatusResult result = new StatusResult( Status.NoError );
             bool transactionError = false;
             // The transaction is set on the wrapper before any read or write. This puts the reads
             // made while validating inside the same transaction as the final write.
@@ -76,7 +76,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                 result = Write( objsToWrite );
                 // A nonzero status from Write counts as a failure, the same as a thrown exception,
                 // so rule violations roll back too.
-                if( result.Code != (Status)0 )
+                if( result.Code != Status.NoError )
                 {
                     transactionError = true;
                     Trace.WriteLine( TraceLevel.Warning, result.Code + "\n" + result.Note, className, "Write" );
@@ -120,7 +120,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
         /// </summary>
         private StatusResult Write( params ObjectInstance[] objsToWrite )
         {
-            StatusResult result = new StatusResult( (Status)0 );
+            StatusResult result = new StatusResult( Status.NoError );
             List<ObjectInstance> objList = new List<ObjectInstance>();
             // Merges writes that share a ReferenceString into the first instance with that
             // reference, so each object is serialized once. This is O(n²) in the number of
@@ -160,7 +160,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                 ushort? nClassId = ClassCacheManager.CurrentCache.GetBACnetClass( obj.Classid );
                 // Objects whose BACnet class maps to class 8 are handled by the time zone branch
                 // below. They never trigger ancestor marking.
-                bool isLMEfdbWrite = nClassId.HasValue && nClassId.Value == ( (ClassId)8 ).AsUShort();
+                bool isLMEfdbWrite = nClassId.HasValue && nClassId.Value == ClassId.Device.AsUShort();
                 if( lmeObjects.Count == 0 && !isLMEfdbWrite )
                 {
                     lmeObjects = DetectLMEUserModification( obj );
@@ -178,7 +178,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                     bool BACnetExposedAttrWasFound = false;
                     foreach( AttributeInstance attr in obj.Attributes )
                     {
-                        switch( (ClassAttr)attr.Id )
+                        switch( attr.Id )
                         {
                             case (ClassAttr)117:
                             case (ClassAttr)661:
@@ -236,7 +236,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                                     // same write, or the whole batch fails with 33320.
                                     if( !statuTextAttributesExist )
                                     {
-                                        throw new GarvevexException( (Status)33320, "States Text and BACnet Exposed must always be written together!" );
+                                        throw new GarvevexException( Status.BACnetEnumValueStatesTextMustBeWritten, "States Text and BACnet Exposed must always be written together!" );
                                     }
                                     // If no state text was supplied, it is generated from the new
                                     // enum set through ControlPort and added to the write.
@@ -365,7 +365,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                                             }
                                             else
                                             {
-                                                throw new GarvevexException( (Status)33320, "States Text and BACnet Exposed must always be written together!" );
+                                                throw new GarvevexException( Status.BACnetEnumValueStatesTextMustBeWritten, "States Text and BACnet Exposed must always be written together!" );
                                             }
                                         }
                                     }
@@ -433,7 +433,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                 {
                     foreach( AttributeInstance attr in obj.Attributes )
                     {
-                        switch( (ClassAttr)attr.Id )
+                        switch( attr.Id )
                         {
                             case (ClassAttr)28:
                             case (ClassAttr)2390:
@@ -477,7 +477,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                     bool lowpassFilterValue = false;
                     foreach( AttributeInstance attr in obj.Attributes )
                     {
-                        switch( (ClassAttr)attr.Id )
+                        switch( attr.Id )
                         {
                             case (ClassAttr)722:
                                 antiSpikeAttributeWritten = true;
@@ -505,7 +505,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                             procs.FDBReadAttributes( obj.ReferenceString, new ushort[]{
                                 3407
                             }, xmlFetch );
-                            ObjectInstance filterSetupInst = (ObjectInstance)GarvevexObjects.Deserialize( xmlFetch.OuterXml )[0];
+                            ObjectInstance filterSetupInst = GarvevexObjects.Deserialize( xmlFetch.OuterXml )[0];
                             filterSetup = (CustomSerializableGarvevexEnum)filterSetupInst.Attributes[0].Value;
                         }
                         // Only the first broken rule is reported, in this order, and the batch
@@ -541,7 +541,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                         bool tzRegionAttrBeingWritten = false;
                         foreach( AttributeInstance temp in obj.Attributes )
                         {
-                            switch( (ClassAttr)temp.Id )
+                            switch( temp.Id )
                             {
                                 case (ClassAttr)119:
                                     {
@@ -691,7 +691,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
             // ones do not.
             foreach( AttributeInstance attr in objToWrite.Attributes )
             {
-                switch( (ClassAttr)attr.Id )
+                switch( attr.Id )
                 {
                     case (ClassAttr)931:
                         {
@@ -705,7 +705,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
                                     931
                                 }, xmlFetch );
                                 // Deserialize
-                                ObjectInstance databaseEnumSetNode = (ObjectInstance)GarvevexObjects.Deserialize( new XmlNodeReader( xmlFetch.DocumentElement ) )[0];
+                                ObjectInstance databaseEnumSetNode = GarvevexObjects.Deserialize( new XmlNodeReader( xmlFetch.DocumentElement ) )[0];
                                 ushort enumSetDatabase = ( (CustomSerializableGarvevexEnum)databaseEnumSetNode.Attributes[0].Value ).ElementId;
                                 ushort enumSetNew = ( (CustomSerializableGarvevexEnum)attr.Value ).ElementId;
                                 if( enumSetDatabase != enumSetNew )

@@ -430,8 +430,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests {
             // The node is copied into a new document without whitespace text nodes, so FirstChild
             // and NextSibling in the writers land only on elements. XPath later runs against this
             // copy, not against the caller's node.
-            XmlNode returnXMLNode = myXmlDocument.FirstChild;
-            return returnXMLNode;
+            return myXmlDocument.FirstChild;
         }
 
         /// <summary>
@@ -769,7 +768,7 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests {
             m_sqlParameter = m_sqlCommand.Parameters.Add("@itemId", SqlDbType.UniqueIdentifier);
             m_sqlParameter.Value = new Guid(strReference);
 
-		    myReader = (SqlDataReader) m_sqlCommand.ExecuteReader();
+		    myReader = m_sqlCommand.ExecuteReader();
 
 		    // create the topLevel Node with proper attributes
 		    XmlNode nodeTopLevel = xmlResult.CreateElement("objects",nsJALBERIO);
