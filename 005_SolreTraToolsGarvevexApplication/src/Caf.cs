@@ -769,11 +769,11 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                 return new List<Failure>(0);
             }
             BACoid BACoid = obj.Properties[AttributeSet.ObjectReference].AsBACoid().Value;
-            Object obj2 = Objects[BACoid];
+            Object cafObject = Objects[BACoid];
             IEnumerable<ValidatePropertyDelegate> validations = Validations.GetValidations(classId.Value, attribute);
             List<Failure> failures = new List<Failure>();
             foreach (ValidatePropertyDelegate del in validations) {
-                failures.AddRange(del(obj2, propertyHandler));
+                failures.AddRange(del(cafObject, propertyHandler));
             }
             return failures;
         }

@@ -862,7 +862,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                                         else
                                         {
                                             var limitValue = this.Properties[AttributeSet.DptLimitFunction].GetElement().ToNode();
-                                            SetDefaultValue1(limitValue);
+                                            SetLimitDefaultValue(limitValue);
                                             this.Properties[AttributeSet.DptLimitFunction].SetElement(limitValue);
                                         }
                                     }
@@ -883,7 +883,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                                         else
                                         {
                                             var setpointValue = this.Properties[AttributeSet.AlarmFunctionSetpoint].GetElement().ToNode();
-                                            SetDefaultValue2(setpointValue);
+                                            SetSetpointDefaultValue(setpointValue);
                                             this.Properties[AttributeSet.AlarmFunctionSetpoint].SetElement(setpointValue);
                                         }
                                     }
@@ -920,13 +920,13 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             return hardwarePoint;
         }
         
-        internal static void SetDefaultValue1(DomNode node)
+        internal static void SetLimitDefaultValue(DomNode node)
         {
             // This walks down the first child until a node with text is found, and that text is
             // set to 0. A node with neither text nor children makes First throw.
             if (node.Content.Text == null)
             {
-                SetDefaultValue1(node.Content.First());                
+                SetLimitDefaultValue(node.Content.First());                
             }
             else
             {
@@ -934,11 +934,11 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             }
         }
 
-        internal static void SetDefaultValue2(DomNode node)
+        internal static void SetSetpointDefaultValue(DomNode node)
         {
             if (node.Content.Text == null)
             {
-                SetDefaultValue2(node.Content.First());
+                SetSetpointDefaultValue(node.Content.First());
             }
             else
             {

@@ -66,10 +66,10 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
             // return null.
             if ((int)this.DataType == 0 && this.TypeProperties[measurementSystem] is FloatProperties floatProperties && floatProperties.DisplayPrecision.HasValue)
             {
-                int num = floatProperties.DisplayPrecision.Value;
+                int displayPrecision = floatProperties.DisplayPrecision.Value;
                 // The stored digit count is inverted against 6, e.g. a precision of 2 becomes set
                 // value 4.
-                return new DisplayPrecisionSet?((DisplayPrecisionSet)(ushort)(6 - num));
+                return new DisplayPrecisionSet?((DisplayPrecisionSet)(ushort)(6 - displayPrecision));
             }
 
             return new DisplayPrecisionSet?();
@@ -103,9 +103,9 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
 
             if (GetDisplayPrecision(measurementSystem).HasValue)
             {
-                if (GenericPointModel.CovIncrementsFromDisplayPrecision.TryGetValue(GetDisplayPrecision(measurementSystem).Value, out var num))
+                if (GenericPointModel.CovIncrementsFromDisplayPrecision.TryGetValue(GetDisplayPrecision(measurementSystem).Value, out var increment))
                 {
-                    return new float?(num);
+                    return new float?(increment);
                 }
 
                 // A precision with no entry in the lookup table throws instead of returning null.

@@ -236,8 +236,8 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
           // reached.
           var setProperty = (propClass as Classes.Elements.ObjectClass).GetProperties().Where(p => p.Id.HasValue && p.Id == prop.SetPropertyId).FirstOrDefault();
 
-          if (setProperty is not null && setProperty.DefaultValue is Classes.Elements.Enum e0)
-            return (EnumSet)(ushort)e0.Content.ToInt32();
+          if (setProperty is not null && setProperty.DefaultValue is Classes.Elements.Enum defaultEnum)
+            return (EnumSet)(ushort)defaultEnum.Content.ToInt32();
           if (prop.Set.HasValue)
             return prop.Set.Value;
           else

@@ -63,7 +63,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             && hLimit < Value
             && !AreEqual(hLimit, Convert.ToDouble(Value)))
         {
-          Failure v_0 = new Failure(
+          Failure highLimitFailure = new Failure(
                 "failure.numeric.range.high.limit.exceeded",
                 Severity.Error,
                 State.Strings,
@@ -71,34 +71,34 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                 hLimit);
           // The fix converts the limit to Value's own runtime type so the property keeps its type
           // after assignment.
-          v_0.AddSuggestions(new Suggestion("suggestion.numeric.range.set.value.to.high.limit", State.Strings, new Action(() => Value = Convert.ChangeType(hLimit, Value.GetType())), hLimit));
-          retVal.Add(v_0);
+          highLimitFailure.AddSuggestions(new Suggestion("suggestion.numeric.range.set.value.to.high.limit", State.Strings, new Action(() => Value = Convert.ChangeType(hLimit, Value.GetType())), hLimit));
+          retVal.Add(highLimitFailure);
         }
         if (lLimit != null
             && Value != null
             && lLimit > Value
             && !AreEqual(lLimit, Convert.ToDouble(Value)))
         {
-          Failure v_1 = new Failure(
+          Failure lowLimitFailure = new Failure(
             "failure.numeric.range.low.limit.exceeded",
             Severity.Error,
             State.Strings,
             this,
             lLimit);
-          v_1.AddSuggestions(new Suggestion(
+          lowLimitFailure.AddSuggestions(new Suggestion(
                                 "suggestion.numeric.range.set.value.to.low.limit",
                                 State.Strings,
                                 new Action(() => Value = Convert.ChangeType(lLimit, Value.GetType())),
                                 lLimit)
                              );
-          retVal.Add(v_1);
+          retVal.Add(lowLimitFailure);
         }
         // This check is independent of the limit checks, so a single value can produce both a
         // limit failure and a zero failure.
         if (zeroAllowed.HasValue && !zeroAllowed.Value
                                  && Value != null && AreEqual(0, Convert.ToDouble(Value)))
         {
-          Failure v_2 = new Failure(
+          Failure zeroFailure = new Failure(
               "failure.numeric.range.zero.not.allowed",
               Severity.Error,
               State.Strings,
@@ -107,14 +107,14 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
           // failure carries no suggestion.
           if (lLimit != null)
           {
-            v_2.AddSuggestions(new Suggestion(
+            zeroFailure.AddSuggestions(new Suggestion(
                                 "suggestion.numeric.range.set.value.to.low.limit",
                                 State.Strings,
                                 new Action(() => Value = Convert.ChangeType(lLimit, Value.GetType())),
                                 lLimit)
                               );
           }
-          retVal.Add(v_2);
+          retVal.Add(zeroFailure);
         }
       }
       return retVal;

@@ -277,16 +277,16 @@ namespace SolreTra.Tools.Useful.Collections
         /// </summary>
         public int GetValueHashCode()
         {
-            var num = -301143667;
+            var hash = -301143667;
             // Mixes the count into the seed before folding in elements; overflow here just wraps
             // in the default unchecked context.
-            num += num * Count;
+            hash += hash * Count;
             foreach (var item in this)
             {
-                num ^= Comparer.GetHashCode(item);
+                hash ^= Comparer.GetHashCode(item);
             }
 
-            return num;
+            return hash;
         }
 
         public IReadOnlyEquatableSet<T> AsReadOnly()

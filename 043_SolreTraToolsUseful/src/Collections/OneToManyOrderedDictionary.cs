@@ -246,13 +246,13 @@ namespace SolreTra.Tools.Useful.Collections
         /// <param name="removeEmptyKey">A value indicating whether to remove the key if the value list is empty.</param>
         public bool Remove(TKey key, TValue value, bool removeEmptyKey = true)
         {
-            if (data.TryGetValue(key, out var value1))
+            if (data.TryGetValue(key, out var values))
             {
-                bool toReturn = value1.Remove(value);
+                bool toReturn = values.Remove(value);
                 // The value's removal result is returned even when the key is then dropped.
                 // Passing removeEmptyKey = false leaves a key with an empty list, which still
                 // counts in Count.
-                if (removeEmptyKey && value1.Count == 0)
+                if (removeEmptyKey && values.Count == 0)
                 {
                     // Removing through Keys drops the key and its list together from the inner
                     // dictionary.

@@ -472,14 +472,14 @@ namespace SolreTra.Tools.Useful.DataStructures
         {
             // An uninitialized and an initialized but empty collection both return this seed,
             // keeping them consistent with Equals, which treats both as empty.
-            const int magicNumber1 = -1960412144;
+            const int hashSeed = -1960412144;
             if (!this.IsInitialized)
             {
-                return magicNumber1;
+                return hashSeed;
             }
             else
             {
-                int result = magicNumber1;
+                int result = hashSeed;
                 foreach (var kvp in this.data)
                 {
                     // XOR is order-independent, matching Equals which ignores order; a key and
