@@ -56,7 +56,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 							if (hwp.HasUnits && units.HasValue) { hwp.Units = (UnitSet)units.Value; }
 
 							// set the hardware point cov-increment, or set the CoV to the custom 'appropriate' setting based on display precision.
-							var hwpCovIncrement = hwPointObject.Properties[AttributeSet.CovIncrement] as PropertyHandler;
+							var hwpCovIncrement = hwPointObject.Properties[AttributeSet.CovIncrement];
 							var covIncrement = point.GetCovIncrement(measurementSystem);
 							if (hwpCovIncrement != null && covIncrement.HasValue) { hwpCovIncrement.AsFloat().Value = covIncrement.Value; }
 							else if (hwpCovIncrement != null)
@@ -65,27 +65,27 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 								// attribute but the definition gives no increment. If the precision
 								// is missing from the table, TryGetValue leaves the value at 0 and
 								// 0 is written.
-								GenericInterfaces.GenericPointModel.CovIncrementsFromDisplayPrecision.TryGetValue((DisplayPrecisionSet)hwp.DisplayPrecision.Value, out float value);
+								GenericInterfaces.GenericPointModel.CovIncrementsFromDisplayPrecision.TryGetValue(hwp.DisplayPrecision.Value, out float value);
 								hwpCovIncrement.AsFloat().Value = value;
 							}
 							
 							// set hw-point high and low limits...
-							var hwpHighLimit = hwPointObject.Properties[AttributeSet.HighLimit] as PropertyHandler;
+							var hwpHighLimit = hwPointObject.Properties[AttributeSet.HighLimit];
 							var highLimit = point.GetMaxValue(measurementSystem);
 							if (hwpHighLimit != null && highLimit.HasValue) { hwpHighLimit.AsFloat().Value = highLimit.Value; }
 
 							// set the hw-point low-limit...
-							var hwpLowLimit = hwPointObject.Properties[AttributeSet.LowLimit] as PropertyHandler;
+							var hwpLowLimit = hwPointObject.Properties[AttributeSet.LowLimit];
 							var lowLimit = point.GetMinValue(measurementSystem);
 							if (hwpLowLimit != null && lowLimit.HasValue) { hwpLowLimit.AsFloat().Value = lowLimit.Value; }
 
 							// set the default value of the hardware point...
-							var hwpDefaultValue =hwPointObject.Properties[AttributeSet.Default] as PropertyHandler;
+							var hwpDefaultValue =hwPointObject.Properties[AttributeSet.Default];
 							var defaultValue = point.GetDefaultValue(measurementSystem);
 							if (hwpDefaultValue != null && defaultValue.HasValue) { hwpDefaultValue.AsFloat().Value = defaultValue.Value; }
 
 							// set the value of the port on the object which uses the hardware point...
-							var portValue = port.Properties[AttributeSet.Value] as PropertyHandler;
+							var portValue = port.Properties[AttributeSet.Value];
 							// The port is seeded with the same default as the hardware point, so
 							// the block starts at the value the hardware reports before any
 							// reading.
@@ -139,12 +139,12 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 								}
 							}
 
-							var hwpDefaultValue = hwPointObject.Properties[AttributeSet.Default] as PropertyHandler;
+							var hwpDefaultValue = hwPointObject.Properties[AttributeSet.Default];
 							var defaultValue = typeProperties.Default;
 							if (hwpDefaultValue != null && defaultValue.HasValue) { hwpDefaultValue.AsEnum().Value = new Enum(defaultValue.Value); }
 
 							// set the value of the port on the object which uses the hardware point...
-							var portValue = port.Properties[AttributeSet.Value] as PropertyHandler;
+							var portValue = port.Properties[AttributeSet.Value];
 							if (portValue != null && defaultValue.HasValue) { portValue.AsEnum().Value = new Enum(defaultValue.Value); }
 							break;
 						}
@@ -184,14 +184,14 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 									SetStateTextRelatedProperties(hwPointObject, custom);
 								}
 							}
-							var hwpDefaultValue = hwPointObject.Properties[AttributeSet.Default] as PropertyHandler;
+							var hwpDefaultValue = hwPointObject.Properties[AttributeSet.Default];
 							var defaultValue = typeProperties.Default;
 							// Boolean defaults are stored as a two-state enum: true becomes 1 and
 							// false becomes 0.
 							if (hwpDefaultValue != null && defaultValue.HasValue) { hwpDefaultValue.AsEnum().Value = new Enum(defaultValue.Value ? (ushort)1 : (ushort)0); }
 							
 							// set the value of the port on the object which uses the hardware point...
-							var portValue = port.Properties[AttributeSet.Value] as PropertyHandler;
+							var portValue = port.Properties[AttributeSet.Value];
 							if (portValue != null && defaultValue.HasValue) { portValue.AsEnum().Value = new Enum(defaultValue.Value ? (ushort)1 : (ushort)0); }
 							break;
 						}

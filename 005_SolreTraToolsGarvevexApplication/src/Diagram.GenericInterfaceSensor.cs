@@ -108,7 +108,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 overridePort.Object.SetDefaultsForAttributeAssociatedObjects();
 
                 // Get a new instance number for the point/block.
-                var instance = (int)Diagram.Object.Objects.GetNextCommonInstance(ClassSet.ANALOG_CONNECTION_BLOCK, GetHardwarePointClass(point.DataType));
+                var instance = Diagram.Object.Objects.GetNextCommonInstance(ClassSet.ANALOG_CONNECTION_BLOCK, GetHardwarePointClass(point.DataType));
                 // The same instance number is used for the block and the hardware point, taken as
                 // the next one free across both classes so neither collides with an existing
                 // object.

@@ -152,7 +152,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 
             // Create the new connection.
             diagram.Object.Properties[(AttributeSet)3118].AsArray().Items.Add();
-            StructPropertyHandler connection = (StructPropertyHandler)diagram.Object.Properties[(AttributeSet)3118].AsArray().Items.Last().AsStruct();
+            StructPropertyHandler connection = diagram.Object.Properties[(AttributeSet)3118].AsArray().Items.Last().AsStruct();
             connection.Items[ComplexAttributes.ActivitySequencer.ConnectionList.SourceBlock].Value = thisBlockIndex;
             connection.Items[ComplexAttributes.ActivitySequencer.ConnectionList.SourceAttribute].Value = (ushort)thisAttribute;
             connection.Items[ComplexAttributes.ActivitySequencer.ConnectionList.DestinationBlock].Value = otherBlockIndex;
@@ -178,7 +178,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 // A new member is appended, and the Last() calls below fill in that same member:
                 // first its index, then its type.
                 stateConnection.AsStruct().Items[ComplexAttributes.ActivitySequencer.StateConnectionList.Members].AsListOf().Items.Add();
-                ((StructPropertyHandler)stateConnection.AsStruct().Items[ComplexAttributes.ActivitySequencer.StateConnectionList.Members].AsListOf().Items.Last().AsStruct()).Items[ComplexAttributes.ActivitySequencer.StateConnectionList.Connection.Index].AsUnsignedShort().Value = (ushort)connectedConnectionIndex;
+                stateConnection.AsStruct().Items[ComplexAttributes.ActivitySequencer.StateConnectionList.Members].AsListOf().Items.Last().AsStruct().Items[ComplexAttributes.ActivitySequencer.StateConnectionList.Connection.Index].AsUnsignedShort().Value = (ushort)connectedConnectionIndex;
 
                 // Source is an output block → Feedback. Input block to output block → Passthrough.
                 // Everything else → Normal.
@@ -195,7 +195,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 {
                     connectionType = ComplexAttributes.ActivitySequencer.StateConnectionList.Connection.Types.Normal;
                 }
-                ((StructPropertyHandler)stateConnection.AsStruct().Items[ComplexAttributes.ActivitySequencer.StateConnectionList.Members].AsListOf().Items.Last().AsStruct()).Items[ComplexAttributes.ActivitySequencer.StateConnectionList.Connection.Type].AsUnsignedShort().Value = connectionType;
+                stateConnection.AsStruct().Items[ComplexAttributes.ActivitySequencer.StateConnectionList.Members].AsListOf().Items.Last().AsStruct().Items[ComplexAttributes.ActivitySequencer.StateConnectionList.Connection.Type].AsUnsignedShort().Value = connectionType;
 
             }
 
@@ -373,7 +373,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 // If unit is specified, set it.
                 if (numProp.Unit != null && numProp.Unit.Value.HasValue)
                 {
-                    this.Object.Properties[(AttributeSet)ObjectsConstants.Attributes.AnalogInstanceAttributes.EngineeringUnit].AsEnum().Value = new Garvevex.Objects.Enum((ushort)numProp.Unit.Value.Value);
+                    this.Object.Properties[ObjectsConstants.Attributes.AnalogInstanceAttributes.EngineeringUnit].AsEnum().Value = new Garvevex.Objects.Enum((ushort)numProp.Unit.Value.Value);
                 }
             }
 
@@ -556,9 +556,9 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 
                     // at this point, it's a non-point object, so sort out states text
                     return this.Object.Properties[(AttributeSet)931]?.AsEnum() != null ||
-                        this.Object.Properties[(AttributeSet)ObjectsConstants.Attributes.BinaryInstanceAttributes.InactiveText] != null ||
-                        this.Object.Properties[(AttributeSet)ObjectsConstants.Attributes.BinaryInstanceAttributes.ActiveText] != null ||
-                        this.Object.Properties[(AttributeSet)ObjectsConstants.Attributes.MultistateInstanceAttributes.StateText] != null;
+                        this.Object.Properties[ObjectsConstants.Attributes.BinaryInstanceAttributes.InactiveText] != null ||
+                        this.Object.Properties[ObjectsConstants.Attributes.BinaryInstanceAttributes.ActiveText] != null ||
+                        this.Object.Properties[ObjectsConstants.Attributes.MultistateInstanceAttributes.StateText] != null;
                 }
             }
 
@@ -778,9 +778,9 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 get
                 {
                     if (this.Block.Object.Properties[(AttributeSet)931]?.AsEnum() != null ||
-                        this.Block.Object.Properties[(AttributeSet)ObjectsConstants.Attributes.BinaryInstanceAttributes.InactiveText] != null ||
-                        this.Block.Object.Properties[(AttributeSet)ObjectsConstants.Attributes.BinaryInstanceAttributes.ActiveText] != null ||
-                        this.Block.Object.Properties[(AttributeSet)ObjectsConstants.Attributes.MultistateInstanceAttributes.StateText] != null)
+                        this.Block.Object.Properties[ObjectsConstants.Attributes.BinaryInstanceAttributes.InactiveText] != null ||
+                        this.Block.Object.Properties[ObjectsConstants.Attributes.BinaryInstanceAttributes.ActiveText] != null ||
+                        this.Block.Object.Properties[ObjectsConstants.Attributes.MultistateInstanceAttributes.StateText] != null)
                     {
                         return true;
                     }

@@ -404,11 +404,11 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                         // comes from whichever form the class defines.
                         if (hardwarePoint.Object.Properties[setAttr].AsNullableEnum() != null)
                         {
-                            enumBlock = (ushort)hardwarePoint.Object.Properties[setAttr].AsNullableEnum().Value.Value.Member;
+                            enumBlock = hardwarePoint.Object.Properties[setAttr].AsNullableEnum().Value.Value.Member;
                         }
                         else
                         {
-                            enumBlock = (ushort)hardwarePoint.Object.Properties[setAttr].AsEnum().Value.Member;
+                            enumBlock = hardwarePoint.Object.Properties[setAttr].AsEnum().Value.Member;
                         }
                         var translations = hardwarePoint.Object.Objects.Caf.Translations.GetSet(enumBlock);
                         // The maximum is the largest key in the translation set; for example, keys

@@ -329,7 +329,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes {
         /// </summary>
         public static UnsignedLong operator ~(UnsignedLong value) {
             // Flips all 32 bits: ~Zero is MaxValue, and ~5 is 4294967290.
-            return new UnsignedLong((UInt32)~value.Value);
+            return new UnsignedLong(~value.Value);
         }
 
         ///<summary>
@@ -337,7 +337,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes {
         /// </summary>
         public static UnsignedLong operator ++(UnsignedLong value) {
             // Wraps in the default unchecked context, so incrementing MaxValue gives Zero.
-            return new UnsignedLong((UInt32)(value.Value + 1));
+            return new UnsignedLong(value.Value + 1);
         }
 
         ///<summary>
@@ -345,7 +345,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes {
         /// </summary>
         public static UnsignedLong operator --(UnsignedLong value) {
             // Decrementing Zero wraps to MaxValue, 4294967295.
-            return new UnsignedLong((UInt32)(value.Value - 1));
+            return new UnsignedLong(value.Value - 1);
         }
         #endregion
 
@@ -356,7 +356,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes {
         public static UnsignedLong operator +(UnsignedLong left, UnsignedLong right) {
             // In an unchecked context this wraps modulo 2^32 rather than throwing, so 4294967295 +
             // 2 gives 1.
-            return new UnsignedLong((UInt32)(left.Value + right.Value));
+            return new UnsignedLong(left.Value + right.Value);
         }
 
         ///<summary>
@@ -364,7 +364,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes {
         /// </summary>
         public static UnsignedLong operator -(UnsignedLong left, UnsignedLong right) {
             // Negative results wrap, so 3 - 5 gives 4294967294.
-            return new UnsignedLong((UInt32)(left.Value - right.Value));
+            return new UnsignedLong(left.Value - right.Value);
         }
 
         ///<summary>
@@ -372,7 +372,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes {
         /// </summary>
         public static UnsignedLong operator *(UnsignedLong left, UnsignedLong right) {
             // The high bits of the product are lost, so 65536 * 65536 gives 0.
-            return new UnsignedLong((UInt32)(left.Value * right.Value));
+            return new UnsignedLong(left.Value * right.Value);
         }
 
         ///<summary>
@@ -381,7 +381,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes {
         public static UnsignedLong operator /(UnsignedLong left, UnsignedLong right) {
             // Integer division truncates, so 7 / 2 gives 3. A zero divisor throws
             // DivideByZeroException.
-            return new UnsignedLong((UInt32)(left.Value / right.Value));
+            return new UnsignedLong(left.Value / right.Value);
         }
 
         ///<summary>
@@ -389,28 +389,28 @@ namespace SolreTra.Tools.Garvevex.DataTypes {
         /// </summary>
         public static UnsignedLong operator %(UnsignedLong left, UnsignedLong right) {
             // A zero divisor throws DivideByZeroException, as it does for /.
-            return new UnsignedLong((UInt32)(left.Value % right.Value));
+            return new UnsignedLong(left.Value % right.Value);
         }
 
         ///<summary>
         /// Bitwise AND operator.
         /// </summary>
         public static UnsignedLong operator &(UnsignedLong left, UnsignedLong right) {
-            return new UnsignedLong((UInt32)(left.Value & right.Value));
+            return new UnsignedLong(left.Value & right.Value);
         }
 
         ///<summary>
         /// Bitwise OR operator.
         /// </summary>
         public static UnsignedLong operator |(UnsignedLong left, UnsignedLong right) {
-            return new UnsignedLong((UInt32)(left.Value | right.Value));
+            return new UnsignedLong(left.Value | right.Value);
         }
 
         ///<summary>
         /// Bitwise XOR operator.
         /// </summary>
         public static UnsignedLong operator ^(UnsignedLong left, UnsignedLong right) {
-            return new UnsignedLong((UInt32)(left.Value ^ right.Value));
+            return new UnsignedLong(left.Value ^ right.Value);
         }
 
         ///<summary>
@@ -419,7 +419,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes {
         public static UnsignedLong operator >>(UnsignedLong left, int right) {
             // The shift count is masked to its low 5 bits, so x >> 32 returns x unchanged and x >>
             // 33 equals x >> 1.
-            return new UnsignedLong((UInt32)(left.Value >> right));
+            return new UnsignedLong(left.Value >> right);
         }
 
         ///<summary>
@@ -428,7 +428,7 @@ namespace SolreTra.Tools.Garvevex.DataTypes {
         public static UnsignedLong operator <<(UnsignedLong left, int right) {
             // Uses the same count masking as >>. Bits shifted past bit 31 are dropped, so
             // 0x80000001 << 1 gives 2.
-            return new UnsignedLong((UInt32)(left.Value << right));
+            return new UnsignedLong(left.Value << right);
         }
 
         ///<summary>

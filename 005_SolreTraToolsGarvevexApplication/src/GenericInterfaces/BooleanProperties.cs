@@ -34,7 +34,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
                 if (SetString == null)
                     return null;
                 else
-                    return (SetString as string).StartsWith("MSEA:set") ? (SetString as string).Substring(8) : SetString;
+                    return SetString.StartsWith("MSEA:set") ? SetString.Substring(8) : SetString;
             }
         }
 
@@ -102,7 +102,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
                 if (SetString == null)
                     return null;
                 else
-                    return (SetString as string).StartsWith("MSEA:set") ? (SetString as string).Substring(8) : SetString;
+                    return SetString.StartsWith("MSEA:set") ? SetString.Substring(8) : SetString;
             }
         }
 

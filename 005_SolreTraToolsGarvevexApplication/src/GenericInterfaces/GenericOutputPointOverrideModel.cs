@@ -46,7 +46,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
                 // example, point "p1" with reference "a" becomes "p1#a". A reference the template
                 // does not have gives null and fails on Update.
                 var reference = genericOutputPointModel.Id + "#" + overrideAttrElement.Reference;
-                attributes.Where(a => a.Id == (string)reference).FirstOrDefault().Update(overrideAttrElement);
+                attributes.Where(a => a.Id == reference).FirstOrDefault().Update(overrideAttrElement);
             }
         }
     }

@@ -262,7 +262,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
     public void UpdateReference(Reference value)
     {
       if (value != null)
-        Value = new AttributeReference((Reference)value, Value.Value.Attribute);
+        Value = new AttributeReference(value, Value.Value.Attribute);
       else
         Value = null;
     }

@@ -130,7 +130,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         protected override List<Failure> ValidateDataType()
         {
             var failures = new List<Failure>();
-            var bitProp = Property as BitsProperty;
+            var bitProp = Property;
 
             if (bitProp == null)
             {

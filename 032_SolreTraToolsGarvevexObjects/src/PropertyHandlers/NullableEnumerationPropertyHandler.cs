@@ -230,7 +230,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         if (!objElement.Contains(prop.SetPropertyId.Value))
         {
           var propClass = prop as Classes.Elements.ClassDataElement;
-          while (propClass is not null and not Classes.Elements.ObjectClass) propClass = (Classes.Elements.ClassDataElement)propClass.Parent;
+          while (propClass is not null and not Classes.Elements.ObjectClass) propClass = propClass.Parent;
 
           // The class is found by walking the definition's parents until the ObjectClass is
           // reached.
@@ -267,7 +267,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         if (!objElement.Contains(prop.SizePropertyId.Value))
         {
           var propClass = prop as Classes.Elements.ClassDataElement;
-          while (propClass is not null and not Classes.Elements.ObjectClass) propClass = (Classes.Elements.ClassDataElement)propClass.Parent;
+          while (propClass is not null and not Classes.Elements.ObjectClass) propClass = propClass.Parent;
 
           var sizeProperty = (propClass as Classes.Elements.ObjectClass).GetProperties().Where(p => p.Id.HasValue && p.Id == prop.SizePropertyId).FirstOrDefault();
 

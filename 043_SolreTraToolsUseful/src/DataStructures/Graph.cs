@@ -335,7 +335,7 @@ namespace SolreTra.Tools.Useful.DataStructures
         {
             unchecked
             {
-                var result = (int)1175948520;
+                var result = 1175948520;
 
                 // Nodes and neighbours are sorted so the hash does not depend on set iteration
                 // order.
@@ -344,14 +344,14 @@ namespace SolreTra.Tools.Useful.DataStructures
 
                 foreach (var node in sorted)
                 {
-                    result = (result * (int) -1521134295) + node.GetHashCode();
+                    result = (result * -1521134295) + node.GetHashCode();
 
                     if (outgoing.TryGetValues(node, out var outgoingNodes))
                     {
                         foreach (var outNode in outgoingNodes.OrderBy(node => node))
                         {
-                            result = (result * (int)-1521134295) + node.GetHashCode();
-                            result = (result * (int)-1521134295) + outNode.GetHashCode();
+                            result = (result * -1521134295) + node.GetHashCode();
+                            result = (result * -1521134295) + outNode.GetHashCode();
                         }
                     }
                 }

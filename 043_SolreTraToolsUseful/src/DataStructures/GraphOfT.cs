@@ -224,12 +224,12 @@ namespace SolreTra.Tools.Useful.DataStructures
         {
             unchecked
             {
-                var result = (int)739600677;
+                var result = 739600677;
 
                 // Node hashes are combined with XOR so the result is independent of enumeration
                 // order.
                 var nodes = new EquatableSet<T>(graphIds.Forward.Keys, Comparer);
-                result = (result * (int) -1521134295) + nodes.GetValueHashCode();
+                result = (result * -1521134295) + nodes.GetValueHashCode();
 
                 foreach (var node in nodes)
                 {
@@ -240,7 +240,7 @@ namespace SolreTra.Tools.Useful.DataStructures
                     foreach (var other in OutgoingConnections(node))
                     {
                         // Mixing nodeHash into each edge term keeps a->b and b->a distinct.
-                        result ^= nodeHash + (Comparer.GetHashCode(other) * (int) -1521134295);
+                        result ^= nodeHash + (Comparer.GetHashCode(other) * -1521134295);
                     }
                 }
 

@@ -246,7 +246,7 @@ namespace SolreTra.Tools.Useful.DataStructures
 
             while (copy.Previous.IsNotNull())
             {
-                copy = (T)copy.Previous;
+                copy = copy.Previous;
             }
 
             return copy;
@@ -258,7 +258,7 @@ namespace SolreTra.Tools.Useful.DataStructures
 
             while (copy.Next.IsNotNull())
             {
-                copy = (T)copy.Next;
+                copy = copy.Next;
             }
 
             return copy;
@@ -317,7 +317,7 @@ namespace SolreTra.Tools.Useful.DataStructures
         /// </summary>
         public IEnumerable<T> To(T ending)
         {
-            LinkedListElement<T> ptr = this as LinkedListElement<T>;
+            LinkedListElement<T> ptr = this;
 
             while (ptr.IsNotNull() && ReferenceEquals(ptr, ending) == false)
             {
