@@ -105,8 +105,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 }
                 else
                 {
-                    var port = Port.GetPortInstance(b, matchingSource);
-                    return port;
+                    return Port.GetPortInstance(b, matchingSource);
                 }
             }
         }
@@ -128,8 +127,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 }
                 else
                 {
-                    var port = Port.GetPortInstance(b, matchingDestination);
-                    return port;
+                    return Port.GetPortInstance(b, matchingDestination);
                 }
             }
         }

@@ -54,8 +54,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 structPropertyHandler.Items[StructElementSet.ExternalReferenceAssociationObject].First().AsString().Value = attribute.Id;
                 structPropertyHandler.Items[StructElementSet.GarvevexAttribute].First().AsString().Value = attribute.Name;
                 // For example, point "AHU1" and attribute "Setpoint" give "AHU1 Setpoint".
-                String hwPointObjectName = $"{pointName} {attribute.Name}";
-                attributeHwPointObject.Properties[AttributeSet.Name].AsString().Value = hwPointObjectName;
+                attributeHwPointObject.Properties[AttributeSet.Name].AsString().Value = $"{pointName} {attribute.Name}";
                 if (attribute.DataType == PortDataTypeSet.Numeric)
                 {
                     // Numeric attributes must have settings for the requested measurement system,

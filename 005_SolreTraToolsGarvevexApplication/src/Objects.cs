@@ -240,8 +240,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
       for (var i = 0; i < classes.Length; i++)
       {
         var objClass = this.Classes.GetClass(classes[i]);
-        var classdata = objClass.BacNetClassId ?? classes[i];
-        classIds[i] = classdata;
+        classIds[i] = objClass.BacNetClassId ?? classes[i];
       }
 
       return this.ReferenceCounts.GetNextCommonInstance(classIds);

@@ -161,17 +161,13 @@ namespace SolreTra.Tools.Garvevex.Plugins.Validations
             // For a static method the instance is still created; for a signature not matching the
             // delegate, CreateDelegate throws.
             var obj = method.DeclaringType.GetConstructor(Type.EmptyTypes).Invoke(null);
-            var result = (ValidateObjectDelegate)method.CreateDelegate(typeof(ValidateObjectDelegate), obj);
-
-            return result;
+            return (ValidateObjectDelegate)method.CreateDelegate(typeof(ValidateObjectDelegate), obj);
         }
 
         private ValidatePropertyDelegate CreatePropertyDelegate(MethodInfo method)
         {
             var obj = method.DeclaringType.GetConstructor(Type.EmptyTypes).Invoke(null);
-            var result = (ValidatePropertyDelegate)method.CreateDelegate(typeof(ValidatePropertyDelegate), obj);
-
-            return result;
+            return (ValidatePropertyDelegate)method.CreateDelegate(typeof(ValidatePropertyDelegate), obj);
         }
     }
 }

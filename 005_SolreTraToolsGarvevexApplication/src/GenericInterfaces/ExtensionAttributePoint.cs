@@ -119,8 +119,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
                 if (sProp == null) return null;
 
                 // FirstOrDefault followed by .Value throws if the property id element is empty.
-                string attributeSetName = (string)sProp.Items[StructElementSet.cafPropertyId].FirstOrDefault().Value;
-                return attributeSetName;
+                return (string)sProp.Items[StructElementSet.cafPropertyId].FirstOrDefault().Value;
             }
         }
 

@@ -51,8 +51,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Primitives
                         MapTableRow tableRow = new MapTableRow();
                         StructPropertyHandler mapTableRow = mapTableRows[i].AsStruct();
                         GenericListPropertyHandler.GenericItems inputCells = mapTableRow[0].AsListOf().Items;
-                        ushort blockOutput = mapTableRow[1].AsUnsignedShort().Value;
-                        tableRow.OutputValue = blockOutput;
+                        tableRow.OutputValue = mapTableRow[1].AsUnsignedShort().Value;
                         tableRow.InputCells = new List<(ushort InputValue, bool StartsSet)>();
                         for (int j = 0; j < inputCellsCount; j++)
                         {
@@ -199,8 +198,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Primitives
                 row.InputCells.Add((MapTableRow.DoNotCare, false));
             }
             row.OutputValue = 0;
-            List<MapTableRow> mapTable = new List<MapTableRow> { row };
-            MapTable = mapTable;
+            MapTable = new List<MapTableRow> { row };
         }
 
         /// <summary>

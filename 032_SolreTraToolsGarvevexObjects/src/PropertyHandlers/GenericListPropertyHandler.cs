@@ -73,8 +73,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             Indexer = indexer;
             PropertyHandlers = new List<PropertyHandler>();
 
-            var typedProperty = (IListProperty)property;
-            Property = typedProperty;
+            Property = (IListProperty)property;
             ValueContainer = objectValue;
             State = state;
             DefaultElementFunc = defaultElementFunc.ThrowOnNullArgument(nameof(defaultElementFunc));

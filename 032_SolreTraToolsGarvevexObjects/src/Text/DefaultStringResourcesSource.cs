@@ -35,8 +35,7 @@ namespace SolreTra.Tools.Garvevex.Objects.Text
                     if (splitString.Length == 2)
                     {
                         string key = splitString[0].Trim();
-                        string value = splitString[1].Trim();
-                        strings[key] = value;
+                        strings[key] = splitString[1].Trim();
                     }
 
                     readLine = myFileReader.ReadLine();

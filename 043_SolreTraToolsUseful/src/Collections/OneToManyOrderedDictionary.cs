@@ -299,8 +299,7 @@ namespace SolreTra.Tools.Useful.Collections
                 // A key with no list is treated as an empty list, so 0 is the only valid position
                 // for the first value.
                 if (index != 0) throw new System.IndexOutOfRangeException("Parameter index must be zero to insert at a key with no elements.");
-                var newValue = new EquatableList<TValue>(ValueComparer) { value };
-                data[key] = newValue;
+                data[key] = new EquatableList<TValue>(ValueComparer) { value };
             }
         }
         /// <summary>

@@ -104,8 +104,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces.Ele
             }
             // Each element type needs a public (GenericInterfaceElement, DomNode) constructor, or
             // this throws.
-            GenericInterfaceElement element = resultType.GetConstructor(new Type[] { typeof(GenericInterfaceElement), typeof(DomNode) }).Invoke(new object[] { parent, node }) as GenericInterfaceElement;
-            return element;
+            return resultType.GetConstructor(new Type[] { typeof(GenericInterfaceElement), typeof(DomNode) }).Invoke(new object[] { parent, node }) as GenericInterfaceElement;
         }
     }
 }
