@@ -151,8 +151,8 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             AttributeSet otherAttribute = other.GetAttribute(PortDirection.Incoming);
 
             // Create the new connection.
-            diagram.Object.Properties[(AttributeSet)3118].AsArray().Items.Add();
-            StructPropertyHandler connection = diagram.Object.Properties[(AttributeSet)3118].AsArray().Items.Last().AsStruct();
+            diagram.Object.Properties[AttributeSet.connectionList].AsArray().Items.Add();
+            StructPropertyHandler connection = diagram.Object.Properties[AttributeSet.connectionList].AsArray().Items.Last().AsStruct();
             connection.Items[ComplexAttributes.ActivitySequencer.ConnectionList.SourceBlock].Value = thisBlockIndex;
             connection.Items[ComplexAttributes.ActivitySequencer.ConnectionList.SourceAttribute].Value = (ushort)thisAttribute;
             connection.Items[ComplexAttributes.ActivitySequencer.ConnectionList.DestinationBlock].Value = otherBlockIndex;
@@ -165,7 +165,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             {
                 // The swimlane membership refers to the connection by the indexer of the entry
                 // just added. For that reason it must be read after the Add above.
-                int connectedConnectionIndex = diagram.Object.Properties[(AttributeSet)3118].AsArray().Items.Last().Indexer;
+                int connectedConnectionIndex = diagram.Object.Properties[AttributeSet.connectionList].AsArray().Items.Last().Indexer;
                 // There is at most one state-connection entry per swimlane value. It is created on
                 // first use and reused by later connections in the same swimlane.
                 PropertyHandler stateConnection = diagram.Object.Properties[(AttributeSet)3461].AsListOf().Items.Where(ph => ph.AsStruct().Items[ComplexAttributes.ActivitySequencer.StateConnectionList.State].AsEnum().Value == swimlane.Value).FirstOrDefault();
@@ -204,7 +204,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             ControlPointPrimitiveBlock controlPointPrimitive = other.Block.AsControlPointPrimitive();
             if (controlPointPrimitive != null)
             {
-                controlPointPrimitive.Object.Properties[(AttributeSet)4127].AsBoolean().Value = false;
+                controlPointPrimitive.Object.Properties[AttributeSet.Enable_4127].AsBoolean().Value = false;
             }
 
             // Selectively updated the sequence graph.
@@ -244,12 +244,12 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
         /// </summary>
         internal static bool IsValidPortClass(ClassSet portClass)
         {
-            return (portClass == (ClassSet)526 ||
-                    portClass == (ClassSet)527 ||
-                    portClass == (ClassSet)528 ||
-                    portClass == (ClassSet)529 ||
-                    portClass == (ClassSet)530 ||
-                    portClass == (ClassSet)531);
+            return (portClass == ClassSet.InputFloatBlock ||
+                    portClass == ClassSet.OutputFloatBlock ||
+                    portClass == ClassSet.InputEnumerationBlock ||
+                    portClass == ClassSet.OutputEnumerationBlock ||
+                    portClass == ClassSet.InputBooleanBlock ||
+                    portClass == ClassSet.OutputBooleanBlock);
         }
 
         public override string ToString()
@@ -328,7 +328,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             {
                 // Any content other than exactly "0" sets the value to true, so "false" or an
                 // empty string also gives true.
-                this.Object.Properties[(AttributeSet)3113].AsBoolean().Value = defaultValue.Content != "0";
+                this.Object.Properties[AttributeSet.DefaultValue].AsBoolean().Value = defaultValue.Content != "0";
             }
         }
 
@@ -353,7 +353,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 // value keeps what it had.
                 if (ushort.TryParse(defaultValue.Content, out enumVal))
                 {
-                    this.Object.Properties[(AttributeSet)3113].AsEnum().Value = new Garvevex.Objects.Enum(enumVal);
+                    this.Object.Properties[AttributeSet.DefaultValue].AsEnum().Value = new Garvevex.Objects.Enum(enumVal);
                 }
             }
         }
@@ -367,7 +367,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 {
                     // Precision and unit are set only when the definition gives a value. Each is
                     // narrowed to ushort with a cast.
-                    this.Object.Properties[(AttributeSet)661].AsEnum().Value = new Garvevex.Objects.Enum((ushort)numProp.Precision.Value.Value);
+                    this.Object.Properties[AttributeSet.DisplayPrecision].AsEnum().Value = new Garvevex.Objects.Enum((ushort)numProp.Precision.Value.Value);
                 }
 
                 // If unit is specified, set it.
@@ -385,7 +385,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 // machine. A default that fails to parse is skipped.
                 if (float.TryParse(defaultValue.Content, NumberStyles.Float, CultureInfo.InvariantCulture, out floatVal))
                 {
-                    this.Object.Properties[(AttributeSet)3113].AsFloat().Value = floatVal;
+                    this.Object.Properties[AttributeSet.DefaultValue].AsFloat().Value = floatVal;
                 }
             }
         }
@@ -472,7 +472,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     if ((direction == PortDirection.Incoming) || (direction == PortDirection.Typical))
                     {
                         // All input blocks are VariableInput
-                        AttributeSet? attribute = (AttributeSet?)this.Object.Properties[(AttributeSet)3365]?.AsEnum()?.Value.Member;
+                        AttributeSet? attribute = (AttributeSet?)this.Object.Properties[AttributeSet.attribute]?.AsEnum()?.Value.Member;
                         if (attribute != null)
                         {
                             return (AttributeSet)attribute;
@@ -489,7 +489,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     if ((direction == PortDirection.Outgoing) || (direction == PortDirection.Typical))
                     {
                         // All output blocks are VariableOutput
-                        AttributeSet? attribute = (AttributeSet?)this.Object.Properties[(AttributeSet)3365]?.AsEnum()?.Value.Member;
+                        AttributeSet? attribute = (AttributeSet?)this.Object.Properties[AttributeSet.attribute]?.AsEnum()?.Value.Member;
                         if (attribute != null)
                         {
                             return (AttributeSet)attribute;
@@ -513,14 +513,14 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 {
                     // The port counts as exposed when its attribute appears in the block's array
                     // 3184.
-                    return this.Block.Object.Properties[(AttributeSet)3184].AsArray().Items.Select(ph => ph.AsEnum().Value.Member).Contains((ushort)this.GetAttribute());
+                    return this.Block.Object.Properties[AttributeSet.exposedPorts].AsArray().Items.Select(ph => ph.AsEnum().Value.Member).Contains((ushort)this.GetAttribute());
                 }
                 set
                 {
                     // Test to see if we already have it.
                     AttributeSet attributeReference = this.GetAttribute();
                     Garvevex.Objects.Enum attributeReferenceAsEnum = new Garvevex.Objects.Enum((ushort)attributeReference);
-                    int index = this.Block.Object.Properties[(AttributeSet)3184].AsArray().Items.IndexOf(attributeReferenceAsEnum);
+                    int index = this.Block.Object.Properties[AttributeSet.exposedPorts].AsArray().Items.IndexOf(attributeReferenceAsEnum);
                     bool isExposed = (index >= 0);
 
                     // If we're being told to expose, but don't already, do so.
@@ -528,13 +528,13 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     {
                         // Added only when absent, so repeated sets never store the attribute
                         // twice. Hiding removes the one matching entry.
-                        this.Block.Object.Properties[(AttributeSet)3184].AsArray().Items.Add(attributeReferenceAsEnum);
+                        this.Block.Object.Properties[AttributeSet.exposedPorts].AsArray().Items.Add(attributeReferenceAsEnum);
                     }
 
                     // Otherwise if we're told to hide, but we are already exposed, do so.
                     else if (!value && isExposed)
                     {
-                        this.Block.Object.Properties[(AttributeSet)3184].AsArray().Items.RemoveAt(index);
+                        this.Block.Object.Properties[AttributeSet.exposedPorts].AsArray().Items.RemoveAt(index);
                     }
                 }
             }
@@ -545,17 +545,17 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 {
                     // For parent classes 555 and 556 the block's own primitive decides. Other
                     // parents fall back to checking the port object's state-text properties.
-                    if (this.Object.Parent.ClassId == (ClassSet)555)
+                    if (this.Object.Parent.ClassId == ClassSet.ControlPointPrimitive)
                     {
                         return this.Block.AsControlPointPrimitive().CanSetStatesText;
                     }
-                    if (this.Object.Parent.ClassId == (ClassSet)556)
+                    if (this.Object.Parent.ClassId == ClassSet.SensorPrimitive)
                     {
                         return this.Block.AsSensorPrimitive().CanSetStatesText;
                     }
 
                     // at this point, it's a non-point object, so sort out states text
-                    return this.Object.Properties[(AttributeSet)931]?.AsEnum() != null ||
+                    return this.Object.Properties[AttributeSet.StatesText]?.AsEnum() != null ||
                         this.Object.Properties[ObjectsConstants.Attributes.BinaryInstanceAttributes.InactiveText] != null ||
                         this.Object.Properties[ObjectsConstants.Attributes.BinaryInstanceAttributes.ActiveText] != null ||
                         this.Object.Properties[ObjectsConstants.Attributes.MultistateInstanceAttributes.StateText] != null;
@@ -570,7 +570,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     {
                         return null;
                     }
-                    return (EnumSet?)this.Object.Properties[(AttributeSet)931]?.AsEnum()?.Value.Member;
+                    return (EnumSet?)this.Object.Properties[AttributeSet.StatesText]?.AsEnum()?.Value.Member;
                 }
                 set
                 {
@@ -581,14 +581,14 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     }
 
                     // if we're a binary point or a multistate point, use that method to update the states
-                    if (this.Object.Parent.ClassId == (ClassSet)555)
+                    if (this.Object.Parent.ClassId == ClassSet.ControlPointPrimitive)
                     {
                         this.Block.AsControlPointPrimitive().StatesText = value;
                         return;
                     }
 
                     // if we're a binary sensor or a multistate sensor, use that method to update the states
-                    if (this.Object.Parent.ClassId == (ClassSet)556)
+                    if (this.Object.Parent.ClassId == ClassSet.SensorPrimitive)
                     {
                         this.Block.AsSensorPrimitive().StatesText = value;
                         return;
@@ -749,26 +749,26 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                 {
                     // Exposure is recorded on the diagram object's array 3184, keyed by the
                     // block's property 3365. It is not recorded on the block itself.
-                    return this.Block.Diagram.Object.Properties[(AttributeSet)3184].AsArray().Items.Select(ph => ph.AsEnum().Value.Member).Contains(this.Block.Object.Properties[(AttributeSet)3365].AsEnum().Value.Member);
+                    return this.Block.Diagram.Object.Properties[AttributeSet.exposedPorts].AsArray().Items.Select(ph => ph.AsEnum().Value.Member).Contains(this.Block.Object.Properties[AttributeSet.attribute].AsEnum().Value.Member);
                 }
                 set
                 {
                     // Test to see if we already have it.
-                    ushort attributeReference = this.Block.Object.Properties[(AttributeSet)3365].AsEnum().Value.Member;
+                    ushort attributeReference = this.Block.Object.Properties[AttributeSet.attribute].AsEnum().Value.Member;
                     Garvevex.Objects.Enum attributeReferenceAsEnum = new Garvevex.Objects.Enum(attributeReference);
-                    int index = this.Block.Diagram.Object.Properties[(AttributeSet)3184].AsArray().Items.IndexOf(attributeReferenceAsEnum);
+                    int index = this.Block.Diagram.Object.Properties[AttributeSet.exposedPorts].AsArray().Items.IndexOf(attributeReferenceAsEnum);
                     bool isExposed = (index >= 0);
 
                     // If we're being told to expose, but don't already, do so.
                     if (value && !isExposed)
                     {
-                        this.Block.Diagram.Object.Properties[(AttributeSet)3184].AsArray().Items.Add(attributeReferenceAsEnum);
+                        this.Block.Diagram.Object.Properties[AttributeSet.exposedPorts].AsArray().Items.Add(attributeReferenceAsEnum);
                     }
 
                     // Otherwise if we're told to hide, but we are already exposed, do so.
                     else if (!value && isExposed)
                     {
-                        this.Block.Diagram.Object.Properties[(AttributeSet)3184].AsArray().Items.RemoveAt(index);
+                        this.Block.Diagram.Object.Properties[AttributeSet.exposedPorts].AsArray().Items.RemoveAt(index);
                     }
                 }
             }
@@ -777,7 +777,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
             {
                 get
                 {
-                    if (this.Block.Object.Properties[(AttributeSet)931]?.AsEnum() != null ||
+                    if (this.Block.Object.Properties[AttributeSet.StatesText]?.AsEnum() != null ||
                         this.Block.Object.Properties[ObjectsConstants.Attributes.BinaryInstanceAttributes.InactiveText] != null ||
                         this.Block.Object.Properties[ObjectsConstants.Attributes.BinaryInstanceAttributes.ActiveText] != null ||
                         this.Block.Object.Properties[ObjectsConstants.Attributes.MultistateInstanceAttributes.StateText] != null)
@@ -796,7 +796,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     {
                         return null;
                     }
-                    return (EnumSet?)this.Block.Object.Properties[(AttributeSet)931]?.AsEnum()?.Value.Member;
+                    return (EnumSet?)this.Block.Object.Properties[AttributeSet.StatesText]?.AsEnum()?.Value.Member;
                 }
                 set
                 {

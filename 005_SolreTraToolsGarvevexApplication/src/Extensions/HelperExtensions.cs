@@ -200,9 +200,9 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Extensions
         /// <param name="classSet">The class set to determine what type it is.</param>
         /// <returns>True if the class provided is an input block.</returns>
         public static bool IsInputBlockClass(this ClassSet classSet)
-            => (classSet == (ClassSet)530
-                || classSet == (ClassSet)528
-                || classSet == (ClassSet)526
+            => (classSet == ClassSet.InputBooleanBlock
+                || classSet == ClassSet.InputEnumerationBlock
+                || classSet == ClassSet.InputFloatBlock
                 );
 
         /// <summary>
@@ -211,9 +211,9 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Extensions
         /// <param name="classSet">The class set to determine what type it is.</param>
         /// <returns>True if the class provided is an output block.</returns>
         public static bool IsOutputBlockClass(this ClassSet classSet)
-            => (classSet == (ClassSet)531
-                || classSet == (ClassSet)529
-                || classSet == (ClassSet)527
+            => (classSet == ClassSet.OutputBooleanBlock
+                || classSet == ClassSet.OutputEnumerationBlock
+                || classSet == ClassSet.OutputFloatBlock
                 );
 
         /// <summary>

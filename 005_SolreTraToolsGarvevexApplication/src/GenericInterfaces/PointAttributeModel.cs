@@ -26,8 +26,8 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
                 // Float, Enum and Boolean map to data type codes 4, 9 and 1; any other element
                 // type throws.
                 if (Element.Data is FloatElement)
-                return (DataTypeSet) 4;
-                return !(Element.Data is EnumElement) ? !(Element.Data is BooleanElement) ? throw new Exception("Unable to determine the input point's data type.") : (DataTypeSet) 1 : (DataTypeSet) 9;
+                return DataTypeSet.Float;
+                return !(Element.Data is EnumElement) ? !(Element.Data is BooleanElement) ? throw new Exception("Unable to determine the input point's data type.") : DataTypeSet.Boolean : DataTypeSet.Multistate;
             }
         }
 
@@ -55,8 +55,8 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
             get
             {
                 if (Element.Data is FloatElement)
-                return 0;
-                return !(Element.Data is EnumElement) ? !(Element.Data is BooleanElement) ? throw new Exception("Unable to determine the input point's data type.") : (PortDataTypeSet) 1 : (PortDataTypeSet) 2;
+                return PortDataTypeSet.Analog;
+                return !(Element.Data is EnumElement) ? !(Element.Data is BooleanElement) ? throw new Exception("Unable to determine the input point's data type.") : PortDataTypeSet.Boolean : PortDataTypeSet.Enum;
             }
         }
 
@@ -64,7 +64,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
         {
             // Only Float attributes (DataType 0) with a stored precision yield a value; all others
             // return null.
-            if ((int)this.DataType == 0 && this.TypeProperties[measurementSystem] is FloatProperties floatProperties && floatProperties.DisplayPrecision.HasValue)
+            if (this.DataType == PortDataTypeSet.Analog && this.TypeProperties[measurementSystem] is FloatProperties floatProperties && floatProperties.DisplayPrecision.HasValue)
             {
                 int displayPrecision = floatProperties.DisplayPrecision.Value;
                 // The stored digit count is inverted against 6, e.g. a precision of 2 becomes set
@@ -81,7 +81,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
         /// </summary>
         public float? GetCovIncrement(MeasurementSystem measurementSystem)
         {
-            if ((int)DataType != 0)
+            if (DataType != PortDataTypeSet.Analog)
             {
                 return new float?();
             }
@@ -117,7 +117,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
 
         public float? GetMaxValue(MeasurementSystem measurementSystem)
         {
-            if ((int)DataType != 0)
+            if (DataType != PortDataTypeSet.Analog)
             {
                 return new float?();
             }
@@ -138,7 +138,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
 
         public float? GetMinValue(MeasurementSystem measurementSystem)
         {
-            if ((int)DataType != 0)
+            if (DataType != PortDataTypeSet.Analog)
             {
                 return new float?();
             }
@@ -159,7 +159,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
 
         public ushort? GetUnits(MeasurementSystem measurementSystem)
         {
-            if ((int)DataType != 0)
+            if (DataType != PortDataTypeSet.Analog)
             {
                 return new ushort?();
             }

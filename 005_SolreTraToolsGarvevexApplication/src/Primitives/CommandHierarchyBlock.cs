@@ -9,7 +9,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Primitives
     /// <summary>
     /// Block that represents the command hierarchy block type.
     /// </summary>
-    [PrimitiveBlock((ClassSet)543)]
+    [PrimitiveBlock(ClassSet.CommandHierarchy)]
     public class CommandHierarchyBlock : Block
     {
         /// <summary>
@@ -83,14 +83,14 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Primitives
                 // port carries it.
                 bool isOutputBinary =
                     OutputPorts.First(p => p.GetAttribute(PortDirection.Typical) == (AttributeSet)32520)
-                        .Object.ClassId == (ClassSet)531;
+                        .Object.ClassId == ClassSet.OutputBooleanBlock;
                 // True marks a binary input port; index i follows the attribute order, the same
                 // order as the cells.
                 bool[] inputClasses = new bool[inputPortsCount];
                 Port[] orderedInputPorts = GetOrderedInputPorts().ToArray();
                 for (int i = 0; i < inputPortsCount; i++)
                 {
-                    inputClasses[i] = orderedInputPorts[i].Object.ClassId == (ClassSet)530;
+                    inputClasses[i] = orderedInputPorts[i].Object.ClassId == ClassSet.InputBooleanBlock;
                 }
                 // Validation
                 for (int r = 0; r < mapTableLength; r++)

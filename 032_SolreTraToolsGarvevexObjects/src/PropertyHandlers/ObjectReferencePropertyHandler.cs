@@ -154,7 +154,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
             // Assumes that the parent of the containing object's element is an Objects collection.
             // If it is not, the cast throws.
             var refObject =
-                ((Garvevex.Objects.Elements.Objects)container.Element.Parent).Items.Where(o => o.Contains((AttributeSet)32527) && ((Elements.String)o[(AttributeSet)32527]).Content == refer).FirstOrDefault();
+                ((Garvevex.Objects.Elements.Objects)container.Element.Parent).Items.Where(o => o.Contains(AttributeSet.ItemReference) && ((Elements.String)o[AttributeSet.ItemReference]).Content == refer).FirstOrDefault();
 
             var classIdAttribute = refObject?.Attributes[ClassIdAttributeName];
 
