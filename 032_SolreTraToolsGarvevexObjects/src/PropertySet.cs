@@ -900,7 +900,7 @@ namespace SolreTra.Tools.Garvevex.Objects
                 );
             }
 
-            if (propertyId == 32527)
+            if (propertyId == (int)AttributeSet.ItemReference)
             {
                 var
                     txt =
@@ -938,7 +938,7 @@ namespace SolreTra.Tools.Garvevex.Objects
                 );
             }
 
-            if (propertyId == 75)
+            if (propertyId == (int)AttributeSet.ObjectIdentifier)
             {
                 var
                     baId =

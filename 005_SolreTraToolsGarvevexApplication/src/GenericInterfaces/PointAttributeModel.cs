@@ -182,7 +182,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
         {
             // Unlike the other getters this casts without a type check, so it needs a
             // FloatProperties entry for the given system.
-            return (int)DataType != 0 ? new float?() : ((FloatProperties)TypeProperties[measurementSystem]).Default;
+            return DataType != PortDataTypeSet.Analog ? new float?() : ((FloatProperties)TypeProperties[measurementSystem]).Default;
         }
 
         /// <summary>
