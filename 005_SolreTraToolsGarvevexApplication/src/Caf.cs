@@ -82,7 +82,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                     readAbleNames.Add(nameKvp.Key, nameKvp.Value);
                 }
 
-                var translationSet = Translations.GetSet(684);
+                var translationSet = Translations.GetSet((int)EnumSet.InternationalizationLanguages);
 
                 foreach (var locale in TranslationPlugin.GetSupportedLocales((IFileSource)new FileSources(TranslationFeature.Contents))) {
                     if (!readAbleNames.Reverse.TryGetValue(locale, out int value)) {
@@ -702,7 +702,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
 
 
             if (chain.Is(ComplexAttributes.FiniteStateMachine.InputInformationArray.InputLabel, PropertyHandlerTypes.Enum).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3304, PropertyHandlerTypes.Array).IsTrue()) {
-                return ph => 509;
+                return ph => (int)EnumSet.Attribute;
             }
 
             if (chain.Is(ComplexAttributes.FiniteStateMachine.SimpleStateArray.StateName, PropertyHandlerTypes.Enum).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3186, PropertyHandlerTypes.Array).IsTrue()) {
@@ -713,7 +713,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
             }
 
             if (chain.Is(ComplexAttributes.FiniteStateMachine.TransitionExpressionArray.Operand, PropertyHandlerTypes.Enum).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3189, PropertyHandlerTypes.Array).IsTrue()) {
-                return ph => 851;
+                return ph => (int)EnumSet.FsmOperators;
             }
             if (chain.Is(ComplexAttributes.FiniteStateMachine.TransitionExpressionArray.OperatorBValue, PropertyHandlerTypes.Enum).ParentIs(PropertyHandlerTypes.Choice).ParentIs(PropertyHandlerTypes.Struct).ParentIs(3189, PropertyHandlerTypes.Array).IsTrue()) {
                 return getOperatorBValueStateText;

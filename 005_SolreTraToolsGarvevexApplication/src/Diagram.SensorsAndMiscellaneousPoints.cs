@@ -222,7 +222,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
                             // The cast to a nullable pair makes FirstOrDefault return null on no
                             // match, instead of a default pair with key 0 that could pass for a
                             // real set.
-                            var setMatch = translations.GetSet(2565).Cast<KeyValuePair<int, string>?>().FirstOrDefault(kvp => kvp.Value.Value.Equals(threeStateSetString));
+                            var setMatch = translations.GetSet((int)EnumSet.TwoToThreeStateMapping).Cast<KeyValuePair<int, string>?>().FirstOrDefault(kvp => kvp.Value.Value.Equals(threeStateSetString));
                             EnumSet setToUse;
 
                             // if there is a match found, use it:

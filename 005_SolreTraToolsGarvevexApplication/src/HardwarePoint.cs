@@ -440,7 +440,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     {
                         ITranslationSource caftsrc = Object.Objects.Caf.Translations;
 
-                        message = $"Expected attribute '{caftsrc.GetSet(509).Get((int)portA.PortModel.Property.Value)}' ({portA.PortModel.Property.Value.AsString()}) on class '{caftsrc.GetSet(508).Get((int)attributeTypeDevice.Object.ClassId)}' ({attributeTypeDevice.Object.ClassId.AsString()}) to be an object reference. This indicates an inconsistency between class data and the device package for device '{portA.Device.Model.ModelName}'.";
+                        message = $"Expected attribute '{caftsrc.GetSet((int)EnumSet.Attribute).Get((int)portA.PortModel.Property.Value)}' ({portA.PortModel.Property.Value.AsString()}) on class '{caftsrc.GetSet((int)EnumSet.ObjectType).Get((int)attributeTypeDevice.Object.ClassId)}' ({attributeTypeDevice.Object.ClassId.AsString()}) to be an object reference. This indicates an inconsistency between class data and the device package for device '{portA.Device.Model.ModelName}'.";
                     }
                     catch
                     {

@@ -206,7 +206,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
                     // request mode.
                     if (hardwarePointObject.Properties[AttributeSet.DisplayUnitsRedirect].AsEnum().EnumSet == EnumSet.TemporaryRequestMode)
                     {
-                        var translationSet = translation.GetSet(2565);
+                        var translationSet = translation.GetSet((int)EnumSet.TwoToThreeStateMapping);
                         if (translationSet.Contains((int)value.Value))
                         {
                             // The translation entry holds the target set number as text, so it is

@@ -34,7 +34,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 		/// <summary>
 		/// The text comes from translation set 2542, indexed by the signal id.
 		/// </summary>
-		public override string ToString() { return this.Caf.Translations.GetSet(2542).Get((int)SignalId); }
+		public override string ToString() { return this.Caf.Translations.GetSet((int)EnumSet.Signals).Get((int)SignalId); }
 
 		internal void WriteProperties(Object hwPointObject)
 		{
