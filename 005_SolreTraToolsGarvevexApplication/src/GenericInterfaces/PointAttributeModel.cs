@@ -26,8 +26,8 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
                 // Float, Enum and Boolean map to data type codes 4, 9 and 1; any other element
                 // type throws.
                 if (Element.Data is FloatElement)
-                return (DataTypeSet) 4;
-                return !(Element.Data is EnumElement) ? !(Element.Data is BooleanElement) ? throw new Exception("Unable to determine the input point's data type.") : (DataTypeSet) 1 : (DataTypeSet) 9;
+                return DataTypeSet.Float;
+                return !(Element.Data is EnumElement) ? !(Element.Data is BooleanElement) ? throw new Exception("Unable to determine the input point's data type.") : DataTypeSet.Boolean : DataTypeSet.Multistate;
             }
         }
 
@@ -55,8 +55,8 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
             get
             {
                 if (Element.Data is FloatElement)
-                return 0;
-                return !(Element.Data is EnumElement) ? !(Element.Data is BooleanElement) ? throw new Exception("Unable to determine the input point's data type.") : (PortDataTypeSet) 1 : (PortDataTypeSet) 2;
+                return PortDataTypeSet.Analog;
+                return !(Element.Data is EnumElement) ? !(Element.Data is BooleanElement) ? throw new Exception("Unable to determine the input point's data type.") : PortDataTypeSet.Boolean : PortDataTypeSet.Enum;
             }
         }
 
@@ -64,12 +64,12 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
         {
             // Only Float attributes (DataType 0) with a stored precision yield a value; all others
             // return null.
-            if ((int)this.DataType == 0 && this.TypeProperties[measurementSystem] is FloatProperties floatProperties && floatProperties.DisplayPrecision.HasValue)
+            if (this.DataType == PortDataTypeSet.Analog && this.TypeProperties[measurementSystem] is FloatProperties floatProperties && floatProperties.DisplayPrecision.HasValue)
             {
-                int num = floatProperties.DisplayPrecision.Value;
+                int displayPrecision = floatProperties.DisplayPrecision.Value;
                 // The stored digit count is inverted against 6, e.g. a precision of 2 becomes set
                 // value 4.
-                return new DisplayPrecisionSet?((DisplayPrecisionSet)(ushort)(6 - num));
+                return new DisplayPrecisionSet?((DisplayPrecisionSet)(ushort)(6 - displayPrecision));
             }
 
             return new DisplayPrecisionSet?();
@@ -81,7 +81,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
         /// </summary>
         public float? GetCovIncrement(MeasurementSystem measurementSystem)
         {
-            if ((int)DataType != 0)
+            if (DataType != PortDataTypeSet.Analog)
             {
                 return new float?();
             }
@@ -103,9 +103,9 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
 
             if (GetDisplayPrecision(measurementSystem).HasValue)
             {
-                if (GenericPointModel.CovIncrementsFromDisplayPrecision.TryGetValue(GetDisplayPrecision(measurementSystem).Value, out var num))
+                if (GenericPointModel.CovIncrementsFromDisplayPrecision.TryGetValue(GetDisplayPrecision(measurementSystem).Value, out var increment))
                 {
-                    return new float?(num);
+                    return new float?(increment);
                 }
 
                 // A precision with no entry in the lookup table throws instead of returning null.
@@ -117,7 +117,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
 
         public float? GetMaxValue(MeasurementSystem measurementSystem)
         {
-            if ((int)DataType != 0)
+            if (DataType != PortDataTypeSet.Analog)
             {
                 return new float?();
             }
@@ -138,7 +138,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
 
         public float? GetMinValue(MeasurementSystem measurementSystem)
         {
-            if ((int)DataType != 0)
+            if (DataType != PortDataTypeSet.Analog)
             {
                 return new float?();
             }
@@ -159,7 +159,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
 
         public ushort? GetUnits(MeasurementSystem measurementSystem)
         {
-            if ((int)DataType != 0)
+            if (DataType != PortDataTypeSet.Analog)
             {
                 return new ushort?();
             }
@@ -182,7 +182,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.GenericInterfaces
         {
             // Unlike the other getters this casts without a type check, so it needs a
             // FloatProperties entry for the given system.
-            return (int)DataType != 0 ? new float?() : ((FloatProperties)TypeProperties[measurementSystem]).Default;
+            return DataType != PortDataTypeSet.Analog ? new float?() : ((FloatProperties)TypeProperties[measurementSystem]).Default;
         }
 
         /// <summary>

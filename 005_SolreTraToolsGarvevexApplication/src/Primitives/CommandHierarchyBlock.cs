@@ -9,7 +9,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Primitives
     /// <summary>
     /// Block that represents the command hierarchy block type.
     /// </summary>
-    [PrimitiveBlock((ClassSet)543)]
+    [PrimitiveBlock(ClassSet.CommandHierarchy)]
     public class CommandHierarchyBlock : Block
     {
         /// <summary>
@@ -51,8 +51,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Primitives
                         MapTableRow tableRow = new MapTableRow();
                         StructPropertyHandler mapTableRow = mapTableRows[i].AsStruct();
                         GenericListPropertyHandler.GenericItems inputCells = mapTableRow[0].AsListOf().Items;
-                        ushort blockOutput = mapTableRow[1].AsUnsignedShort().Value;
-                        tableRow.OutputValue = blockOutput;
+                        tableRow.OutputValue = mapTableRow[1].AsUnsignedShort().Value;
                         tableRow.InputCells = new List<(ushort InputValue, bool StartsSet)>();
                         for (int j = 0; j < inputCellsCount; j++)
                         {
@@ -84,14 +83,14 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Primitives
                 // port carries it.
                 bool isOutputBinary =
                     OutputPorts.First(p => p.GetAttribute(PortDirection.Typical) == (AttributeSet)32520)
-                        .Object.ClassId == (ClassSet)531;
+                        .Object.ClassId == ClassSet.OutputBooleanBlock;
                 // True marks a binary input port; index i follows the attribute order, the same
                 // order as the cells.
                 bool[] inputClasses = new bool[inputPortsCount];
                 Port[] orderedInputPorts = GetOrderedInputPorts().ToArray();
                 for (int i = 0; i < inputPortsCount; i++)
                 {
-                    inputClasses[i] = orderedInputPorts[i].Object.ClassId == (ClassSet)530;
+                    inputClasses[i] = orderedInputPorts[i].Object.ClassId == ClassSet.InputBooleanBlock;
                 }
                 // Validation
                 for (int r = 0; r < mapTableLength; r++)
@@ -199,8 +198,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers.Primitives
                 row.InputCells.Add((MapTableRow.DoNotCare, false));
             }
             row.OutputValue = 0;
-            List<MapTableRow> mapTable = new List<MapTableRow> { row };
-            MapTable = mapTable;
+            MapTable = new List<MapTableRow> { row };
         }
 
         /// <summary>

@@ -230,14 +230,14 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         if (!objElement.Contains(prop.SetPropertyId.Value))
         {
           var propClass = prop as Classes.Elements.ClassDataElement;
-          while (propClass is not null and not Classes.Elements.ObjectClass) propClass = (Classes.Elements.ClassDataElement)propClass.Parent;
+          while (propClass is not null and not Classes.Elements.ObjectClass) propClass = propClass.Parent;
 
           // The class is found by walking the definition's parents until the ObjectClass is
           // reached.
           var setProperty = (propClass as Classes.Elements.ObjectClass).GetProperties().Where(p => p.Id.HasValue && p.Id == prop.SetPropertyId).FirstOrDefault();
 
-          if (setProperty is not null && setProperty.DefaultValue is Classes.Elements.Enum e0)
-            return (EnumSet)(ushort)e0.Content.ToInt32();
+          if (setProperty is not null && setProperty.DefaultValue is Classes.Elements.Enum defaultEnum)
+            return (EnumSet)(ushort)defaultEnum.Content.ToInt32();
           if (prop.Set.HasValue)
             return prop.Set.Value;
           else
@@ -267,7 +267,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
         if (!objElement.Contains(prop.SizePropertyId.Value))
         {
           var propClass = prop as Classes.Elements.ClassDataElement;
-          while (propClass is not null and not Classes.Elements.ObjectClass) propClass = (Classes.Elements.ClassDataElement)propClass.Parent;
+          while (propClass is not null and not Classes.Elements.ObjectClass) propClass = propClass.Parent;
 
           var sizeProperty = (propClass as Classes.Elements.ObjectClass).GetProperties().Where(p => p.Id.HasValue && p.Id == prop.SizePropertyId).FirstOrDefault();
 

@@ -246,13 +246,13 @@ namespace SolreTra.Tools.Useful.Collections
         /// <param name="removeEmptyKey">A value indicating whether to remove the key if the value list is empty.</param>
         public bool Remove(TKey key, TValue value, bool removeEmptyKey = true)
         {
-            if (data.TryGetValue(key, out var value1))
+            if (data.TryGetValue(key, out var values))
             {
-                bool toReturn = value1.Remove(value);
+                bool toReturn = values.Remove(value);
                 // The value's removal result is returned even when the key is then dropped.
                 // Passing removeEmptyKey = false leaves a key with an empty list, which still
                 // counts in Count.
-                if (removeEmptyKey && value1.Count == 0)
+                if (removeEmptyKey && values.Count == 0)
                 {
                     // Removing through Keys drops the key and its list together from the inner
                     // dictionary.
@@ -299,8 +299,7 @@ namespace SolreTra.Tools.Useful.Collections
                 // A key with no list is treated as an empty list, so 0 is the only valid position
                 // for the first value.
                 if (index != 0) throw new System.IndexOutOfRangeException("Parameter index must be zero to insert at a key with no elements.");
-                var newValue = new EquatableList<TValue>(ValueComparer) { value };
-                data[key] = newValue;
+                data[key] = new EquatableList<TValue>(ValueComparer) { value };
             }
         }
         /// <summary>
