@@ -784,7 +784,7 @@ namespace SolreTra.GarvevexIII.MoiConversions
                         output.WriteAttributeString("id", bacnetOid.ObjectType.ToString());
                         // The instance number is written as uint, so it prints as an unsigned
                         // value.
-                        output.WriteString(((uint)bacnetOid.InstanceNumber).ToString());
+                        output.WriteString(bacnetOid.InstanceNumber.ToString());
                     }
                     else
                     {

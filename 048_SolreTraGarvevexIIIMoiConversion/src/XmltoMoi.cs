@@ -106,7 +106,7 @@ namespace SolreTra.GarvevexIII.MoiConversions
             }
             buffer[12] = 0;
             buffer[13] = 0;
-            f.Write(buffer, 0, (int)buffer.Length);						 
+            f.Write(buffer, 0, buffer.Length);						 
         }
 
         private void WriteMoiFile(Stream f, MoiConversionType type)
@@ -527,7 +527,7 @@ namespace SolreTra.GarvevexIII.MoiConversions
         internal static ObjectIdentifier ObjectIdfromXmlNode(XmlNode node)
         {
             // With no id attribute the object type defaults to 1023.
-            ObjectIdentifier objId = new ObjectIdentifier(((node.Attributes["id"] != null) ? (uint)Convert.ToUInt32(node.Attributes["id"].Value) : 1023),
+            ObjectIdentifier objId = new ObjectIdentifier(((node.Attributes["id"] != null) ? Convert.ToUInt32(node.Attributes["id"].Value) : 1023),
                                                           Convert.ToUInt32(node.InnerText));
             return objId;
         }

@@ -886,13 +886,13 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading
         internal DevicePlanFile FinalizeFilePlan(FileOid fileID, DeviceInfoPushFile receiveMetadata)
         {
             DevicePlanFile plan;
-            if (!this._FilePlans.TryGetValue((FileOid)fileID, out plan))
+            if (!this._FilePlans.TryGetValue(fileID, out plan))
             {
                 // A file with no entry yet gets InvalidPackageData, unless the whole plan already
                 // lacks a package for the target version, because that flag already explains the
                 // gap.
                 PlanExcuseType mask = this.Excuses.HasFlag(PlanExcuseType.NoPackageForTargetDeviceVersion) ? PlanExcuseType.None : PlanExcuseType.InvalidPackageData;
-                plan = new DevicePlanFile(this) { FileID = (FileOid)fileID, Excuses = mask };
+                plan = new DevicePlanFile(this) { FileID = fileID, Excuses = mask };
                 _FilePlans.Add(fileID, plan);
             }
             plan.CalculateFileSizeCompatibility(receiveMetadata);

@@ -79,7 +79,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.SABusProvisioning
                 }
                 else if (child.Model == null)
                 {
-                    Log.LogInformation("Other SA Device: Skipped {Device}({ClassId}:{Instance}) because no device model/package was available", (string)child.Object.Properties[Constants.AttributeSet.ModelName]?.AsString().Value, child.Object.ClassId, child.Object.Instance);
+                    Log.LogInformation("Other SA Device: Skipped {Device}({ClassId}:{Instance}) because no device model/package was available", child.Object.Properties[Constants.AttributeSet.ModelName]?.AsString().Value, child.Object.ClassId, child.Object.Instance);
 
                     // not handling custom sa devices
                     continue;

@@ -155,7 +155,7 @@ namespace SolreTra.Garvevex.BACnet
 
 			public override uint Decode(BACnetReader reader)
 			{
-				return (uint)reader.ReadEnumAP();
+				return reader.ReadEnumAP();
 			}
 		}
 
@@ -249,7 +249,7 @@ namespace SolreTra.Garvevex.BACnet
 
 			public override uint Decode(BACnetReader reader)
 			{
-				return (uint)reader.ReadUnsignedAP();
+				return reader.ReadUnsignedAP();
 			}
 		}
 

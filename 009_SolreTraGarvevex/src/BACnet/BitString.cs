@@ -106,7 +106,7 @@ namespace SolreTra.Garvevex.BACnet
 		private static bool IsBitSet(byte theByte, int index)
 		{
 			byte bitMask = BitMasks[index];
-			return ((int)(theByte & bitMask) != 0);
+			return ((theByte & bitMask) != 0);
 		}
 
 		#region Support for equality

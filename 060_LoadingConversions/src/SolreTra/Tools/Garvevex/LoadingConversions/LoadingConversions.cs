@@ -305,7 +305,7 @@ namespace SolreTra.Tools.Garvevex.LoadingConversions
 				ushort propertyId = ushort.Parse(propertyToWrite.Attribute("id").Value);
 				ushort bacnetClassId = ushort.Parse(parent.Attribute("bacnetClassid").Value);
 				string objectId = parent.Attribute("objectid").Value;
-				log.LogDebug("Merge candidate (BACnetClass:oid | property) : {1}:{2} | {3}", bacnetClassId, uint.Parse((string)objectId), propertyId);
+				log.LogDebug("Merge candidate (BACnetClass:oid | property) : {1}:{2} | {3}", bacnetClassId, uint.Parse(objectId), propertyId);
 
 				// Don't overwrite objectID with the oid from the archive...
 				if (propertyId == 32527)
@@ -332,7 +332,7 @@ namespace SolreTra.Tools.Garvevex.LoadingConversions
 				else
 				{
 					// find objects with corresponding bacnetClass and oid to merge
-					log.LogDebug("Find {1}:{2} in target XML", bacnetClassId, uint.Parse((string)objectId));
+					log.LogDebug("Find {1}:{2} in target XML", bacnetClassId, uint.Parse(objectId));
 					mergeToObject = mergeTo.Elements($"{CoreNamespace + "object"}")
 						.Where(obj => obj.Attribute("objectid").Value == objectId
 						&& ClassIdToBACnetClassId(ushort.Parse(obj.Attribute("classid").Value), classData, log) == bacnetClassId)
