@@ -156,8 +156,7 @@ namespace SolreTra.GarvevexIII.MoiConversions
             // Unlike the other overloads, this one sets the culture only on the stream overload,
             // so the path overload reaches it through this call.
             Thread.CurrentThread.CurrentCulture = Culture;
-            PSStoXML px = new PSStoXML ();
-            return px.PssToXml (pssDir, classFileStream, version);
+            return new PSStoXML ().PssToXml (pssDir, classFileStream, version);
         }
     }
 }

@@ -527,9 +527,8 @@ namespace SolreTra.GarvevexIII.MoiConversions
         internal static ObjectIdentifier ObjectIdfromXmlNode(XmlNode node)
         {
             // With no id attribute the object type defaults to 1023.
-            ObjectIdentifier objId = new ObjectIdentifier(((node.Attributes["id"] != null) ? Convert.ToUInt32(node.Attributes["id"].Value) : 1023),
+            return new ObjectIdentifier(((node.Attributes["id"] != null) ? Convert.ToUInt32(node.Attributes["id"].Value) : 1023),
                                                           Convert.ToUInt32(node.InnerText));
-            return objId;
         }
 
         internal static DateTime Timestamp2Datetime(uint ts)

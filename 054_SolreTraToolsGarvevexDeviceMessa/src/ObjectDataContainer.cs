@@ -74,8 +74,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging
         {
             if (reference == null) throw new ArgumentNullException(nameof(reference));
 
-            var reference2 = ReceiveReference(reference);
-            return Add(reference2);
+            return Add(ReceiveReference(reference));
         }
         public PropertyValueContainer Add(GarvevexReference reference)
         {
@@ -95,8 +94,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging
         {
             if (reference == null) throw new ArgumentNullException(nameof(reference));
 
-            var reference2 = ReceiveReference(reference);
-            Add(reference2, errorCode);
+            Add(ReceiveReference(reference), errorCode);
         }
         public void Add(GarvevexReference reference, uint errorCode)
         {

@@ -148,8 +148,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging
                 throw MyException();
             }
 
-            var object_ = new BACoid((ClassId) instance, cls);
-            return new RemoteFieldObjectReference(device, object_);
+            return new RemoteFieldObjectReference(device, new BACoid((ClassId) instance, cls));
         }
 
         /// <summary>

@@ -393,8 +393,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Soap
             // The base handlers are registered first, then every handler in the assembly that
             // holds GarvevexReference.
             base.PostHandlers(bus);
-            var asm = typeof(GarvevexReference).Assembly;
-            bus.RegisterAssembly(asm);
+            bus.RegisterAssembly(typeof(GarvevexReference).Assembly);
         }
     }
 }

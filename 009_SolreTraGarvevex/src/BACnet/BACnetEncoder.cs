@@ -461,8 +461,7 @@ namespace SolreTra.Garvevex.BACnet
 		{
 			// A fresh reader over the whole payload is used. Trailing bytes after one value are
 			// ignored.
-			var reader = new BACnetReader(payload);
-			return this.Decode(reader);
+			return this.Decode(new BACnetReader(payload));
 		}
 	}
 	#endregion BACnetEncoder{T}

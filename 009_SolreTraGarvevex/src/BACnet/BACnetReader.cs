@@ -1157,8 +1157,7 @@ namespace SolreTra.Garvevex.BACnet
 
             // The bytes are passed on as they are; the year byte is not converted to a calendar
             // year here.
-            var date = new BACnetDate(year, month, dayOfMonth, dayOfWeek);
-            return date;
+            return new BACnetDate(year, month, dayOfMonth, dayOfWeek);
         }
 
         /// <summary> Reads four bytes (in big endian) and return a BacnetTime object.</summary>
@@ -1180,8 +1179,7 @@ namespace SolreTra.Garvevex.BACnet
 
             // The bytes are not range-checked, so 255 (unspecified) and other out-of-range values
             // are kept as they are.
-            var time = new BACnetTime(hour, minute, second, hundredth);
-            return time;
+            return new BACnetTime(hour, minute, second, hundredth);
         }
 
         ///<summary>Read four bytes and return an ObjectIdentifier.</summary>

@@ -149,8 +149,7 @@ namespace SolreTra.Garvevex.BACnet
                 Reset();
                 try
                 {
-                    var str = reader.ReadStringCS(tag);
-                    return str;
+                    return reader.ReadStringCS(tag);
                 }
                 catch
                 {
@@ -167,8 +166,7 @@ namespace SolreTra.Garvevex.BACnet
         {
             get
             {
-                var s = StringValue;
-                return s?.Replace("\0", string.Empty);
+                return StringValue?.Replace("\0", string.Empty);
             }
         }
 
@@ -251,8 +249,7 @@ namespace SolreTra.Garvevex.BACnet
             }
             var tag = reader.PeekAtTagNumberCS();
 
-            var payload = reader.ReadCS(tag);
-            return new ContextSpecificField(payload);
+            return new ContextSpecificField(reader.ReadCS(tag));
         }
 
 

@@ -50,8 +50,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Handlers
                 List<SubordinateDeviceStatus> result0 = new List<SubordinateDeviceStatus>(hierarchy.Count);
                 foreach (var devStat in hierarchy)
                 {
-                    var cast = Convert.ToListDataType(devStat);
-                    result0.Add(new SubordinateDeviceStatus(Request.Device, cast));
+                    result0.Add(new SubordinateDeviceStatus(Request.Device, Convert.ToListDataType(devStat)));
                 }
 
                 return result0;

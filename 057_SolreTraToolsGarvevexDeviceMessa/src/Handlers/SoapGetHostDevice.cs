@@ -38,8 +38,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Soap.Handlers
             var node = result.Descendants().FirstOrDefault(x => x.Name.LocalName == "node");
             try
             {
-                var mr = GarvevexObjectReference.Parse(node.Attribute("reference").Value);
-                return mr.Supervisor;
+                return GarvevexObjectReference.Parse(node.Attribute("reference").Value).Supervisor;
             }
             catch (System.Exception ex)
             {
