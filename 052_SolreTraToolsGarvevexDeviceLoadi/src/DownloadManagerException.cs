@@ -48,7 +48,7 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.DownloadManagerTransfers
         /// Code 41 is fixed here; callers catching the base type still see ErrorCode 41 and can
         /// tell a busy service apart from other failures.
         /// </summary>
-        public DownloadManagerBusyException() : base(41, "The Download Manager is in use by a different client.") { }
+        public DownloadManagerBusyException() : base((uint)DownloadManagerError.ServerBusy, "The Download Manager is in use by a different client.") { }
     }
 
     /// <summary>
@@ -61,6 +61,6 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.DownloadManagerTransfers
         /// Code 53 is fixed here, so a rejected load type reaches callers as ErrorCode 53 on the
         /// base exception type.
         /// </summary>
-        public DownloadManagerUnsupportedOperationException() : base(53, "The Download Manager service does not support the requested load type.") { }
+        public DownloadManagerUnsupportedOperationException() : base((uint)DownloadManagerError.InvalidLoadType, "The Download Manager service does not support the requested load type.") { }
     }
 }

@@ -305,7 +305,7 @@ namespace SolreTra.Garvevex.BACnet
             var headerByte = rdr.ReadByte();
             // The application tag number is the high nibble; extended tag numbers (15) are not
             // handled here, so they fail the type check.
-            var tagType = (TagType) (byte) ((0xF0 & headerByte) >> 4);
+            var tagType = (TagType) (byte) ((Tag.NumberMask & headerByte) >> 4);
 
             if (expectedType != tagType)
             {
@@ -314,14 +314,14 @@ namespace SolreTra.Garvevex.BACnet
             }
 
             // Bit 3 is the class bit: 0 means application, 1 means context-specific.
-            var userInt = ((0x8 & headerByte) >> 3);
+            var userInt = ((Tag.ClassMask & headerByte) >> 3);
             if (userInt != 0)
             {
                 throw new BACnetException(
                     "When decoding a " + expectedType.ToString() + ", expected a Application class tag, but the tag was ContextSpecific.", this.BaseStream);
             }
 
-            var lvt = (byte) (0x07 & headerByte);
+            var lvt = (byte) (Tag.LVTMask & headerByte);
 
             // The boolean check must come before ReadLength, because a value of 1 would otherwise
             // be taken as a one-byte length.
@@ -405,7 +405,7 @@ namespace SolreTra.Garvevex.BACnet
             var length = this.ReadContextSpecificHeader(expectedTagNumber);
             // Value 6 in the low three bits marks an opening tag; ReadContextSpecificHeader
             // returns 6 and 7 as they are, without reading a length.
-            if (length != 6)
+            if (length != Tag.Open)
             {
                 throw new BACnetException("The BACnetReader expected an open constructed tag, but instead read " + length.ToString("X"), this.BaseStream);
             }
@@ -419,7 +419,7 @@ namespace SolreTra.Garvevex.BACnet
         {
             var length = this.ReadContextSpecificHeader(expectedTagNumber);
             // Value 7 in the low three bits marks a closing tag.
-            if (length != 7)
+            if (length != Tag.Close)
             {
                 throw new BACnetException("The BACnetReader expected a close constructed tag, but instead read " + length.ToString("X"), this.BaseStream);
             }
@@ -665,9 +665,9 @@ namespace SolreTra.Garvevex.BACnet
             var headByte = this.rdr.ReadByte(); //consume the head byte of the next tag
             // This reads the high nibble whatever the class, so for an application tag it is the
             // type number.
-            var tagType = (byte) ((0xF0 & headByte) >> 4);
+            var tagType = (byte) ((Tag.NumberMask & headByte) >> 4);
             //temporarily read the type out of the high 4 bits of this head byte
-            if (tagType == 15) // Determine if the type was in the extended value of next byte
+            if (tagType == Tag.ExtendedNumber) // Determine if the type was in the extended value of next byte
             {
                 // Go through end of stream check again just to be safe
                 if (this.EndOfStream)
@@ -687,7 +687,7 @@ namespace SolreTra.Garvevex.BACnet
         {
             // PeekAtTypeCS returns 255 for application tags, so an application tag with a length
             // of 6 is not taken for an opening tag.
-            return 6 == PeekAtTypeCS();
+            return Tag.Open == PeekAtTypeCS();
         }
 
         /// <summary> Peeks ahead to determine if the next structure is a constructed type tag and matches a particular tag number. See also PeekForOpen</summary>
@@ -705,7 +705,7 @@ namespace SolreTra.Garvevex.BACnet
         /// <returns> true if the next structure is an closing tag. </returns>
         public bool PeekForClose()
         {
-            return 7 == PeekAtTypeCS();
+            return Tag.Close == PeekAtTypeCS();
         }
 
         /// <summary> Peeks ahead to determine if the next structure is an a close tag and
@@ -730,7 +730,7 @@ namespace SolreTra.Garvevex.BACnet
             //Save our current position (the head byte of the next tag).
             var old = this.rdr.BaseStream.Position;
             var headByte = this.rdr.ReadByte(); //consume the head byte of the next tag
-            var tagClass = (byte) ((0x8 & headByte) >> 3);
+            var tagClass = (byte) ((Tag.ClassMask & headByte) >> 3);
             this.rdr.BaseStream.Position = old; // Reset our current position
             return (TagClass) tagClass;
         }
@@ -754,13 +754,13 @@ namespace SolreTra.Garvevex.BACnet
             byte tagType;
             // The low three bits hold a length (or a boolean value) for application tags, so they
             // are ignored unless the context bit is set.
-            if (((byte) (0x8 & headByte)) == 0)
+            if (((byte) (Tag.ClassMask & headByte)) == 0)
             {
                 tagType = InvalidType;
             }
             else
             {
-                tagType = (byte) (0x7 & headByte); //the type is the last three bits
+                tagType = (byte) (Tag.LVTMask & headByte); //the type is the last three bits
             }
             this.rdr.BaseStream.Position = old; // Reset our current position
             return tagType;
@@ -779,7 +779,7 @@ namespace SolreTra.Garvevex.BACnet
             var headByte = this.rdr.ReadByte(); //consume the head byte of the next tag
 
             //determine if the next structure is a context specific tag, the fourth bit is the class, 0 is application specific
-            var tagtype = ((byte) (0x8 & headByte)) == 0;
+            var tagtype = ((byte) (Tag.ClassMask & headByte)) == 0;
             this.rdr.BaseStream.Position = old; // Reset our current position
 
             return tagtype;
@@ -793,8 +793,8 @@ namespace SolreTra.Garvevex.BACnet
         protected uint ReadContextSpecificHeader(byte expectedTagNumber)
         {
             var headerByte = this.rdr.ReadByte();
-            var tagType = (byte) ((0xF0 & headerByte) >> 4);
-            if (tagType == 15) // Determine if the type was in the extended value of next byte
+            var tagType = (byte) ((Tag.NumberMask & headerByte) >> 4);
+            if (tagType == Tag.ExtendedNumber) // Determine if the type was in the extended value of next byte
             {
                 // The extended tag byte comes before any extended length bytes, so it must be read
                 // here, ahead of ReadLength.
@@ -806,7 +806,7 @@ namespace SolreTra.Garvevex.BACnet
                 throw new BACnetException("The BACnetReader expected a tag number of " + expectedTagNumber.ToString() + ", but we read " + tagType.ToString(), this.BaseStream);
             }
 
-            var userInt = ((0x8 & headerByte) >> 3);
+            var userInt = ((Tag.ClassMask & headerByte) >> 3);
             // The class is checked only after the tag number, so an application tag with a
             // mismatched number is reported as a tag number error.
             if (userInt != 1)
@@ -814,11 +814,11 @@ namespace SolreTra.Garvevex.BACnet
                 throw new BACnetException("The BACnetReader expected a Context-Specific class tag, but the tag was Application.", this.BaseStream);
             }
 
-            var lvt = (byte) (0x07 & headerByte);
+            var lvt = (byte) (Tag.LVTMask & headerByte);
 
             // 5 is left out because it means an extended length byte follows; 6 and 7 are returned
             // as they are so that the open and close checks can tell them apart.
-            if ((lvt == 6) || (lvt == 7) || (lvt < 5)) // If these cases we know the length
+            if ((lvt == Tag.Open) || (lvt == Tag.Close) || (lvt < Tag.ExtendedLVT)) // If these cases we know the length
             {
                 //no further length is needed for these tags
                 return lvt;
@@ -835,7 +835,7 @@ namespace SolreTra.Garvevex.BACnet
         /// <returns> The length.</returns>
         private uint ReadLength(byte lvt)
         {
-            if (lvt < 5) // LVT was stored in the head byte
+            if (lvt < Tag.ExtendedLVT) // LVT was stored in the head byte
             {
                 return lvt;
             }
@@ -844,11 +844,11 @@ namespace SolreTra.Garvevex.BACnet
             // follow, and 255 means four more. For example, FE 01 2C gives a length of 300.
             var extLengthVal = this.rdr.ReadByte();
 
-            if (extLengthVal < 254)
+            if (extLengthVal < Tag.ExtendedLength16)
             {
                 return extLengthVal;
             }
-            if (extLengthVal == 254)
+            if (extLengthVal == Tag.ExtendedLength16)
             {
                 return ReadBigEndianUnsigned(2); // We are reading an unsigned
             }

@@ -643,19 +643,19 @@ namespace SolreTra.Garvevex.BACnet
 		{
 			// An opening tag is the context tag with 6 in its low three bits, and a closing tag
 			// uses 7; they must be written as a matching pair.
-			this.WriteTypeTag(tagNumber, 0x06);
+			this.WriteTypeTag(tagNumber, Tag.Open);
 		}
 
 		public void WriteCloseCS(byte tagNumber)
 		{
-			this.WriteTypeTag(tagNumber, 0x07);
+			this.WriteTypeTag(tagNumber, Tag.Close);
 		}
 
 		private void WriteTypeTag(byte tagNumber, byte type)
 		{
 			// 255 is refused here; tag numbers from 15 through 254 are written as an extra octet
 			// after the initial byte.
-			if (tagNumber == 0xff)
+			if (tagNumber == Tag.InvalidNumber)
 				throw new BACnetException("Cannot use a tag number of 255");
 
 			byte initial = MakeInitialTagCS(tagNumber);
@@ -663,7 +663,7 @@ namespace SolreTra.Garvevex.BACnet
 
 			this.wrtr.Write(initial);
 
-			if (tagNumber >= 15)
+			if (tagNumber >= Tag.ExtendedNumber)
 				this.wrtr.Write(tagNumber);
 		}
 
@@ -671,13 +671,13 @@ namespace SolreTra.Garvevex.BACnet
 		{
 			byte initial;
 
-			if (tagNumber < 15)
+			if (tagNumber < Tag.ExtendedNumber)
 				initial = (byte)(tagNumber << 4);
 			else
 				initial = 0xf0;
 
 			// Bit 3 is the class bit that marks a context-specific tag.
-			initial |= 0x8;
+			initial |= Tag.ClassMask;
 			return initial;
 		}
 
@@ -699,22 +699,22 @@ namespace SolreTra.Garvevex.BACnet
                 //Just a write a 0,1,2,3,4 into the low bit
 				initial |= (byte)length;
 				this.wrtr.Write(initial);
-                if (csTagNumber >= 15)
+                if (csTagNumber >= Tag.ExtendedNumber)
                     this.wrtr.Write(csTagNumber);
 
 				return;
 			}
 
 
-			initial |= 5;
+			initial |= Tag.ExtendedLVT;
 			this.wrtr.Write(initial);
-            if (csTagNumber >= 15)
+            if (csTagNumber >= Tag.ExtendedNumber)
                 this.wrtr.Write(csTagNumber);
 
 
 			// Lengths 5 to 253 take one octet. 254 is a marker for a 2-octet length and 255 is a
 			// marker for a 4-octet length, e.g. 300 is written as FE 01 2C.
-			if (length < 254)
+			if (length < Tag.ExtendedLength16)
 			{
 				this.wrtr.Write((byte)length);
 				return;
@@ -722,12 +722,12 @@ namespace SolreTra.Garvevex.BACnet
 
 			if (length <= ushort.MaxValue)
 			{
-				this.wrtr.Write((byte)254);
+				this.wrtr.Write(Tag.ExtendedLength16);
 				this.WriteBigEndian((ushort)length, 2);
 				return;
 			}
 
-			this.wrtr.Write((byte)255);
+			this.wrtr.Write(Tag.ExtendedLength32);
 			this.WriteBigEndian(length, 4);
 		}
 

@@ -67,7 +67,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Handlers
                     {
                         // The status is rebuilt under enum set 25 so it matches the set used on
                         // the command path.
-                        status = new EnumMember((EnumSetId)25, enumMember.Member);
+                        status = new EnumMember(EnumSetId.JalberioSystemStatus, enumMember.Member);
                     }
 
                     obj.TryGetValue(44u, out IDataTypeValue description);
@@ -105,7 +105,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Handlers
                 // The reply is read by fixed position, so a reply with 15 or fewer entries or a
                 // wrong type fails here and becomes UnexpectedDataException.
                 EnumMember status = (EnumMember)cmdResult[15];
-                basicResult = new ControllerInformation(Request.Device, new EnumMember((EnumSetId)25, status.Member));
+                basicResult = new ControllerInformation(Request.Device, new EnumMember(EnumSetId.JalberioSystemStatus, status.Member));
                 basicResult.DeviceObjectName = cmdResult[0].ToString();
                 basicResult.DeviceObjectDescription = cmdResult[1].ToString();
 

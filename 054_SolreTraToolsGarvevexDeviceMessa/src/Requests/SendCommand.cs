@@ -237,9 +237,9 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Requests
             // never returns normally.
             switch (errorCode)
             {
-                case 431:
-                case 432:
-                case 34616:
+                case DeviceUnavailableException.ObjectNotBoundStatus:
+                case DeviceUnavailableException.DeviceOfflineStatus:
+                case DeviceUnavailableException.AbortOtherStatus:
                     throw new DeviceUnavailableException(errorCode, command);
                 default:
                     throw new CommandFailedException(errorCode, command);
