@@ -654,15 +654,15 @@ namespace SolreTra.GarvevexIII.MoiConversions
                     // attribute type
                     output.WriteStartElement("float");
 
-                    var tag2 = (BACNetType)reader.PeekAtTagNumber();
+                    var valueTag = (BACNetType)reader.PeekAtTagNumber();
 
-                    if ((int)tag2 == UtilityExtensions.APPLICATION_TAG_NUMBER_NULL)
+                    if ((int)valueTag == UtilityExtensions.APPLICATION_TAG_NUMBER_NULL)
                     {
                         reader.ReadNullAP();
                         output.WriteAttributeString("xsi", "nil", nameSpace, "1");
                     }
                     // make sure the reader is set to the right place
-                    else if (tag2 == BACNetType.Float)            // Float Tag
+                    else if (valueTag == BACNetType.Float)            // Float Tag
                     {
                         // G9 gives enough digits for a float to round-trip exactly.
                         var outputFloat=reader.ReadRealAP().AsNormalizedXmlFloat();
@@ -677,7 +677,7 @@ namespace SolreTra.GarvevexIII.MoiConversions
                         if (recoveryMode == true)
                         {
                             wType = AttributeWarning.WarningType.AutoConvertType;
-                            switch (tag2)
+                            switch (valueTag)
                             {
                                 // just write out the value,auto conversion will take care of converting unsigned to float
                                 case BACNetType.ULong:
@@ -690,11 +690,11 @@ namespace SolreTra.GarvevexIII.MoiConversions
                                     output.WriteString(reader.ReadSignedAP().ToString());
                                     break;
                                 default:
-                                    throw new BACnetException($"Expected a BACnet type of {nameof(BACNetType.Float)} and could not auto-convert the type {tag2} to it");
+                                    throw new BACnetException($"Expected a BACnet type of {nameof(BACNetType.Float)} and could not auto-convert the type {valueTag} to it");
                             }
                         }
                         else
-                            throw new BACnetException($"Expected a BACnet type of {nameof(BACNetType.Float)} but encountered the type {tag2}");
+                            throw new BACnetException($"Expected a BACnet type of {nameof(BACNetType.Float)} but encountered the type {valueTag}");
                     }
 
                     output.WriteEndElement();
@@ -957,8 +957,8 @@ namespace SolreTra.GarvevexIII.MoiConversions
                         //Device BACoid
                         if (!reader.PeekForClose())
                         {
-                            var bacnetOid2 = reader.ReadObjectIdentifierAP();
-                            output.WriteAttributeString("devBACoid", bacnetOid2.ObjectType + ":" + bacnetOid2.InstanceNumber);
+                            var deviceOid = reader.ReadObjectIdentifierAP();
+                            output.WriteAttributeString("devBACoid", deviceOid.ObjectType + ":" + deviceOid.InstanceNumber);
                         }
 
                     }
@@ -975,7 +975,7 @@ namespace SolreTra.GarvevexIII.MoiConversions
 
                     // attribute type
                     output.WriteStartElement("attrref");
-                    var str2 = "";
+                    var attrReferenceString = "";
 
                     if (reader.PeekAtTagNumber() == UtilityExtensions.APPLICATION_TAG_NUMBER_NULL)
                     {
@@ -991,7 +991,7 @@ namespace SolreTra.GarvevexIII.MoiConversions
                     }
                     else
                     {
-                        str2 = reader.ReadStringAP();
+                        attrReferenceString = reader.ReadStringAP();
                     }
 
                     // device object reference
@@ -1038,15 +1038,15 @@ namespace SolreTra.GarvevexIII.MoiConversions
                             //Device BACoid
                             if (!reader.PeekForClose())
                             {
-                                var bacnetOid2 = reader.ReadObjectIdentifierAP();
-                                output.WriteAttributeString("devBACoid", bacnetOid2.ObjectType + ":" + bacnetOid2.InstanceNumber);
+                                var deviceOid = reader.ReadObjectIdentifierAP();
+                                output.WriteAttributeString("devBACoid", deviceOid.ObjectType + ":" + deviceOid.InstanceNumber);
                             }
 
                         }
                     }
 
-                    if (!str2.Equals(""))
-                        output.WriteString(str2);
+                    if (!attrReferenceString.Equals(""))
+                        output.WriteString(attrReferenceString);
 
                     output.WriteEndElement();
 

@@ -202,20 +202,20 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Soap
                 // Fault strings may wrap the server message after this prefix; the last occurrence
                 // is used so nested exception text does not hide the innermost message.
                 const string exceptionPrefix = "Exception: ";
-                var response1 = ex.SoapFault.FaultString;
+                var faultString = ex.SoapFault.FaultString;
 
-                var errorIndex = response1.LastIndexOf(exceptionPrefix);
+                var errorIndex = faultString.LastIndexOf(exceptionPrefix);
 
                 string errorCode;
                 if (errorIndex > -1)
                 {
                     // For example "Error. Exception: Invalid Credentials" yields "Invalid
                     // Credentials".
-                    errorCode = response1.Substring(exceptionPrefix.Length + errorIndex);
+                    errorCode = faultString.Substring(exceptionPrefix.Length + errorIndex);
                 }
                 else
                 {
-                    errorCode = response1;
+                    errorCode = faultString;
                 }
                 // Matching is ordinal-prefix on English server text, so a localized or reworded
                 // fault falls through to the rethrow below.

@@ -177,13 +177,13 @@ namespace SolreTra.Tools.Garvevex.DeviceLoading.DownloadManagerTransfers.Handler
                 streamData.Closed = true;
             }
 
-            var argss = new List(new IDataTypeValue[] {
+            var commandArguments = new List(new IDataTypeValue[] {
                     new UnsignedLong(SessionID), 
                     new String(base64Data), 
                     new UnsignedLong((uint)bytesInBuffer), 
                 });
 
-            var request = SendCommand.InternalCommand(TrueDownloadManager, DownloadCommand, new IDataTypeValue[] { argss });
+            var request = SendCommand.InternalCommand(TrueDownloadManager, DownloadCommand, new IDataTypeValue[] { commandArguments });
             request.RequestLogLevel = TransferRequestLogLevel;
             request.ResponseLogLevel = TransferResponseLogLevel;
 

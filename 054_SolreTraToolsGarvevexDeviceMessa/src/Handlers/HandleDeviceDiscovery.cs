@@ -59,17 +59,17 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Handlers
 
             // The loop runs while the device reports 1 from the list poll; starting at 1
             // guarantees at least one poll after the first delay.
-            int r = 1;
+            int retCode = 1;
 
             try
             {
-                while (r == 1)
+                while (retCode == 1)
                 {
                     // The delay comes before each poll, so the first list request is sent one
                     // interval after discovery starts.
                     await Task.Delay(this.Request.PollInterval, cancellationToken);
 
-                    r = await this.PollDiscoveredList(cancellationToken);
+                    retCode = await this.PollDiscoveredList(cancellationToken);
                 }
 
                 return _currentResults;
@@ -77,7 +77,7 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Handlers
             finally
             {
                 // Clean up discovery if still running
-                if (r == 1)
+                if (retCode == 1)
                     this.CancelDeviceDiscovery();
             }
         }
@@ -89,13 +89,13 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Handlers
                     new UnsignedShort((ushort)this.Request.TrunkNumber)
                 });
 
-            IList<IDataTypeValue> r = await this.Bus.Submit<IList<IDataTypeValue>>(listRequest, cancellationToken);
+            IList<IDataTypeValue> reply = await this.Bus.Submit<IList<IDataTypeValue>>(listRequest, cancellationToken);
 
             // The first element carries the device's return code; the fourth carries the list of
             // discovered entries.
-            int retCode = (int)Convert.ToEnumMember(r[0]).Member;
+            int retCode = (int)Convert.ToEnumMember(reply[0]).Member;
 
-            List discoveryValues = Convert.ToListDataType(r[3]);
+            List discoveryValues = Convert.ToListDataType(reply[3]);
             // Except compares results by equality, so only entries not already reported are logged
             // and passed to Progress.
             var newDiscoveries = this.AssembleResults(discoveryValues).Except(_currentResults);

@@ -47,13 +47,13 @@ namespace SolreTra.Tools.Garvevex.DeviceMessaging.Handlers
                 // Any entry that is not a list, or that SubordinateDeviceStatus rejects, fails the
                 // whole call as UnexpectedDataException.
                 var hierarchy = Convert.ToListDataType(properties[50360u]);
-                List<SubordinateDeviceStatus> result0 = new List<SubordinateDeviceStatus>(hierarchy.Count);
+                List<SubordinateDeviceStatus> statuses = new List<SubordinateDeviceStatus>(hierarchy.Count);
                 foreach (var devStat in hierarchy)
                 {
-                    result0.Add(new SubordinateDeviceStatus(Request.Device, Convert.ToListDataType(devStat)));
+                    statuses.Add(new SubordinateDeviceStatus(Request.Device, Convert.ToListDataType(devStat)));
                 }
 
-                return result0;
+                return statuses;
             }
             catch (System.Exception ex)
             {
