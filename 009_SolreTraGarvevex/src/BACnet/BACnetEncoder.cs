@@ -155,7 +155,7 @@ namespace SolreTra.Garvevex.BACnet
 
 			public override uint Decode(BACnetReader reader)
 			{
-				return (uint)reader.ReadEnumAP();
+				return reader.ReadEnumAP();
 			}
 		}
 
@@ -249,7 +249,7 @@ namespace SolreTra.Garvevex.BACnet
 
 			public override uint Decode(BACnetReader reader)
 			{
-				return (uint)reader.ReadUnsignedAP();
+				return reader.ReadUnsignedAP();
 			}
 		}
 
@@ -461,8 +461,7 @@ namespace SolreTra.Garvevex.BACnet
 		{
 			// A fresh reader over the whole payload is used. Trailing bytes after one value are
 			// ignored.
-			var reader = new BACnetReader(payload);
-			return this.Decode(reader);
+			return this.Decode(new BACnetReader(payload));
 		}
 	}
 	#endregion BACnetEncoder{T}
