@@ -46,7 +46,7 @@ namespace Evvedor.Service.LicenseService.Common
                 {
                     if (wcfException.Code.IsSenderFault)  // i.e, Compatibility issue
                     {
-                        int messageCode = (int)ExceptionCodes.APP_NOT_COMPATIBLE;
+                        int messageCode = ExceptionCodes.APP_NOT_COMPATIBLE;
                         LogWriter.Error("GlobalError", "{0}Method: {1}{2}Message:{3}{4}ErrorDetail:{5}", Environment.NewLine, error.TargetSite.Name, Environment.NewLine, "CLC compatibility error detected", Environment.NewLine, error.Message);
                         FaultException<UnexpectedTechnicalExceptionFault> technicalFaultException = new FaultException<UnexpectedTechnicalExceptionFault>(new UnexpectedTechnicalExceptionFault() { ServiceCLCMessage = new ClcMessage() { MessageCode = messageCode } }, messageCode.ToString(), new FaultCode(messageCode.ToString()));
                         MessageFault messageFault = technicalFaultException.CreateMessageFault();
@@ -67,7 +67,7 @@ namespace Evvedor.Service.LicenseService.Common
             if (!isUnknownException)
             {
                 LogWriter.Error("GlobalError","{0}Method: {1}{2}Message:{3}", Environment.NewLine, error.TargetSite.Name, Environment.NewLine, error.Message);
-                int messageCode = (int)ExceptionCodes.UNKNOWN_EXCEPTION;
+                int messageCode = ExceptionCodes.UNKNOWN_EXCEPTION;
                 FaultException<UnexpectedTechnicalExceptionFault> technicalFaultException = new FaultException<UnexpectedTechnicalExceptionFault>(new UnexpectedTechnicalExceptionFault() { ServiceCLCMessage = new ClcMessage() { MessageCode = messageCode } },  messageCode.ToString(), new FaultCode(messageCode.ToString()));
                 MessageFault messageFault = technicalFaultException.CreateMessageFault();
                 fault = Message.CreateMessage(version, messageFault, technicalFaultException.Action);

@@ -230,7 +230,7 @@ namespace Evvedor.Service.LicenseService.Common
             }
 
             LogWriter.Trace(eventId, Resource.CLC_UNEXPECTED_ERROR, e.Message);
-            string messageCode = ((int)ExceptionCodes.UNKNOWN_EXCEPTION).ToString();
+            string messageCode = ExceptionCodes.UNKNOWN_EXCEPTION.ToString();
             throw new FaultException<UnexpectedTechnicalExceptionFault>(new UnexpectedTechnicalExceptionFault(messageCode), messageCode, new FaultCode(messageCode));
         }
 
