@@ -284,7 +284,7 @@ namespace Evvedor.Ui.ViewModel
                                                         new Evvedor.Common.Dto.Services.DataContracts.Feature
                                                         {
                                                             Name = "- " + hist.FeatureName + "  " + hist.FeatureVersion
-                                                        }).Cast<Feature>().ToList();
+                                                        }).ToList();
 
                             var licHist = license.FirstOrDefault();
 

@@ -175,7 +175,7 @@ namespace Evvedor.Ui.ViewModel
                             MaxCount = lic.MaxCount,
                             IsStackable = lic.IsStackableLicense,
                             ConnectedCount = lic.ConnectedCount
-                        }).Cast<FeatureInventory>().ToList();
+                        }).ToList();
 
                         // Totals are built from stackable rows before they are removed from
                         // featureList below, so the lead rows can show the summed quantities.
