@@ -56,7 +56,7 @@ namespace Evvedor.Downloader
             }
             // The match compares values by their ToString() result, so a null product name or
             // version throws once a same-sized property set is reached.
-            var index = source.ToList()
+            return source.ToList()
                 .FindIndex(d => d.ExtendedProperties.IsParameterEquals(new Dictionary<string, object>
                 {
                     {
@@ -66,8 +66,6 @@ namespace Evvedor.Downloader
                         "ProductVersion", baseProductVersion
                     }
                 }));
-
-            return index;
         }
 
         public static bool GetAccessRanges(this RemoteFileInfo remoteFileInfo)
