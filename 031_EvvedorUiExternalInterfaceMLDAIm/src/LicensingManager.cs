@@ -104,36 +104,28 @@ namespace Evvedor.Ui.ExternalInterface.MLDA.Impl
         {
             var proxy = new LicenseManagerProxy();
 
-            var response = proxy.GetAllLicenses();
-
-            return response;
+            return proxy.GetAllLicenses();
         }
 
         public ConnectionStatusResponse GetConnectionStatus(ProxyCredentials proxyDetails)
         {
             var proxy = new LicenseManagerProxy();
 
-            var response = proxy.GetConnectionStatus(proxyDetails);
-
-            return response;
+            return proxy.GetConnectionStatus(proxyDetails);
         }
 
         public ReadSystemIdResponse GetSystemId()
         {
             var proxy = new LicenseManagerProxy();
 
-            var response = proxy.GetSystemId();
-
-            return response;
+            return proxy.GetSystemId();
         }
 
         public IEnumerable<GraceLicenseDetails> GetGraceLicenseDetails()
         {
             var proxy = new LicenseManagerProxy();
 
-            var response = proxy.GetGraceLicenseDetails();
-
-            return response;
+            return proxy.GetGraceLicenseDetails();
         }
 
 
@@ -146,9 +138,7 @@ namespace Evvedor.Ui.ExternalInterface.MLDA.Impl
         {
             var proxy = new LicenseManagerProxy();
 
-            var response = proxy.ReadLicenseHistory();
-
-            return response;
+            return proxy.ReadLicenseHistory();
         }
 
         public FeatureRegisterResponse RegisterFeature(FeatureRegisterRequest request)
@@ -181,9 +171,7 @@ namespace Evvedor.Ui.ExternalInterface.MLDA.Impl
         {
             var proxy = new LicenseManagerProxy();
 
-            var response = proxy.GetProxyDetails();
-
-            return response;
+            return proxy.GetProxyDetails();
         }
 
         /// <summary>
@@ -194,54 +182,42 @@ namespace Evvedor.Ui.ExternalInterface.MLDA.Impl
         {
             var proxy = new LicenseManagerProxy();
 
-            var response = proxy.SetProxyDetails(request);
-
-            return response;
+            return proxy.SetProxyDetails(request);
         }
 
         public IEnumerable<LicenseDetails> GetAllLicenseDetails()
         {
             var proxy = new LicenseManagerProxy();
 
-            var response = proxy.GetAllLicenseDetails();
-
-            return response;
+            return proxy.GetAllLicenseDetails();
         }
 
         public GetMachineTagResponse GetMachineTag(GetMachineTagRequest request)
         {
             var proxy = new LicenseManagerProxy();
 
-            var response = proxy.GetMachineTag(request);
-
-            return response;
+            return proxy.GetMachineTag(request);
         }
 
         public SetMachineTagResponse SetMachineTag(SetMachineTagRequest request)
         {
             var proxy = new LicenseManagerProxy();
 
-            var response = proxy.SetMachineTag(request);
-
-            return response;
+            return proxy.SetMachineTag(request);
         }
 
         public ActivatePreviewResponse ProductKeyPreviewDetails(ActivatePreviewRequest request)
         {
             var proxy = new LicenseManagerProxy();
 
-            var response = proxy.ProductKeyPreviewDetails(request);
-
-            return response;
+            return proxy.ProductKeyPreviewDetails(request);
         }
 
         public GetLicenseReleaseContentResponse GetLicenseReleaseContent(GetLicenseReleaseContentRequest request)
         {
             var proxy = new LicenseManagerProxy();
 
-            var response = proxy.GetLicenseReleaseContent(request);
-
-            return response;
+            return proxy.GetLicenseReleaseContent(request);
         }
 
         /// <summary>
@@ -253,9 +229,7 @@ namespace Evvedor.Ui.ExternalInterface.MLDA.Impl
         {
             var proxy = new LicenseManagerProxy();
 
-            var response = proxy.GetFeatureInfo(request);
-
-            return response;
+            return proxy.GetFeatureInfo(request);
         }
 
         /// <summary>
@@ -271,8 +245,7 @@ namespace Evvedor.Ui.ExternalInterface.MLDA.Impl
         public IEnumerable<ConnectionOption> GetOnlineLicensingOptions(GetConnectionOptionRequest request)
         {
             var proxy = new LicenseManagerProxy();
-            var response = proxy.GetOnlineLicensingOptions(request);
-            return response;
+            return proxy.GetOnlineLicensingOptions(request);
         }
 
         /// <summary>
@@ -281,8 +254,7 @@ namespace Evvedor.Ui.ExternalInterface.MLDA.Impl
         public ConnectionOption ReadConnectionOption(byte[] sourceMessage)
         {
             var proxy = new LicenseManagerProxy();
-            var response = proxy.ReadConnectionOption(sourceMessage);
-            return response;
+            return proxy.ReadConnectionOption(sourceMessage);
         }
     }
 }
