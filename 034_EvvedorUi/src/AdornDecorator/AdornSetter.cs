@@ -55,9 +55,7 @@ namespace Evvedor.Ui.AdornDecorator
             // searches upward, so the Window itself would find no layer.
             var childrenEnumerator = LogicalTreeHelper.GetChildren(activeWindow).GetEnumerator();
             childrenEnumerator.MoveNext();
-            var objToAdorn = (UIElement)childrenEnumerator.Current;
-
-            return objToAdorn;
+            return (UIElement)childrenEnumerator.Current;
         }
 
         /// <summary>

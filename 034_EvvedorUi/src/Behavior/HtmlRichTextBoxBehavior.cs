@@ -137,9 +137,8 @@ namespace Evvedor.Ui.Behavior
             {
                 // Any converter or parser error shows the invalid-content message instead of the
                 // HTML.
-                FlowDocument bindText = XamlReader.Parse(
+                richTextBox.Document = XamlReader.Parse(
                     HtmlToXamlConverter.ConvertHtmlToXaml(rawContent, true)) as FlowDocument;
-                richTextBox.Document = bindText;
                 LogWriter.MethodLog("ExternalInterface.ApiBase.HandleApiResponse.OnValueChanged", false);
             }
             catch (Exception ex)

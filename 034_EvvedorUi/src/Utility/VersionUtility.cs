@@ -18,8 +18,7 @@ namespace Evvedor.Ui.Utility
             get
             {
                 // The version of the assembly that contains this class.
-                System.Version slmsProdVersion = Assembly.GetExecutingAssembly().GetName().Version;
-                return slmsProdVersion;
+                return Assembly.GetExecutingAssembly().GetName().Version;
             }
         }
 

@@ -59,8 +59,7 @@ namespace Evvedor.Ui.View
                 {
                     // Takes the first StackPanel inside the header as its content width; a header
                     // without one throws here.
-                    var textblockWidth = VisualTreeHelper.GetVisualChildCollection<StackPanel>(p)[0].ActualWidth;
-                    p.Column.MinWidth = textblockWidth;
+                    p.Column.MinWidth = VisualTreeHelper.GetVisualChildCollection<StackPanel>(p)[0].ActualWidth;
                 }
                 MinWidth = MinWidth + p.Column.MinWidth;
             }
