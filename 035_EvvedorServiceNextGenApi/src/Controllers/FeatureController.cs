@@ -47,7 +47,7 @@ namespace Evvedor.Service.NextGen.Api.Controllers
             catch (Exception ex)
             {
                 _log?.LogError(ex, $"Feature Name {request?.FeatureName} and Version {request?.FeatureVersion}.");
-                return StatusCode(500);
+                return StatusCode(StatusCodes.Status500InternalServerError);
             }
             finally
             {
@@ -77,7 +77,7 @@ namespace Evvedor.Service.NextGen.Api.Controllers
             catch (Exception ex)
             {
                 _log?.LogError(ex, $"Feature Name {request?.FeatureName} and Version {request?.FeatureVersion}");
-                return StatusCode(500);
+                return StatusCode(StatusCodes.Status500InternalServerError);
             }
             finally
             {
@@ -116,7 +116,7 @@ namespace Evvedor.Service.NextGen.Api.Controllers
             catch (Exception ex)
             {
                 _log?.LogError(ex, "Exception");
-                return StatusCode(500);
+                return StatusCode(StatusCodes.Status500InternalServerError);
             }
             finally
             {
