@@ -104,28 +104,36 @@ namespace Evvedor.Ui.ExternalInterface.MLDA.Impl
         {
             var proxy = new LicenseManagerProxy();
 
-            return proxy.GetAllLicenses();
+            var response = proxy.GetAllLicenses();
+
+            return response;
         }
 
         public ConnectionStatusResponse GetConnectionStatus(ProxyCredentials proxyDetails)
         {
             var proxy = new LicenseManagerProxy();
 
-            return proxy.GetConnectionStatus(proxyDetails);
+            var response = proxy.GetConnectionStatus(proxyDetails);
+
+            return response;
         }
 
         public ReadSystemIdResponse GetSystemId()
         {
             var proxy = new LicenseManagerProxy();
 
-            return proxy.GetSystemId();
+            var response = proxy.GetSystemId();
+
+            return response;
         }
 
         public IEnumerable<GraceLicenseDetails> GetGraceLicenseDetails()
         {
             var proxy = new LicenseManagerProxy();
 
-            return proxy.GetGraceLicenseDetails();
+            var response = proxy.GetGraceLicenseDetails();
+
+            return response;
         }
 
 
@@ -138,7 +146,9 @@ namespace Evvedor.Ui.ExternalInterface.MLDA.Impl
         {
             var proxy = new LicenseManagerProxy();
 
-            return proxy.ReadLicenseHistory();
+            var response = proxy.ReadLicenseHistory();
+
+            return response;
         }
 
         public FeatureRegisterResponse RegisterFeature(FeatureRegisterRequest request)
@@ -171,7 +181,9 @@ namespace Evvedor.Ui.ExternalInterface.MLDA.Impl
         {
             var proxy = new LicenseManagerProxy();
 
-            return proxy.GetProxyDetails();
+            var response = proxy.GetProxyDetails();
+
+            return response;
         }
 
         /// <summary>
@@ -182,42 +194,54 @@ namespace Evvedor.Ui.ExternalInterface.MLDA.Impl
         {
             var proxy = new LicenseManagerProxy();
 
-            return proxy.SetProxyDetails(request);
+            var response = proxy.SetProxyDetails(request);
+
+            return response;
         }
 
         public IEnumerable<LicenseDetails> GetAllLicenseDetails()
         {
             var proxy = new LicenseManagerProxy();
 
-            return proxy.GetAllLicenseDetails();
+            var response = proxy.GetAllLicenseDetails();
+
+            return response;
         }
 
         public GetMachineTagResponse GetMachineTag(GetMachineTagRequest request)
         {
             var proxy = new LicenseManagerProxy();
 
-            return proxy.GetMachineTag(request);
+            var response = proxy.GetMachineTag(request);
+
+            return response;
         }
 
         public SetMachineTagResponse SetMachineTag(SetMachineTagRequest request)
         {
             var proxy = new LicenseManagerProxy();
 
-            return proxy.SetMachineTag(request);
+            var response = proxy.SetMachineTag(request);
+
+            return response;
         }
 
         public ActivatePreviewResponse ProductKeyPreviewDetails(ActivatePreviewRequest request)
         {
             var proxy = new LicenseManagerProxy();
 
-            return proxy.ProductKeyPreviewDetails(request);
+            var response = proxy.ProductKeyPreviewDetails(request);
+
+            return response;
         }
 
         public GetLicenseReleaseContentResponse GetLicenseReleaseContent(GetLicenseReleaseContentRequest request)
         {
             var proxy = new LicenseManagerProxy();
 
-            return proxy.GetLicenseReleaseContent(request);
+            var response = proxy.GetLicenseReleaseContent(request);
+
+            return response;
         }
 
         /// <summary>
@@ -229,7 +253,9 @@ namespace Evvedor.Ui.ExternalInterface.MLDA.Impl
         {
             var proxy = new LicenseManagerProxy();
 
-            return proxy.GetFeatureInfo(request);
+            var response = proxy.GetFeatureInfo(request);
+
+            return response;
         }
 
         /// <summary>
@@ -245,7 +271,8 @@ namespace Evvedor.Ui.ExternalInterface.MLDA.Impl
         public IEnumerable<ConnectionOption> GetOnlineLicensingOptions(GetConnectionOptionRequest request)
         {
             var proxy = new LicenseManagerProxy();
-            return proxy.GetOnlineLicensingOptions(request);
+            var response = proxy.GetOnlineLicensingOptions(request);
+            return response;
         }
 
         /// <summary>
@@ -254,7 +281,8 @@ namespace Evvedor.Ui.ExternalInterface.MLDA.Impl
         public ConnectionOption ReadConnectionOption(byte[] sourceMessage)
         {
             var proxy = new LicenseManagerProxy();
-            return proxy.ReadConnectionOption(sourceMessage);
+            var response = proxy.ReadConnectionOption(sourceMessage);
+            return response;
         }
     }
 }
