@@ -5,7 +5,7 @@ using System.Xml.Serialization;
 namespace SolreTra.GarvevexIII.WebServices.Interfaces
 {
     /// <summary>
-    /// Members take implicit values 0 to 5 in declared order, so reordering or inserting changes
+    /// Members take implicit values 0 to 6 in declared order, so reordering or inserting changes
     /// their numbers.
     /// </summary>
     public enum NavigationViewType
