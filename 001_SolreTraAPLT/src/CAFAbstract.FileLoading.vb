@@ -507,7 +507,9 @@ Partial Public Class CAF_Abstract
                 Exit Function
             End If
 
-            LoadCAFIntoXMLDoc = LoadCAFIntoXMLDoc(New FileStream(FileNamePath, FileMode.Open, FileAccess.Read))
+            Using fs As New FileStream(FileNamePath, FileMode.Open, FileAccess.Read)
+                LoadCAFIntoXMLDoc = LoadCAFIntoXMLDoc(fs)
+            End Using
 
         Catch ex As Exception
             ErrHnd(System.Reflection.MethodBase.GetCurrentMethod.ReflectedType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
@@ -574,8 +576,11 @@ Partial Public Class CAF_Abstract
 
             ' Holt die XML Datei aus dem Container
             Using outStr = New MemoryStream
-                cafZipped.Entries(0).Open.CopyTo(outStr)
-                cafZipped.Dispose()
+                Try
+                    cafZipped.Entries(0).Open.CopyTo(outStr)
+                Finally
+                    cafZipped.Dispose()
+                End Try
 
                 ' Rewinds after CopyTo, which leaves the position at the end. Without this,
                 ' Load would see no data.
