@@ -155,7 +155,7 @@ Public Class ClsCommandStatus
             Dim nodes As XmlNodeList = doc.SelectNodes("/Response/QueryResult/RecordsetXml/xml/CommandStatus/row")
             Dim row As DataSet_Info.dtCommandStatusRow
             ' This runs only after LoadXml succeeds. Malformed XML goes to the Catch and
-            ' leaves the previous rows and NeedRefresh untouched.
+            ' leaves the previous rows untouched.
             mdtStatusTable.Rows.Clear()
             Dim moveFirst As Boolean = True
             ' Assume nothing is running, then let any in-progress row turn this back on. A
@@ -229,6 +229,7 @@ Public Class ClsCommandStatus
                 mdtStatusTable.AdddtCommandStatusRow(row)
             Next
         Catch ex As Exception
+            m_NeedRefresh = True
             ErrHnd(MethodBase.GetCurrentMethod().ReflectedType.FullName, MethodBase.GetCurrentMethod().Name, ex.Message, False)
         End Try
     End Sub
