@@ -53,7 +53,7 @@ Public Class ClsDownload
     GetFirstFreeIndex = -99
     Try
       If LBound(bv) = UBound(bv) Then
-        GetFirstFreeIndex = 0
+        If Not bv(LBound(bv)) Then GetFirstFreeIndex = LBound(bv)
       Else
         j = LBound(bv)
         i = UBound(bv)
@@ -171,19 +171,19 @@ Public Class ClsDownload
         MiscFileTranfer = ControllerInfo.LoadOperation.FindByID(0)
         If Not MiscFileTranfer Is Nothing Then
           If MiscFileTranfer.IsRequired Then
-            pobjControllerInfo.OperationType = SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.TRFFHND
-            DownloadOperation(pobjControllerInfo)
+            ControllerInfo.OperationType = SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.TRFFHND
+            DownloadOperation(ControllerInfo)
           End If
         End If
       Else
         ' Direction follows p_ToolMode: TransferToDevice sends configuration, any other mode reads
         ' it back.
         If p_ToolMode = EnuToolMode.TransferToDevice Then
-          pobjControllerInfo.OperationType = (SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.TRFFDWN)
+          ControllerInfo.OperationType = (SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.TRFFDWN)
         Else
-          pobjControllerInfo.OperationType = (SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.TRFFGPL2UPL)
+          ControllerInfo.OperationType = (SolreTra.Garvevex.DataAccess.Synchronization.Common.OperationType.TRFFGPL2UPL)
         End If
-        DownloadOperation(pobjControllerInfo)
+        DownloadOperation(ControllerInfo)
       End If
 
     Catch ex As System.Exception
