@@ -193,14 +193,14 @@ Public Class ClsDownloadLog
 
 				' Pads the name towards 8 characters. Because of Math.Abs, a 5-character name gets
 				' 3 spaces and a 10-character name gets 2. The load action is padded the same way
-				' towards 13. "hh" is the 12-hour clock, so 14:05:09 is written as 02:05:09.
+				' towards 13. "HH" is the 24-hour clock, so 14:05:09 is written as 14:05:09.
 				txt = drDeviceList.DeviceName + Space(Math.Abs(8 - drDeviceList.DeviceName.Length)) + vbTab +
 							drDeviceList.ModelName + vbTab +
 							drDeviceList.InstanceNumber.ToString + vbTab +
 							drDeviceList.ControllerNumber.ToString + vbTab +
 							drDeviceList.LoadActionDisplay + Space(Math.Abs(13 - drDeviceList.LoadActionDisplay.Length)) + vbTab +
-							Format(drDeviceList.DownloadStartTime, "hh:mm:ss").ToString + vbTab +
-							Format(drDeviceList.DownloadEndTime, "hh:mm:ss").ToString + vbTab +
+							Format(drDeviceList.DownloadStartTime, "HH:mm:ss").ToString + vbTab +
+							Format(drDeviceList.DownloadEndTime, "HH:mm:ss").ToString + vbTab +
 							GetDurationString(drDeviceList.DownloadStartTime, drDeviceList.DownloadEndTime)
 
 				' The row is counted even when the append below is skipped because the file does
