@@ -162,6 +162,7 @@ Public Class ClsInitSettings
       Me.NetworkInterface_IP = DFLT_NETWORK_INTERFACE_IP
       Me.ImportFolderPath = DFLT_IMPORT_FOLDER_PATH
       Me.ExportFolderPath = DFLT_EXPORT_FOLDER_PATH
+      Me.UploadFolderPath = DFLT_UPLOAD_FOLDER_PATH
       Me.DiscoverAfterConnected = DFLT_DISCOVER_AFTER_CONNECTED
       Me.MaxNumbParallelDownload = DFLT_MAX_NUMB_PARALLEL_DOWNLOAD
 
@@ -447,7 +448,7 @@ Public Class ClsInitSettings
             If xmlRootElement Is Nothing Then
               Kill(filename)
               If isSecondAttempt Then Save(filename)
-              Load(filename, True)
+              Return Load(filename, True)
             End If
 
             Me.UDPPort = GetInt(GetXmlSettingsNodeInnerText(xmlDoc, UDP_PORT), 0, 0)
