@@ -332,7 +332,7 @@ Public Class ClsObjectInfo
                         Dim ErrorCodeAttr As Xml.XmlAttribute = StatusResultNode.Attributes("Code")
                         If ErrorCodeAttr IsNot Nothing Then
                             Me.PropertyValue = "<Command Error>"
-                            Me.Write_StatusResult = "ERROR " & ErrorCodeAttr.InnerText
+                            Me.Command_StatusResult = "ERROR " & ErrorCodeAttr.InnerText
                         Else
                             Me.PropertyValue = "<Command Error>"
                             Me.Command_StatusResult = "ERROR"
@@ -340,7 +340,7 @@ Public Class ClsObjectInfo
                     End If
                 Else
                     Me.PropertyValue = "<Command Error>"
-                    Me.Write_StatusResult = "ERROR"
+                    Me.Command_StatusResult = "ERROR"
                 End If
             End If
         Catch ex As Exception
