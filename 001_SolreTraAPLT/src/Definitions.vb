@@ -500,7 +500,8 @@ Public Class Definitions
 
     Try
       ' Matches the text against DevModelNames member names in the same way as
-      ' Device_GetInfo(String), then finds the row by ModelNameID. No match gives Nothing.
+      ' Device_GetInfo(String); if no name matches, the text is looked up as a library item id.
+      ' The row is then found by ModelNameID. No match gives Nothing.
       Dim DeviceModelEnumId As DevModelNames = DevModelNames.Unknown
       For Each DevModelNameIdEnum As Integer In [Enum].GetValues(GetType(DevModelNames))
         If (StrComp(DevModelNameID, [Enum].GetName(GetType(DevModelNames), DevModelNameIdEnum), CompareMethod.Text) = 0) Then
@@ -508,6 +509,10 @@ Public Class Definitions
           Exit For
         End If
       Next
+
+      If DeviceModelEnumId = DevModelNames.Unknown Then
+        DeviceModelEnumId = Device_GetModelNameID_ByLibraryItemID(DevModelNameID)
+      End If
 
       dr_Return = mdt_DeviceInformation.FindByModelNameID(DeviceModelEnumId)
 
@@ -820,6 +825,10 @@ Public Class Definitions
     Dim ModelNameIDReturn As DevModelNames = DevModelNames.Unknown
 
     Try
+      If String.IsNullOrEmpty(LibraryPartID) Then
+        Exit Function
+      End If
+
       ' Every row is compared, case is ignored, and the last match wins. No match leaves Unknown.
       For Each dRow As DataSet_Definitions.DeviceInformationRow In mdt_DeviceInformation
         If UCase(dRow.LibraryPartID_SABus) = UCase(LibraryPartID) Then
