@@ -12,8 +12,8 @@ Public Class DownloadRules
 
         ' Only the first action of each type counts. Type and Neccessity are compared
         ' case-sensitively against the enum names.
-        Dim bootCodeAction As DeviceAction = deviceLoadAction.Actions.DeviceAction.FirstOrDefault(Function(x) x.Type.Equals(OperationType.TransferBootCodeToDevice.ToString()))
-        Dim mainCodeAction As DeviceAction = deviceLoadAction.Actions.DeviceAction.FirstOrDefault(Function(y) y.Type.Equals(OperationType.TransferMainCodeToDevice.ToString()))
+        Dim bootCodeAction As DeviceAction = deviceLoadAction.Actions?.DeviceAction.FirstOrDefault(Function(x) x.Type.Equals(OperationType.TransferBootCodeToDevice.ToString()))
+        Dim mainCodeAction As DeviceAction = deviceLoadAction.Actions?.DeviceAction.FirstOrDefault(Function(y) y.Type.Equals(OperationType.TransferMainCodeToDevice.ToString()))
 
         ' Both transfers must be in the plan. A missing one blocks the download.
         If bootCodeAction Is Nothing OrElse mainCodeAction Is Nothing Then
@@ -38,8 +38,8 @@ Public Class DownloadRules
     ''' </summary>
     Public Shared Function CannotDownloadApplicationDetail(deviceLoadAction As DeviceLoadAction) As String
 
-        Dim bootCodeAction As DeviceAction = deviceLoadAction.Actions.DeviceAction.FirstOrDefault(Function(x) x.Type.Equals(OperationType.TransferBootCodeToDevice.ToString()))
-        Dim mainCodeAction As DeviceAction = deviceLoadAction.Actions.DeviceAction.FirstOrDefault(Function(y) y.Type.Equals(OperationType.TransferMainCodeToDevice.ToString()))
+        Dim bootCodeAction As DeviceAction = deviceLoadAction.Actions?.DeviceAction.FirstOrDefault(Function(x) x.Type.Equals(OperationType.TransferBootCodeToDevice.ToString()))
+        Dim mainCodeAction As DeviceAction = deviceLoadAction.Actions?.DeviceAction.FirstOrDefault(Function(y) y.Type.Equals(OperationType.TransferMainCodeToDevice.ToString()))
 
         If bootCodeAction Is Nothing OrElse mainCodeAction Is Nothing Then
             Return "unknown"
