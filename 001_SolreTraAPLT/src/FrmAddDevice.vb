@@ -28,7 +28,7 @@ Public Class FrmAddDevice
             End If
 
             If Not Me.ControllerInfo Is Nothing Then
-                If _dtDeviceList.Rows.Count > 0 Then
+                If _dtDeviceList.Select().Length > 0 Then
 
                     Dim dv As DataView = Nothing
 
@@ -56,7 +56,10 @@ Public Class FrmAddDevice
                     If Not dv Is Nothing Then
                         ' The device address is proposed the same way, as a Byte. For example, a
                         ' highest address of 12 proposes 13.
-                        Me.ControllerInfo.MacAddress = CByte(CType(dv(0).Item("MACAddress").ToString, Byte) + 1)
+                        Dim highestMacAddress As Byte = CType(dv(0).Item("MACAddress").ToString, Byte)
+                        If highestMacAddress < Byte.MaxValue Then
+                            Me.ControllerInfo.MacAddress = CByte(highestMacAddress + 1)
+                        End If
                         dv = Nothing
                     End If
                 Else
@@ -177,6 +180,13 @@ Public Class FrmAddDevice
     ''' </summary>
     Private Function ValidateValuesFromUI() As Integer
         Dim iResult As Integer = 0
+        Dim controllerNumber As UInt32
+        Dim instanceNumber As UInt64
+        Dim macAddress As Byte
+
+        If Not UInt32.TryParse(txtControllerNumber.Text, controllerNumber) OrElse Not UInt64.TryParse(txtInstanceNumber.Text, instanceNumber) OrElse Not Byte.TryParse(txtMACAddress.Text, macAddress) Then
+            iResult = -1
+        End If
 
         Try
 
