@@ -214,16 +214,15 @@ Partial Public Class FrmDeviceInfo
             '- InstanceNumber
             res = ValidateBlankTextBox(txtInstanceNumber, ErrorProvider)
             If res = 0 Then
-                ' The instance number must lie within the bounds 0 and 4194392 passed here.
-                res = ValidateNumericTextBox(txtInstanceNumber, ErrorProvider, GetType(ULong).Name, 0UL, 4194392UL)
+                ' The instance number must lie within the bounds 0 and 4194303 passed here.
+                res = ValidateNumericTextBox(txtInstanceNumber, ErrorProvider, GetType(ULong).Name, 0UL, 4194303UL)
                 If res = 0 Then
                     Dim instanceNumber As ULong = ULong.Parse(txtInstanceNumber.Text)
 
                     If Not _orig_InstanceNumber = instanceNumber Then
                         Dim existingDevCnt As Integer = _dtDeviceList.Select("InstanceNumber =" & instanceNumber.ToString).Count
-                        ' A single matching row passes, and only two or more rows are reported as
-                        ' a duplicate.
-                        If (existingDevCnt > 1) Then 'due perchè nella _dtDeviceList c'è il dispositivo stesso, che non va contato, ma potrebbe anche essere cancellato dall'utente
+                        ' Any matching row is reported as a duplicate.
+                        If (existingDevCnt > 0) Then 'zero perchè nella _dtDeviceList il dispositivo stesso ha ancora il valore originale e non viene contato
                             ErrorProvider.SetError(txtInstanceNumber, "This value MUST BE UNIQUE!")
                             txtInstanceNumber.BackColor = Color.Yellow
                             res = -1
