@@ -52,7 +52,7 @@ Partial Public Class FrmDeviceList
                                 'INSTANCE NUMBER
                                 iRes = ModUtility.ValidateBlankDGVCell(dgvcInstanceNumber)
                                 If iRes = 0 Then
-                                    iRes = ModUtility.ValidateNumericDGVCell(dgvcInstanceNumber, GetType(UInt64).Name, 0UL, 4194392UL)
+                                    iRes = ModUtility.ValidateNumericDGVCell(dgvcInstanceNumber, GetType(UInt64).Name, 0UL, 4194303UL)
 
                                     If iRes = 0 Then
                                         ' Parse runs only after the numeric check returned 0, so
@@ -233,7 +233,7 @@ Partial Public Class FrmDeviceList
 
                                                                 Case "UNSIGNEDSHORT"
                                                                     'NUMERIC 
-                                                                    iRes = ModUtility.ValidateNumericDGVCell(dgvcColView, GetType(Double).Name, p_drViewColumn.LowLimitValue, p_drViewColumn.HighLimitValue)
+                                                                    iRes = ModUtility.ValidateNumericDGVCell(dgvcColView, GetType(UInt16).Name, p_drViewColumn.LowLimitValue, p_drViewColumn.HighLimitValue)
                                                                 Case "ENUM"
                                                                     'ENUM
                                                                     iRes = ModUtility.ValidateEnumDGVCell(dgvcColView, dgvMain)
