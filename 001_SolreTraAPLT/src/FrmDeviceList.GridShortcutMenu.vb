@@ -105,10 +105,10 @@ Partial Public Class FrmDeviceList
                       .ForeColor = Color.Black
                   }
                 Case Else
-                  ' The in-progress words are tested before the failure words, so a status holding
-                  ' both, such as "verification failed", is painted light yellow. A status
+                  ' A status holding both in-progress and failure words, such as "verification
+                  ' failed", is painted red. A status
                   ' matching neither list keeps the disabled style set above.
-                  If downloadStatus.Contains("starting") Or downloadStatus.Contains("progress") Or downloadStatus.Contains("verification") Or downloadStatus.Contains("initiating") Or downloadStatus.Contains("retrieving status") Or downloadStatus.Contains("transferring") Then
+                  If (downloadStatus.Contains("starting") Or downloadStatus.Contains("progress") Or downloadStatus.Contains("verification") Or downloadStatus.Contains("initiating") Or downloadStatus.Contains("retrieving status") Or downloadStatus.Contains("transferring")) And Not (downloadStatus.Contains("skipped") Or downloadStatus.Contains("error") Or downloadStatus.Contains("failed")) Then
                     cellStyle = New DataGridViewCellStyle With {
                         .BackColor = Color.LightYellow,
                         .ForeColor = Color.Black
@@ -684,7 +684,7 @@ Partial Public Class FrmDeviceList
                 OpenFileDialog.FilterIndex = 1
 
                 If value.Length > 0 Then
-                  If System.IO.Directory.Exists(value) Then OpenFileDialog.FileName = value
+                  If System.IO.File.Exists(value) Then OpenFileDialog.FileName = value
                 End If
 
                 OpenFileDialog.ShowDialog()
