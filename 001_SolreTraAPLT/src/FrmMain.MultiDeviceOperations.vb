@@ -114,7 +114,7 @@ Partial Public Class FrmMain
         End Try
     End Sub
 
-    Private Sub ActivateFilesAfterDownloading()
+    Private Async Sub ActivateFilesAfterDownloading()
         Try
             ' Activation only happens after multicast transfers to devices; in any other mode this
             ' does nothing.
@@ -128,7 +128,7 @@ Partial Public Class FrmMain
                         ' otherwise the cast below throws for that row.
                         Try
                             Dim deviceToActivate = CType(drDevice.DeviceObject, RemoteFieldDevice)
-                            Dim ret = ActivateDownloadedFiles_Async(deviceToActivate.DeviceObject)
+                            Await ActivateDownloadedFiles_Async(deviceToActivate.DeviceObject)
                             drDevice.DownloadStatus = "Download completed & Activated"
                         Catch ex As Exception
                             ErrHnd(MethodBase.GetCurrentMethod().ReflectedType.FullName, "SubmitPlannerSchedule_Async", "ERROR while sending 'SCHEDULE_SWITCHOVER_COMMAND': " & ex.Message, False)
@@ -391,7 +391,7 @@ Partial Public Class FrmMain
                         ssStatusLabel.Text = "Read/Write Operation Cancelled"
                         lblTitle.Text = "Read/write Attributes - Read/Write Process Cancelled"
                 End Select
-                ssStatusLabel.Text = pstrStatusLabel
+                pstrStatusLabel = ssStatusLabel.Text
                 pobjDownloadLog.TermImportStepLog(-1, 0)
                 pobjDownloadLog.TermLogFile()
 
