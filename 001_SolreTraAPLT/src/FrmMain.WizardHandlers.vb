@@ -105,9 +105,9 @@ Partial Public Class FrmMain
                         Case EnuToolActionType.WriteAttribute
                             Call StartBackgroundWorker(bgwWriteAttribute)
                             p_drDeviceList.InstanceNumberUpdated = True
+                            pblnOperationSequenceInProgress = True
                     End Select
 
-                    pblnOperationSequenceInProgress = True
                 End If
             End If
 
@@ -466,7 +466,7 @@ Partial Public Class FrmMain
                         Call StartBACnetRouterConnection()
                     End If
 
-                    tmrRefreshUI.Enabled = True
+                    Me.Invoke(New System.Windows.Forms.MethodInvoker(Sub() tmrRefreshUI.Enabled = True))
 
                 Case EnuComunicationMethod.DirectEthernet
                     If pInitSettings.EnableMulticastDownload AndAlso p_ToolMode = EnuToolMode.TransferToDevice Then
@@ -475,7 +475,7 @@ Partial Public Class FrmMain
                         Call StartDirectEthernetConnection()
                     End If
 
-                    tmrRefreshUI.Enabled = True
+                    Me.Invoke(New System.Windows.Forms.MethodInvoker(Sub() tmrRefreshUI.Enabled = True))
             End Select
 
         Catch ex As Exception
