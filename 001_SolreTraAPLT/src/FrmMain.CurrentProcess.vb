@@ -17,6 +17,7 @@ Imports SolreTra.Tools.Garvevex.DeviceMessaging.Mce
 Imports SolreTra.Tools.Garvevex.DeviceMessaging.Soap
 Imports System.Net.Http
 Imports System.Text.Json
+Imports System.Threading.Tasks
 
 Partial Public Class FrmMain
     Inherits System.Windows.Forms.Form
@@ -103,7 +104,7 @@ Partial Public Class FrmMain
                     'Disconnetti tutte le risorse
                     If p_ProcessStep > 0 Then
                         If pInitSettings.EnableMulticastDownload = True AndAlso p_ToolMode = EnuToolMode.TransferToDevice Then
-                            ResetConnection_Async().GetAwaiter()
+                            Task.Run(Function() ResetConnection_Async()).GetAwaiter().GetResult()
                             If p_PackageManager IsNot Nothing Then
                                 p_PackageManager = Nothing
                             End If
@@ -657,6 +658,7 @@ Partial Public Class FrmMain
             pobjCommandStatus.ParseXML(xmlResponse)
 
         Catch ex As Exception
+            e.Cancel = True
             ErrHnd(System.Reflection.MethodBase.GetCurrentMethod().ReflectedType.FullName, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, False)
         End Try
 
@@ -670,7 +672,7 @@ Partial Public Class FrmMain
         Dim ldrDeviceList As Utils_DS.DeviceListRow
 
         Try
-            If pobjCommandStatus.StatusTable IsNot Nothing Then
+            If Not e.Cancelled AndAlso pobjCommandStatus.StatusTable IsNot Nothing Then
                 If pobjCommandStatus.StatusTable.Rows.Count > 0 Then
 
                     'Update the download status of the Device into the DeviceList DataSet
