@@ -255,16 +255,16 @@ Partial Public Class FrmMain
                             If devPlan.FilePlans.ContainsKey(FileOid.BootCode) Then
                                 Dim objFilePlan As DevicePlanFile = devPlan.FilePlans(FileOid.BootCode)
                                 If objFilePlan.Scheduled Then
-                                    p_drDeviceList.ForceBootDownload = True
-                                    p_drDeviceList.BootDownloadLocked = True
+                                    drDevice.ForceBootDownload = True
+                                    drDevice.BootDownloadLocked = True
                                     pobjControllerInfo.InserUpdateLoadOperationDT(0, pobjControllerInfo.BootCodeVersion, "Not Started", EnuOperationType.DownloadBootCode, True)
                                 End If
                             End If
                             If devPlan.FilePlans.ContainsKey(FileOid.MainCode) Then
                                 Dim objFilePlan As DevicePlanFile = devPlan.FilePlans(FileOid.MainCode)
                                 If objFilePlan.Scheduled Then
-                                    p_drDeviceList.ForceMainDownload = True
-                                    p_drDeviceList.MainDownloadLocked = True
+                                    drDevice.ForceMainDownload = True
+                                    drDevice.MainDownloadLocked = True
                                     pobjControllerInfo.InserUpdateLoadOperationDT(1, pobjControllerInfo.FirmwareVersion, "Not Started", EnuOperationType.DownloadMainCode, True)
                                 End If
                             End If
@@ -362,6 +362,7 @@ Partial Public Class FrmMain
                                 ctrlCaf = New Caf(entryStream, p_PackageManager)
                             Catch ex As Exception
                                 ErrHnd(System.Reflection.MethodBase.GetCurrentMethod().ReflectedType.FullName, System.Reflection.MethodBase.GetCurrentMethod().Name, "Error during the creation of CAF object: " & ex.Message, False)
+                                Return
                             End Try
                         End Using
                     End Using
