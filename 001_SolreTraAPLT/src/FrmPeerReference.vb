@@ -153,16 +153,16 @@ Public Class FrmPeerReference
         Try
             Dim retVal As Integer = 0
             retVal = ValidateBlankTextBox(TxtDevInstanceNumber, ErrorProvider)
-            ' The range is 0 to 4194392. Because 4194392 is far below Integer.MaxValue
+            ' The range is 0 to 4194303. Because 4194303 is far below Integer.MaxValue
             ' (2147483647), the Integer.Parse calls in SetPeerReferenceValue cannot overflow once
             ' this passes.
-            If retVal = 0 Then retVal = ValidateNumericTextBox(TxtDevInstanceNumber, ErrorProvider, GetType(ULong).Name, 0UL, 4194392UL)
+            If retVal = 0 Then retVal = ValidateNumericTextBox(TxtDevInstanceNumber, ErrorProvider, GetType(ULong).Name, 0UL, 4194303UL)
             ' Only negative results are kept, and both boxes are always checked so each one gets
             ' its own error mark. If both fail, the object box's code is the one returned.
             If retVal < 0 Then ValidationResult = retVal
 
             retVal = ValidateBlankTextBox(TxtObjectIdentifierInstance, ErrorProvider)
-            If retVal = 0 Then retVal = ValidateNumericTextBox(TxtObjectIdentifierInstance, ErrorProvider, GetType(ULong).Name, 0UL, 4194392UL)
+            If retVal = 0 Then retVal = ValidateNumericTextBox(TxtObjectIdentifierInstance, ErrorProvider, GetType(ULong).Name, 0UL, 4194303UL)
             If retVal < 0 Then ValidationResult = retVal
 
         Catch ex As Exception
