@@ -53,13 +53,13 @@ Public Class FrmPreference
             TxtImportFolderPath.TabIndex = intTabIndex
 
             intTabIndex += 1
+            btnBrowse_ImportFolderPath.TabIndex = intTabIndex
+
+            intTabIndex += 1
             TxtUploadFolderPath.TabIndex = intTabIndex
 
             intTabIndex += 1
             BtnBrowse_UploadFolderPath.TabIndex = intTabIndex
-
-            intTabIndex += 1
-            btnBrowse_ImportFolderPath.TabIndex = intTabIndex
 
             intTabIndex += 1
             chkDiscoverAfterConnected.TabIndex = intTabIndex
