@@ -15,6 +15,10 @@ Partial Public Class FrmViewDefinition
                 oData = RefData_DS.vViewColumn
                 ' The previous view's columns are cleared first, so they do not stay mixed in with
                 ' the new view's columns.
+                Dim intSelectedColId As Integer = -1
+                If mdrSelectedViewColGridRow IsNot Nothing Then
+                    intSelectedColId = mdrSelectedViewColGridRow.ID
+                End If
                 oData.Clear()
                 If mdrSelectedViewGridRow IsNot Nothing Then
                     ' Only columns of the selected view are taken, ordered by SortOrder, and rows
@@ -42,7 +46,7 @@ Partial Public Class FrmViewDefinition
                         For Each oRow In dgvViewCol.Rows
                             ' Matches on the first cell, which must hold the column ID, to keep
                             ' the same column selected after a reload.
-                            If oRow.Cells(0).Value.ToString.Equals(mdrSelectedViewColGridRow.ID.ToString) Then
+                            If oRow.Cells(0).Value.ToString.Equals(intSelectedColId.ToString) Then
                                 sRowId = oRow.Index
                                 Exit For
                             End If
@@ -495,7 +499,7 @@ Partial Public Class FrmViewDefinition
         Dim intRet As Integer = -99
         Try
 
-            mintLastSelectedViewRowIndex = ModUtility.GetSelectedRowIndex(dgvViewCol)
+            mintLastSelectedViewColRowIndex = ModUtility.GetSelectedRowIndex(dgvViewCol)
 
             dgvViewCol.ClearSelection()
             mblnIsViewColNewRow = True
