@@ -128,8 +128,8 @@ Partial Friend Module ModCAF
                                             ' already in the source file are left as they are.
                                             If controllerInfo.DHCPEnabled = False Then
                                                 methodResult = CAFExplorer.SetObjectDefaultValue("", "8-1", 1135, "array", controllerInfo.IPAddress, False) 'Ip Address
-                                                methodResult = CAFExplorer.SetObjectDefaultValue("", "8-1", 1136, "array", controllerInfo.IPMask, False) 'Ip Mask
-                                                methodResult = CAFExplorer.SetObjectDefaultValue("", "8-1", 1137, "listof", controllerInfo.IPRouter, False) 'Ip Router
+                                                If methodResult = 0 Then methodResult = CAFExplorer.SetObjectDefaultValue("", "8-1", 1136, "array", controllerInfo.IPMask, False) 'Ip Mask
+                                                If methodResult = 0 Then methodResult = CAFExplorer.SetObjectDefaultValue("", "8-1", 1137, "listof", controllerInfo.IPRouter, False) 'Ip Router
                                             End If
                                         End If
                                     End If
