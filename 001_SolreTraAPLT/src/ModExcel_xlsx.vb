@@ -1,4 +1,5 @@
 Imports System
+Imports System.Globalization
 Imports System.Linq
 Imports DocumentFormat.OpenXml
 Imports DocumentFormat.OpenXml.Packaging
@@ -112,9 +113,9 @@ Friend Module ModExcel_xlsx
                 dataTableInfo.Columns.Add(col)
               End If
 
-              ' A cell is consumed only when its column matches. Otherwise the field stays empty
-              ' and the same cell is tested against the next column.
-              If GetColRowIdx(cell.CellReference).ColumnIdx = currentiColumnIndex + 1 Then
+              ' A cell is consumed when its column matches or when it has no reference. Otherwise the
+              ' field stays empty and the same cell is tested against the next column.
+              If cell.CellReference Is Nothing OrElse GetColRowIdx(cell.CellReference).ColumnIdx = currentiColumnIndex + 1 Then
                 'have to use the column name as the actual name of a data column
                 newRow(currentiColumnIndex.ToString) = GetCellValue(SpreadsheetDoc.WorkbookPart, cell)
 
@@ -332,11 +333,11 @@ ExitTheFunction:
           End Select
         Case ValueType.VT_Date
           CellVType = CellValues.Date
-          '2x Conversion DateTime --> double value --> String!!!
-          CellVStr = CType(Value, Date).ToOADate.ToString
+          'Conversion DateTime --> ISO 8601 String!!!
+          CellVStr = CType(Value, Date).ToString("s", CultureInfo.InvariantCulture)
         Case ValueType.VT_Number
           If IsNumeric(Value) = True Then
-            CellVStr = CType(Value, Double).ToString
+            CellVStr = CType(Value, Double).ToString(CultureInfo.InvariantCulture)
             CellVType = CellValues.Number
           Else
             CellVStr = Value.ToString
