@@ -228,7 +228,7 @@ Module ModImpExpExcel
                                 ' The row joins the table only after its key and the other columns
                                 ' are filled. True tells the update routine this is a new row.
                                 dtDeviceList.AddDeviceListRow(dr)
-                            Else
+                            ElseIf Not dr Is Nothing Then
                                 ' Matched rows are renumbered as well, so after the import
                                 ' RowIndex follows the order of the Excel file rather than the
                                 ' earlier list order.
@@ -428,7 +428,7 @@ Module ModImpExpExcel
                                 UpdateDeviceList02Row(dr, dr1, dcc, dtDeviceList, ImportType, True, View_ID, p_dtViewColumn)
 
                                 dtDeviceList.AddDeviceListRow(dr)
-                            Else
+                            ElseIf Not dr Is Nothing Then
                                 NewRow = False
                                 rowIdx += 1
                                 dr.RowIndex = rowIdx
@@ -625,7 +625,7 @@ Module ModImpExpExcel
                                 UpdateDeviceList03Row(dr, dr1, dcc, dtDeviceList, ImportType, True, View_ID, p_dtViewColumn)
 
                                 dtDeviceList.AddDeviceListRow(dr)
-                            Else
+                            ElseIf Not dr Is Nothing Then
                                 rowIdx += 1
                                 dr.RowIndex = rowIdx 'id
                                 UpdateDeviceList03Row(FindByControllerNumber(dtDeviceList, GetUInt(dr1.ControllerNumber, 0, 0), GetULng(dr1.InstanceNumber, 0, 0), GetByte(dr1.MACAddress, 0, 0)), dr1, dcc, dtDeviceList, ImportType, False, View_ID, p_dtViewColumn)
