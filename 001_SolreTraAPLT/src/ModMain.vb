@@ -844,6 +844,7 @@ Module ModMain
                 Try
                     p_DeviceLoadActions = CType(diXmlSerializer.Deserialize(New XmlNodeReader(resXmlDoc.FirstChild.FirstChild)), DeviceLoadActions)
                 Catch ex As Exception
+                    p_DeviceLoadActions = Nothing
                     strError = "Error Deserializing the load action response: controller " & pobjControllerInfo.MacAddress.ToString & "/" & pobjControllerInfo.InstanceNumber.ToString & ", received response = '" & result & "'"
                     ErrHnd(MethodBase.GetCurrentMethod().ReflectedType.FullName, MethodBase.GetCurrentMethod().Name, strError)
                 End Try
@@ -1027,10 +1028,10 @@ Module ModMain
             sb.Append(port.ToString)
             sb.Append("</string>")
             sb.Append("<string xmlns:ns1=""http://www.w3.org/2001/XMLSchema-instance"">")
-            sb.Append(username)
+            sb.Append(SecurityElement.Escape(username))
             sb.Append("</string>")
             sb.Append("<string xmlns:ns1=""http://www.w3.org/2001/XMLSchema-instance"">")
-            sb.Append(New NetworkCredential("", pwd).Password)
+            sb.Append(SecurityElement.Escape(New NetworkCredential("", pwd).Password))
             sb.Append("</string>")
             sb.Append("<boolean xmlns:ns1=""http://www.w3.org/2001/XMLSchema-instance"">")
             ' IIf returns Object, hence ToString; the flag goes out as "true" or "false".
@@ -2025,7 +2026,6 @@ Module ModMain
                                     StructData = StructData & "<structElement><enum set=""509"">85</enum></structElement>"
                                     StructData = StructData & "<structElement><unsignedShort>65535</unsignedShort></structElement>"
                                     StructData = StructData & "<structElement><BACoid id=""8"">" & Lan_Address(1) & "</BACoid></structElement>"
-                                    sb.AppendFormat("<struct>{0}</struct>", StructData)
                                     sb.AppendFormat("<data><struct>{0}</struct></data>", StructData)
                                 End If
                             End If
