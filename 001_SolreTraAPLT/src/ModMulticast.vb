@@ -359,6 +359,7 @@ Module ModMulticast
       Dim abort As Boolean = False
       ' Create a cancellation token that gets cancelled
       ' when Canceller.Token gets cancelled
+      TaskCanceller?.Dispose()
       TaskCanceller = CancellationTokenSource.CreateLinkedTokenSource(CancelToken)
 
       Dim trunknumbervalue As UInteger
@@ -550,7 +551,7 @@ Module ModMulticast
                 ElseIf update.DeviceCompleted Then
                   If update.DownloadManagerError.HasValue AndAlso update.DownloadManagerError.ToString().Length > 0 Then
                     .DownloadStatus = Left("Download completed with error (" & update.DownloadManagerError.ToString() & ")", 255)
-                  Else
+                  ElseIf .ProcessStatus < 5 Then
                     .DownloadStatus = "Download completed" & IIf(.ActivateAfterTransfer, ", Activation pending", "").ToString()
                     .ProcessStatus = 5
                     .DownloadEndTime = Date.Now
@@ -593,7 +594,7 @@ Module ModMulticast
             ElseIf update.DeviceCompleted Then
               If update.DownloadManagerError.HasValue AndAlso update.DownloadManagerError.ToString().Length > 0 Then
                 .DownloadStatus = Left("Download completed with error (" & update.DownloadManagerError.ToString() & ")", 255)
-              Else
+              ElseIf .ProcessStatus < 5 Then
                 .DownloadStatus = "Download completed" & IIf(.ActivateAfterTransfer, ", Activation pending", "").ToString()
                 .ProcessStatus = 5
                 .DownloadEndTime = Date.Now
@@ -927,8 +928,8 @@ Module ModMulticast
                 End If
                 If (InStr(getdeviceinforesp.Device.DeviceFragment, "i.") <= 0) Then ' Not IP-Device
                   If pobjControllerInfo.MacAddress = 0 Then
-                    Dim tempMac As String = objectData.Item(objectData.References(0)).Item(6056).ToString()
-                    pobjControllerInfo.MacAddress = If(IsNumeric(tempMac), CType(tempMac, UInteger), CUInt(0))
+                    Dim tempMac As UInteger? = Await ReadOnlineControllerNumber(fieldDevice.DeviceObject)
+                    pobjControllerInfo.MacAddress = If(tempMac.HasValue, tempMac.Value, CUInt(0))
                   End If
                 End If
                 objectData = Nothing
@@ -990,10 +991,9 @@ Module ModMulticast
                   ' A device whose IP settings could not be written is excluded from the plan, and
                   ' the other devices still go ahead.
                   If Not updated Then
-                    ' First throws when no device plan has this fragment. The outer catch then
-                    ' ends the function before the schedule is submitted, so no device of this
-                    ' model is downloaded.
-                    Dim singleDevicePlan As DevicePlan = p_Planner.DevicePlans.Select(Function(d) d).Where(Function(f) f.Device.DeviceFragment = onlineDevice.DeviceFragment).First()
+                    ' When no device plan has this fragment there is nothing to exclude, and the
+                    ' schedule is still submitted for the other devices.
+                    Dim singleDevicePlan As DevicePlan = p_Planner.DevicePlans.Select(Function(d) d).Where(Function(f) f.Device.DeviceFragment = onlineDevice.DeviceFragment).FirstOrDefault()
                     If (singleDevicePlan IsNot Nothing) Then
                       singleDevicePlan.Exclude()
                     End If
@@ -1101,9 +1101,12 @@ Module ModMulticast
       End If
       If (p_CommandEngineAdapter IsNot Nothing) Then
 
-        ' An exception from Disconnect skips the rest; the outer catch logs it, and
-        ' p_CommandEngineAdapter and p_Bus stay set.
-        Await p_CommandEngineAdapter.Disconnect(CancelToken)
+        ' An exception from Disconnect is logged, and the adapter and bus are still disposed.
+        Try
+          Await p_CommandEngineAdapter.Disconnect(CancelToken)
+        Catch ex As Exception
+          ErrHnd(Reflection.MethodBase.GetCurrentMethod().ReflectedType.FullName, Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, False)
+        End Try
 
         Try
           ' A Dispose failure is logged, and the reference is still cleared below.
