@@ -126,10 +126,10 @@ Friend Module ModPublicConst
 
     Friend Const INSTANCENUMBER_MIN_VALUE As ULong = &H0UL
     ''' <summary>
-    ''' &amp;H400058 is 4194392 in decimal. With the minimum of 0, this bounds instance numbers held
+    ''' &amp;H3FFFFF is 4194303 in decimal. With the minimum of 0, this bounds instance numbers held
     ''' as ULong.
     ''' </summary>
-    Friend Const INSTANCENUMBER_MAX_VALUE As ULong = &H400058UL
+    Friend Const INSTANCENUMBER_MAX_VALUE As ULong = &H3FFFFFUL
 
     Friend Const MACADDRESS_MIN_VALUE As Byte = 4
     Friend Const MACADDRESS_MAX_VALUE As Byte = 255
