@@ -1615,9 +1615,10 @@ Module ModUtility
             If bgw.CancellationPending Then
                 Dim j As Integer = 0
                 While bgw.CancellationPending And j <= 30
-                    ' Thread.Sleep blocks the caller; on the UI thread the window stops responding
-                    ' for the whole wait.
+                    ' Thread.Sleep blocks the caller between polls; DoEvents then lets the UI thread
+                    ' deliver the worker's completion, which clears CancellationPending.
                     Thread.Sleep(2000)
+                    Application.DoEvents()
                     j = j + 1
                 End While
                 If Not bgw.CancellationPending Then
@@ -1700,7 +1701,7 @@ Module ModUtility
         Dim functReturnValue As String = ""
         Try
             If NumbOfDots > 0 Then
-                For i As Integer = 0 To NumbOfDots
+                For i As Integer = 1 To NumbOfDots
                     functReturnValue &= "."
                 Next
             End If
@@ -3043,7 +3044,10 @@ Module ModUtility
                     If functionReturnValue.Length > 12 Then
                         Dim ii As Integer = InStr(functionReturnValue, ".")
                         If functionReturnValue.Length - ii > 6 Then
-                            functionReturnValue = Math.Round(Double.Parse(functionReturnValue), 6).ToString
+                            functionReturnValue = Math.Round(Double.Parse(Replace(functionReturnValue, ".", decSeparator)), 6).ToString
+                            If ii > 0 Then
+                                functionReturnValue = Replace(functionReturnValue, decSeparator, ".")
+                            End If
                         End If
                     End If
 
