@@ -199,9 +199,9 @@ Public Class XMLHandling
 
         Try
             If XMLDoc IsNot Nothing Then
-                ' "jobInfo" has no prefix, so in XPath 1.0 it matches only an element in no
-                ' namespace, even though its parent is in the caf namespace.
-                objNode = XMLDoc.SelectSingleNode("/caf:objects/jobInfo", mobjNSM)
+                ' "jobInfo" is matched both in the caf namespace and in no namespace, because
+                ' an unprefixed XPath 1.0 step matches only an element in no namespace.
+                objNode = XMLDoc.SelectSingleNode("/caf:objects/caf:jobInfo | /caf:objects/jobInfo", mobjNSM)
             End If
 
         Catch ex As Exception
