@@ -237,7 +237,7 @@ Partial Public Class FrmDeviceList
     Private Sub BgwGetControllerInfo_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles bgwGetControllerInfo.RunWorkerCompleted
         Try
             If pobjControllerInfo IsNot Nothing Then
-                If m_deviceListRow IsNot Nothing Then
+                If m_deviceListRow IsNot Nothing AndAlso m_deviceListRow.Table IsNot Utils_DS.DeviceList Then
                     With pobjControllerInfo
                         m_deviceListRow.ModelName = .ModelName
                         m_deviceListRow.MainCodeVersion = .FirmwareVersion
