@@ -153,6 +153,7 @@ Partial Public Class FrmMain
                     p_ComunicationBusType = EnuComunicationBusType.BACnet_MSTP
                 Case tpgZigBee.Name
                     p_ComunicationMethod = EnuComunicationMethod.ZigBee
+                    p_ComunicationBusType = EnuComunicationBusType.BACnet_MSTP
             End Select
         Catch ex As Exception
             ErrHnd(System.Reflection.MethodBase.GetCurrentMethod().ReflectedType.FullName, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, False)
@@ -207,6 +208,9 @@ Partial Public Class FrmMain
                     ' re-enables them.
                     cmbNxEPassthru_SupervDevice.SelectedIndex = 0
                     cmbNxEPassthru_SupervDevice.Enabled = True
+                Else
+                    EnableNxEPassThruLoginControls(True)
+                    Me.Cursor = Cursors.Default
                 End If
             Else
                 If p_GetSupervisoryDeviceListStatus <> EnuJALBERIOReturnCodes.Success Then
