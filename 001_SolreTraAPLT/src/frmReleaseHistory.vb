@@ -32,9 +32,11 @@ Public Class FrmReleaseHistory
 
         Try
             Dim sKeyPath As String = "Software\SolreTra\APLT"
-            If My.Computer.Registry.CurrentUser.GetValue(sKeyPath) Is Nothing Then
-                My.Computer.Registry.CurrentUser.CreateSubKey(sKeyPath)
-            End If
+            Using oExistingKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(sKeyPath)
+                If oExistingKey Is Nothing Then
+                    My.Computer.Registry.CurrentUser.CreateSubKey(sKeyPath).Close()
+                End If
+            End Using
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\" & sKeyPath,
                                           "ShownReleaseHistory", My.Application.Info.Version.ToString)
         Catch ex As Exception
