@@ -128,7 +128,7 @@ Public Class frm_ExcelWksSelect
                 Dim objWkShtPart As DocumentFormat.OpenXml.Packaging.WorksheetPart = CType(SpreadsheetDoc.WorkbookPart.GetPartById(strRelID), WorksheetPart)
 
                 'load data into worksheet datatable
-                Dim objDataTable = GetWorksheetData(SpreadsheetDoc, objWkShtPart, mintNumberOfColumnsToRead, mintNumberOfColumnsToRead)
+                Dim objDataTable = GetWorksheetData(SpreadsheetDoc, objWkShtPart, mintNumberOfRowsToRead, mintNumberOfColumnsToRead)
 
                 'create tab page for worksheet then add the Tab page
                 objTabPage = New TabPage
