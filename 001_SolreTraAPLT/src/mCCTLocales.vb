@@ -147,7 +147,7 @@ Public Module mCCTLocales
         Case CCTLocales.Italian_Italy : ReturnVal.Country = "IT" : ReturnVal.Language = "it" : ReturnVal.LocaleString = "itIT"
         Case CCTLocales.Japanese_Japan : ReturnVal.Country = "JP" : ReturnVal.Language = "ja" : ReturnVal.LocaleString = "jaJP"
         Case CCTLocales.NorwegianBokmal_Norway : ReturnVal.Country = "NO" : ReturnVal.Language = "nb" : ReturnVal.LocaleString = "nbNO"
-        Case CCTLocales.Polish_Poland : ReturnVal.Country = "PL" : ReturnVal.Language = "po" : ReturnVal.LocaleString = "poPL"
+        Case CCTLocales.Polish_Poland : ReturnVal.Country = "PL" : ReturnVal.Language = "pl" : ReturnVal.LocaleString = "plPL"
         Case CCTLocales.Portuguese_Brazil : ReturnVal.Country = "BR" : ReturnVal.Language = "pt" : ReturnVal.LocaleString = "ptBR"
         Case CCTLocales.Russian_RussianFederation : ReturnVal.Country = "RU" : ReturnVal.Language = "ru" : ReturnVal.LocaleString = "ruRU"
         Case CCTLocales.Spanish_Spain : ReturnVal.Country = "ES" : ReturnVal.Language = "es" : ReturnVal.LocaleString = "esES"
