@@ -14,7 +14,7 @@ Module mMain
       Dim PropertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(Obj.GetType).Find(PropertyName, True)
       Dim attr As DisplayNameAttribute = PropertyDescriptor.Attributes(GetType(DisplayNameAttribute))
       Dim fi As System.Reflection.FieldInfo = attr.GetType().GetField("_displayName", BindingFlags.Instance Or BindingFlags.NonPublic)
-      If fi IsNot Nothing Then
+      If fi IsNot Nothing AndAlso attr IsNot DisplayNameAttribute.Default Then
         fi.SetValue(attr, Transl4Displ(Dict_Context, "PropDisplName", PropertyDescriptor.DisplayName))
       End If
     Catch ex As System.Exception
