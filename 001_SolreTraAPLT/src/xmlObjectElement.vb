@@ -70,7 +70,7 @@ Public Class XmlObjectElement
             ' True when some classid 556 object lists this Reference in property 3399. Only the
             ' first match is looked for.
             Dim InputNode As System.Xml.XmlNode = mxndMe.OwnerDocument _
-                .SelectSingleNode("/caf:objects/caf:object[@classid=556 and ./caf:property[@id=3399 and ./caf:data/caf:array/caf:attrref='" & Me.Reference & "']]", mxmlNSpcMgr)
+                .SelectSingleNode("/caf:objects/caf:object[@classid=556 and ./caf:property[@id=3399 and ./caf:data/caf:array/caf:attrref=" & XPathLiteral(Me.Reference) & "]]", mxmlNSpcMgr)
             rVal = Not (InputNode Is Nothing)
 
         Catch ex As Exception
@@ -201,14 +201,14 @@ Public Class XmlObjectElement
 
             ' The absolute path needs an owning document; without one an empty list is returned.
             If mxndMe.OwnerDocument Is Nothing Then Return rVal
-            ' Matches every object whose ref attribute begins with this Reference, with no dot
-            ' appended. Descendants at any depth are included, and so are objects whose ref only
-            ' shares the prefix: "A.B" also matches "A.B2". An empty Reference matches every
-            ' object.
-            Dim Lst As System.Xml.XmlNodeList = mxndMe.SelectNodes("/caf:objects/caf:object[starts-with(@ref, '" & Me.Reference & "')]", mxmlNSpcMgr)
+            ' Matches every object whose ref attribute begins with this Reference followed by a
+            ' dot or a slash. Descendants at any depth are included. An empty Reference returns
+            ' an empty list.
+            If String.IsNullOrEmpty(Me.Reference) Then Return rVal
+            Dim Lst As System.Xml.XmlNodeList = mxndMe.SelectNodes("/caf:objects/caf:object[starts-with(@ref, " & XPathLiteral(Me.Reference & ".") & ") or starts-with(@ref, " & XPathLiteral(Me.Reference & "/") & ")]", mxmlNSpcMgr)
 
             For Each objNode As System.Xml.XmlNode In Lst
-                ' The prefix test also matches this object's own ref, so it is skipped here.
+                ' This object itself is never a child, so it is skipped here.
                 If objNode Is mxndMe Then Continue For
                 rVal.Add(New XmlObjectElement(objNode, mxmlNSpcMgr))
             Next
@@ -234,8 +234,7 @@ Public Class XmlObjectElement
     End Function
     ''' <summary>
     ''' The signal is read from the classid 555 object that lists this Reference in property 3672,
-    ''' not from this object. When no such object exists, the call on xObjNode throws. The catch
-    ''' then shows a message box and Unknown is returned.
+    ''' not from this object. When no such object exists, Unknown is returned.
     ''' </summary>
     Friend Function GetPropertyValue_Signal_ControlPoint() As mSignals.Signals
         Dim rVal As mSignals.Signals = mSignals.Signals.Unknown
@@ -245,6 +244,7 @@ Public Class XmlObjectElement
             Dim xObjNode As System.Xml.XmlNode = mxndMe.OwnerDocument _
                 .SelectSingleNode("/caf:objects/caf:object[@classid=555" &
                                   " and ./caf:property[@id=3672" & " and ./caf:data/caf:array/caf:attrref='" & Reference & "']]", mxmlNSpcMgr)
+            If xObjNode Is Nothing Then Return rVal
             ' values are taken from here /../CTRLServ/mSignals.vb
             ' and they are the same in APOGEE
             ' Apogee.Dev.Model/Modeling/Configuration/PointConfiguration/Sensor
@@ -276,6 +276,7 @@ Public Class XmlObjectElement
             Dim xObjNode As System.Xml.XmlNode = mxndMe.OwnerDocument _
                 .SelectSingleNode("/caf:objects/caf:object[@classid=556" &
                                   " and ./caf:property[@id=3399" & " and ./caf:data/caf:array/caf:attrref='" & Reference & "']]", mxmlNSpcMgr)
+            If xObjNode Is Nothing Then Return rVal
             ' values are taken from here /../CTRLServ/mSignals.vb
             ' and they are the same in APOGEE
             ' Apogee.Dev.Model/Modeling/Configuration/PointConfiguration/Sensor
@@ -329,18 +330,19 @@ Public Class XmlObjectElement
         Return rVal
     End Function
     ''' <summary>
-    ''' The loop overwrites rVal on every match, so when several objects match, the last one in
-    ''' document order is returned. starts-with(., …) tests the object's whole text value, not its
-    ''' ref attribute, and matches only when that text begins with Reference followed by a dot.
+    ''' The loop stops at the first match, so when several objects match, the first one in
+    ''' document order is returned. starts-with(@ref, …) tests the object's ref attribute and
+    ''' matches only when it begins with Reference followed by a dot.
     ''' </summary>
     Friend Function Get_FirstDirectChildByClassID(ByVal ClassID As Integer) As XmlObjectElement
         Dim rVal As XmlObjectElement = Nothing
         Try
 
             Dim xNodeSet As System.Xml.XmlNodeList = mxndMe.OwnerDocument _
-                .SelectNodes("/caf:objects/caf:object[@classid=" & ClassID & " and starts-with(., '" & Me.Reference & ".')]", mxmlNSpcMgr)
+                .SelectNodes("/caf:objects/caf:object[@classid=" & ClassID & " and starts-with(@ref, '" & Me.Reference & ".')]", mxmlNSpcMgr)
             For Each xNode As System.Xml.XmlNode In xNodeSet
                 rVal = New XmlObjectElement(xNode, mxmlNSpcMgr)
+                Exit For
             Next
 
         Catch ex As Exception
@@ -350,8 +352,8 @@ Public Class XmlObjectElement
     End Function
 
     ''' <summary>
-    ''' Returns Nothing when there is no BACoid node. If parsing fails after the instance is
-    ''' created, the catch returns that instance with whatever fields were already set.
+    ''' Returns Nothing when there is no BACoid node. If parsing fails, the catch also returns
+    ''' Nothing.
     ''' </summary>
     Friend Function GetObject_Property_BACoidValues(ByVal PropertyID As mCAF_XML.CAFObj_PropertyIDs) As XMLHandling.BACoidInfo
         Dim rVal As XMLHandling.BACoidInfo = Nothing
@@ -366,6 +368,7 @@ Public Class XmlObjectElement
             End With
 
         Catch ex As Exception
+            rVal = Nothing
             ErrHnd(System.Reflection.MethodBase.GetCurrentMethod.ReflectedType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, "ObjRef: '" & Me.Reference & "' Property: '" & CType(PropertyID, Integer) & "'; " & ex.Message)
         End Try
         Return rVal
@@ -761,4 +764,10 @@ Public Class XmlObjectElement
     Private Sub ErrHnd(ByVal txt1 As String, ByVal Method As String, ByVal Message As String)
         MsgBox("Error: '" & Message & "'" & vbCrLf & "in " & txt1 & "\" & Method)
     End Sub
+
+    Private Shared Function XPathLiteral(ByVal Value As String) As String
+        If Not Value.Contains("'") Then Return "'" & Value & "'"
+        If Not Value.Contains("""") Then Return """" & Value & """"
+        Return "concat('" & Value.Replace("'", "', ""'"", '") & "')"
+    End Function
 End Class
