@@ -493,15 +493,15 @@ Public Class MSEADictionaryXML
 
     ''' <summary>
     ''' Builds an id-to-string map. Repeated enum ids are skipped by the inner Try, so the first
-    ''' occurrence wins. On the unsorted path a missing set leaves the arrays Nothing, UBound
-    ''' throws, and Nothing is returned.
+    ''' occurrence wins. A missing set, or one with no enums, leaves the arrays Nothing on either
+    ''' path, UBound throws, and Nothing is returned.
     ''' </summary>
     Public Function GetMSEAEnumSetFromDictionary(ByVal strEnumerationSet As String, ByVal boolSorted As Boolean) As Dictionary(Of Integer, String)
 
         Try
             Dim myEnumSet As New Dictionary(Of Integer, String)
-            Dim strEnumSortedStrings(0) As String
-            Dim strEnumSortedIDs(0) As String
+            Dim strEnumSortedStrings() As String = Nothing
+            Dim strEnumSortedIDs() As String = Nothing
             Dim intTempVar As Integer
             Dim I As Integer
 
@@ -794,7 +794,7 @@ Public Class MSEADictionaryXML
             strFilter = LCase(strFilter)
 
             ' Get the enumstrings that contain the filter
-            strXpath = "/dictionary/set/enum[contains(translate(@string, 'ABCDEFGHIJKLMNOPQRSTUVWXYZ', 'abcdefghijklmnopqrstuvwxyz'),'" & strFilter & "')]"
+            strXpath = "/dictionary/set/enum[contains(translate(@string, 'ABCDEFGHIJKLMNOPQRSTUVWXYZ', 'abcdefghijklmnopqrstuvwxyz')," & XPathLiteral(strFilter) & ")]"
             xmlSetList = xmlDictionary.SelectNodes(strXpath)
             ' Starts zero-length so that UBound = -1 means nothing has been collected yet.
             ReDim strfilterresults(-1)
@@ -884,6 +884,13 @@ Public Class MSEADictionaryXML
 
             Return False
         End Try
+    End Function
+
+    'Returns the text as an XPath string literal, quoted to suit the quotes it contains
+    Private Function XPathLiteral(ByVal strValue As String) As String
+        If InStr(strValue, "'") = 0 Then Return "'" & strValue & "'"
+        If InStr(strValue, """") = 0 Then Return """" & strValue & """"
+        Return "concat('" & strValue.Replace("'", "',""'"",'") & "')"
     End Function
 
     ''' <summary>
