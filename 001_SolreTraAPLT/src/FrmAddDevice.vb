@@ -247,9 +247,8 @@ Public Class FrmAddDevice
             OpenFileDialog.FilterIndex = 1
 
             If tmpValue.Length > 0 Then
-                ' The current text is used as the starting location only when it names an existing
-                ' directory.
-                If IO.Directory.Exists(tmpValue) = True Then
+                ' The current text is preselected only when it names an existing file.
+                If IO.File.Exists(tmpValue) = True Then
                     OpenFileDialog.FileName = tmpValue
                 End If
             End If

@@ -340,9 +340,8 @@ Partial Public Class FrmDeviceInfo
             OpenFileDialog.CheckFileExists = bForOpen
 
             If CAFFileName.Length > 0 Then
-                ' The previous text is preset in the dialog only when it names an existing
-                ' directory.
-                If IO.Directory.Exists(CAFFileName) Then
+                ' The previous text is preset in the dialog only when it names an existing file.
+                If IO.File.Exists(CAFFileName) Then
                     OpenFileDialog.FileName = CAFFileName
                 End If
             End If

@@ -143,8 +143,8 @@ Partial Public Class FrmDeviceList
             OpenFileDialog.Multiselect = False
             OpenFileDialog.Filter = "CCT (.caf)|*.caf"
             OpenFileDialog.FilterIndex = 1
-            ' The dialog starts at the stored path only when it is an existing directory.
-            If strFolder.Length > 0 Then If Directory.Exists(strFolder) Then OpenFileDialog.FileName = strFolder
+            ' The stored path is preselected only when it is an existing file.
+            If strFolder.Length > 0 Then If File.Exists(strFolder) Then OpenFileDialog.FileName = strFolder
             OpenFileDialog.ShowDialog()
             ' FileName was reset above, so when no folder was stored an empty value here means no
             ' file was chosen.
