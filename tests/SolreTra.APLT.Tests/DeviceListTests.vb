@@ -164,4 +164,87 @@ Public Class DeviceListTests
             f.BackToStart()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub RefusesAnInstanceNumberThatAnotherDeviceHasInTheDeviceInfo()
+        ConnectAndDiscover(f.Main.RabMode_TransferToDevice)
+        Try
+            Dim info = OpenDeviceInfo(4)
+            ' VAV-7 (MAC 7) has 1007; the device's own row still holds 1004 while the dialog is open.
+            f.Ui(Sub()
+                     info.txtInstanceNumber.Text = "1007"
+                     info.btnOK.PerformClick()
+                 End Sub)
+            Assert.Equal("True|This value MUST BE UNIQUE!", f.Ui(Function() info.Visible & "|" & info.ErrorProvider.GetError(info.txtInstanceNumber)))
+        Finally
+            CloseDialogs(f)
+            f.BackToStart()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub KeepsTheAddDeviceDialogOpenOnADeviceAddressAbove255()
+        ConnectAndDiscover(f.Main.RabMode_TransferToDevice)
+        Try
+            Post(f, Sub() f.DeviceList.tsbAdd.PerformClick())
+            Dim add = WaitForm(Of FrmAddDevice)(f)
+            f.Ui(Sub()
+                     add.txtDeviceName.Text = "VAV-300"
+                     add.txtMACAddress.Text = "300"
+                     add.btnOK.PerformClick()
+                 End Sub)
+            Assert.True(f.Ui(Function() add.Visible), "OK closed the dialog")
+            Assert.Empty(f.Ui(Function() f.DeviceList.Utils_DS.DeviceList.Select("DeviceName = 'VAV-300'")))
+        Finally
+            CloseDialogs(f)
+            f.BackToStart()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ShowsTheDeviceInfoAfterAForceDownloadTick()
+        ConnectAndDiscover(f.Main.RabMode_TransferToDevice)
+        Try
+            SelectRow(4)
+            ' The user ticks the row's force main download box, then asks for the device info.
+            f.Ui(Sub()
+                     Dim grid = f.DeviceList.dgvMain
+                     Dim cell = grid.CurrentRow.Cells(f.DeviceList.dgvMain_ForceMainDownload.Index)
+                     grid.CurrentCell = cell
+                     GetType(DataGridView).GetMethod("OnCellContentClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, New Object() {New DataGridViewCellEventArgs(cell.ColumnIndex, cell.RowIndex)})
+                 End Sub)
+            Dim info = OpenDeviceInfo(4)
+            Assert.Equal("AHU-1", f.Ui(Function() info.txtDeviceName.Text))
+            Assert.Single(f.Ui(Function() f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 4")))
+        Finally
+            CloseDialogs(f)
+            f.BackToStart()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RefusesAnInstanceNumberAboveTheBACnetLimitInTheGrid()
+        ConnectAndDiscover(f.Main.RabMode_TransferToDevice)
+        Dim row As Utils_DS.DeviceListRow = Nothing
+        Try
+            ' The user ticks the row and types 4194304, one above the largest BACnet instance, then validates.
+            row = f.Ui(Function()
+                           f.DeviceList.TscViewCombo.SelectedIndex = 0
+                           Dim r As Utils_DS.DeviceListRow = f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 4")(0)
+                           r.Selected = True
+                           r.InstanceNumber = 4194304
+                           Return r
+                       End Function)
+            f.Ui(Sub() f.DeviceList.btnValidate.PerformClick())
+            Assert.True(f.WaitFor(Function() f.DeviceList.btnValidate.Enabled, 30))
+            Assert.Equal("This value MUST BE >0 AND <=4194303!", f.Ui(Function() f.DeviceList.dgvMain.Rows.Cast(Of DataGridViewRow).
+                First(Function(r) CInt(CType(r.DataBoundItem, Data.DataRowView)("MACAddress")) = 4).Cells(f.DeviceList.dgvMain_InstanceNumber.Index).ErrorText))
+        Finally
+            If row IsNot Nothing Then f.Ui(Sub()
+                                               row.InstanceNumber = 1004
+                                               row.Selected = False
+                                           End Sub)
+            f.BackToStart()
+        End Try
+    End Sub
 End Class
