@@ -697,6 +697,7 @@ Public Class CAF_Explorer
                 ' CAFIsCorrupted, with the message added to the details.
                 oZipArchive = New ZipArchive(fileStream, ZipArchiveMode.Read)
             Catch ex As Exception
+                fileStream.Dispose()
                 Me.menuLoadResult = LoadCAFResults.CAFIsCorrupted
                 Me.mstrLoadResultDetails &= ex.Message & vbNewLine
                 blnErrorOccured = True
@@ -719,8 +720,11 @@ Public Class CAF_Explorer
             ' The entry is copied into memory so the archive can be disposed before parsing.
             ' CopyTo leaves the position at the end, which is why it is reset before Load.
             Using objXmlStream As New IO.MemoryStream
-                oZipArchive.Entries(0).Open.CopyTo(objXmlStream)
-                oZipArchive.Dispose()
+                Try
+                    oZipArchive.Entries(0).Open.CopyTo(objXmlStream)
+                Finally
+                    oZipArchive.Dispose()
+                End Try
                 ' Datei wider auf Anfang zurückspulen
                 objXmlStream.Position = 0
 
