@@ -984,7 +984,7 @@ Partial Public Class CAF_Abstract
 
             ' Matches only the three network device classes that StoreHardwareDevInfos passes
             ' in.
-            Dim nodeDev As System.Xml.XmlNode = mxmlDoc.SelectSingleNode("/caf:objects/caf:object[@ref='" & DeviceReference & "'  and (@classid=" & CStr(CAFObj_ClassIDs.RCM_Classic_Device) & " or @classid=" & CStr(CAFObj_ClassIDs.Smart_Sensor) & " or @classid=" & CStr(CAFObj_ClassIDs.Field_Application_Module) & ")]", mxmlNSpcMgr)
+            Dim nodeDev As System.Xml.XmlNode = mxmlDoc.SelectSingleNode("/caf:objects/caf:object[@ref=" & XmlObjectElement.XPathLiteral(DeviceReference) & "  and (@classid=" & CStr(CAFObj_ClassIDs.RCM_Classic_Device) & " or @classid=" & CStr(CAFObj_ClassIDs.Smart_Sensor) & " or @classid=" & CStr(CAFObj_ClassIDs.Field_Application_Module) & ")]", mxmlNSpcMgr)
 
             If nodeDev Is Nothing Then
                 Throw New System.Exception("Can't find the device node for '" & DeviceReference & "'")

@@ -84,7 +84,7 @@ Public Class XmlObjectElement
 
             ' True when some classid 555 object lists this Reference in property 3672.
             Dim InputNode As System.Xml.XmlNode = mxndMe.OwnerDocument _
-                .SelectSingleNode("/caf:objects/caf:object[@classid=555 and ./caf:property[@id=3672 and ./caf:data/caf:array/caf:attrref='" & Me.Reference & "']]", mxmlNSpcMgr)
+                .SelectSingleNode("/caf:objects/caf:object[@classid=555 and ./caf:property[@id=3672 and ./caf:data/caf:array/caf:attrref=" & XPathLiteral(Me.Reference) & "]]", mxmlNSpcMgr)
             rVal = Not (InputNode Is Nothing)
 
         Catch ex As Exception
@@ -171,7 +171,7 @@ Public Class XmlObjectElement
         Dim rVal As XmlObjectElement = Nothing
         Try
 
-            Dim xPath As String = "/caf:objects/caf:object[@classid=556 and ./caf:property[@id=3399]/caf:data/caf:array/caf:attrref='" & Me.Reference & "']"
+            Dim xPath As String = "/caf:objects/caf:object[@classid=556 and ./caf:property[@id=3399]/caf:data/caf:array/caf:attrref=" & XPathLiteral(Me.Reference) & "]"
             ' An absolute path searches the whole document even when selected from this node. The
             ' first match in document order is returned.
             Dim Node As System.Xml.XmlNode = mxndMe.SelectSingleNode(xPath, mxmlNSpcMgr)
@@ -186,7 +186,7 @@ Public Class XmlObjectElement
         Dim rVal As XmlObjectElement = Nothing
         Try
 
-            Dim xPath As String = "/caf:objects/caf:object[@classid=555 and ./caf:property[@id=3672]/caf:data/caf:array/caf:attrref='" & Me.Reference & "']"
+            Dim xPath As String = "/caf:objects/caf:object[@classid=555 and ./caf:property[@id=3672]/caf:data/caf:array/caf:attrref=" & XPathLiteral(Me.Reference) & "]"
             Dim Node As System.Xml.XmlNode = mxndMe.SelectSingleNode(xPath, mxmlNSpcMgr)
             If Not Node Is Nothing Then rVal = New XmlObjectElement(Node, mxmlNSpcMgr)
 
@@ -243,7 +243,7 @@ Public Class XmlObjectElement
             ' Get Node: /caf:objects/caf:object[@classid="555" and ./caf:property[@id="3672" and ./caf:data/caf:array/caf:attrref="` + $val + `"]]
             Dim xObjNode As System.Xml.XmlNode = mxndMe.OwnerDocument _
                 .SelectSingleNode("/caf:objects/caf:object[@classid=555" &
-                                  " and ./caf:property[@id=3672" & " and ./caf:data/caf:array/caf:attrref='" & Reference & "']]", mxmlNSpcMgr)
+                                  " and ./caf:property[@id=3672" & " and ./caf:data/caf:array/caf:attrref=" & XPathLiteral(Reference) & "]]", mxmlNSpcMgr)
             If xObjNode Is Nothing Then Return rVal
             ' values are taken from here /../CTRLServ/mSignals.vb
             ' and they are the same in APOGEE
@@ -275,7 +275,7 @@ Public Class XmlObjectElement
             ' Get Node: /caf:objects/caf:object[@classid="556" and ./caf:property[@id="3399" and ./caf:data/caf:array/caf:attrref="` + $val + `"]]
             Dim xObjNode As System.Xml.XmlNode = mxndMe.OwnerDocument _
                 .SelectSingleNode("/caf:objects/caf:object[@classid=556" &
-                                  " and ./caf:property[@id=3399" & " and ./caf:data/caf:array/caf:attrref='" & Reference & "']]", mxmlNSpcMgr)
+                                  " and ./caf:property[@id=3399" & " and ./caf:data/caf:array/caf:attrref=" & XPathLiteral(Reference) & "]]", mxmlNSpcMgr)
             If xObjNode Is Nothing Then Return rVal
             ' values are taken from here /../CTRLServ/mSignals.vb
             ' and they are the same in APOGEE
@@ -303,7 +303,7 @@ Public Class XmlObjectElement
             ' Get Node: /caf:objects/caf:object[@classid="555" and ./caf:property[@id="3672" and ./caf:data/caf:array/caf:attrref="` + $val + `"]]
             Dim xObjNode As System.Xml.XmlNode = mxndMe.OwnerDocument _
                 .SelectSingleNode("/caf:objects/caf:object[@classid=555" &
-                                  " and ./caf:property[@id=3672" & " and ./caf:data/caf:array/caf:attrref='" & Reference & "']]", mxmlNSpcMgr)
+                                  " and ./caf:property[@id=3672" & " and ./caf:data/caf:array/caf:attrref=" & XPathLiteral(Reference) & "]]", mxmlNSpcMgr)
             If Not xObjNode Is Nothing Then rVal = New XmlObjectElement(xObjNode, mxmlNSpcMgr)
 
         Catch ex As Exception
@@ -321,7 +321,7 @@ Public Class XmlObjectElement
             ' Get Node: /caf:objects/caf:object[@classid="556" and ./caf:property[@id="3399" and ./caf:data/caf:array/caf:attrref="` + $val + `"]]
             Dim xObjNode As System.Xml.XmlNode = mxndMe.OwnerDocument _
                 .SelectSingleNode("/caf:objects/caf:object[@classid=556" &
-                                  " and ./caf:property[@id=3399" & " and ./caf:data/caf:array/caf:attrref='" & Reference & "']]", mxmlNSpcMgr)
+                                  " and ./caf:property[@id=3399" & " and ./caf:data/caf:array/caf:attrref=" & XPathLiteral(Reference) & "]]", mxmlNSpcMgr)
             If Not xObjNode Is Nothing Then rVal = New XmlObjectElement(xObjNode, mxmlNSpcMgr)
 
         Catch ex As Exception
@@ -339,7 +339,7 @@ Public Class XmlObjectElement
         Try
 
             Dim xNodeSet As System.Xml.XmlNodeList = mxndMe.OwnerDocument _
-                .SelectNodes("/caf:objects/caf:object[@classid=" & ClassID & " and starts-with(@ref, '" & Me.Reference & ".')]", mxmlNSpcMgr)
+                .SelectNodes("/caf:objects/caf:object[@classid=" & ClassID & " and starts-with(@ref, " & XPathLiteral(Me.Reference & ".") & ")]", mxmlNSpcMgr)
             For Each xNode As System.Xml.XmlNode In xNodeSet
                 rVal = New XmlObjectElement(xNode, mxmlNSpcMgr)
                 Exit For
@@ -749,7 +749,7 @@ Public Class XmlObjectElement
         Try
 
             If mxndMe.OwnerDocument Is Nothing Then Return rVal
-            rVal = mxndMe.SelectSingleNode("/caf:objects/caf:object[@ref='" & ItemReference & "']", mxmlNSpcMgr)
+            rVal = mxndMe.SelectSingleNode("/caf:objects/caf:object[@ref=" & XPathLiteral(ItemReference) & "]", mxmlNSpcMgr)
 
         Catch ex As Exception
             ErrHnd(System.Reflection.MethodBase.GetCurrentMethod.ReflectedType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
@@ -765,7 +765,7 @@ Public Class XmlObjectElement
         MsgBox("Error: '" & Message & "'" & vbCrLf & "in " & txt1 & "\" & Method)
     End Sub
 
-    Private Shared Function XPathLiteral(ByVal Value As String) As String
+    Friend Shared Function XPathLiteral(ByVal Value As String) As String
         If Not Value.Contains("'") Then Return "'" & Value & "'"
         If Not Value.Contains("""") Then Return """" & Value & """"
         Return "concat('" & Value.Replace("'", "', ""'"", '") & "')"
