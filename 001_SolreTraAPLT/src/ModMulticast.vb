@@ -1078,8 +1078,9 @@ Module ModMulticast
       Dim commandReply As IList(Of IDataTypeValue) = Await p_Bus.Submit(command, CancellationToken.None)
 
     Catch ex As Exception
+      ' Logged and passed on: the caller marks the device activated only when this succeeds.
       ErrHnd(Reflection.MethodBase.GetCurrentMethod().ReflectedType.FullName, Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, False)
-      Exit Function
+      Throw
     End Try
   End Function
 
