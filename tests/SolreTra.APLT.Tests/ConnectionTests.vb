@@ -168,4 +168,29 @@ Public Class ConnectionTests
             End Try
         End Using
     End Sub
+
+    ''' <summary>A user name and password with markup characters (an ampersand, an angle bracket) log in as typed.</summary>
+    <Fact>
+    Public Sub LogsInToNxEWithMarkupCharactersInTheUserNameAndPassword()
+        Dim table As XElement = XElement.Load(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "SolreTra", "APLT", "ProgramData", "DataAccess", "devices.xml"))
+        table.AddFirst(New XElement("user", New XAttribute("name", "O&M <1>"), New XAttribute("id", "8"), New XAttribute("password", "Stand-in&<2>")))
+        Using server As New ControllerServer(DeviceTable.Load(table), 0)
+            Dim description As String = "NxE stand-in " & server.Port
+            f.Ui(Sub() f.Main.rabNxEPassthru.Checked = True)
+            AddHost(description, server.Port)
+            Try
+                f.Ui(Sub()
+                         f.Main.cmbNxEPassthru_HostName.SelectedIndex = HostIndex(description)
+                         f.Main.txtNxEPassthru_UserName.Text = "O&M <1>"
+                         f.Main.txtNxEPassthru_Password.Text = "Stand-in&<2>"
+                         f.Main.btnNxEPassthru_Login.PerformClick()
+                     End Sub)
+                Assert.True(f.WaitFor(Function() f.Main.cmbNxEPassthru_SupervDevice.Items.Count > 0 AndAlso f.Main.btnNxEPassthru_Login.Enabled, 60), f.Ui(Function() ModMain.p_GetSupervisoryDeviceListStatus & "|" & f.Main.ErrorProvider.GetError(f.Main.txtNxEPassthru_UserName)))
+            Finally
+                CloseDialogs(f)
+                RemoveHost(description)
+                f.Ui(Sub() f.Main.rabBluetooth.Checked = True)
+            End Try
+        End Using
+    End Sub
 End Class
