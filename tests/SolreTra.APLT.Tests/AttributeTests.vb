@@ -92,4 +92,19 @@ Public Class AttributeTests
             f.BackToStart()
         End Try
     End Sub
+
+    ''' <summary>Reading goes on to its end when the row's instance number was edited (only a write sends it).</summary>
+    <Fact>
+    Public Sub ReadsAnAttributeOfARowWithAnEditedInstanceNumber()
+        Dim row = ConnectAndQueue(f.Main.RabMode_ReadWriteAttr, 7)
+        Try
+            ChooseView(1, 77)
+            f.Ui(Sub() row.InstanceNumber = row.Orig_InstNumber + 1UI)
+            Click(f.Main.btnReadAttribute)
+            Assert.True(f.WaitFor(Function() f.Main.ssStatusLabel.Text = "Reading Process Completed", 60), f.Ui(Function() f.Main.ssStatusLabel.Text))
+            Assert.Equal("VAV-7", f.Ui(Function() row("_v2_c1").ToString))
+        Finally
+            f.BackToStart()
+        End Try
+    End Sub
 End Class
