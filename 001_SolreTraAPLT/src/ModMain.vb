@@ -2033,7 +2033,7 @@ Module ModMain
 
                     Case Else
                         ' Example: "float" and "21.5" give <data><float>21.5</float></data>.
-                        sb.AppendFormat("<data><{0}>{1}</{0}></data>", propertyDataType, propertyValue)
+                        sb.AppendFormat("<data><{0}>{1}</{0}></data>", propertyDataType, SecurityElement.Escape(propertyValue))
 
                 End Select
 
