@@ -1037,7 +1037,7 @@ Partial Public Class CAF_Abstract
             Dim nodeGraphicParam As System.Xml.XmlNode
 
             'For the FC-BUS we want the Enumset alone point or variable
-            nodeGraphicParam = mxmlDoc.SelectSingleNode("/caf:objects/caf:object[@classid=556 and ./caf:property[@id=3399]/caf:data/caf:array/caf:attrref[@id=85 and text()='" & strGraphicRef & "']]", mxmlNSpcMgr)
+            nodeGraphicParam = mxmlDoc.SelectSingleNode("/caf:objects/caf:object[@classid=556 and ./caf:property[@id=3399]/caf:data/caf:array/caf:attrref[@id=85 and text()=" & XmlObjectElement.XPathLiteral(strGraphicRef) & "]]", mxmlNSpcMgr)
             If Not nodeGraphicParam Is Nothing Then
                 Dim elemProp As System.Xml.XmlNode = nodeGraphicParam.SelectSingleNode("./caf:property[@id=2330]/caf:data/caf:hexBinary", mxmlNSpcMgr)
                 If Not elemProp Is Nothing Then
@@ -1046,7 +1046,7 @@ Partial Public Class CAF_Abstract
             End If
 
             'For the NAE/SA-BUS we want the Binary value and this have to be multistate IO programmed
-            nodeGraphicParam = mxmlDoc.SelectSingleNode("/caf:objects/caf:object[@classid=555 and ./caf:property[@id=3672]/caf:data/caf:array/caf:attrref[@id=85 and text()='" & strGraphicRef & "']]", mxmlNSpcMgr)
+            nodeGraphicParam = mxmlDoc.SelectSingleNode("/caf:objects/caf:object[@classid=555 and ./caf:property[@id=3672]/caf:data/caf:array/caf:attrref[@id=85 and text()=" & XmlObjectElement.XPathLiteral(strGraphicRef) & "]]", mxmlNSpcMgr)
             If Not nodeGraphicParam Is Nothing Then
                 Dim elemProp As System.Xml.XmlNode = nodeGraphicParam.SelectSingleNode("./caf:property[@id=2330]/caf:data/caf:hexBinary", mxmlNSpcMgr)
                 If Not elemProp Is Nothing Then

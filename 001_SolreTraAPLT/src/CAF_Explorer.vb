@@ -106,10 +106,8 @@ Public Class CAF_Explorer
         Dim oResult As String = ""
         Try
 
-            ' Only direct children of the root are searched. The ref sits inside single quotes, so
-            ' a ref containing an apostrophe makes the XPath invalid; the error is caught and ""
-            ' is returned.
-            Dim objects As XmlElement = Me.mxmlDoc.DocumentElement.SelectSingleNode("./caf:object[@ref='" & objectRef & "']", mxmlNSpcMgr)
+            ' Only direct children of the root are searched.
+            Dim objects As XmlElement = Me.mxmlDoc.DocumentElement.SelectSingleNode("./caf:object[@ref=" & XmlObjectElement.XPathLiteral(objectRef) & "]", mxmlNSpcMgr)
             If objects IsNot Nothing Then
 
                 If propertyID > 0 Then
@@ -136,7 +134,7 @@ Public Class CAF_Explorer
         Dim oResult As String = ""
         Try
 
-            Dim objects As XmlElement = Me.mxmlDoc.DocumentElement.SelectSingleNode("./caf:object[@ref='" & ObjectRef & "']", mxmlNSpcMgr)
+            Dim objects As XmlElement = Me.mxmlDoc.DocumentElement.SelectSingleNode("./caf:object[@ref=" & XmlObjectElement.XPathLiteral(ObjectRef) & "]", mxmlNSpcMgr)
             If objects IsNot Nothing Then
                 If PropertyID > 0 Then
                     If Me.Object_HasProperty(objects, PropertyID) = True Then
@@ -293,7 +291,7 @@ Public Class CAF_Explorer
                     End If
 
                     If objects Is Nothing And String.IsNullOrEmpty(ObjectRef) = False Then
-                        objects = Me.mxmlDoc.DocumentElement.SelectSingleNode("./caf:object[@ref='" & ObjectRef & "']", mxmlNSpcMgr)
+                        objects = Me.mxmlDoc.DocumentElement.SelectSingleNode("./caf:object[@ref=" & XmlObjectElement.XPathLiteral(ObjectRef) & "]", mxmlNSpcMgr)
 
                         ' objectid is only overwritten on the ObjectRef path, never when the
                         ' object was found through AttributeName.
@@ -387,7 +385,7 @@ Public Class CAF_Explorer
                                 ' It's a no SubItem reference
 
                                 ' Falls es noch nicht existiert wird der 'Sensor' nun hinzugefügt.
-                                Dim objects As XmlElement = Me.mxmlDoc.DocumentElement.SelectSingleNode("./caf:object[@ref='" & ObjectReference & "']", mxmlNSpcMgr)
+                                Dim objects As XmlElement = Me.mxmlDoc.DocumentElement.SelectSingleNode("./caf:object[@ref=" & XmlObjectElement.XPathLiteral(ObjectReference) & "]", mxmlNSpcMgr)
                                 If objects IsNot Nothing Then
                                     ' CInt throws when classid is missing or not numeric, which
                                     ' ends the whole loop with -999.
@@ -442,7 +440,7 @@ Public Class CAF_Explorer
                             Else
 
                                 Dim oPropertyReference() As String = Split(ObjectReference, "#")
-                                Dim objects As XmlElement = Me.mxmlDoc.DocumentElement.SelectSingleNode("./caf:object[@ref='" & oPropertyReference(0) & "']", mxmlNSpcMgr)
+                                Dim objects As XmlElement = Me.mxmlDoc.DocumentElement.SelectSingleNode("./caf:object[@ref=" & XmlObjectElement.XPathLiteral(oPropertyReference(0)) & "]", mxmlNSpcMgr)
                                 If objects IsNot Nothing Then
                                     If IsNumeric(oPropertyReference(1)) = True Then
 

@@ -34,15 +34,14 @@ Public Class XMLHandling
 
 
     ''' <summary>
-    ''' ItemReference is placed inside single quotes in the XPath, so it must not contain a
-    ''' quote character. Returns the first matching object, or Nothing if none match.
+    ''' Returns the first object whose ref is ItemReference, or Nothing if none match.
     ''' </summary>
     Friend Function GetObjectNode(ByRef XMLDoc As Xml.XmlDocument, ByVal ItemReference As String) As XmlNode
         Dim objNode As XmlNode = Nothing
 
         Try
             If XMLDoc IsNot Nothing Then
-                objNode = XMLDoc.SelectSingleNode("/caf:objects/caf:object[@ref='" & ItemReference & "']", mobjNSM)
+                objNode = XMLDoc.SelectSingleNode("/caf:objects/caf:object[@ref=" & XmlObjectElement.XPathLiteral(ItemReference) & "]", mobjNSM)
             End If
 
         Catch ex As Exception

@@ -731,7 +731,7 @@ Public Class XmlObjectElement
         Dim rVal As Integer = -1
         Try
 
-            Dim Node As System.Xml.XmlNode = mxndMe.SelectSingleNode("caf:property[caf:data/caf:objref='" & ObjectReference & "']", mxmlNSpcMgr)
+            Dim Node As System.Xml.XmlNode = mxndMe.SelectSingleNode("caf:property[caf:data/caf:objref=" & XPathLiteral(ObjectReference) & "]", mxmlNSpcMgr)
             If Node Is Nothing Then Return rVal
             Dim strID As String = DirectCast(Node, System.Xml.XmlElement).GetAttribute("id")
             rVal = CInt(strID)
