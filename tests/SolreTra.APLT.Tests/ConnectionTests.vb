@@ -71,7 +71,9 @@ Public Class ConnectionTests
                  change(editor.RefData_DS.tHost)
                  editor.btnOK.PerformClick()
              End Sub)
-        Assert.True(f.WaitFor(Function() Not editor.Visible, 30))
+        ' Until its ShowDialog has returned (Modal), the next click on the lookup button would meet the
+        ' editor still modal, and ShowDialog would throw instead of opening it.
+        Assert.True(f.WaitFor(Function() Not editor.Visible AndAlso Not editor.Modal, 30))
     End Sub
 
     Private Sub AddHost(description As String, port As Integer)
