@@ -55,4 +55,13 @@ Public Class PreferenceTests
         Assert.True(f.WaitFor(Function() pref.IsDisposed, 30))
         Assert.Equal(before, f.Ui(Function() ModMain.pInitSettings.UploadFolderPath))
     End Sub
+
+    <Fact>
+    Public Sub ASettingsFileWithAnotherRootIsNotReadAsZeros()
+        Dim file As String = TempFile(".xml")
+        IO.File.WriteAllText(file, "<Settings><Preferences /></Settings>")
+        Dim settings As New ClsInitSettings(ModMain.pGlobalInfo)
+        settings.Load(file)
+        Assert.Equal(ClsInitSettings.DFLT_UDP_PORT & "|" & ClsInitSettings.DFLT_MAX_NUMB_PARALLEL_DOWNLOAD, settings.UDPPort & "|" & settings.MaxNumbParallelDownload)
+    End Sub
 End Class
