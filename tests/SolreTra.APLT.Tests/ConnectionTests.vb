@@ -117,14 +117,35 @@ Public Class ConnectionTests
         Return hosts.FindIndex(Function(r) r("Description").ToString = description)
     End Function
 
-    ''' <summary>Logs in to the listed host as the stand-in's operator (the Login button).</summary>
-    Private Sub LogIn(description As String)
+    ''' <summary>Logs in to the listed host, as the stand-in's operator unless a user is given (the Login button).</summary>
+    Private Sub LogIn(description As String, Optional user As String = "operator", Optional password As String = "Stand-in#1")
         f.Ui(Sub()
                  f.Main.cmbNxEPassthru_HostName.SelectedIndex = HostIndex(description)
-                 f.Main.txtNxEPassthru_UserName.Text = "operator"
-                 f.Main.txtNxEPassthru_Password.Text = "Stand-in#1"
+                 f.Main.txtNxEPassthru_UserName.Text = user
+                 f.Main.txtNxEPassthru_Password.Text = password
                  f.Main.btnNxEPassthru_Login.PerformClick()
              End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The NxE page with a listed host: a controller stand-in serving the installed devices table (after the change, if given).
+    ''' The steps get the host's description; the host is removed again after them.
+    ''' </summary>
+    Private Sub WithNxEStandIn(steps As Action(Of String), Optional change As Action(Of XElement) = Nothing)
+        Dim table As XElement = XElement.Load(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "SolreTra", "APLT", "ProgramData", "DataAccess", "devices.xml"))
+        If change IsNot Nothing Then change(table)
+        Using server As New ControllerServer(DeviceTable.Load(table), 0)
+            Dim description As String = "NxE stand-in " & server.Port
+            f.Ui(Sub() f.Main.rabNxEPassthru.Checked = True)
+            AddHost(description, server.Port)
+            Try
+                steps(description)
+            Finally
+                CloseDialogs(f)
+                RemoveHost(description)
+                f.Ui(Sub() f.Main.rabBluetooth.Checked = True)
+            End Try
+        End Using
     End Sub
 
     <Fact>
@@ -149,50 +170,25 @@ Public Class ConnectionTests
 
     <Fact>
     Public Sub LogsInToNxEConnectsThroughTheTrunkAndDiscovers()
-        Dim table As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "SolreTra", "APLT", "ProgramData", "DataAccess", "devices.xml")
-        Using server As New ControllerServer(DeviceTable.Load(XElement.Load(table)), 0)
-            Dim description As String = "NxE stand-in " & server.Port
-            f.Ui(Sub() f.Main.rabNxEPassthru.Checked = True)
-            AddHost(description, server.Port)
-            Try
-                LogIn(description)
-                ' The supervisory devices of the login, then the trunks of the first one.
-                Assert.True(f.WaitFor(Function() f.Main.cmbNxEPassthru_Trunk.Items.Count > 0 AndAlso f.Main.btnNxEPassthru_Login.Enabled, 60), f.Ui(Function() HostIndex(description) & "|" & ModMain.p_Host & ":" & ModMain.p_Port & "|" & f.Main.cmbNxEPassthru_SupervDevice.Items.Count & "|" & ModMain.p_GetSupervisoryDeviceListStatus & "|" & f.Main.ErrorProvider.GetError(f.Main.txtNxEPassthru_UserName)))
-                Assert.Equal("SITE:NAE1", ModMain.p_SupervDeviceReference)
-                Assert.Equal("FC Bus 1", f.Ui(Function() CType(f.Main.cmbNxEPassthru_Trunk.SelectedItem, ClsTrunkInfo).TrunkName))
-                ConnectDiscoverAndStepBack(f.Main.rabNxEPassthru, Sub()
-                                                                  End Sub)
-                Assert.Equal("AHU-1", f.Ui(Function() f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 4")(0)("DeviceName").ToString))
-            Finally
-                CloseDialogs(f)
-                RemoveHost(description)
-                f.Ui(Sub() f.Main.rabBluetooth.Checked = True)
-            End Try
-        End Using
+        WithNxEStandIn(Sub(description)
+                           LogIn(description)
+                           ' The supervisory devices of the login, then the trunks of the first one.
+                           Assert.True(f.WaitFor(Function() f.Main.cmbNxEPassthru_Trunk.Items.Count > 0 AndAlso f.Main.btnNxEPassthru_Login.Enabled, 60), f.Ui(Function() HostIndex(description) & "|" & ModMain.p_Host & ":" & ModMain.p_Port & "|" & f.Main.cmbNxEPassthru_SupervDevice.Items.Count & "|" & ModMain.p_GetSupervisoryDeviceListStatus & "|" & f.Main.ErrorProvider.GetError(f.Main.txtNxEPassthru_UserName)))
+                           Assert.Equal("SITE:NAE1", ModMain.p_SupervDeviceReference)
+                           Assert.Equal("FC Bus 1", f.Ui(Function() CType(f.Main.cmbNxEPassthru_Trunk.SelectedItem, ClsTrunkInfo).TrunkName))
+                           ConnectDiscoverAndStepBack(f.Main.rabNxEPassthru, Sub()
+                                                                             End Sub)
+                           Assert.Equal("AHU-1", f.Ui(Function() f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 4")(0)("DeviceName").ToString))
+                       End Sub)
     End Sub
 
     ''' <summary>A user name and password with markup characters (an ampersand, an angle bracket) log in as typed.</summary>
     <Fact>
     Public Sub LogsInToNxEWithMarkupCharactersInTheUserNameAndPassword()
-        Dim table As XElement = XElement.Load(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "SolreTra", "APLT", "ProgramData", "DataAccess", "devices.xml"))
-        table.AddFirst(New XElement("user", New XAttribute("name", "O&M <1>"), New XAttribute("id", "8"), New XAttribute("password", "Stand-in&<2>")))
-        Using server As New ControllerServer(DeviceTable.Load(table), 0)
-            Dim description As String = "NxE stand-in " & server.Port
-            f.Ui(Sub() f.Main.rabNxEPassthru.Checked = True)
-            AddHost(description, server.Port)
-            Try
-                f.Ui(Sub()
-                         f.Main.cmbNxEPassthru_HostName.SelectedIndex = HostIndex(description)
-                         f.Main.txtNxEPassthru_UserName.Text = "O&M <1>"
-                         f.Main.txtNxEPassthru_Password.Text = "Stand-in&<2>"
-                         f.Main.btnNxEPassthru_Login.PerformClick()
-                     End Sub)
-                Assert.True(f.WaitFor(Function() f.Main.cmbNxEPassthru_SupervDevice.Items.Count > 0 AndAlso f.Main.btnNxEPassthru_Login.Enabled, 60), f.Ui(Function() ModMain.p_GetSupervisoryDeviceListStatus & "|" & f.Main.ErrorProvider.GetError(f.Main.txtNxEPassthru_UserName)))
-            Finally
-                CloseDialogs(f)
-                RemoveHost(description)
-                f.Ui(Sub() f.Main.rabBluetooth.Checked = True)
-            End Try
-        End Using
+        WithNxEStandIn(Sub(description)
+                           LogIn(description, "O&M <1>", "Stand-in&<2>")
+                           Assert.True(f.WaitFor(Function() f.Main.cmbNxEPassthru_SupervDevice.Items.Count > 0 AndAlso f.Main.btnNxEPassthru_Login.Enabled, 60), f.Ui(Function() ModMain.p_GetSupervisoryDeviceListStatus & "|" & f.Main.ErrorProvider.GetError(f.Main.txtNxEPassthru_UserName)))
+                       End Sub,
+                       Sub(table) table.AddFirst(New XElement("user", New XAttribute("name", "O&M <1>"), New XAttribute("id", "8"), New XAttribute("password", "Stand-in&<2>"))))
     End Sub
 End Class
