@@ -50,11 +50,15 @@ Public Class AttributeTests
         f.Ui(Sub() GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(button, New Object() {EventArgs.Empty}))
     End Sub
 
-    <Fact>
-    Public Sub ReadsAnAttributeIntoTheViewColumn()
+    ''' <summary>Reading goes on to its end also when the row's instance number was edited (only a write sends it).</summary>
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub ReadsAnAttributeIntoTheViewColumn(instanceNumberEdited As Boolean)
         Dim row = ConnectAndQueue(f.Main.RabMode_ReadWriteAttr, 7)
         Try
             ChooseView(1, 77)
+            If instanceNumberEdited Then f.Ui(Sub() row.InstanceNumber = row.Orig_InstNumber + 1UI)
             Click(f.Main.btnReadAttribute)
             Assert.True(f.WaitFor(Function() f.Main.ssStatusLabel.Text = "Reading Process Completed", 60), f.Ui(Function() f.Main.ssStatusLabel.Text))
             Assert.Equal("VAV-7", f.Ui(Function() row("_v2_c1").ToString))
@@ -88,21 +92,6 @@ Public Class AttributeTests
             Click(f.Main.BtnOnlineCommand)
             Assert.True(f.WaitFor(Function() f.Main.ssStatusLabel.Text = "Applying Commands Completed", 60), f.Ui(Function() f.Main.ssStatusLabel.Text & "|" & row.Status))
             Assert.Equal("5|Done", f.Ui(Function() row.ProcessStatus & "|" & row.Status))
-        Finally
-            f.BackToStart()
-        End Try
-    End Sub
-
-    ''' <summary>Reading goes on to its end when the row's instance number was edited (only a write sends it).</summary>
-    <Fact>
-    Public Sub ReadsAnAttributeOfARowWithAnEditedInstanceNumber()
-        Dim row = ConnectAndQueue(f.Main.RabMode_ReadWriteAttr, 7)
-        Try
-            ChooseView(1, 77)
-            f.Ui(Sub() row.InstanceNumber = row.Orig_InstNumber + 1UI)
-            Click(f.Main.btnReadAttribute)
-            Assert.True(f.WaitFor(Function() f.Main.ssStatusLabel.Text = "Reading Process Completed", 60), f.Ui(Function() f.Main.ssStatusLabel.Text))
-            Assert.Equal("VAV-7", f.Ui(Function() row("_v2_c1").ToString))
         Finally
             f.BackToStart()
         End Try
