@@ -32,13 +32,16 @@ Public Class DeviceListTests
         Assert.True(f.WaitFor(Function() f.DeviceList.btnDiscovery.Enabled AndAlso f.DeviceList.Utils_DS.DeviceList.Rows.Count >= If(directEthernet, 1, 2), 180))
     End Sub
 
+    ''' <summary>The grid row of the device with the MAC address (call on the UI thread).</summary>
+    Private Function GridRow(mac As Integer) As DataGridViewRow
+        Return f.DeviceList.dgvMain.Rows.Cast(Of DataGridViewRow).First(Function(r) CInt(CType(r.DataBoundItem, Data.DataRowView)("MACAddress")) = mac)
+    End Function
+
     ''' <summary>The user clicks a cell of the grid row of the device with the MAC address.</summary>
     Private Sub SelectRow(mac As Integer)
         f.Ui(Sub()
-                 Dim grid = f.DeviceList.dgvMain
-                 Dim row = grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CInt(CType(r.DataBoundItem, Data.DataRowView)("MACAddress")) = mac)
-                 grid.ClearSelection()
-                 grid.CurrentCell = row.Cells(f.DeviceList.dgvMain_DeviceName.Index)
+                 f.DeviceList.dgvMain.ClearSelection()
+                 f.DeviceList.dgvMain.CurrentCell = GridRow(mac).Cells(f.DeviceList.dgvMain_DeviceName.Index)
              End Sub)
     End Sub
 
@@ -47,6 +50,18 @@ Public Class DeviceListTests
         SelectRow(mac)
         f.Ui(Sub() f.DeviceList.btnGetDeviceInfo.PerformClick())
         Return WaitForm(Of FrmDeviceInfo)(f)
+    End Function
+
+    ''' <summary>The user adds a device by hand (the list's Add): its name and device address, then OK.</summary>
+    Private Function AddDevice(name As String, address As String) As FrmAddDevice
+        Post(f, Sub() f.DeviceList.tsbAdd.PerformClick())
+        Dim add = WaitForm(Of FrmAddDevice)(f)
+        f.Ui(Sub()
+                 add.txtDeviceName.Text = name
+                 add.txtMACAddress.Text = address
+                 add.btnOK.PerformClick()
+             End Sub)
+        Return add
     End Function
 
     <Fact>
@@ -92,7 +107,7 @@ Public Class DeviceListTests
                      f.DeviceList.TscViewCombo.SelectedIndex = index
                  End Sub)
             Dim column As Integer = f.Ui(Function() f.DeviceList.dgvMain.Columns("_dgv_v" & (index + 1) & "_c100").Index)
-            Dim row As Integer = f.Ui(Function() f.DeviceList.dgvMain.Rows.Cast(Of DataGridViewRow).First(Function(r) CInt(CType(r.DataBoundItem, Data.DataRowView)("MACAddress")) = 7).Index)
+            Dim row As Integer = f.Ui(Function() GridRow(7).Index)
             ' The user double-clicks the cell.
             Post(f, Sub() GetType(DataGridView).GetMethod("OnCellMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.DeviceList.dgvMain,
                      New Object() {New DataGridViewCellMouseEventArgs(column, row, 1, 1, New MouseEventArgs(MouseButtons.Left, 2, 1, 1, 0))}))
@@ -147,13 +162,7 @@ Public Class DeviceListTests
     Public Sub AddsADeviceByHand()
         ConnectAndDiscover(f.Main.RabMode_TransferToDevice)
         Try
-            Post(f, Sub() f.DeviceList.tsbAdd.PerformClick())
-            Dim add = WaitForm(Of FrmAddDevice)(f)
-            f.Ui(Sub()
-                     add.txtDeviceName.Text = "VAV-9"
-                     add.txtMACAddress.Text = "9"
-                     add.btnOK.PerformClick()
-                 End Sub)
+            AddDevice("VAV-9", "9")
             Assert.True(f.WaitFor(Function() f.DeviceList.Utils_DS.DeviceList.Select("DeviceName = 'VAV-9'").Length = 1, 30))
             Assert.Equal("9|1008|False", f.Ui(Function()
                                                    Dim r = f.DeviceList.Utils_DS.DeviceList.Select("DeviceName = 'VAV-9'")(0)
@@ -186,13 +195,7 @@ Public Class DeviceListTests
     Public Sub KeepsTheAddDeviceDialogOpenOnADeviceAddressAbove255()
         ConnectAndDiscover(f.Main.RabMode_TransferToDevice)
         Try
-            Post(f, Sub() f.DeviceList.tsbAdd.PerformClick())
-            Dim add = WaitForm(Of FrmAddDevice)(f)
-            f.Ui(Sub()
-                     add.txtDeviceName.Text = "VAV-300"
-                     add.txtMACAddress.Text = "300"
-                     add.btnOK.PerformClick()
-                 End Sub)
+            Dim add = AddDevice("VAV-300", "300")
             Assert.True(f.Ui(Function() add.Visible), "OK closed the dialog")
             Assert.Empty(f.Ui(Function() f.DeviceList.Utils_DS.DeviceList.Select("DeviceName = 'VAV-300'")))
         Finally
@@ -237,8 +240,7 @@ Public Class DeviceListTests
                        End Function)
             f.Ui(Sub() f.DeviceList.btnValidate.PerformClick())
             Assert.True(f.WaitFor(Function() f.DeviceList.btnValidate.Enabled, 30))
-            Assert.Equal("This value MUST BE >0 AND <=4194303!", f.Ui(Function() f.DeviceList.dgvMain.Rows.Cast(Of DataGridViewRow).
-                First(Function(r) CInt(CType(r.DataBoundItem, Data.DataRowView)("MACAddress")) = 4).Cells(f.DeviceList.dgvMain_InstanceNumber.Index).ErrorText))
+            Assert.Equal("This value MUST BE >0 AND <=4194303!", f.Ui(Function() GridRow(4).Cells(f.DeviceList.dgvMain_InstanceNumber.Index).ErrorText))
         Finally
             If row IsNot Nothing Then f.Ui(Sub()
                                                row.InstanceNumber = 1004
