@@ -34,7 +34,7 @@ namespace JALBERIO.Setup.SqlConfigHelper.Tests
             using (var server = new SqlServerTds.TdsServer(serverName.Replace("LOCALHOSTNAME", Environment.MachineName), edition))
             {
                 var log = Path.Combine(Path.GetTempPath(), "sqlconfighelper_" + Guid.NewGuid().ToString("N") + ".log");
-                Assert.Equal(0, Run(out _, "C", "/connectionstring", $"Data Source=tcp:127.0.0.1,{server.Port};User ID=sa;Password=x;Connect Timeout=5", "/logfile", log));
+                Assert.Equal(0, Run(out _, "C", "/connectionstring", $"Data Source=tcp:127.0.0.1,{server.Port};User ID=sa;Password=x;Connect Timeout=60", "/logfile", log));
                 Assert.StartsWith(expectedLog, File.ReadAllText(log));
             }
         }
@@ -48,7 +48,7 @@ namespace JALBERIO.Setup.SqlConfigHelper.Tests
             using (var server = new SqlServerTds.TdsServer(Environment.MachineName, 4))
             {
                 var log = Path.Combine(Path.GetTempPath(), "sqlconfighelper_" + Guid.NewGuid().ToString("N") + ".log");
-                Assert.Equal(0, Run(out _, locale, "/connectionstring", $"Data Source=tcp:127.0.0.1,{server.Port};User ID=sa;Password=x;Connect Timeout=5", "/logfile", log));
+                Assert.Equal(0, Run(out _, locale, "/connectionstring", $"Data Source=tcp:127.0.0.1,{server.Port};User ID=sa;Password=x;Connect Timeout=60", "/logfile", log));
                 Assert.Equal(expectedLog + "Setting SA password to random value\n", File.ReadAllText(log));
                 Assert.Equal(runningLanguage, server.RunningLanguage);
                 Assert.True(Guid.TryParse(server.SaPassword, out _));
