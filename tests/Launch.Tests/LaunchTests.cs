@@ -63,6 +63,9 @@ namespace Launch.Tests
         // Waits for the top-level window of that title, closes it as a window manager does, and waits for the exit.
         static void CloseWindow(string title, Process p)
         {
+            // Xlib's default handler ends this process on an error, such as BadWindow for a window of another
+            // process (on the shared display) or of the closing box that went away after XQueryTree listed it.
+            XSetErrorHandler(IgnoreXErrors);
             var display = XOpenDisplay(null);
             for (var i = 0; i < 20 && display == IntPtr.Zero; i++) { Thread.Sleep(250); display = XOpenDisplay(null); }
             Assert.NotEqual(IntPtr.Zero, display);
@@ -110,6 +113,10 @@ namespace Launch.Tests
             public IntPtr message_type; public int format; public IntPtr l0, l1, l2, l3, l4;
         }
 
+        [UnmanagedFunctionPointer(CallingConvention.Cdecl)] delegate int XErrorHandler(IntPtr display, IntPtr errorEvent);
+        static readonly XErrorHandler IgnoreXErrors = (display, errorEvent) => 0;
+
+        [DllImport("libX11.so.6")] static extern IntPtr XSetErrorHandler(XErrorHandler handler);
         [DllImport("libX11.so.6")] static extern IntPtr XOpenDisplay(string name);
         [DllImport("libX11.so.6")] static extern IntPtr XDefaultRootWindow(IntPtr display);
         [DllImport("libX11.so.6")] static extern int XQueryTree(IntPtr display, IntPtr w, out IntPtr root, out IntPtr parent, out IntPtr children, out int n);
