@@ -26,7 +26,10 @@ namespace Evvedor.Downloader.Tests
 
         static DownloadWrapperTests()
         {
-            UpdateServicePort = FreePort();
+            // The port stays bound here until the update service stand-in takes it: freed at once, another
+            // process binding a port of its own in the meantime could be given it.
+            UpdateServicePortHolder.Start();
+            UpdateServicePort = ((IPEndPoint)UpdateServicePortHolder.LocalEndpoint).Port;
             File.WriteAllText(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile,
                 $"<configuration><appSettings><add key=\"JalberioProductUpdateServicePortNumber\" value=\"{UpdateServicePort}\" /></appSettings></configuration>");
             Directory.CreateDirectory(Folder);
@@ -143,6 +146,7 @@ namespace Evvedor.Downloader.Tests
             WaitFor("E", w => w.State == "EndedWithError");
             using (var service = new ProductUpdateService.ProductUpdateServer(updates, UpdateServicePort))
             {
+                UpdateServicePortHolder.Stop();
                 service.Start();
 
                 var link = expired;
@@ -156,6 +160,8 @@ namespace Evvedor.Downloader.Tests
         }
 
         private static int UpdateServicePort { get; }
+
+        private static readonly TcpListener UpdateServicePortHolder = new TcpListener(IPAddress.Loopback, 0);
 
         private static int FreePort()
         {
