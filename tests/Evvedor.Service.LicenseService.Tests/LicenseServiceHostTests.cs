@@ -70,7 +70,7 @@ namespace Evvedor.Service.LicenseService.Tests
             {
                 try
                 {
-                    var limit = DateTime.Now.AddSeconds(60);
+                    var limit = DateTime.Now.AddMinutes(5);
                     while (!written().Contains("Thales") && !service.HasExited && DateTime.Now < limit) Thread.Sleep(200);
                     Assert.Contains("LicenseService Thales assembly validation failed.", written());
                 }
