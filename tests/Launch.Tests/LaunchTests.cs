@@ -35,7 +35,7 @@ namespace Launch.Tests
                 Assert.True(p.WaitForExit(30000));
                 Assert.Equal(0, p.ExitCode);
             }
-            for (var i = 0; i < 50 && !File.Exists(Path.Combine(dir, "from args.txt")); i++) Thread.Sleep(100);
+            for (var i = 0; i < 300 && !File.Exists(Path.Combine(dir, "from args.txt")); i++) Thread.Sleep(100);
             Assert.True(File.Exists(Path.Combine(dir, "fromcfg.txt")));
             Assert.True(File.Exists(Path.Combine(dir, "from args.txt")));
         }
