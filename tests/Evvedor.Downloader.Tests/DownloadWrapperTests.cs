@@ -23,6 +23,8 @@ namespace Evvedor.Downloader.Tests
         private readonly string url;
         private readonly DownloadWrapper wrapper = new DownloadWrapper();
         private int active;
+        // While reset, the server sends each range's first block and holds the rest (see HoldUntilPaused).
+        private readonly ManualResetEventSlim hold = new ManualResetEventSlim(true);
 
         static DownloadWrapperTests()
         {
@@ -48,6 +50,7 @@ namespace Evvedor.Downloader.Tests
 
         public void Dispose()
         {
+            hold.Set();
             listener.Stop();
             lock (listener)
                 while (active > 0)
@@ -60,10 +63,12 @@ namespace Evvedor.Downloader.Tests
         {
             var file = Path.Combine(Folder, "a.zip");
             Assert.Equal(ProductUpdateResponseCode.SUCCESS, wrapper.AddDownloadItemToQueue("A", "1.0", "Product A", url, file, 4).StatusCode);
+            // The server holds the rest of each range until a progress between the first blocks and the end has been seen.
+            hold.Reset();
             Assert.Equal(ProductUpdateResponseCode.SUCCESS, wrapper.StartDownload(Args("A")).StatusCode);
 
             var progress = new List<double>();
-            var item = WaitFor("A", w => { progress.Add(w.Progress); return w.State == "Ended"; });
+            var item = WaitFor("A", w => { progress.Add(w.Progress); if (w.Progress > 0) hold.Set(); return w.State == "Ended"; });
 
             Assert.Equal(content, File.ReadAllBytes(file));
             Assert.Equal("256 KB", item.Transferred);
@@ -76,6 +81,7 @@ namespace Evvedor.Downloader.Tests
         {
             var file = Path.Combine(Folder, "b.zip");
             wrapper.AddDownloadItemToQueue("B", "1.0", "Product B", url, file, 2);
+            HoldUntilPaused("B");
             wrapper.StartDownload(Args("B"));
             var live = DownloadManager.Instance.Downloads[DownloadManager.Instance.Downloads.FindDownloadItemIndex("B", "1.0")];
             // Each segment has data before the pause, so none is asked again from its start.
@@ -103,6 +109,7 @@ namespace Evvedor.Downloader.Tests
         {
             var file = Path.Combine(Folder, "c.zip");
             wrapper.AddDownloadItemToQueue("C", "1.0", "Product C", url, file, 2);
+            HoldUntilPaused("C");
             wrapper.StartDownload(Args("C"));
             WaitFor("C", w => w.Progress > 0);
 
@@ -177,6 +184,17 @@ namespace Evvedor.Downloader.Tests
             return new DownloadEventArgs { BaseProductName = product, BaseProductVersion = "1.0", PackageCdnUrl = packageUrl ?? url };
         }
 
+        /// <summary>
+        /// The download of the product gets only the first block of each range until it is paused (or cancelled), so
+        /// the pause meets it unfinished however late the test gets to it.
+        /// </summary>
+        private void HoldUntilPaused(string product)
+        {
+            var downloader = DownloadManager.Instance.Downloads[DownloadManager.Instance.Downloads.FindDownloadItemIndex(product, "1.0")];
+            downloader.StateChanged += (s, e) => { if (downloader.State == DownloaderState.Pausing) hold.Set(); };
+            hold.Reset();
+        }
+
         private static DownloadWrapper WaitFor(string product, Func<DownloadWrapper, bool> condition)
         {
             for (var i = 0; i < 1000; i++)
@@ -238,6 +256,7 @@ namespace Evvedor.Downloader.Tests
                 if (context.Request.HttpMethod == "HEAD") return;
                 for (var position = from; position <= to && listener.IsListening; position += 4096)
                 {
+                    if (position > from) hold.Wait();
                     response.OutputStream.Write(content, (int)position, (int)Math.Min(4096, to - position + 1));
                     response.OutputStream.Flush();
                     Thread.Sleep(15);
