@@ -118,7 +118,8 @@ namespace Evvedor.Ui.Tests
             Directory.CreateDirectory(folder);
             try
             {
-                string zipPath = Path.Combine(folder, "licences.zip");
+                // The extractor unpacks into the temp folder under the archive's name: a name of its own per run.
+                string zipPath = Path.Combine(folder, "licences-" + Guid.NewGuid().ToString("N") + ".zip");
                 using (var zip = ZipFile.Open(zipPath, ZipArchiveMode.Create))
                 {
                     Write(zip.CreateEntry("first.txt").Open(), Encoding.UTF8.GetBytes("ACTIVATION-ONE"));
