@@ -19,7 +19,7 @@ public sealed class StandIn : IDisposable
 		var table = DeviceTable.Load(XElement.Load(Path.Combine(folder, "devices.xml")));
 		https = new ControllerServer(table, 0, StandInCertificate.LoadOrCreate(Path.Combine(Path.GetTempPath(), "controller-stand-in-tests.pfx")));
 		http = new ControllerServer(table, 0);
-		config = Path.Combine(Path.GetTempPath(), "stand-in-clients-" + https.Port + ".config");
+		config = Path.Combine(Path.GetTempPath(), "stand-in-clients-" + Guid.NewGuid().ToString("N") + ".config");
 		new XElement("configuration", new XElement("appSettings",
 			new XElement("add", new XAttribute("key", "SiteDirectorPort"), new XAttribute("value", https.Port)),
 			new XElement("add", new XAttribute("key", "SecurePort"), new XAttribute("value", https.Port)),
