@@ -756,6 +756,7 @@ Public Class CAF_Explorer
                 Exit Function
             End If
 
+            Me.menuLoadResult = LoadCAFResults.OK
             oResult = True
 
         Catch ex As Exception

@@ -248,4 +248,22 @@ Public Class ViewDefinitionTests
         Assert.Equal(3113, CInt(column("PropertyID")))
         CancelAndWait(vd)
     End Sub
+
+    ''' <summary>The CAF the attribute browser reads: a valid file loads and its result says OK.</summary>
+    <Fact>
+    Public Sub LoadsAValidCAFWithTheResultOK()
+        Dim caf As String = TempFile(".caf")
+        Try
+            Using zip As New IO.Compression.ZipArchive(IO.File.Create(caf), IO.Compression.ZipArchiveMode.Create)
+                Using writer As New StreamWriter(zip.CreateEntry("caf.xml").Open())
+                    writer.Write("<objects xmlns='urn:caf'><object classid='2' objectid='1331' ref='AHU.2_1331'/></objects>")
+                End Using
+            End Using
+            Dim explorer As New CAF_Explorer
+            Assert.True(explorer.LoadCAFIntoXMLDoc(caf))
+            Assert.Equal(CAF_Explorer.LoadCAFResults.OK, explorer.Load_Result)
+        Finally
+            IO.File.Delete(caf)
+        End Try
+    End Sub
 End Class
