@@ -218,4 +218,12 @@ public class GarvevexIIITests
 		item.Restore(reader);
 		Assert.Equal(time, item.DetectionDateTime);
 	}
+
+	[Fact]
+	public void DisplayDataWithoutStatusReadsTheDefaultStatus()
+	{
+		var union = new DisplayDataUnion(DataType.Float, new BitString(true, false, false, false, false), "Temp", null, null, null, null);
+
+		Assert.Equal((ObjectStatus)0, union.AttributeStatus);
+	}
 }

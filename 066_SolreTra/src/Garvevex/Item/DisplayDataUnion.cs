@@ -340,7 +340,7 @@ namespace SolreTra.Garvevex.Item
         }
 
         public ObjectStatus AttributeStatus
-        { get { return (ObjectStatus)(ushort)displayData[DD_ATTR_STATUS].ToEnum(); } }
+        { get { return displayData[DD_ATTR_STATUS].IsEnumerated ? (ObjectStatus)(ushort)displayData[DD_ATTR_STATUS].ToEnum() : (ObjectStatus)0; } }
 
 
         public BACnetValue Minimum
