@@ -4,6 +4,7 @@ using System.IO;
 using SolreTra.Garvevex;
 using SolreTra.Garvevex.BACnet;
 using SolreTra.Garvevex.Item;
+using SolreTra.Garvevex.Logging;
 using SolreTra.Garvevex.Navigation;
 using SolreTra.Garvevex.NotificationAndCollection.AuditTrails.RepositoryView;
 using SolreTra.Garvevex.NotificationAndCollection.Common.RepositoryView;
@@ -225,5 +226,18 @@ public class GarvevexIIITests
 		var union = new DisplayDataUnion(DataType.Float, new BitString(true, false, false, false, false), "Temp", null, null, null, null);
 
 		Assert.Equal((ObjectStatus)0, union.AttributeStatus);
+	}
+
+	[Fact]
+	public void CatastrophicMessagesReachLog4Net()
+	{
+		var appender = new log4net.Appender.MemoryAppender();
+		log4net.Config.BasicConfigurator.Configure(log4net.LogManager.GetRepository(typeof(LinuxLogging).Assembly), appender);
+		var log = new LinuxLogging();
+
+		log.Write(Level.Catastrophic, "disk lost");
+
+		Assert.True(log.IsEnabled(Level.Catastrophic));
+		Assert.Contains(appender.GetEvents(), e => e.RenderedMessage == "disk lost" && e.Level == log4net.Core.Level.Fatal);
 	}
 }

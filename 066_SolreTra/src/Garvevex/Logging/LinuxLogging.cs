@@ -3,7 +3,7 @@ using log4net;
 namespace SolreTra.Garvevex.Logging
 {
     /// <summary>
-    /// Maps the four levels onto log4net; enablement comes entirely from the log4net configuration.
+    /// Maps the five levels onto log4net; enablement comes entirely from the log4net configuration.
     /// </summary>
     public class LinuxLogging : BaseLog
     {
@@ -32,6 +32,9 @@ namespace SolreTra.Garvevex.Logging
                 case Level.Error:
                     log4Net.Error(message);
                     break;
+                case Level.Catastrophic:
+                    log4Net.Fatal(message);
+                    break;
             }
         }
 
@@ -39,6 +42,8 @@ namespace SolreTra.Garvevex.Logging
         {
             switch (level)
             {
+                case Level.Catastrophic:
+                    return log4Net.IsFatalEnabled;
                 case Level.Error:
                     return log4Net.IsErrorEnabled;
                 case Level.Warning:
