@@ -14,6 +14,7 @@ using SolreTra.GarvevexIII;
 using SolreTra.GarvevexIII.AuditTrails;
 using SolreTra.GarvevexIII.Constants;
 using SolreTra.GarvevexIII.CoreXmlDatatypes;
+using SolreTra.GarvevexIII.EventManagement;
 using SolreTra.GarvevexIII.EventManagement.Collections;
 using Xunit;
 
@@ -239,5 +240,22 @@ public class GarvevexIIITests
 
 		Assert.True(log.IsEnabled(Level.Catastrophic));
 		Assert.Contains(appender.GetEvents(), e => e.RenderedMessage == "disk lost" && e.Level == log4net.Core.Level.Fatal);
+	}
+
+	[Fact]
+	public void ClonedEventKeepsItsData()
+	{
+		var fmsEvent = new FmsEvent { ProviderName = "Gateway", ProviderVersion = "2.1", LanguageId = "en", PlatformId = "Site",
+			ReceptionTimestamp = new TimeStamp(new DateTime(2024, 5, 1, 10, 0, 0, DateTimeKind.Utc)), EventType = new EnumWrapper(576, 3),
+			EventCategory = new EnumWrapper(577, 4), RawEvent = "raw", OccurrenceCount = 2 };
+
+		var clone = fmsEvent.Clone();
+
+		var writer = new BACnetWriter();
+		fmsEvent.Encode(writer);
+		var cloneWriter = new BACnetWriter();
+		clone.Encode(cloneWriter);
+		Assert.Equal(writer.ToArray(), cloneWriter.ToArray());
+		Assert.Equal(2, clone.OccurrenceCount);
 	}
 }

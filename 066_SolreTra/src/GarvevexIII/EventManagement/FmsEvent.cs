@@ -796,10 +796,9 @@ namespace SolreTra.GarvevexIII.EventManagement
         /// </summary>
         public FmsEvent Clone()
         {
-            // The EnumWrapper and TimeStamp instances passed to the constructor are shared with
-            // the copy, not duplicated; only BACnetProperties gets a new instance. Fields not set
-            // here, such as ProviderName, RawEvent and the back-end-only members, keep their
-            // defaults in the clone.
+            // The EnumWrapper and TimeStamp instances are shared with the copy, not duplicated;
+            // only BACnetProperties gets a new instance. The back-end-only
+            // members are not set here and keep their defaults in the clone.
             FmsEvent c = new FmsEvent(
                                      this.DetectionTimestamp,
                                      this.ItemName, 
@@ -829,6 +828,15 @@ namespace SolreTra.GarvevexIII.EventManagement
             c.CreationTimestamp = this.CreationTimestamp;
             c.UniqueIdentifier = this.UniqueIdentifier;
             c.EventId = this.EventId;
+            c.OccurrenceCount = this.OccurrenceCount;
+            c.ProviderName = this.ProviderName;
+            c.ProviderVersion = this.ProviderVersion;
+            c.ReceptionTimestamp = this.ReceptionTimestamp;
+            c.LanguageId = this.LanguageId;
+            c.PlatformId = this.PlatformId;
+            c.EventType = this.EventType;
+            c.EventCategory = this.EventCategory;
+            c.RawEvent = this.RawEvent;
             if (this.BACnetProperties != null)
             {
                 c.BACnetProperties = new FmsEventBACnetProperties(this.BACnetProperties.BACnetDevice, this.BACnetProperties.BACnetPoint, this.BACnetProperties.BACnetTimestampType, this.BACnetProperties.BACnetTimestamp);
