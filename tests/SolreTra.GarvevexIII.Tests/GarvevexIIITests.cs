@@ -8,6 +8,7 @@ using SolreTra.Garvevex.Logging;
 using SolreTra.Garvevex.Navigation;
 using SolreTra.Garvevex.NotificationAndCollection.AuditTrails.RepositoryView;
 using SolreTra.Garvevex.NotificationAndCollection.Common.RepositoryView;
+using SolreTra.Garvevex.NotificationAndCollection.EventManagement.RepositoryView;
 using SolreTra.Garvevex.ObjectInterface;
 using SolreTra.Garvevex.TrendLog;
 using SolreTra.GarvevexIII;
@@ -257,5 +258,20 @@ public class GarvevexIIITests
 		clone.Encode(cloneWriter);
 		Assert.Equal(writer.ToArray(), cloneWriter.ToArray());
 		Assert.Equal(2, clone.OccurrenceCount);
+	}
+
+	[Fact]
+	public void EventItemClonesCopyOrShareItsEvent()
+	{
+		var fmsEvent = new FmsEvent { AcknowledgeRequired = true };
+		var item = new EventViewListItem("E1", AnnotationCountEnum.NoAnnotations, StateEnum.Discarded, ResultEnum.Ok, UIItemStateEnum.Add, fmsEvent);
+
+		var deep = (EventViewListItem)item.Clone(false);
+		var shallow = (EventViewListItem)item.Clone(true);
+
+		Assert.NotSame(fmsEvent, deep.Event);
+		Assert.True(deep.Event.AcknowledgeRequired);
+		Assert.Same(fmsEvent, shallow.Event);
+		Assert.Equal(StateEnum.Acknowledged, shallow.GetPreviousState());
 	}
 }

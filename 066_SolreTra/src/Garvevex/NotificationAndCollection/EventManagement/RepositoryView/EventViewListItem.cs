@@ -122,7 +122,7 @@ namespace SolreTra.Garvevex.NotificationAndCollection.EventManagement.Repository
             retVal = State.CompareTo(first.State);
             if (retVal != 0)
                 return retVal;
-            // An item without an Event, such as a shallow clone, is ordered by state alone.
+            // An item without an Event is ordered by state alone.
             if (Event == null || first.Event == null)
                 return 0;
             retVal = Event.Priority.CompareTo(first.Event.Priority);
@@ -149,13 +149,12 @@ namespace SolreTra.Garvevex.NotificationAndCollection.EventManagement.Repository
         /// <returns>A deep or shallow copy of this.</returns>
         public override ViewListItem Clone(bool shallowCopy)
         {
-            // The shallow copy has no Event at all, so GetPreviousState on it would fail where it
-            // reads Event.
+            // The shallow copy shares the same FmsEvent instance with this item.
             if (shallowCopy)
-                return new EventViewListItem(UniqueIdentifier, AnnotationCount, State, Result, UIItemState);
+                return new EventViewListItem(UniqueIdentifier, AnnotationCount, State, Result, UIItemState, Event);
 
-            // The same FmsEvent instance is shared with the copy; it is not cloned here.
-            return new EventViewListItem(UniqueIdentifier, AnnotationCount, State, Result, UIItemState, Event);
+            // The deep copy gets its own clone of the FmsEvent.
+            return new EventViewListItem(UniqueIdentifier, AnnotationCount, State, Result, UIItemState, Event == null ? null : Event.Clone());
         }
         
         /// <include file='Framework.xml' path='Framework/NotificationAndCollection/EventManagement/RepositoryView/objects[@type="SolreTra.Garvevex.NotificationAndCollection.EventManagement.RepositoryView.EventViewListItem"]/GetBACnetMaxSize/*'/>
