@@ -1,11 +1,15 @@
 using System;
 using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Sockets;
 using System.Security.Cryptography;
 using System.Text;
 using System.Xml;
 using SolreTra.Garvevex.BACnet;
 using SolreTra.Garvevex.WebReferences;
 using SolreTra.GarvevexIII.Security;
+using SolreTra.GarvevexIII.WebReferences;
 using Xunit;
 
 public class WebServicesTests
@@ -62,5 +66,43 @@ public class WebServicesTests
 		Assert.Equal(7, back.OwnerId);
 		Assert.Equal("operator", back.OwnerName);
 		Assert.Null(back.UserSecurityRecord);
+	}
+
+	[Fact]
+	public void DownloadStartedAsynchronouslySendsTheReferenceAndTransferDataOfTheOperation()
+	{
+		var free = new TcpListener(IPAddress.Loopback, 0);
+		free.Start();
+		int port = ((IPEndPoint)free.LocalEndpoint).Port;
+		free.Stop();
+		var listener = new HttpListener();
+		listener.Prefixes.Add("http://localhost:" + port + "/");
+		listener.Start();
+		try
+		{
+			GarvevexClientConnectionManager.Instance.SetSchemeForHost("localhost", port, "http");
+			var service = new DownloadService { Url = "http://localhost:" + port + "/GarvevexIII/WS/DownloadService.asmx" };
+			var call = service.BeginInitiateDownload("SITE:NAE1", "transfer data", null, null);
+
+			var pending = listener.BeginGetContext(null, null);
+			Assert.True(pending.AsyncWaitHandle.WaitOne(30000));
+			var context = listener.EndGetContext(pending);
+			var request = new XmlDocument();
+			request.Load(context.Request.InputStream);
+			var answer = Encoding.UTF8.GetBytes("<soap:Envelope xmlns:soap='http://schemas.xmlsoap.org/soap/envelope/'><soap:Body><InitiateDownloadResponse xmlns='http://solretra.com/GarvevexIII/WebServices/DownloadService/'/></soap:Body></soap:Envelope>");
+			context.Response.ContentType = "text/xml; charset=utf-8";
+			context.Response.OutputStream.Write(answer, 0, answer.Length);
+			context.Response.Close();
+			service.EndInitiateDownload(call);
+
+			var operation = request.GetElementsByTagName("InitiateDownload")[0];
+			Assert.Equal(new[] { "reference", "transferData" }, operation.ChildNodes.Cast<XmlNode>().Select(n => n.LocalName));
+			Assert.Equal("transfer data", operation["transferData"].InnerText);
+		}
+		finally
+		{
+			GarvevexClientConnectionManager.Instance.InvalidateCacheForHost("localhost");
+			listener.Close();
+		}
 	}
 }

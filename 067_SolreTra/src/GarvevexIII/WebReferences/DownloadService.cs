@@ -29,16 +29,10 @@ namespace SolreTra.GarvevexIII.WebReferences {
                         transferData});
         }
         
-        public System.IAsyncResult BeginInitiateDownload(string reference, string id, string fileName, long fileSize, string fileHash, bool isCommuncationThroughSiteDirector, string serverUrl, bool installImmediately, System.AsyncCallback callback, object asyncState) {
+        public System.IAsyncResult BeginInitiateDownload(string reference, string transferData, System.AsyncCallback callback, object asyncState) {
             return this.BeginInvoke("InitiateDownload", new object[] {
                         reference,
-                        id,
-                        fileName,
-                        fileSize,
-                        fileHash,
-                        isCommuncationThroughSiteDirector,
-                        serverUrl,
-                        installImmediately}, callback, asyncState);
+                        transferData}, callback, asyncState);
         }
         
         public void EndInitiateDownload(System.IAsyncResult asyncResult) {
