@@ -81,6 +81,23 @@ namespace SolreTra.GarvevexIII.Security
             }
             base.Dispose();
         }
+
+        /// <summary>
+        /// Determines if we are connected and ready to store samples
+        /// </summary>
+        public bool IsConnected
+        {
+            get { return bIsConnected; }
+        }
+
+        /// <summary>
+        /// The error message that describes why the dial-up connection failed.
+        /// If no failure occurred, this will be null.
+        /// </summary>
+        public AuditStrings? ConnectErrorDescription
+        {
+            get { return connectErrorDescription; }
+        }
    
         /// <summary>
         /// Instantiates the network call to the remote system to invoke the webmethod
@@ -91,8 +108,8 @@ namespace SolreTra.GarvevexIII.Security
         /// <returns></returns>
         public string StoreSamples(string reference, storeSamplesRequest storageRequest)
         {
-            // A failed dial returns String.Empty without any remote call. This class exposes no
-            // IsConnected, so the empty string is the only sign that the call was skipped.
+            // A failed dial returns String.Empty without any remote call. IsConnected and
+            // ConnectErrorDescription tell the caller that the call was skipped and why.
             if (adsConnectionInfo != null && adsConnectionInfo.WillForwardOverDial && !bIsConnected)
             {
                 return String.Empty;
