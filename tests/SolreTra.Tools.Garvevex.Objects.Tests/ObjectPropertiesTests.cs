@@ -2,6 +2,7 @@ using System;
 using System.Linq;
 using SolreTra.Tools.Garvevex.Constants;
 using SolreTra.Tools.Garvevex.Objects.Global;
+using SolreTra.Tools.Translations;
 using SolreTra.Tools.Useful.Xml;
 using Xunit;
 using ClassData = SolreTra.Tools.Garvevex.Classes.Classes;
@@ -24,6 +25,12 @@ namespace SolreTra.Tools.Garvevex.Objects.Tests
             "<objectClass id='101' superClassid='100'><propertyDefns>" +
             "<propertyDefn id='85' type='numeric' c='1'><unsignedShort>5</unsignedShort></propertyDefn>" +
             "</propertyDefns></objectClass>" +
+            "<objectClass id='102'><propertyDefns>" +
+            "<propertyDefn id='74' type='unsignedShort' c='1'><unsignedShort>3</unsignedShort></propertyDefn>" +
+            "<propertyDefn id='60077' type='unsignedShort' c='1'><unsignedShort>3</unsignedShort></propertyDefn>" +
+            "<propertyDefn id='80' type='enum' c='1'><uniqueProp category='36'><enumProp set='65535'/></uniqueProp><enum>0</enum></propertyDefn>" +
+            "<propertyDefn id='81' type='enum' c='1' n='1'><uniqueProp category='36'><enumProp set='65535'/></uniqueProp><enum>0</enum></propertyDefn>" +
+            "</propertyDefns></objectClass>" +
             "</objectClasses>";
 
         private static (GarvevexObject obj, State state) Load(string valueElement)
@@ -31,14 +38,20 @@ namespace SolreTra.Tools.Garvevex.Objects.Tests
             return LoadProperties("<property id='85'><data>" + valueElement + "</data></property>");
         }
 
-        private static (GarvevexObject obj, State state) LoadProperties(string properties)
+        private static (GarvevexObject obj, State state) LoadProperties(string properties, int classId = 101, ITranslationSource translation = null)
         {
             var classes = new ClassData(new System.IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(ClassXml)));
-            var state = new State(classes);
+            var state = new State(classes, translation);
             var node = XmlProcessor.Read(
-                "<object xmlns='" + Core + "' classid='101'>" + properties + "</object>");
+                "<object xmlns='" + Core + "' classid='" + classId + "'>" + properties + "</object>");
             var element = state.ObjectFactory.Create<ObjectElement>(null, node, state);
-            return (new GarvevexObject(classes[(ClassSet)101], element, state), state);
+            return (new GarvevexObject(classes[(ClassSet)classId], element, state), state);
+        }
+
+        private class NoTranslations : ITranslationSource
+        {
+            public TranslationSet GetSet(int setId) => throw new System.Collections.Generic.KeyNotFoundException("No set " + setId);
+            public bool Contains(int setId) => false;
         }
 
         [Fact]
@@ -141,6 +154,15 @@ namespace SolreTra.Tools.Garvevex.Objects.Tests
 
             Assert.ThrowsAny<Exception>(() => handler.Value = "nine");
             Assert.Equal((ushort)7, handler.Value);
+        }
+
+        [Fact]
+        public void AStatesEnumOfTheOpenSetMissingFromTheTranslationsValidatesWithoutFailure()
+        {
+            var (obj, _) = LoadProperties("<property id='80'><data><enum>1</enum></data></property><property id='81'><data><enum>1</enum></data></property>", 102, new NoTranslations());
+
+            Assert.Empty(obj.Properties[(AttributeSet)80].AsEnum().Validate());
+            Assert.Empty(obj.Properties[(AttributeSet)81].AsNullableEnum().Validate());
         }
 
         [Fact]

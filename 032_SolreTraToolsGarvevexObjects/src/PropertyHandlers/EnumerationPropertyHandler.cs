@@ -160,7 +160,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
                         // The value is read as dynamic so that it can be compared whatever numeric
                         // element type numberOfStates holds. A null value skips the check.
                         dynamic categoryProperty = parent.Properties[AttributeSet.NumberOfStates].Value;
-                        if (categoryProperty != null && categoryProperty > State.Translation.GetSet((int)set).Size)
+                        if (categoryProperty != null && State.Translation.Contains((int)set) && categoryProperty > State.Translation.GetSet((int)set).Size)
                         {
                             var failure = new Failure("failure.enum.set.size.less.than.state.size", Severity.Error, State.Strings, this, State.Translation.GetSet((int)set).Size, categoryProperty);
                             failures.Add(failure);

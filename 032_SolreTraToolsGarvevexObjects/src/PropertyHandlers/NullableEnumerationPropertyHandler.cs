@@ -172,7 +172,7 @@ namespace SolreTra.Tools.Garvevex.Objects.PropertyHandlers
           // time; a null value skips the size check.
           dynamic objectProperty = parentObject.Properties[AttributeSet.ObjectProperty].Value;
           if (objectProperty != null)
-            if (objectProperty > this.State.Translation.GetSet((Int32)_eSet).Size)
+            if (this.State.Translation.Contains((Int32)_eSet) && objectProperty > this.State.Translation.GetSet((Int32)_eSet).Size)
             {
               Failure f = new Failure("failure.enum.set.size.less.than.state.size", Severity.Error, this.State.Strings, this, this.State.Translation.GetSet((Int32)_eSet).Size, objectProperty);
               l.Add(f);
