@@ -810,8 +810,8 @@ namespace SolreTra.GarvevexIII.MoiConversions
               XmlNode timestampChild = GetListElement( referenceNode, 1 );
               DateTime dt = XmltoMoi.Timestamp2Datetime( Convert.ToUInt32( timestampChild.InnerText ) );
               writer.WriteOpenCS( (Byte)2 );
-                // DayOfWeek is passed as its enum value, where Sunday is 0.
-                writer.WriteDateAP( new BACnetDate( Convert.ToByte( dt.Year ), Convert.ToByte( dt.Month ), Convert.ToByte( dt.Day ), Convert.ToByte( dt.DayOfWeek ) ) );
+                // The year is written since 1900 and the weekday as Monday 1 to Sunday 7.
+                writer.WriteDateAP( new BACnetDate( dt ) );
                 writer.WriteTimeAP( new BACnetTime( Convert.ToByte( dt.Hour ), Convert.ToByte( dt.Minute ), Convert.ToByte( dt.Second ), 0 ) );
               writer.WriteCloseCS( (Byte)2 );
             }

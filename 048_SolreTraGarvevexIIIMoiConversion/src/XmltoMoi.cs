@@ -533,9 +533,10 @@ namespace SolreTra.GarvevexIII.MoiConversions
 
         internal static DateTime Timestamp2Datetime(uint ts)
         {
-            // Seconds are counted from 1 January of year 1.
-            DateTime dt = new DateTime();
-            dt = dt.AddSeconds(ts);
+            // Seconds are counted from 1 January 1970 UTC, as MoitoXml.DateTime2Timestamp writes them,
+            // and the result is in local time.
+            DateTime dt = new DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc);
+            dt = dt.AddSeconds(ts).ToLocalTime();
             return dt;
         }
     }

@@ -131,4 +131,27 @@ public class MoiConversionTests
 
 		Assert.Equal("1", outDoc.GetElementsByTagName("boolean")[0].InnerText);
 	}
+
+	[Theory]
+	[InlineData("1699963200")] // 2023-11-14 12:00 UTC, a Tuesday
+	[InlineData("1700395200")] // 2023-11-19 12:00 UTC, a Sunday
+	public void ADateAndTimeEventTimestampComesBackAsTheSameSeconds(string seconds)
+	{
+		var xml = Load("<objects xmlns='" + Ns + "'><object classid='2' classVersion='3.1' objectid='5'>" +
+			"<property id='130'><data><array><struct><structElement><unsignedByte>2</unsignedByte></structElement>" +
+			"<structElement><unsignedLong>" + seconds + "</unsignedLong></structElement></struct></array></data></property></object></objects>");
+		var moi = new MemoryStream();
+		MoiConversion.XmlToMoi(xml, moi, MoiConversionType.Create, out _, out _);
+		var bytes = moi.ToArray();
+		var outDoc = new XmlDocument();
+		MoiConversion.MoiToXml(new MemoryStream(bytes), new MemoryStream(), new MemoryStream(Encoding.UTF8.GetBytes(
+			ClassFile.Replace("<prop id='28' type='string'/>", "<prop id='28' type='string'/><prop id='130' type='array'><uniqueProp><arrayProp type='struct' size='1'/></uniqueProp></prop>"))),
+			out _, out _, outDoc);
+
+		Assert.Equal(seconds, outDoc.GetElementsByTagName("unsignedLong")[0]?.InnerText);
+		// The application-tagged date (tag 10, length 4) holds the year since 1900 and the BACnet weekday, Monday 1 to Sunday 7.
+		var date = System.Array.IndexOf(bytes, (byte)0xA4);
+		Assert.Equal(123, bytes[date + 1]);
+		Assert.Equal(seconds == "1699963200" ? 2 : 7, bytes[date + 4]);
+	}
 }
