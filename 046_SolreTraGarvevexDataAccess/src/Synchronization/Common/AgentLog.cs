@@ -24,6 +24,9 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Common
         private static string tracefile;
         private static FileInfo TraceFile;
 
+        // Held while an entry is written, as the writer itself is replaced for each entry.
+        private static readonly object traceLock = new object();
+
         static AgentLog()
         {
             InitializeAgentLog();
@@ -251,10 +254,10 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Common
 
                 if (traceWriter != null && level <= traceSwitch.Level)
                 {
-                    lock (traceWriter)
+                    lock (traceLock)
                     {
                         // The file is reopened and closed for each entry, so it is not held open
-                        // between writes; the lock is on the writer object being replaced.
+                        // between writes.
                         traceWriter = new StreamWriter(TraceFile.Open(FileMode.Append, FileAccess.Write, FileShare.ReadWrite));
                         traceWriter.WriteLine(logMessage.ToString());
                         traceWriter.Flush();
