@@ -40,5 +40,11 @@ namespace SolreTra.Garvevex.DataAccess.Tests
         {
             Assert.Equal(800, LinesKeptFromThreads("WriteError", Configuration.TraceFile));
         }
+
+        [Fact]
+        public void HistoryLinesWrittenAtOnceAreAllKept()
+        {
+            Assert.Equal(800, LinesKeptFromThreads("WriteHistory", Path.Combine(Configuration.TracePath, "HistoryLog.txt")));
+        }
     }
 }

@@ -27,6 +27,9 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Common
         // Held while an entry is written, as the writer itself is replaced for each entry.
         private static readonly object traceLock = new object();
 
+        // Held while a history line is written, as the writer is opened, closed and nulled for each line.
+        private static readonly object historyLock = new object();
+
         static AgentLog()
         {
             InitializeAgentLog();
@@ -275,15 +278,15 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Common
         {
             try
             {
-                if (historyWriter == null)
-                {
-                    initializeHistoryLog();
-                }
-
                 // The history file is opened, written once and closed for each call, so every call
                 // reopens it.
-                lock (historyWriter)
+                lock (historyLock)
                 {
+                    if (historyWriter == null)
+                    {
+                        initializeHistoryLog();
+                    }
+
                     historyWriter.WriteLine(message);
                     historyWriter.Flush();
                     historyWriter.Close();
@@ -301,13 +304,11 @@ namespace SolreTra.Garvevex.DataAccess.Synchronization.Common
             Type type = typeof(AgentLog);
             try
             {
-                // Same locking pattern as InitializeAgentLog: a thread that had to wait returns
-                // with historyWriter possibly null, and WriteHistory then fails with an error that
-                // is only logged.
+                // A thread that has to wait (InitializeAgentLog holds the same lock) still opens
+                // the history file once it has the lock.
                 if (Monitor.TryEnter(type) == false)
                 {
                     Monitor.Enter(type);
-                    return;
                 }
 
                 string file = string.Format(
