@@ -338,8 +338,7 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
           // namespace and both XPath queries.
           nsMgr.AddNamespace("jalberio", inXmlDoc.FirstChild.NamespaceURI);
 
-          // The property is removed from the first matching object that has it, and the break
-          // stops after that one removal.
+          // The property is removed from every matching object that has it.
           System.Xml.XmlNodeList axisNodes = inXmlDoc.FirstChild.SelectNodes("jalberio:object[@classid='529'] | jalberio:object[@classid='528']", nsMgr);
           foreach (System.Xml.XmlNode axis in axisNodes)
           {
@@ -347,7 +346,6 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
               if (cfmConstNode != null)
               {
                   axis.RemoveChild(cfmConstNode);
-                  break;
               }
           }
 

@@ -486,9 +486,6 @@ namespace SolreTra.Garvevex.DataAccess.LocalRequests
 				if (node != null)
 				{
 					xn.RemoveChild(node);
-					// The loop stops after the first removal, so at most one object loses its 931
-					// property.
-					break;
 				}
 			}
 
