@@ -37,8 +37,13 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests {
                 proptime = PerformanceTimer.CurrentTicks;
             }
             xmlInput = RemoveXmlWhiteSpace(xmlInput);
+            SqlTransaction transaction = null;
             try
             {
+                // Without a caller's transaction, the delete and the insert below share one of
+                // their own, so a failure in between brings the deleted values back.
+                transaction = HasTransaction ? null : FDBBeginTransaction();
+                FDBSetTransaction(transaction);
 
                 XmlNamespaceManager Jns = new XmlNamespaceManager(xmlInput.OwnerDocument.NameTable);
                 Jns.AddNamespace("jalberio", xmlInput.NamespaceURI);
@@ -86,6 +91,10 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests {
                     // nothing is inserted.
                     WriteDataSetParms();
                     DataAdapter.Update(WriteDataSet, "tblValue");
+                    if (transaction != null)
+                    {
+                        FDBCommitTransaction(transaction);
+                    }
 
 
                 }
@@ -114,6 +123,12 @@ namespace SolreTra.Garvevex.DataAccess.Fdb.LocalRequests {
                 //without the close above the next line will throw:
                 //"There is already an open DataReader associated with this Command which must be closed first."
                 ((FdbStoredProcWrapper)procs).M_sqlCommand.CommandType = CommandType.StoredProcedure;
+                // A transaction of this call that is still open (Connection is null once it is
+                // committed or ended) is rolled back after the reader is closed.
+                if (transaction != null && transaction.Connection != null)
+                {
+                    FDBRollbackTransaction(transaction);
+                }
                 // Without verbose tracing both start times are Int64.MaxValue, so the durations
                 // logged here have no meaning.
                 double proptimec = PerformanceTimer.ComputeTickDelta(proptime, PerformanceTimer.CurrentTicks) / 1000.00;
