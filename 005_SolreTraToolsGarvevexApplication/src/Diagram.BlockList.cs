@@ -34,7 +34,7 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers {
 				//Add the "supported signal" to the attribute.
 				controlPoint.Object.Properties[AttributeSet.SupportedSignals].AsArray().Items.Add((ushort)signal.SignalId);
 				controlPoint.AddPort(signal.ControlPointPortClass.Value, AttributeSet.OutputValue, true);
-				controlPoint.AddPort(ClassSet.AnalogHardwarePoint, AttributeSet.OperatingSchedule, true).Object.SetDefaultsForAttributeAssociatedObjects();
+				controlPoint.AddPort(ClassSet.InputFloatBlock, AttributeSet.OperatingSchedule, true).Object.SetDefaultsForAttributeAssociatedObjects();
 				//Clear out the Schedule Labels attribute.
 				controlPoint.Object.Properties[AttributeSet.ScheduleLabels].AsArray().Items.Clear();
 				//Add in a basic schedule label.
