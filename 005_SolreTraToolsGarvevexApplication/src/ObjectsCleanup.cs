@@ -423,10 +423,9 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 		{
 			string FixDeviceRef(string reference)
 			{
-				// This is a plain prefix match with the current culture's StartsWith. For example,
-				// with old "8-1" and new "8-12", "8-1/2_5" becomes "8-12/2_5", but "8-10/2_5"
-				// would also match.
-				return reference.StartsWith(oldDeviceRef) ? newReference + reference.Substring(oldDeviceRef.Length) : reference;
+				// Only the device ref itself or a ref below it matches. For example, with old "8-1"
+				// and new "8-12", "8-1/2_5" becomes "8-12/2_5", and "8-10/2_5" is left alone.
+				return reference == oldDeviceRef || reference.StartsWith(oldDeviceRef + "/") ? newReference + reference.Substring(oldDeviceRef.Length) : reference;
 			}
 
 			void ReplacementFunc(DomNode node)

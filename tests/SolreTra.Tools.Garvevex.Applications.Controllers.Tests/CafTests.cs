@@ -4,6 +4,7 @@ using System.Linq;
 using System.Text;
 using SolreTra.Tools.Garvevex.Applications.Controllers;
 using Xunit;
+using A = SolreTra.Tools.Garvevex.Constants.AttributeSet;
 
 public class CafTests
 {
@@ -124,6 +125,22 @@ public class CafTests
             caf.Locale = SolreTra.Tools.Garvevex.Constants.LocaleSet.de_DE;
             Assert.Equal("Raum", caf.Translations.GetSet(815).Get(1));
             Assert.Equal(new[] { "Englisch", "Deutsch" }, caf.SupportedLocales.Select(l => l.DisplayString).OrderByDescending(n => n));
+        }
+    }
+
+    [Fact]
+    public void OpensACafOfDevice5AndMovesOnlyItsOwnReferencesNotThoseToDevice10()
+    {
+        using (var packages = new Packages())
+        {
+            var xml = Packages.CafXml.Replace("objectid='1'><property id='75'><data><BACoid id='8'>1<", "objectid='5'><property id='75'><data><BACoid id='8'>5<")
+                .Replace("<string>Zone temperature</string></data></property>", "<string>Zone temperature</string></data></property>" +
+                    $"<property id='{(int)A.HardwareReference}'><data><array><attrref id='85'>8-1/972_2.627_4</attrref><attrref id='85'>8-10/628_1</attrref></array></data></property>");
+            var caf = new Caf(Text(xml), packages.Load());
+
+            var references = caf.Device.SensorActuatorBus.Devices.Single().Points.Single().Object.Properties[A.HardwareReference].AsArray().Items
+                .Select(i => i.AsAttributeReference().Value.Reference.AsFullyQualifiedReference().Value);
+            Assert.Equal(new[] { "8-5/972_2.627_4", "8-10/628_1" }, references);
         }
     }
 }

@@ -51,7 +51,7 @@ public sealed class Packages : IDisposable
         "</structProp></uniqueProp></listofProp></uniqueProp><listof/></propertyDefn>" + $"</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
         $"<objectClass id='972' classVersion='1.0'><propertyDefns>{Common}</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
         $"<objectClass id='627' classVersion='1.0'><propertyDefns>{Common}{Prop(A.ModelName, "string", "")}</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
-        $"<objectClass id='628' classVersion='1.0' bacnetClassid='0'><propertyDefns>{Common}{Prop(A.PresentValue, "float", "0")}</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
+        $"<objectClass id='628' classVersion='1.0' bacnetClassid='0'><propertyDefns>{Common}{Prop(A.PresentValue, "float", "0")}{Array(A.HardwareReference, "attrref")}</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
         // Logic block 535, sensor primitive 556 and its output port class 527.
         $"<objectClass id='535' classVersion='1.0'><propertyDefns>{Common}</propertyDefns><viewDefns/><commandDefns/></objectClass>" +
         $"<objectClass id='556' classVersion='1.0' superClassid='535'><propertyDefns>{Common}{Prop(A.ParentAlias, "string", "")}{Array(A.Signals, "unsignedShort")}{Array(A.exposedPorts, "enum")}" +
