@@ -50,9 +50,9 @@ namespace SolreTra.Tools.Garvevex.Applications.Controllers
 
                 // Properties are written only when the object's class defines them; an absent
                 // property reads as null and is skipped.
-                if (Object.Properties[AttributeSet.AimAlarmState] != null)
+                if (Object.Properties[AttributeSet.ModelName] != null)
                 {
-                    Object.Properties[AttributeSet.AimAlarmState].AsString().Value = model.ModelName;
+                    Object.Properties[AttributeSet.ModelName].AsString().Value = model.ModelName;
                 }
 
                 if (Object.Properties[AttributeSet.AimDeviceIdentifier] != null && model.Guid != null)

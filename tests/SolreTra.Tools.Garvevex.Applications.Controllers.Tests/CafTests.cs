@@ -129,6 +129,23 @@ public class CafTests
     }
 
     [Fact]
+    public void AChildDeviceAddedToTheBusIsFoundByItsModelOnceSavedAndOpenedAgain()
+    {
+        using (var packages = new Packages())
+        {
+            var pm = packages.Load();
+            var caf = new Caf(Text(Packages.CafXml), pm);
+
+            var child = caf.Device.SensorActuatorBus.AddChildDevice(caf.DeviceModels.Single(m => m.ModelName == "NS8000"));
+            Assert.Equal("NS8000", child.Object.Properties[A.ModelName].AsString().Value);
+
+            var xml = new MemoryStream();
+            caf.Save(xml, OutputFormat.Xml, false);
+            Assert.All(new Caf(new MemoryStream(xml.ToArray()), pm).Device.SensorActuatorBus.Devices, d => Assert.Equal("NS8000", d.Model?.ModelName));
+        }
+    }
+
+    [Fact]
     public void OpensACafOfDevice5AndMovesOnlyItsOwnReferencesNotThoseToDevice10()
     {
         using (var packages = new Packages())
