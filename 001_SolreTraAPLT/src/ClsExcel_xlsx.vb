@@ -473,6 +473,7 @@ ErrorHandlerExit:
     Friend Function Datatable2ExcelFileWTemplateAndExtra(ByRef sourceTbl As DataTable, templateName As String, fileNamePath As String, view_ID As Integer, Optional sheetName As String = "") As String
         Dim rtn = ""
         Dim cultureBev As System.Globalization.CultureInfo = System.Globalization.CultureInfo.CurrentCulture
+        Dim document As SpreadsheetDocument = Nothing
         Try
             Dim row1 As UInt32
 
@@ -481,7 +482,6 @@ ErrorHandlerExit:
             Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
             '//-----------------------------------
-            Dim document As SpreadsheetDocument = Nothing
 
             '20190313 to have auto-elongation working we have to add an empty row
             'Also starting with 1+2==rowIND starting as well with 3 for the first inserte data.
@@ -649,6 +649,8 @@ ErrorHandlerExit:
         End Try
 
 ErrorHandlerExit:
+        ' An export that stopped early still closes the document, so the file is not left open.
+        If document IsNot Nothing Then document.Dispose()
         Thread.CurrentThread.CurrentCulture = cultureBev
         Return rtn
     End Function
