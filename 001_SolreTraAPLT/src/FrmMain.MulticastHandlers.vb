@@ -362,6 +362,12 @@ Partial Public Class FrmMain
                                 ctrlCaf = New Caf(entryStream, p_PackageManager)
                             Catch ex As Exception
                                 ErrHnd(System.Reflection.MethodBase.GetCurrentMethod().ReflectedType.FullName, System.Reflection.MethodBase.GetCurrentMethod().Name, "Error during the creation of CAF object: " & ex.Message, False)
+                                ' The row is marked failed, as one whose CAF file cannot be updated, so the
+                                ' next row is taken.
+                                Invoke(New MethodInvoker(Sub()
+                                                             p_drDeviceList.ProcessStatus = -99
+                                                             p_drDeviceList.LoadActionDisplay = "NO ACTIONS"
+                                                         End Sub))
                                 Return
                             End Try
                         End Using

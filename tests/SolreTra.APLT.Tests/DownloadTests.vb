@@ -195,6 +195,24 @@ Public Class DownloadTests
         Assert.Null(ModMulticast.p_CommandEngineAdapter)
     End Sub
 
+    ''' <summary>Multicast: a CAF that the program cannot read (VAV-7's, with no control sequence) fails the row, and the plan goes on.</summary>
+    <Fact>
+    Public Sub MulticastPlanFailsTheRowOfACafThatCannotBeRead()
+        InstallPackages()
+        pInitSettings.EnableMulticastDownload = True
+        Try
+            f.Ui(Sub() ConnectionTests.SetStandInRouter(f))
+            Dim rowState = PlanRow(f.Main.rabBACnetRouter, 7)
+            Assert.True(f.WaitFor(Function() ModMain.p_ProcessStep = 6, 120), rowState())
+            Assert.StartsWith("-99|", rowState())
+            Assert.Contains("|NO ACTIONS|", rowState())
+        Finally
+            f.BackToStart()
+            pInitSettings.EnableMulticastDownload = False
+            IO.File.Delete(caf)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Installs, as a release of the tools does, signed packages (signed with the test's own
     ''' certificate) for a CAF of device version 2: the common and release packages (with the class
