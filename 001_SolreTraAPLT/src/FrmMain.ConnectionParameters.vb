@@ -209,8 +209,11 @@ Partial Public Class FrmMain
                     cmbNxEPassthru_SupervDevice.SelectedIndex = 0
                     cmbNxEPassthru_SupervDevice.Enabled = True
                 Else
+                    ' With no supervisory device no trunk list is loaded, so the busy state ends
+                    ' here as it does after the trunk list.
                     EnableNxEPassThruLoginControls(True)
                     Me.Cursor = Cursors.Default
+                    panLeftPanel.Enabled = True
                 End If
             Else
                 If p_GetSupervisoryDeviceListStatus <> EnuJALBERIOReturnCodes.Success Then

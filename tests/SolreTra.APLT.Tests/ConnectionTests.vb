@@ -182,6 +182,17 @@ Public Class ConnectionTests
                        End Sub)
     End Sub
 
+    ''' <summary>A login whose supervisor lists no supervisory device ends the busy state: the login and the connection types take input again.</summary>
+    <Fact>
+    Public Sub LoginWithNoSupervisoryDeviceEndsTheBusyState()
+        WithNxEStandIn(Sub(description)
+                           LogIn(description)
+                           Assert.True(f.WaitFor(Function() Not f.Main.bgwGetSupervisoryList.IsBusy, 60))
+                           Assert.True(f.Ui(Function() f.Main.cmbNxEPassthru_SupervDevice.Items.Count = 0 AndAlso f.Main.btnNxEPassthru_Login.Enabled AndAlso f.Main.panLeftPanel.Enabled AndAlso f.Main.Cursor Is Cursors.Default))
+                       End Sub,
+                       Sub(table) table.Elements("object").Remove())
+    End Sub
+
     ''' <summary>A user name and password with markup characters (an ampersand, an angle bracket) log in as typed.</summary>
     <Fact>
     Public Sub LogsInToNxEWithMarkupCharactersInTheUserNameAndPassword()
