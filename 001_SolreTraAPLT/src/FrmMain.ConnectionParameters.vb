@@ -225,6 +225,7 @@ Partial Public Class FrmMain
 
                     EnableNxEPassThruLoginControls(True)
                     Me.Cursor = Cursors.Default
+                    panLeftPanel.Enabled = True
                 End If
             End If
         Catch ex As Exception

@@ -182,11 +182,13 @@ Public Class ConnectionTests
                        End Sub)
     End Sub
 
-    ''' <summary>A login whose supervisor lists no supervisory device ends the busy state: the login and the connection types take input again.</summary>
-    <Fact>
-    Public Sub LoginWithNoSupervisoryDeviceEndsTheBusyState()
+    ''' <summary>A login whose supervisor lists no supervisory device, or that is refused, ends the busy state: the login and the connection types take input again.</summary>
+    <Theory>
+    <InlineData("Stand-in#1")>
+    <InlineData("wrong")>
+    Public Sub LoginWithNoSupervisoryDeviceEndsTheBusyState(password As String)
         WithNxEStandIn(Sub(description)
-                           LogIn(description)
+                           LogIn(description, password:=password)
                            Assert.True(f.WaitFor(Function() Not f.Main.bgwGetSupervisoryList.IsBusy, 60))
                            Assert.True(f.Ui(Function() f.Main.cmbNxEPassthru_SupervDevice.Items.Count = 0 AndAlso f.Main.btnNxEPassthru_Login.Enabled AndAlso f.Main.panLeftPanel.Enabled AndAlso f.Main.Cursor Is Cursors.Default))
                        End Sub,
