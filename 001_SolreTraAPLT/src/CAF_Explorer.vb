@@ -559,8 +559,8 @@ Public Class CAF_Explorer
     End Function
 
     ''' <summary>
-    ''' Builds property, data and child elements, with the property and data elements created
-    ''' without a namespace. When the child cannot be built, the data element is still added, empty.
+    ''' Builds property, data and child elements in the namespace of the document's root, which the
+    ''' caf prefix is bound to. When the child cannot be built, the data element is still added, empty.
     ''' </summary>
     Private Function CreatePropertyXmlElem(ByRef xmlDoc As XmlDocument, ByVal id As String, ByVal dataType As String, ByVal innerText As String, Optional idOrSet As String = "", Optional SubItemElem As XmlElement = Nothing) As XmlElement
 
@@ -569,11 +569,11 @@ Public Class CAF_Explorer
 
             Dim ExistsAlready As Boolean = False
             If xmlDoc IsNot Nothing Then
-                propertyElem = xmlDoc.CreateElement("property", "")
+                propertyElem = xmlDoc.CreateElement("property", xmlDoc.DocumentElement.NamespaceURI)
                 If propertyElem IsNot Nothing Then
                     propertyElem.SetAttribute("id", id)
 
-                    Dim dataElem As System.Xml.XmlElement = xmlDoc.CreateElement("data")
+                    Dim dataElem As System.Xml.XmlElement = xmlDoc.CreateElement("data", xmlDoc.DocumentElement.NamespaceURI)
                     If dataElem IsNot Nothing Then
                         Dim simpleDataChildElem As XmlElement = Me.CreateSimpleDataChildElem(xmlDoc, dataType, innerText, idOrSet, SubItemElem)
                         If simpleDataChildElem IsNot Nothing Then
@@ -596,8 +596,8 @@ Public Class CAF_Explorer
 
     ''' <summary>
     ''' Builds the value child of a data element. dataType is either "name" or "name attribute":
-    ''' "enum set" with idOrSet "3" gives an enum element with set="3". Elements are created without
-    ''' a namespace. With no attribute part and a SubItemElem, SubItemElem itself is returned,
+    ''' "enum set" with idOrSet "3" gives an enum element with set="3". Elements are created in the
+    ''' root's namespace. With no attribute part and a SubItemElem, SubItemElem itself is returned,
     ''' unless AppendAsChild is True, in which case it is nested under a new element.
     ''' </summary>
     Private Function CreateSimpleDataChildElem(ByRef xmlDoc As XmlDocument, ByVal dataType As String, ByVal innerText As String, Optional ByVal idOrSet As String = "", Optional ByVal SubItemElem As XmlElement = Nothing, Optional ByVal AppendAsChild As Boolean = False) As XmlElement
@@ -625,7 +625,7 @@ Public Class CAF_Explorer
 
                 If Len(dataChildName) > 0 Then
                     If Len(dataChildType) > 0 Then
-                        dataChildElem = xmlDoc.CreateElement(dataChildName)
+                        dataChildElem = xmlDoc.CreateElement(dataChildName, xmlDoc.DocumentElement.NamespaceURI)
                         If dataChildElem IsNot Nothing Then
                             dataChildElem.SetAttribute(dataChildType, idOrSet)
                             dataChildElem.InnerText = innerText
@@ -633,7 +633,7 @@ Public Class CAF_Explorer
                     Else
                         If SubItemElem IsNot Nothing Then
                             If AppendAsChild Then
-                                dataChildElem = xmlDoc.CreateElement(dataChildName)
+                                dataChildElem = xmlDoc.CreateElement(dataChildName, xmlDoc.DocumentElement.NamespaceURI)
                                 If dataChildElem IsNot Nothing Then
                                     dataChildElem.InnerText = innerText
                                     dataChildElem.AppendChild(SubItemElem)
@@ -642,7 +642,7 @@ Public Class CAF_Explorer
                                 dataChildElem = SubItemElem
                             End If
                         Else
-                            dataChildElem = xmlDoc.CreateElement(dataChildName)
+                            dataChildElem = xmlDoc.CreateElement(dataChildName, xmlDoc.DocumentElement.NamespaceURI)
                             If dataChildElem IsNot Nothing Then
                                 dataChildElem.InnerText = innerText
                             End If
