@@ -93,9 +93,10 @@ Public Class ClsExcel_xlsx
 
             ' The first sheet row becomes the column names so the source can be matched to
             ' TargetTable by name. A repeated heading text throws DuplicateNameException, which
-            ' ends the import in the outer Catch with Success False.
+            ' ends the import in the outer Catch with Success False. A blank heading keeps the
+            ' column's own name, as a column name may not be empty.
             For i = 0 To Sourcetbl.Columns.Count - 1
-                Sourcetbl.Columns(i).ColumnName = SourceRow.Item(i).ToString
+                If SourceRow.Item(i).ToString <> "" Then Sourcetbl.Columns(i).ColumnName = SourceRow.Item(i).ToString
             Next
 
             IDX_username = -1

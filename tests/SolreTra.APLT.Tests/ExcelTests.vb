@@ -137,4 +137,15 @@ Public Class ExcelTests
         Assert.Contains("AHU-77", f.Ui(Function() CType(picker.TabControl_WorkSheets.TabPages(1).Controls.OfType(Of DataGridView)().Single().DataSource, DataTable).Rows(2).ItemArray.Select(Function(v) v.ToString).ToArray()))
         ImportTheSecondSheetAndStepBack(import, picker)
     End Sub
+
+    <Fact>
+    Public Sub ImportsASheetWithANoteInAColumnWithoutHeading()
+        Dim file As String = TempFile(".xlsx")
+        ExportAHU77(file)
+        ' The user writes a note beside the data row, in a column whose heading cells are blank.
+        EditWorkbook(file, ("xl/worksheets/sheet1.xml", Function(sheet) Text.RegularExpressions.Regex.Replace(sheet, "(<(\w+:)?row\b[^>]*?\br=""3"".*?)(</(\w+:)?row>)",
+            "$1<$4c r=""Z3"" t=""str""><$4v>note</$4v></$4c>$3", Text.RegularExpressions.RegexOptions.Singleline)))
+        AddNotesSheet(file)
+        ImportTheSecondSheetAndStepBack(StartImport(file), WaitForm(Of frm_ExcelWksSelect)(f))
+    End Sub
 End Class
