@@ -914,8 +914,14 @@ ErrorHandlerExit:
 
             Dim hiddenColumns As Columns = GenerateColumns(columnNumber)
             ' The schema requires cols to follow sheetFormatPr, which is why the element is
-            ' inserted right after SheetFormatProperties.
-            ws.InsertAfter(Of Columns)(hiddenColumns, ws.SheetFormatProperties)
+            ' inserted right after SheetFormatProperties. A sheet holds one cols element, so where
+            ' it has one already the hidden column joins it, ahead of the columns after it.
+            Dim sheetColumns As Columns = ws.GetFirstChild(Of Columns)()
+            If sheetColumns Is Nothing Then
+                ws.InsertAfter(Of Columns)(hiddenColumns, ws.SheetFormatProperties)
+            Else
+                sheetColumns.InsertBefore(hiddenColumns.GetFirstChild(Of Column)().CloneNode(True), sheetColumns.Elements(Of Column)().FirstOrDefault(Function(c) c.Min.Value > columnNumber))
+            End If
 
             ws.Save()
 
