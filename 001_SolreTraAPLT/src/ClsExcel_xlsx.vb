@@ -399,6 +399,9 @@ Public Class ClsExcel_xlsx
 
 
 ErrorHandlerExit:
+        ' A cancelled sheet choice or a failed read still closes the workbook, so the file is not
+        ' left open.
+        If spreadSheet IsNot Nothing Then spreadSheet.Dispose()
 
         Return rtn
 
