@@ -198,14 +198,21 @@ Public Class DownloadTests
     ''' <summary>Multicast: a CAF that the program cannot read (VAV-7's, with no control sequence) fails the row, and the plan goes on.</summary>
     <Fact>
     Public Sub MulticastPlanFailsTheRowOfACafThatCannotBeRead()
+        WithMulticastPlan(Nothing, Sub(rowState)
+                                       Assert.StartsWith("-99|", rowState())
+                                       Assert.Contains("|NO ACTIONS|", rowState())
+                                   End Sub)
+    End Sub
+
+    ''' <summary>Multicast through the BACnet router stand-in, with the packages installed: plans VAV-7 with the CAF until the plan step ends, then the steps get the row's state.</summary>
+    Private Sub WithMulticastPlan(cafXml As String, steps As Action(Of Func(Of String)))
         InstallPackages()
         pInitSettings.EnableMulticastDownload = True
         Try
             f.Ui(Sub() ConnectionTests.SetStandInRouter(f))
-            Dim rowState = PlanRow(f.Main.rabBACnetRouter, 7)
+            Dim rowState = PlanRow(f.Main.rabBACnetRouter, 7, cafXml)
             Assert.True(f.WaitFor(Function() ModMain.p_ProcessStep = 6, 120), rowState())
-            Assert.StartsWith("-99|", rowState())
-            Assert.Contains("|NO ACTIONS|", rowState())
+            steps(rowState)
         Finally
             f.BackToStart()
             pInitSettings.EnableMulticastDownload = False
@@ -255,28 +262,19 @@ Public Class DownloadTests
     ''' </summary>
     <Fact>
     Public Sub MulticastPlanStopsAtTheLicenceCheckAndTheLicensedPlanEndsDone()
-        InstallPackages()
-        pInitSettings.EnableMulticastDownload = True
-        Try
-            f.Ui(Sub() ConnectionTests.SetStandInRouter(f))
-            Dim rowState = PlanRow(f.Main.rabBACnetRouter, 7, MulticastCaf)
-            Assert.True(f.WaitFor(Function() ModMain.p_ProcessStep = 6, 120), rowState())
-            Assert.StartsWith("-1|", rowState())
-            Assert.Contains("|LICENSE REQUIREMENT MISS", rowState())
-            Dim planner As New SolreTra.Tools.Garvevex.DeviceLoading.LoadPlanner(New SolreTra.Tools.Garvevex.DeviceLoading.LoadPlannerOptions(), ModMulticast.p_Bus, ModMulticast.p_ControlDataCache,
-                                                                                   New TrivialLicenseSource(SolreTra.Tools.Packaging.Licensing.LicenseQueryStatus.Licensed), ModMulticast.logFactory)
-            Using zip As New IO.Compression.ZipArchive(IO.File.OpenRead(caf))
-                planner.AddDevice(f.Ui(Function() CType(f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 7")(0)("DeviceObject"), SolreTra.Tools.Garvevex.DeviceMessaging.RemoteFieldDevice))).AddCaf(
-                    New SolreTra.Tools.Garvevex.Applications.Controllers.Caf(zip.Entries.Single().Open(), ModMulticast.p_PackageManager))
-            End Using
-            planner.CalculatePlan(Threading.CancellationToken.None).Wait()
-            ModMulticast.p_PlannerList(0) = planner
-            StartLicensed(f, 7, ModMain.EnuOperationType.DownloadApplication, f.Main.BtnDownload)
-            Assert.True(f.WaitFor(Function() rowState().StartsWith("5|") AndAlso f.Main.picResult.Visible, 120), rowState())
-        Finally
-            f.BackToStart()
-            pInitSettings.EnableMulticastDownload = False
-            IO.File.Delete(caf)
-        End Try
+        WithMulticastPlan(MulticastCaf, Sub(rowState)
+                                            Assert.StartsWith("-1|", rowState())
+                                            Assert.Contains("|LICENSE REQUIREMENT MISS", rowState())
+                                            Dim planner As New SolreTra.Tools.Garvevex.DeviceLoading.LoadPlanner(New SolreTra.Tools.Garvevex.DeviceLoading.LoadPlannerOptions(), ModMulticast.p_Bus, ModMulticast.p_ControlDataCache,
+                                                                                                                   New TrivialLicenseSource(SolreTra.Tools.Packaging.Licensing.LicenseQueryStatus.Licensed), ModMulticast.logFactory)
+                                            Using zip As New IO.Compression.ZipArchive(IO.File.OpenRead(caf))
+                                                planner.AddDevice(f.Ui(Function() CType(f.DeviceList.Utils_DS.DeviceList.Select("MACAddress = 7")(0)("DeviceObject"), SolreTra.Tools.Garvevex.DeviceMessaging.RemoteFieldDevice))).AddCaf(
+                                                    New SolreTra.Tools.Garvevex.Applications.Controllers.Caf(zip.Entries.Single().Open(), ModMulticast.p_PackageManager))
+                                            End Using
+                                            planner.CalculatePlan(Threading.CancellationToken.None).Wait()
+                                            ModMulticast.p_PlannerList(0) = planner
+                                            StartLicensed(f, 7, ModMain.EnuOperationType.DownloadApplication, f.Main.BtnDownload)
+                                            Assert.True(f.WaitFor(Function() rowState().StartsWith("5|") AndAlso f.Main.picResult.Visible, 120), rowState())
+                                        End Sub)
     End Sub
 End Class
